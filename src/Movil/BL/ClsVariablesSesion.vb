@@ -1,9 +1,7 @@
 Imports MySql.Data.MySqlClient
-Imports modEntities.Movil.BL
 Imports System.Runtime.InteropServices
 
-Namespace Movil.BL
-Public Class ClsVariablesSesion
+Partial Public Class ClsVariablesSesion
     Private Shared _Instancia As ClsVariablesSesion
 
     Private _conn As MySqlConnection
@@ -11,10 +9,10 @@ Public Class ClsVariablesSesion
 
     Private _ttl As Date
 
-    Private Shared _DbDomain As String
+    Private Shared _DbDomain As String = My.Settings.DbDomain
     Private Shared _DbUser As String
     Private Shared _DbPass As String
-    Private Shared _DbName As String
+    Private Shared _DbName As String = My.Settings.Db
 
     Private Declare Function GetLastInputInfo Lib "User32.dll" (ByRef lastInput As LASTINPUTINFO) As Boolean
 
@@ -84,6 +82,7 @@ Public Class ClsVariablesSesion
         End Get
         Set(ByVal Value As String)
             _DbDomain = Value
+            My.Settings.DbDomain = Value
         End Set
     End Property
 
@@ -105,14 +104,44 @@ Public Class ClsVariablesSesion
         End Set
     End Property
 
-    Public Shared Property DbName() As String
+    Public Shared Property Db() As String
         Get
             Return _DbName
         End Get
         Set(ByVal Value As String)
             _DbName = Value
+            My.Settings.Db = Value
         End Set
     End Property
+
+    Public Shared Property SSlMode() As String
+        Get
+            Return My.Settings.SSlMode
+        End Get
+        Set(ByVal Value As String)
+            My.Settings.SSlMode = Value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' Opens and closes a connection to ip with the session's database and credential; err holds
+    ''' the server's message when it fails.
+    ''' </summary>
+    Public Shared Function ProbarConexion(ByVal ip As String, ByRef err As String) As Boolean
+        Dim dominio As String = _DbDomain
+        Try
+            _DbDomain = ip
+            Using cnx As MySqlConnection = New ClsVariablesSesion()._conn
+                cnx.Open()
+            End Using
+            Return True
+        Catch ex As Exception
+            err = ex.Message
+            Return False
+        Finally
+            _DbDomain = dominio
+        End Try
+    End Function
 
     Public Shared Property Instancia() As ClsVariablesSesion
         Get
@@ -189,6 +218,19 @@ Public Class ClsVariablesSesion
         End Get
     End Property
 
+    Private _cajaOperacion As caja_operacion
+    Public Property CajaOperacion As caja_operacion
+        Set(value As caja_operacion)
+            _cajaOperacion = value
+        End Set
+        Get
+            If _cajaOperacion Is Nothing Then
+                _cajaOperacion = New caja_operacion
+            End If
+            Return _cajaOperacion
+        End Get
+    End Property
+
     Private _empresa As empresa
     Public Property Empresa As empresa
         Set(value As empresa)
@@ -243,4 +285,3 @@ Public Class ClsVariablesSesion
         End Get
     End Property
 End Class
-End Namespace

@@ -1,4 +1,3 @@
-Namespace Movil.BL
 ''' <summary>
 ''' Can be placed more than once on a property. isRefresh returns the constructor flag.
 ''' </summary>
@@ -14,4 +13,3 @@ Public Class EnumRefresh
         Return _refresh
     End Function
 End Class
-End Namespace

@@ -509,9 +509,9 @@ Partial Public Class ClsEnumerados
         Get
             If _lst_Estado_Tarea Is Nothing Then
                 _lst_Estado_Tarea = New List(Of String)
-                ' The lookup goes through modEntities.Instancia rather than this object's own
+                ' The lookup goes through the shared Instancia rather than this object's own
                 ' BuscarEnumeradoEnBD. The result is still cached in this object's field.
-                _lst_Estado_Tarea = modEntities.Instancia.BuscarEnumeradoEnBD("tarea", "estado")
+                _lst_Estado_Tarea = Instancia.BuscarEnumeradoEnBD("tarea", "estado")
             End If
             Return _lst_Estado_Tarea
         End Get
@@ -860,7 +860,7 @@ Partial Public Class ClsEnumerados
                 ' order lstCaracteristica gives them. If none match, the list holds only "TODAS"
                 ' or nothing at all. It is not Nothing, so it stays cached and is never looked up
                 ' again.
-                _lst_CaracteristicaPresupuestoSituacion.AddRange(modEntities.Instancia.lstCaracteristica.FindAll(Function(x) x.tipo = "PRESUPUESTO.SITUACION"))
+                _lst_CaracteristicaPresupuestoSituacion.AddRange(Instancia.lstCaracteristica.FindAll(Function(x) x.tipo = "PRESUPUESTO.SITUACION"))
 
             End If
 
@@ -1045,6 +1045,79 @@ Partial Public Class ClsEnumerados
                 End With
             End If
             Return _lstIvaCliente
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Every list property here builds its list on the first read and keeps it in its backing
+    ''' field. Later reads return that same List instance, so a caller that adds, removes or sorts
+    ''' items changes the list for every other caller.
+    ''' </summary>
+    Dim _lst_ComisionTipo As List(Of String)
+    Public ReadOnly Property lst_ComisionTipo As List(Of String)
+        Get
+            If _lst_ComisionTipo Is Nothing Then
+                ' Database-backed lists are queried once with the pair of names shown, and the
+                ' result is kept. Changes made in the database afterwards are not seen through
+                ' this instance. If the lookup returns Nothing, the check above stays true and the
+                ' next read queries again.
+                _lst_ComisionTipo = BuscarEnumeradoEnBD("comision", "tipo")
+            End If
+            Return _lst_ComisionTipo
+        End Get
+    End Property
+    Dim _lstClienteIIBB As List(Of String)
+    Public ReadOnly Property lstClienteIIBB As List(Of String)
+        Get
+            If _lstClienteIIBB Is Nothing Then
+                _lstClienteIIBB = BuscarEnumeradoEnBD("cliente", "iibb")
+            End If
+            Return _lstClienteIIBB
+        End Get
+    End Property
+    Dim _lst_TipoTramite As List(Of String)
+    Public ReadOnly Property lst_TipoTramite As List(Of String)
+        Get
+            If _lst_TipoTramite Is Nothing Then
+                _lst_TipoTramite = BuscarEnumeradoEnBD("tramite", "tipo_tramite")
+            End If
+            Return _lst_TipoTramite
+        End Get
+    End Property
+
+    Dim _lstNeumaticosCaracteristicaTecnologia As List(Of String)
+    Public ReadOnly Property lstNeumaticosCaracteristicaTecnologia As List(Of String)
+        Get
+            If _lstNeumaticosCaracteristicaTecnologia Is Nothing Then
+                _lstNeumaticosCaracteristicaTecnologia = BuscarEnumeradoEnBD("neumaticos_caracteristica_sucursal", "tecnologia")
+            End If
+            Return _lstNeumaticosCaracteristicaTecnologia
+        End Get
+    End Property
+
+    Dim _lstNeumaticosCaracteristicaTyre As List(Of String)
+    Public ReadOnly Property lstNeumaticosCaracteristicaTyre As List(Of String)
+        Get
+            If _lstNeumaticosCaracteristicaTyre Is Nothing Then
+                _lstNeumaticosCaracteristicaTyre = BuscarEnumeradoEnBD("neumaticos_caracteristica_sucursal", "tyre")
+            End If
+            Return _lstNeumaticosCaracteristicaTyre
+        End Get
+    End Property
+
+    Dim _lstTipoPregunta As List(Of String)
+    Public ReadOnly Property lstTipoPregunta As List(Of String)
+        Get
+            If _lstTipoPregunta Is Nothing Then
+                _lstTipoPregunta = New List(Of String)
+
+                With _lstTipoPregunta
+                    .Add("VALORACION")
+                    .Add("COMENTARIO")
+                    .Add("SINO")
+                End With
+            End If
+            Return _lstTipoPregunta
         End Get
     End Property
 

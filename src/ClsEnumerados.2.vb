@@ -19,6 +19,81 @@ Partial Public Class ClsEnumerados
     Private _lst_usuarioAutorizado As List(Of usuario_autorizado)
     Private _lst_GrupoDepDeposito As List(Of grupo_dep_deposito)
 
+    Private Shared _Instancia As ClsEnumerados
+    Private _lstTables As List(Of dbTABLAS)
+    Private _lstCaracteristica As List(Of caracteristica)
+
+    ''' <summary>
+    ''' The one set of lists of the program, made on the first read.
+    ''' </summary>
+    Public Shared ReadOnly Property Instancia As ClsEnumerados
+        Get
+            If _Instancia Is Nothing Then _Instancia = New ClsEnumerados
+            Return _Instancia
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Access level that a parameter asks of the user who may change it.
+    ''' </summary>
+    Public Enum Acceso
+        MEDIO
+        ALTO
+        TOTAL
+    End Enum
+
+    ''' <summary>
+    ''' The values that an ENUM (or SET) column of the session's database allows, in their order;
+    ''' empty when the column is not there.
+    ''' </summary>
+    Public Function BuscarEnumeradoEnBD(tabla As String, campo As String) As List(Of String)
+        Dim lst As New List(Of String)
+        Using cmd As New MySqlCommand
+            cmd.Connection = ClsVariablesSesion.Instancia.getConn
+            cmd.CommandText = "SELECT COLUMN_TYPE FROM information_schema.COLUMNS WHERE TABLE_SCHEMA = DATABASE() AND TABLE_NAME = ?tabla AND COLUMN_NAME = ?campo"
+            cmd.Parameters.AddWithValue("?tabla", tabla)
+            cmd.Parameters.AddWithValue("?campo", campo)
+            Dim tipo = cmd.ExecuteScalar()
+            If tipo IsNot Nothing AndAlso tipo IsNot DBNull.Value Then
+                For Each m As System.Text.RegularExpressions.Match In System.Text.RegularExpressions.Regex.Matches(tipo.ToString, "'((?:[^']|'')*)'")
+                    lst.Add(m.Groups(1).Value.Replace("''", "'"))
+                Next
+            End If
+        End Using
+        Return lst
+    End Function
+
+    ''' <summary>
+    ''' The tables of the session's database, read once: lists of tables that not every database
+    ''' has look here first.
+    ''' </summary>
+    Public ReadOnly Property lstTables As List(Of dbTABLAS)
+        Get
+            If _lstTables Is Nothing Then
+                Dim lst As New List(Of dbTABLAS)
+                Using cmd As New MySqlCommand("SELECT TABLE_NAME FROM information_schema.TABLES WHERE TABLE_SCHEMA = DATABASE()", ClsVariablesSesion.Instancia.getConn)
+                    Using dr = cmd.ExecuteReader()
+                        While dr.Read()
+                            lst.Add(New dbTABLAS With {.name = dr.GetString(0)})
+                        End While
+                    End Using
+                End Using
+                _lstTables = lst
+            End If
+            Return _lstTables
+        End Get
+    End Property
+
+    Public Property lstCaracteristica As List(Of caracteristica)
+        Get
+            If _lstCaracteristica Is Nothing Then _lstCaracteristica = caracteristica.FillList(ClsVariablesSesion.Instancia.getConn)
+            Return _lstCaracteristica
+        End Get
+        Set(value As List(Of caracteristica))
+            _lstCaracteristica = value
+        End Set
+    End Property
+
 #Region "Listas"
 
     ''' <summary>

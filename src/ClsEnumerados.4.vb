@@ -623,4 +623,270 @@ Partial Public Class ClsEnumerados
         End Set
     End Property
 
+    Private _lstCondicionIva As List(Of condicion_iva)
+    Public Property lstCondicionIva() As List(Of condicion_iva)
+        Get
+            If _lstCondicionIva Is Nothing Then _lstCondicionIva = condicion_iva.FillList(ClsVariablesSesion.Instancia.getConn)
+            Return _lstCondicionIva
+        End Get
+        Set(value As List(Of condicion_iva))
+            _lstCondicionIva = value
+        End Set
+    End Property
+
+    Private _lstCentroCostos As List(Of centro_costo)
+    Public Property lstCentroCostos() As List(Of centro_costo)
+        Get
+            If _lstCentroCostos Is Nothing Then _lstCentroCostos = centro_costo.FillList(ClsVariablesSesion.Instancia.getConn)
+            Return _lstCentroCostos
+        End Get
+        Set(value As List(Of centro_costo))
+            _lstCentroCostos = value
+        End Set
+    End Property
+
+    Private _lstConvenios As List(Of convenio)
+    Public Property lstConvenios() As List(Of convenio)
+        Get
+            If _lstConvenios Is Nothing Then _lstConvenios = convenio.FillList(ClsVariablesSesion.Instancia.getConn)
+            Return _lstConvenios
+        End Get
+        Set(value As List(Of convenio))
+            _lstConvenios = value
+        End Set
+    End Property
+
+    Private _lstComision As List(Of comision)
+    Public Property lstComision() As List(Of comision)
+        Get
+            If _lstComision Is Nothing Then _lstComision = comision.FillList(ClsVariablesSesion.Instancia.getConn)
+            Return _lstComision
+        End Get
+        Set(value As List(Of comision))
+            _lstComision = value
+        End Set
+    End Property
+
+    Private _lstCondicion As List(Of comision_condicion)
+    Public Property lstCondicion() As List(Of comision_condicion)
+        Get
+            If _lstCondicion Is Nothing Then _lstCondicion = comision_condicion.FillList(ClsVariablesSesion.Instancia.getConn)
+            Return _lstCondicion
+        End Get
+        Set(value As List(Of comision_condicion))
+            _lstCondicion = value
+        End Set
+    End Property
+
+    Private _lstComisionComisionCondicion As List(Of comision_comision_condicion)
+    Public Property lstComisionComisionCondicion() As List(Of comision_comision_condicion)
+        Get
+            If _lstComisionComisionCondicion Is Nothing Then _lstComisionComisionCondicion = comision_comision_condicion.FillList(ClsVariablesSesion.Instancia.getConn)
+            Return _lstComisionComisionCondicion
+        End Get
+        Set(value As List(Of comision_comision_condicion))
+            _lstComisionComisionCondicion = value
+        End Set
+    End Property
+
+    Private _lstComisionFormaPago As List(Of comision_forma_pago)
+    Public Property lstComisionFormaPago() As List(Of comision_forma_pago)
+        Get
+            If _lstComisionFormaPago Is Nothing Then _lstComisionFormaPago = comision_forma_pago.FillList(ClsVariablesSesion.Instancia.getConn)
+            Return _lstComisionFormaPago
+        End Get
+        Set(value As List(Of comision_forma_pago))
+            _lstComisionFormaPago = value
+        End Set
+    End Property
+
+    Private _lstComisionListaPrecio As List(Of comision_lista_precio)
+    Public Property lstComisionListaPrecio() As List(Of comision_lista_precio)
+        Get
+            If _lstComisionListaPrecio Is Nothing Then _lstComisionListaPrecio = comision_lista_precio.FillList(ClsVariablesSesion.Instancia.getConn)
+            Return _lstComisionListaPrecio
+        End Get
+        Set(value As List(Of comision_lista_precio))
+            _lstComisionListaPrecio = value
+        End Set
+    End Property
+
+    Private _lstComisionMarca As List(Of comision_marca)
+    Public Property lstComisionMarca() As List(Of comision_marca)
+        Get
+            If _lstComisionMarca Is Nothing Then _lstComisionMarca = comision_marca.FillList(ClsVariablesSesion.Instancia.getConn)
+            Return _lstComisionMarca
+        End Get
+        Set(value As List(Of comision_marca))
+            _lstComisionMarca = value
+        End Set
+    End Property
+
+    Private _lstComisionRubro As List(Of comision_rubro)
+    Public Property lstComisionRubro() As List(Of comision_rubro)
+        Get
+            If _lstComisionRubro Is Nothing Then _lstComisionRubro = comision_rubro.FillList(ClsVariablesSesion.Instancia.getConn)
+            Return _lstComisionRubro
+        End Get
+        Set(value As List(Of comision_rubro))
+            _lstComisionRubro = value
+        End Set
+    End Property
+
+    Private _lstComisionServicio As List(Of comision_servicio)
+    Public Property lstComisionServicio() As List(Of comision_servicio)
+        Get
+            If _lstComisionServicio Is Nothing Then _lstComisionServicio = comision_servicio.FillList(ClsVariablesSesion.Instancia.getConn)
+            Return _lstComisionServicio
+        End Get
+        Set(value As List(Of comision_servicio))
+            _lstComisionServicio = value
+        End Set
+    End Property
+
+    Private _lstComisionSucursal As List(Of comision_sucursal)
+    Public Property lstComisionSucursal() As List(Of comision_sucursal)
+        Get
+            If _lstComisionSucursal Is Nothing Then _lstComisionSucursal = comision_sucursal.FillList(ClsVariablesSesion.Instancia.getConn)
+            Return _lstComisionSucursal
+        End Get
+        Set(value As List(Of comision_sucursal))
+            _lstComisionSucursal = value
+        End Set
+    End Property
+
+    Private _lstUsuarioComision As List(Of usuario_comision)
+    Public Property lstUsuarioComision() As List(Of usuario_comision)
+        Get
+            If _lstUsuarioComision Is Nothing Then _lstUsuarioComision = usuario_comision.FillList(ClsVariablesSesion.Instancia.getConn)
+            Return _lstUsuarioComision
+        End Get
+        Set(value As List(Of usuario_comision))
+            _lstUsuarioComision = value
+        End Set
+    End Property
+
+    Private _lstListaPrecio As List(Of lista_precio)
+    Public Property lstListaPrecio() As List(Of lista_precio)
+        Get
+            If _lstListaPrecio Is Nothing Then _lstListaPrecio = lista_precio.FillList(ClsVariablesSesion.Instancia.getConn)
+            Return _lstListaPrecio
+        End Get
+        Set(value As List(Of lista_precio))
+            _lstListaPrecio = value
+        End Set
+    End Property
+
+    Public ReadOnly Property lstListaPrecioActivas As List(Of lista_precio)
+        Get
+            Return lstListaPrecio.FindAll(Function(x) Not x.baja)
+        End Get
+    End Property
+
+    Private _lstMarca As List(Of marca)
+    Public Property lstMarca() As List(Of marca)
+        Get
+            If _lstMarca Is Nothing Then _lstMarca = marca.FillList(ClsVariablesSesion.Instancia.getConn)
+            Return _lstMarca
+        End Get
+        Set(value As List(Of marca))
+            _lstMarca = value
+        End Set
+    End Property
+
+    Private _lstModelo As List(Of modelo)
+    Public Property lstModelo() As List(Of modelo)
+        Get
+            If _lstModelo Is Nothing Then _lstModelo = modelo.FillList(ClsVariablesSesion.Instancia.getConn)
+            Return _lstModelo
+        End Get
+        Set(value As List(Of modelo))
+            _lstModelo = value
+        End Set
+    End Property
+
+    Private _lstPlato As List(Of plato)
+    Public Property lstPlato() As List(Of plato)
+        Get
+            If _lstPlato Is Nothing Then _lstPlato = plato.FillList(ClsVariablesSesion.Instancia.getConn)
+            Return _lstPlato
+        End Get
+        Set(value As List(Of plato))
+            _lstPlato = value
+        End Set
+    End Property
+
+    Private _lstPromocionLinea As List(Of promocion_linea)
+    Public Property lstPromocionLinea() As List(Of promocion_linea)
+        Get
+            If _lstPromocionLinea Is Nothing Then _lstPromocionLinea = promocion_linea.FillList(ClsVariablesSesion.Instancia.getConn)
+            Return _lstPromocionLinea
+        End Get
+        Set(value As List(Of promocion_linea))
+            _lstPromocionLinea = value
+        End Set
+    End Property
+
+    Private _lstTipoProductoCalculo As List(Of tipo_producto_calculo)
+    Public Property lstTipoProductoCalculo() As List(Of tipo_producto_calculo)
+        Get
+            If _lstTipoProductoCalculo Is Nothing Then _lstTipoProductoCalculo = tipo_producto_calculo.FillList(ClsVariablesSesion.Instancia.getConn)
+            Return _lstTipoProductoCalculo
+        End Get
+        Set(value As List(Of tipo_producto_calculo))
+            _lstTipoProductoCalculo = value
+        End Set
+    End Property
+
+    Private _lstListado As List(Of listado)
+    Public Property lstListado() As List(Of listado)
+        Get
+            If _lstListado Is Nothing Then _lstListado = listado.FillList(ClsVariablesSesion.Instancia.getConn)
+            Return _lstListado
+        End Get
+        Set(value As List(Of listado))
+            _lstListado = value
+        End Set
+    End Property
+
+    Private _lstListadoParametro As List(Of listado_parametro)
+    Public Property lstListadoParametro() As List(Of listado_parametro)
+        Get
+            If _lstListadoParametro Is Nothing Then _lstListadoParametro = listado_parametro.FillList(ClsVariablesSesion.Instancia.getConn)
+            Return _lstListadoParametro
+        End Get
+        Set(value As List(Of listado_parametro))
+            _lstListadoParametro = value
+        End Set
+    End Property
+
+    Private _lstListadoColumna As List(Of listado_columna)
+    Public Property lstListadoColumna() As List(Of listado_columna)
+        Get
+            If _lstListadoColumna Is Nothing Then _lstListadoColumna = listado_columna.FillList(ClsVariablesSesion.Instancia.getConn)
+            Return _lstListadoColumna
+        End Get
+        Set(value As List(Of listado_columna))
+            _lstListadoColumna = value
+        End Set
+    End Property
+
+    Private _lstListadoCondicion As List(Of listado_condicion)
+    Public Property lstListadoCondicion() As List(Of listado_condicion)
+        Get
+            If _lstListadoCondicion Is Nothing Then _lstListadoCondicion = listado_condicion.FillList(ClsVariablesSesion.Instancia.getConn)
+            Return _lstListadoCondicion
+        End Get
+        Set(value As List(Of listado_condicion))
+            _lstListadoCondicion = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' Finds, as a predicate of lstServicio.Find, the service that parameter SERVICIO SENA names.
+    ''' </summary>
+    Public Function FindServicioId(s As servicio) As Boolean
+        Return s.id = CInt(parametro.GetValor("SERVICIO SENA", 1, "Servicio para tomar Señas"))
+    End Function
+
 End Class

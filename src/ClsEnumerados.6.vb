@@ -2,6 +2,22 @@ Imports modEntities.ModEnumerados
 Imports modEntities.ClsSistemaGestion
 Imports MySql.Data.MySqlClient
 Partial Public Class ClsEnumerados
+    Private _lst_impuesto As List(Of impuesto)
+    Public Property lst_impuesto As List(Of impuesto)
+        Get
+            ' Lazy load: the query runs on the first read only. Setting the property to Nothing
+            ' makes the next read query again. The same pattern is used by the list properties
+            ' below.
+            If _lst_impuesto Is Nothing Then
+                _lst_impuesto = New List(Of impuesto)
+                _lst_impuesto = impuesto.FillList(ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _lst_impuesto
+        End Get
+        Set(value As List(Of impuesto))
+            _lst_impuesto = value
+        End Set
+    End Property
     ''' <summary>
     ''' Each list is queried through the session connection on the first read and then reused.
     ''' Setting a property to Nothing makes the next read query again.

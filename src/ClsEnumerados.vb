@@ -2,22 +2,6 @@ Imports modFunciones
 Imports MySql.Data.MySqlClient
 Partial Public Class ClsEnumerados
 
-    Public Property lst_impuesto As List(Of impuesto)
-        Get
-            ' Lazy load: the query runs on the first read only. Setting the property to Nothing
-            ' makes the next read query again. The same pattern is used by the list properties
-            ' below.
-            If _lst_impuesto Is Nothing Then
-                _lst_impuesto = New List(Of impuesto)
-                _lst_impuesto = impuesto.FillList(ClsVariablesSesion.Instancia.getConn)
-            End If
-            Return _lst_impuesto
-        End Get
-        Set(value As List(Of impuesto))
-            _lst_impuesto = value
-        End Set
-    End Property
-
     Public ReadOnly Property lstTipoMaterial As List(Of String)
         Get
             ' Fixed values in a fixed order, with MONEDA first. They do not come from the

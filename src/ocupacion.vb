@@ -13,7 +13,7 @@ Public Class ocupacion
             vOcupacionFecha = Me.med.Trim
             ' The day is appended only when it differs from the type default; the "m" pattern
             ' prints month and day in the current culture, without the year.
-            If Me.fecha_celebracion <> getDefaultValue(Me.fecha_celebracion.GetType) Then
+            If Me.fecha_celebracion <> dbCOLUMNS.getDefaultValue(Me.fecha_celebracion.GetType) Then
                 vOcupacionFecha &= " " & Me.fecha_celebracion.ToString("m")
             End If
         End Get

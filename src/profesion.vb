@@ -12,7 +12,7 @@ Public Class profesion
     Public ReadOnly Property vProfesionFecha As String
         Get
             Dim Nombre As String = mee.Trim
-            If fecha_celebracion <> getDefaultValue(fecha_celebracion.GetType) Then
+            If fecha_celebracion <> dbCOLUMNS.getDefaultValue(fecha_celebracion.GetType) Then
                 ' The "m" format gives month and day only, for the current culture, because the
                 ' day repeats every year. For example, 2024-05-12 shows as "May 12" under en-US,
                 ' so the property returns "Engineer May 12".

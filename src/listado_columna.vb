@@ -1,0 +1,51 @@
+Imports MySql.Data.MySqlClient
+
+''' <summary>
+''' A column of a listing (listado).
+''' </summary>
+Public Class listado_columna
+    Public Property id As Integer
+    Public Property listado_id As Integer
+    Public Property nombre As String
+
+    Private Shared ReadOnly Property tabla As String
+        Get
+            Return "listado_columna"
+        End Get
+    End Property
+    Private Shared ReadOnly Property prefijo As String
+        Get
+            Return tabla.Substring(0, 1)
+        End Get
+    End Property
+    Public Shared ReadOnly Property CAMPOS As String
+        Get
+            Return dbTABLAS.CAMPOS(tabla)
+        End Get
+    End Property
+
+    Public Sub New()
+        dbTABLAS.Nuevo(Me, tabla)
+    End Sub
+
+    Public Shared Function FillList(ByRef _Conexion As MySqlConnection) As List(Of listado_columna)
+        Using cmd As New MySqlCommand("SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo, _Conexion)
+            Return Leer(cmd)
+        End Using
+    End Function
+
+    Private Shared Function Leer(cmd As MySqlCommand) As List(Of listado_columna)
+        Dim lst As New List(Of listado_columna)
+        Dim Dt As New DataTable
+        Using da As New MySqlDataAdapter(cmd)
+            da.Fill(Dt)
+        End Using
+        For Each Fila As DataRow In Dt.Rows
+            Dim O As New listado_columna
+            dbTABLAS.CargarFila(O, tabla, Fila)
+            lst.Add(O)
+        Next
+        Return lst
+    End Function
+
+End Class

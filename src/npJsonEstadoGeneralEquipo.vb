@@ -1,0 +1,6 @@
+''' <summary>
+''' One general state that an air equipment may be in (npJsonListasEquiposAire.lstEstadoGeneralEquipo).
+''' </summary>
+Public Class npJsonEstadoGeneralEquipo
+    Public Property nombre As String = ""
+End Class

@@ -1,0 +1,6 @@
+''' <summary>
+''' One range that an air equipment may be given (npJsonListasEquiposAire.lstRango).
+''' </summary>
+Public Class npJsonRango
+    Public Property nombre As String = ""
+End Class

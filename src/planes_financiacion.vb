@@ -1,0 +1,50 @@
+Imports MySql.Data.MySqlClient
+
+''' <summary>
+''' Financing plan offered on card payments.
+''' </summary>
+Public Class planes_financiacion
+    Public Property id As Integer
+    Public Property nombre As String
+
+    Private Shared ReadOnly Property tabla As String
+        Get
+            Return "planes_financiacion"
+        End Get
+    End Property
+    Private Shared ReadOnly Property prefijo As String
+        Get
+            Return tabla.Substring(0, 1)
+        End Get
+    End Property
+    Public Shared ReadOnly Property CAMPOS As String
+        Get
+            Return dbTABLAS.CAMPOS(tabla)
+        End Get
+    End Property
+
+    Public Sub New()
+        dbTABLAS.Nuevo(Me, tabla)
+    End Sub
+
+    Public Shared Function FillList(ByRef _Conexion As MySqlConnection) As List(Of planes_financiacion)
+        Using cmd As New MySqlCommand("SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo, _Conexion)
+            Return Leer(cmd)
+        End Using
+    End Function
+
+    Private Shared Function Leer(cmd As MySqlCommand) As List(Of planes_financiacion)
+        Dim lst As New List(Of planes_financiacion)
+        Dim Dt As New DataTable
+        Using da As New MySqlDataAdapter(cmd)
+            da.Fill(Dt)
+        End Using
+        For Each Fila As DataRow In Dt.Rows
+            Dim O As New planes_financiacion
+            dbTABLAS.CargarFila(O, tabla, Fila)
+            lst.Add(O)
+        Next
+        Return lst
+    End Function
+
+End Class

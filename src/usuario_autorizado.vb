@@ -1,0 +1,51 @@
+Imports MySql.Data.MySqlClient
+
+''' <summary>
+''' User who may give an authorisation (autorizado_id is the autorizacion).
+''' </summary>
+Public Class usuario_autorizado
+    Public Property id As Integer
+    Public Property autorizado_id As Integer
+    Public Property usuario_id As Integer
+
+    Private Shared ReadOnly Property tabla As String
+        Get
+            Return "usuario_autorizado"
+        End Get
+    End Property
+    Private Shared ReadOnly Property prefijo As String
+        Get
+            Return tabla.Substring(0, 1)
+        End Get
+    End Property
+    Public Shared ReadOnly Property CAMPOS As String
+        Get
+            Return dbTABLAS.CAMPOS(tabla)
+        End Get
+    End Property
+
+    Public Sub New()
+        dbTABLAS.Nuevo(Me, tabla)
+    End Sub
+
+    Public Shared Function FillList(ByRef _Conexion As MySqlConnection) As List(Of usuario_autorizado)
+        Using cmd As New MySqlCommand("SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo, _Conexion)
+            Return Leer(cmd)
+        End Using
+    End Function
+
+    Private Shared Function Leer(cmd As MySqlCommand) As List(Of usuario_autorizado)
+        Dim lst As New List(Of usuario_autorizado)
+        Dim Dt As New DataTable
+        Using da As New MySqlDataAdapter(cmd)
+            da.Fill(Dt)
+        End Using
+        For Each Fila As DataRow In Dt.Rows
+            Dim O As New usuario_autorizado
+            dbTABLAS.CargarFila(O, tabla, Fila)
+            lst.Add(O)
+        Next
+        Return lst
+    End Function
+
+End Class

@@ -4,7 +4,7 @@ Imports MySql.Data.MySqlClient
 ''' One row of information_schema.COLUMNS. String fields start as "" and numbers as 0, so a fresh
 ''' object has no Nothing strings.
 ''' </summary>
-Public Class COLUMNS
+Public Class dbCOLUMNS
     Public Property TABLE_CATALOG As String = ""
     Public Property TABLE_SCHEMA As String = ""
     Public Property TABLE_NAME As String = ""
@@ -40,11 +40,22 @@ Public Class COLUMNS
         End Get
     End Property
     ''' <summary>
+    ''' The value that stands for "no value" in a property of the given type: 1900-01-01 for a date,
+    ''' "" for text, 0 for a number, Nothing for a nullable or other reference type. dbTABLAS gives it
+    ''' to a NULL column on load and writes it back as NULL where the column allows NULL.
+    ''' </summary>
+    Public Shared Function getDefaultValue(tipo As Type) As Object
+        If tipo Is GetType(Date) Then Return New Date(1900, 1, 1)
+        If tipo Is GetType(String) Then Return ""
+        If tipo.IsValueType AndAlso Nullable.GetUnderlyingType(tipo) Is Nothing Then Return Activator.CreateInstance(tipo)
+        Return Nothing
+    End Function
+    ''' <summary>
     ''' Every property is a String, number or Char, so the copy shares nothing with the original. A
     ''' new property has to be added here or it will be lost on copy.
     ''' </summary>
-    Public Function Clone() As COLUMNS
-        Dim clon As New COLUMNS
+    Public Function Clone() As dbCOLUMNS
+        Dim clon As New dbCOLUMNS
         clon.TABLE_CATALOG = Me.TABLE_CATALOG
         clon.TABLE_SCHEMA = Me.TABLE_SCHEMA
         clon.TABLE_NAME = Me.TABLE_NAME
@@ -67,9 +78,9 @@ Public Class COLUMNS
         clon.EstadoFila = Me.EstadoFila
         Return clon
     End Function
-    Public Shared Function FillList(ByRef _Conexion As MySqlConnection) As List(Of COLUMNS)
+    Public Shared Function FillList(ByRef _Conexion As MySqlConnection) As List(Of dbCOLUMNS)
         Using objComando As New MySqlCommand
-            Dim Lista As New List(Of COLUMNS)
+            Dim Lista As New List(Of dbCOLUMNS)
             ' There is no ORDER BY, so rows can come back in any order. Callers that need columns
             ' in table order must sort on ORDINAL_POSITION.
             objComando.CommandText = "SELECT " & CAMPOS & " FROM information_schema.COLUMNS C WHERE TABLE_SCHEMA=?baseDatos"
@@ -86,11 +97,11 @@ Public Class COLUMNS
             Return Lista
         End Using
     End Function
-    Private Shared Sub CargarLista(ByRef Dt As DataTable, ByRef Lista As List(Of COLUMNS))
+    Private Shared Sub CargarLista(ByRef Dt As DataTable, ByRef Lista As List(Of dbCOLUMNS))
         ' An empty result leaves the list empty. FillList still returns a list and never Nothing.
         If Dt.Rows.Count > 0 Then
             For Each row As DataRow In Dt.Rows
-                Dim Objeto As New COLUMNS
+                Dim Objeto As New dbCOLUMNS
                 CargarFila(row, Objeto)
                 Lista.Add(Objeto)
             Next
@@ -100,7 +111,7 @@ Public Class COLUMNS
     ''' Fields are matched by name, so every name read here must appear in CAMPOS. Once one read
     ''' throws, the fields after it keep their previous values.
     ''' </summary>
-    Private Shared Sub CargarFila(ByRef Fila As DataRow, ByRef O As COLUMNS)
+    Private Shared Sub CargarFila(ByRef Fila As DataRow, ByRef O As dbCOLUMNS)
         Try
             If Fila("TABLE_CATALOG") IsNot DBNull.Value Then
                 O.TABLE_CATALOG = Fila("TABLE_CATALOG")

@@ -323,7 +323,7 @@ Public Class combo
                     .Parameters.AddWithValue("?codigoONombre", "%" & codigoONombre & "%")
                 End If
                 ' This uses the session connection, not one passed in by the caller.
-                .Connection = modRecursos.ClsVariablesSesion.Instancia.getConn()
+                .Connection = ClsVariablesSesion.Instancia.getConn()
                 Dim ad As New MySqlDataAdapter(comm)
                 Dim Dt As New DataTable
                 ad.Fill(Dt)

@@ -176,11 +176,11 @@ Public Class movimiento_comprobante
 
 #Region "Constructores"
     Sub New()
-        modData.dbTABLAS.Nuevo(Me, tabla)
+        dbTABLAS.Nuevo(Me, tabla)
     End Sub
     Public Function Clone() As movimiento_comprobante
         dim nObj As New movimiento_comprobante()
-        modData.dbTABLAS.Clone(Me, tabla, nObj)
+        dbTABLAS.Clone(Me, tabla, nObj)
         Return nObj
     End Function
     Private Shared Sub CargarLista(ByRef Dt As DataTable, ByRef Lista As List(Of movimiento_comprobante))
@@ -193,7 +193,7 @@ Public Class movimiento_comprobante
         End If
     End Sub
     Public Shared Sub CargarFila(ByRef Fila As DataRow, ByRef O As movimiento_comprobante)
-        modData.dbTABLAS.CargarFila(O, tabla, Fila)
+        dbTABLAS.CargarFila(O, tabla, Fila)
     End Sub
 
     Public Shared Function FillList(ByRef _Conexion As MySqlConnection) As List(Of movimiento_comprobante)
@@ -389,24 +389,24 @@ Public Class movimiento_comprobante
 
     Public Function Insert(ByRef _Conexion As mysqlconnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
         If caja_operacion_id = 0 AndAlso ClsVariablesSesion.Instancia.CajaOperacion.id > 0 AndAlso Not ClsVariablesSesion.Instancia.CajaOperacion.vCerrada Then caja_operacion_id = ClsVariablesSesion.Instancia.CajaOperacion.id
-        Me.id = modData.dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
+        Me.id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
 
         Return Me.id
     End Function
 
     Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
         If caja_operacion_id = 0 AndAlso ClsVariablesSesion.Instancia.CajaOperacion.id > 0 AndAlso Not ClsVariablesSesion.Instancia.CajaOperacion.vCerrada Then caja_operacion_id = ClsVariablesSesion.Instancia.CajaOperacion.id
-        Return modData.dbTABLAS.Update(Me, tablaBase, _Conexion, _tran)
+        Return dbTABLAS.Update(Me, tablaBase, _Conexion, _tran)
     End Function
 
     Public Function InsertUpdate(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
         If Me.id = 0 AndAlso ClsVariablesSesion.Instancia.CajaOperacion.id > 0 AndAlso Not Me.CajaOperacion.vCerrada Then caja_operacion_id = ClsVariablesSesion.Instancia.CajaOperacion.id
-        If Not modData.dbTABLAS.misColumnas(tabla, True).Count = 0 Then
-            Dim Res = modData.dbTABLAS.InsertUpdate(Me, tabla, _Conexion, _tran)
+        If Not dbTABLAS.misColumnas(tabla, True).Count = 0 Then
+            Dim Res = dbTABLAS.InsertUpdate(Me, tabla, _Conexion, _tran)
             If Res > 0 Then Me.id = Res
             Return Me.id
-        ElseIf Not modData.dbTABLAS.misColumnas(tablaBase, True).Count = 0 Then
-            Dim Res = modData.dbTABLAS.InsertUpdate(Me, tablaBase, _Conexion, _tran)
+        ElseIf Not dbTABLAS.misColumnas(tablaBase, True).Count = 0 Then
+            Dim Res = dbTABLAS.InsertUpdate(Me, tablaBase, _Conexion, _tran)
             If Res > 0 Then Me.id = Res
             Return Me.id
         Else
@@ -415,10 +415,10 @@ Public Class movimiento_comprobante
     End Function
 
     Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        If Not modData.dbTABLAS.misColumnas(tabla, True).Count = 0 Then
-            Return modData.dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
-        ElseIf Not modData.dbTABLAS.misColumnas(tablaBase, True).Count = 0 Then
-            Return modData.dbTABLAS.Delete(Me, tablaBase, _Conexion, _tran)
+        If Not dbTABLAS.misColumnas(tabla, True).Count = 0 Then
+            Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
+        ElseIf Not dbTABLAS.misColumnas(tablaBase, True).Count = 0 Then
+            Return dbTABLAS.Delete(Me, tablaBase, _Conexion, _tran)
         Else
             Throw New Exception("No se  pudo identificar la clave de la tabla " & tabla & ".")
         End If

@@ -87,7 +87,7 @@ Partial Public Class producto
 
 
                 .CommandText &= " ORDER BY p.descripcion "
-                .Connection = modRecursos.ClsVariablesSesion.Instancia.getConn
+                .Connection = ClsVariablesSesion.Instancia.getConn
 
                 Dim da As New MySqlDataAdapter(MiCommand)
                 Dim dt As New DataTable
@@ -142,7 +142,7 @@ Partial Public Class producto
  JOIN propiedad pr ON pr.id=prpr.propiedad_id 
  WHERE UPPER(pr.nombre) IN (" & strPropiedades & ") 
  AND UPPER(prpr.valor) IN (" & strValor & ") "
-                    .Connection = modRecursos.ClsVariablesSesion.Instancia.getConn
+                    .Connection = ClsVariablesSesion.Instancia.getConn
 
                     Dim da As New MySqlDataAdapter(MiCommand)
                     Dim dt As New DataTable

@@ -175,6 +175,7 @@ Public Module dbTABLAS
     Private Function dbtValorColumna(c As dbCOLUMNS, m As MemberInfo, obj As Object) As Object
         Dim valor = dbtLeer(m, obj)
         If valor Is Nothing Then Return DBNull.Value
+        If TypeOf valor Is String AndAlso m.GetCustomAttributes(GetType(modFunciones.dbAtributos.dbCampo), True).Cast(Of modFunciones.dbAtributos.dbCampo).Any(Function(a) a.esLimpiarEspacios) Then valor = DirectCast(valor, String).Trim
         If TypeOf valor Is Date AndAlso DirectCast(valor, Date) = Date.MinValue Then valor = dbCOLUMNS.getDefaultValue(GetType(Date))
         If c.IS_NULLABLE = "YES" AndAlso Not TypeOf valor Is Boolean AndAlso valor.Equals(dbCOLUMNS.getDefaultValue(valor.GetType)) Then Return DBNull.Value
         If TypeOf valor Is [Enum] Then Return valor.ToString

@@ -55,7 +55,7 @@ Public Class fiscal
             If _Pto_vta Is Nothing Then
                 _Pto_vta = New pto_vta
                 If _pto_vta_id > 0 Then
-                    Dim r = From p In modRecursos.ClsEnumerados.Instancia.lstPtoVta
+                    Dim r = From p In ClsEnumerados.Instancia.lstPtoVta
                             Where p.id = pto_vta_id
                     If r.Count > 0 Then
                         _Pto_vta = r.First

@@ -68,7 +68,42 @@ GRANT EXECUTE ON PROCEDURE erp.sp_erp_activar_puesto TO 'erp_login'@'%', 'erp_lo
 
 -- ===== shared: the shared layer and the entities every part uses
 
+-- The extra values of an entity (class adicional): "nombre=valor,nombre2=valor2" in its adicionales
+-- column, several values of one name joined by '|'. Gives the value under the name, or NULL.
+DELIMITER //
+CREATE OR REPLACE FUNCTION sfGetAdicional(p_adicionales TEXT, p_nombre VARCHAR(255)) RETURNS TEXT DETERMINISTIC
+BEGIN
+  DECLARE v_resto TEXT DEFAULT p_adicionales;
+  DECLARE v_seg TEXT;
+  DECLARE i INT;
+  WHILE v_resto IS NOT NULL AND v_resto <> '' DO
+    SET v_seg = SUBSTRING_INDEX(v_resto, ',', 1);
+    SET i = LOCATE('=', v_seg);
+    IF i > 1 AND TRIM(LEFT(v_seg, i - 1)) = p_nombre THEN
+      RETURN TRIM(SUBSTRING(v_seg, i + 1));
+    END IF;
+    SET v_resto = IF(LOCATE(',', v_resto) = 0, '', SUBSTRING(v_resto, LOCATE(',', v_resto) + 1));
+  END WHILE;
+  RETURN NULL;
+END //
+DELIMITER ;
 
+CREATE TABLE IF NOT EXISTS log_acceso (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  fechahora DATETIME NULL,
+  tipo VARCHAR(50) NULL,
+  nombre VARCHAR(255) NULL,
+  origen VARCHAR(255) NULL,
+  nombre_bd VARCHAR(100) NULL
+);
+
+CREATE TABLE IF NOT EXISTS ordencompra_linea_comprobante_linea (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  ordencompra_linea_id INT NULL,
+  factura_linea_id INT NULL,
+  remito_linea_id INT NULL,
+  cantidad DECIMAL(18,4) NOT NULL DEFAULT 0
+);
 
 -- ===== end shared
 

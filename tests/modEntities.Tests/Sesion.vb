@@ -1,25 +1,32 @@
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' Opens the session the way the example does: the server and database come from the settings,
-''' the station's saved credential is applied, and a station that is not activated yet is
-''' activated once with the test user that .ci/run seeds (tests/seed.sql).
+''' the station's saved credential is applied, and a station that is not activated yet (or whose
+''' credential no longer connects) is activated with the test user that .ci/run seeds
+''' (tests/seed.sql).
 ''' </summary>
 Public Module Sesion
     Public Const UsuarioPrueba As String = "prueba"
     Public Const ClavePrueba As String = "Clave-Prueba"
 
-    Private _abierta As Boolean
-
     Public Function Conn() As MySqlConnection
-        If Not _abierta Then
-            If Not ClsCredencialBd.Aplicar() Then
-                Dim mensaje As String = ""
-                If Not ClsCredencialBd.Activar(ClsVariablesSesion.DbDomain, ClsVariablesSesion.Db, UsuarioPrueba, ClavePrueba, mensaje) Then
-                    Throw New InvalidOperationException("Station activation failed: " & mensaje)
-                End If
+        Dim err As String = ""
+        If Not ClsCredencialBd.Aplicar() OrElse Not ClsVariablesSesion.ProbarConexion(ClsVariablesSesion.DbDomain, err) Then
+            If Not ClsCredencialBd.Activar(ClsVariablesSesion.DbDomain, ClsVariablesSesion.Db, UsuarioPrueba, ClavePrueba, err) Then
+                Throw New InvalidOperationException("Station activation failed: " & err)
             End If
             ClsVariablesSesion.Instancia = Nothing
-            _abierta = True
         End If
         Return ClsVariablesSesion.Instancia.getConn
     End Function
+
+    ''' <summary>Pumps the window messages until the condition holds (at most 30 s).</summary>
+    Public Sub Esperar(ByVal condicion As Func(Of Boolean))
+        Dim hasta = Now.AddSeconds(30)
+        While Not condicion() AndAlso Now < hasta
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        End While
+    End Sub
 End Module

@@ -9,10 +9,10 @@ Public Class ClsAsterisk
 	Dim _conn As MySqlConnection
 	Dim _trn As MySqlTransaction
 	Dim _ttl As DateTime
-	Private Shared _asterisk_ip As String
+	Private Shared _asterisk_ip As String = My.Settings.AsteriskIp
 	Private Shared _cdr_user As String
 	Private Shared _cdr_pass As String
-	Private Shared _cdr_db As String
+	Private Shared _cdr_db As String = My.Settings.CdrDb
 
 	Dim lastInputInf As New LASTINPUTINFO
 
@@ -20,8 +20,8 @@ Public Class ClsAsterisk
 
 	Private Shared _Instancia As ClsAsterisk
 	''' <summary>
-	''' The shared asterisk_ip, cdr_db, cdr_user and cdr_pass must be set before the first Instancia
-	''' access. The connection string is built only here and is not rebuilt when they change later.
+	''' asterisk_ip and cdr_db start from the settings AsteriskIp and CdrDb; they, cdr_user and cdr_pass
+	''' must be set before the first Instancia access. The connection string is built only here and is not rebuilt when they change later.
 	''' </summary>
 	Sub New()
 		_ttl = Now

@@ -1,6 +1,6 @@
 '------------------------------------------------------------------------------
 ' Settings of modEntities (Settings.settings): the server, the database and the SSL mode that the
-' session reads and the setup dialog saves.
+' session reads and the setup dialog saves, and the server and database of the call records (ClsAsterisk).
 '------------------------------------------------------------------------------
 
 Option Strict On
@@ -52,6 +52,28 @@ Namespace My
             End Get
             Set
                 Me("SSlMode") = Value
+            End Set
+        End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(),
+         Global.System.Configuration.DefaultSettingValueAttribute("127.0.0.1")>
+        Public Property AsteriskIp() As String
+            Get
+                Return CType(Me("AsteriskIp"), String)
+            End Get
+            Set
+                Me("AsteriskIp") = Value
+            End Set
+        End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(),
+         Global.System.Configuration.DefaultSettingValueAttribute("asteriskcdrdb")>
+        Public Property CdrDb() As String
+            Get
+                Return CType(Me("CdrDb"), String)
+            End Get
+            Set
+                Me("CdrDb") = Value
             End Set
         End Property
     End Class

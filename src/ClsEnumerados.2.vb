@@ -20,7 +20,7 @@ Partial Public Class ClsEnumerados
     Private _lst_GrupoDepDeposito As List(Of grupo_dep_deposito)
 
     Private Shared _Instancia As ClsEnumerados
-    Private _lstTables As List(Of dbTABLAS)
+    Private _lstTables As List(Of Tabla)
     Private _lstCaracteristica As List(Of caracteristica)
 
     ''' <summary>
@@ -64,17 +64,24 @@ Partial Public Class ClsEnumerados
     End Function
 
     ''' <summary>
+    ''' A table of the session's database, as lstTables lists it.
+    ''' </summary>
+    Public Class Tabla
+        Public Property name As String
+    End Class
+
+    ''' <summary>
     ''' The tables of the session's database, read once: lists of tables that not every database
     ''' has look here first.
     ''' </summary>
-    Public ReadOnly Property lstTables As List(Of dbTABLAS)
+    Public ReadOnly Property lstTables As List(Of Tabla)
         Get
             If _lstTables Is Nothing Then
-                Dim lst As New List(Of dbTABLAS)
+                Dim lst As New List(Of Tabla)
                 Using cmd As New MySqlCommand("SELECT TABLE_NAME FROM information_schema.TABLES WHERE TABLE_SCHEMA = DATABASE()", ClsVariablesSesion.Instancia.getConn)
                     Using dr = cmd.ExecuteReader()
                         While dr.Read()
-                            lst.Add(New dbTABLAS With {.name = dr.GetString(0)})
+                            lst.Add(New Tabla With {.name = dr.GetString(0)})
                         End While
                     End Using
                 End Using

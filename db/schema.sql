@@ -110,6 +110,343 @@ CREATE TABLE IF NOT EXISTS ordencompra_linea_comprobante_linea (
 
 -- ===== core: lookups, parameters, grid columns, bank file history, listings
 
+-- Lookups that ClsEnumerados lists (ClsEnumerados.Instancia), with the tables of their classes.
+CREATE TABLE IF NOT EXISTS asiento (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(100) NULL
+);
+CREATE TABLE IF NOT EXISTS caja_pto_vta (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  caja_id INT NULL,
+  pto_vta_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS carrito_categoria (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(100) NULL,
+  carrito_categoria_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS carrito_estado_tipo (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(100) NULL,
+  efecto VARCHAR(30) NULL
+);
+CREATE TABLE IF NOT EXISTS certificado (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(100) NULL
+);
+CREATE TABLE IF NOT EXISTS comunicacion_cat (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  descripcion VARCHAR(100) NULL,
+  pertenece VARCHAR(20) NULL,
+  baja TINYINT(1) NOT NULL DEFAULT 0
+);
+CREATE TABLE IF NOT EXISTS comunicacion_estado (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(100) NULL,
+  cerrar TINYINT(1) NOT NULL DEFAULT 0
+);
+CREATE TABLE IF NOT EXISTS condicion_iva (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(100) NULL,
+  afip_id INT NULL,
+  adicionales TEXT NULL
+);
+CREATE TABLE IF NOT EXISTS deposito_entidad (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  deposito_id INT NULL,
+  entidad_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS estilo_control (
+  id MEDIUMINT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(80) NULL
+);
+CREATE TABLE IF NOT EXISTS estilo_propiedad (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(80) NULL,
+  valor VARCHAR(150) NULL,
+  estilo_control_id MEDIUMINT NULL
+);
+CREATE TABLE IF NOT EXISTS feriado (
+  id INT UNSIGNED NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(150) NULL,
+  fecha DATE NULL,
+  bancario TINYINT(1) NOT NULL DEFAULT 0
+);
+CREATE TABLE IF NOT EXISTS feriado_linea (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  feriado_id INT NULL,
+  fecha DATE NULL
+);
+CREATE TABLE IF NOT EXISTS formulario (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(100) NULL,
+  formulario_grupo_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS formulario_argumento (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  argumento VARCHAR(100) NULL,
+  formulario_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS formulario_configuracion (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  formulario VARCHAR(100) NULL,
+  adicionales TEXT NULL
+);
+CREATE TABLE IF NOT EXISTS formulario_grupo (
+  id MEDIUMINT UNSIGNED NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(80) NULL,
+  descripcion VARCHAR(80) NULL,
+  observacion VARCHAR(250) NULL,
+  tooltip VARCHAR(60) NULL,
+  orden MEDIUMINT UNSIGNED NULL,
+  icono BLOB NULL,
+  formulario_grupo_id MEDIUMINT UNSIGNED NULL
+);
+CREATE TABLE IF NOT EXISTS formulario_rol (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  formulario_id INT NULL,
+  rol_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS fuente (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(50) NULL,
+  tipo ENUM('EVENTO DEPORTIVO','PUBLICIDAD DIARIOS','PUBLICIDAD CALLE','OTRO CLIENTE') NULL,
+  fecha DATETIME NULL,
+  entidad_id INT UNSIGNED NULL
+);
+CREATE TABLE IF NOT EXISTS habitacion_servicio (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  habitacion_id INT NULL,
+  servicio_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS motivacion (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  fecha_alta DATETIME NULL,
+  entidad_id INT UNSIGNED NULL,
+  fuente_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS motivo (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  descripcion VARCHAR(100) NULL,
+  pertenece ENUM('CLIENTE','PROVEEDOR','INTERNA') NULL
+);
+CREATE TABLE IF NOT EXISTS ocupacion (
+  id INT UNSIGNED NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  ocupacion VARCHAR(60) NULL,
+  fecha_celebracion DATE NULL
+);
+CREATE TABLE IF NOT EXISTS pais (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(100) NULL
+);
+CREATE TABLE IF NOT EXISTS planes_financiacion (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(100) NULL
+);
+CREATE TABLE IF NOT EXISTS posnet (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  descripcion VARCHAR(100) NULL,
+  sucursal_id INT NULL,
+  localidad_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS profesion (
+  id INT UNSIGNED NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  profesion VARCHAR(50) NULL,
+  fecha_celebracion DATE NULL
+);
+CREATE TABLE IF NOT EXISTS relacion (
+  id INT UNSIGNED NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  relacion VARCHAR(100) NULL,
+  entidad_id_Origen INT UNSIGNED NULL,
+  entidad_id_Destino INT UNSIGNED NULL
+);
+CREATE TABLE IF NOT EXISTS rol_restriccion (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  rol_id INT NULL,
+  nombre VARCHAR(100) NULL
+);
+CREATE TABLE IF NOT EXISTS rol_restriccion_seccion (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  seccion VARCHAR(100) NULL
+);
+CREATE TABLE IF NOT EXISTS rubro_carrito_categoria (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  rubro_id INT NULL,
+  carrito_categoria_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS rubro_codigo (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  rubro_id INT NULL,
+  codigo VARCHAR(30) NULL
+);
+CREATE TABLE IF NOT EXISTS salutacion_categoria (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(100) NULL,
+  adicionales TEXT NULL
+);
+CREATE TABLE IF NOT EXISTS salutacion (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(100) NULL,
+  asunto VARCHAR(255) NULL,
+  mensaje TEXT NULL,
+  salutacion_categoria_id INT NULL,
+  fecha_alta DATETIME NULL,
+  usuario_id INT NULL,
+  plantilla TINYINT(1) NOT NULL DEFAULT 0,
+  activa TINYINT(1) NOT NULL DEFAULT 1,
+  baja TINYINT(1) NOT NULL DEFAULT 0,
+  adicionales TEXT NULL
+);
+CREATE TABLE IF NOT EXISTS sector (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(100) NULL,
+  sucursal_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS sucursal_grupo (
+  id SMALLINT UNSIGNED NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  sucursal_id MEDIUMINT UNSIGNED NULL,
+  nombre VARCHAR(80) NULL
+);
+CREATE TABLE IF NOT EXISTS tarjeta_plastico (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(100) NULL,
+  tarjeta_id INT NULL,
+  baja TINYINT(1) NOT NULL DEFAULT 0
+);
+CREATE TABLE IF NOT EXISTS usuario_autorizado (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  autorizado_id INT NULL,
+  usuario_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS usuario_pto_vta (
+  pto_vta_id SMALLINT UNSIGNED NOT NULL,
+  usuario_id INT UNSIGNED NOT NULL,
+  baja TINYINT(1) NOT NULL DEFAULT 0,
+  PRIMARY KEY (pto_vta_id, usuario_id)
+);
+CREATE TABLE IF NOT EXISTS usuario_rol (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  usuario_id INT NULL,
+  rol_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS usuario_sucursal (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  usuario_id INT NULL,
+  sucursal_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS log_categoria_relacion (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  tipo VARCHAR(50) NULL,
+  pertenece VARCHAR(50) NULL,
+  adicionales TEXT NULL
+);
+CREATE TABLE IF NOT EXISTS yg_productos_en_stock (
+  producto_id INT NOT NULL,
+  deposito_id INT NOT NULL,
+  cantidad INT NOT NULL DEFAULT 0,
+  PRIMARY KEY (producto_id, deposito_id)
+);
+
+-- Listings: a stored query (sentencia) with its parameters and their conditions.
+CREATE TABLE IF NOT EXISTS listado (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(100) NULL,
+  nombre_alias VARCHAR(100) NULL,
+  descripcion VARCHAR(255) NULL,
+  sentencia TEXT NULL,
+  adicionales TEXT NULL
+);
+CREATE TABLE IF NOT EXISTS listado_columna (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  listado_id INT NULL,
+  nombre VARCHAR(100) NULL
+);
+CREATE TABLE IF NOT EXISTS listado_parametro (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  listado_id INT NULL,
+  nombre VARCHAR(100) NULL,
+  nombre_alias VARCHAR(100) NULL,
+  tipo VARCHAR(30) NULL,
+  defecto VARCHAR(30) NULL,
+  adicionales TEXT NULL
+);
+CREATE TABLE IF NOT EXISTS listado_condicion (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  listado_parametro_id INT NULL,
+  identificador VARCHAR(100) NULL,
+  condicion TEXT NULL
+);
+
+-- Settings of a user per form ("clave=valor,..."), such as the grid columns of ClsColumnasUsuario.
+CREATE TABLE IF NOT EXISTS usuario_configuracion (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre_form VARCHAR(150) NULL,
+  adicionales TEXT NULL,
+  usuario_id INT NULL
+);
+
+-- Bank file history (ClsArchivoProcesado, ucHistorialArchivos): the agreement of each bank and
+-- format, and one row per processed file with its content and hash.
+CREATE TABLE IF NOT EXISTS convenio_banco_config (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  banco_key VARCHAR(20) NULL,
+  formato VARCHAR(20) NULL,
+  cuentas_cta_cte VARCHAR(255) NULL,
+  baja DATETIME NULL
+);
+CREATE TABLE IF NOT EXISTS convenio_archivo_procesado (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  empresa_id INT NULL,
+  convenio_id INT NULL,
+  banco_key VARCHAR(20) NULL,
+  nombre_archivo VARCHAR(255) NULL,
+  ruta_relativa VARCHAR(255) NULL,
+  fecha_proceso DATETIME NULL,
+  usuario_id INT NULL,
+  proceso_id INT NULL,
+  cant_aceptadas INT NOT NULL DEFAULT 0,
+  cant_rechazadas INT NOT NULL DEFAULT 0,
+  recibos_generados INT NOT NULL DEFAULT 0,
+  total_cobrado DECIMAL(18,2) NOT NULL DEFAULT 0,
+  hash CHAR(64) NULL,
+  contenido LONGBLOB NULL,
+  baja DATETIME NULL,
+  KEY (hash)
+);
+
+-- The call records of the telephone exchange (ClsAsterisk, asterisk_cdr): a second database, named
+-- by the setting CdrDb on the server of the setting AsteriskIp, reached with the account cdr_erp.
+CREATE DATABASE IF NOT EXISTS asteriskcdrdb CHARACTER SET utf8mb4 COLLATE utf8mb4_general_ci;
+CREATE TABLE IF NOT EXISTS asteriskcdrdb.cdr (
+  calldate DATETIME NOT NULL DEFAULT '1900-01-01 00:00:00',
+  clid VARCHAR(80) NOT NULL DEFAULT '',
+  src VARCHAR(80) NOT NULL DEFAULT '',
+  dst VARCHAR(80) NOT NULL DEFAULT '',
+  dcontext VARCHAR(80) NOT NULL DEFAULT '',
+  channel VARCHAR(80) NOT NULL DEFAULT '',
+  dstchannel VARCHAR(80) NOT NULL DEFAULT '',
+  lastapp VARCHAR(80) NOT NULL DEFAULT '',
+  lastdata VARCHAR(80) NOT NULL DEFAULT '',
+  duration INT NOT NULL DEFAULT 0,
+  billsec INT NOT NULL DEFAULT 0,
+  disposition VARCHAR(45) NOT NULL DEFAULT '',
+  amaflags INT NOT NULL DEFAULT 0,
+  accountcode VARCHAR(20) NOT NULL DEFAULT '',
+  uniqueid VARCHAR(32) NOT NULL DEFAULT '',
+  userfield VARCHAR(255) NOT NULL DEFAULT '',
+  recordingfile VARCHAR(255) NOT NULL DEFAULT '',
+  cnum VARCHAR(80) NOT NULL DEFAULT '',
+  cnam VARCHAR(80) NOT NULL DEFAULT '',
+  outbound_cnum VARCHAR(80) NOT NULL DEFAULT '',
+  outbound_cnam VARCHAR(80) NOT NULL DEFAULT '',
+  dst_cnam VARCHAR(80) NOT NULL DEFAULT '',
+  did VARCHAR(50) NOT NULL DEFAULT '',
+  KEY (calldate),
+  KEY (src)
+);
+CREATE OR REPLACE USER 'cdr_erp'@'%' IDENTIFIED BY 'cdr-erp';
+CREATE OR REPLACE USER 'cdr_erp'@'localhost' IDENTIFIED BY 'cdr-erp';
+GRANT SELECT, INSERT, UPDATE, DELETE ON asteriskcdrdb.* TO 'cdr_erp'@'%', 'cdr_erp'@'localhost';
 
 
 -- ===== end core

@@ -46,7 +46,7 @@ Public Class asterisk_cdr
         get
             ' Any disposition not listed here, including an empty one, shows as an empty string.
             Select Case Me.disposition
-                Case "ANSWERED" : return "CONSTESTADA"
+                Case "ANSWERED" : return "CONTESTADA"
                 Case "NO ANSWER" : return "NO CONTESTADA"
                 Case "FAILED" : return "HA FALLADO"
                 Case "BUSY" : return "OCUPADO"

@@ -105,6 +105,231 @@ CREATE TABLE IF NOT EXISTS ordencompra_linea_comprobante_linea (
   cantidad DECIMAL(18,4) NOT NULL DEFAULT 0
 );
 
+-- The entities that every part uses.
+
+CREATE TABLE IF NOT EXISTS provincia (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(255) NULL,
+  pais_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS localidad (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(255) NULL,
+  cp VARCHAR(255) NULL,
+  provincia_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS mail (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  entidad_id INT NULL,
+  direccion VARCHAR(255) NULL,
+  adicionales TEXT NULL
+);
+
+CREATE TABLE IF NOT EXISTS telefono (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  entidad_id INT NULL,
+  tipo VARCHAR(255) NULL,
+  cod_area VARCHAR(255) NULL,
+  numero VARCHAR(255) NULL
+);
+
+CREATE TABLE IF NOT EXISTS marca (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  descripcion VARCHAR(255) NULL
+);
+
+CREATE TABLE IF NOT EXISTS rubro (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  descripcion VARCHAR(255) NULL,
+  cod_bar VARCHAR(255) NULL,
+  rubro_padre_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS moneda (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(255) NULL,
+  simbolo VARCHAR(255) NULL,
+  cotizacion DECIMAL(18,4) NULL,
+  moneda_depende_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS cuenta (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  descripcion VARCHAR(255) NULL,
+  madre_id INT NULL,
+  imputable TINYINT(1) NOT NULL DEFAULT 0,
+  moneda_id INT NULL,
+  tipo VARCHAR(255) NULL
+);
+
+CREATE TABLE IF NOT EXISTS impuesto (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(255) NULL,
+  grupo VARCHAR(255) NULL,
+  tipo VARCHAR(255) NULL,
+  valor DECIMAL(18,4) NULL,
+  cuenta_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS forma_pago (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(255) NULL,
+  abreviatura VARCHAR(255) NULL,
+  tipo VARCHAR(255) NULL,
+  moneda_id INT NULL,
+  cuenta_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS tarjeta (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(255) NULL,
+  tipo VARCHAR(255) NULL
+);
+
+CREATE TABLE IF NOT EXISTS servicio (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  descripcion VARCHAR(255) NULL,
+  cuenta_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS cliente_categoria (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  categoria VARCHAR(255) NULL
+);
+
+CREATE TABLE IF NOT EXISTS pto_vta (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nro INT NULL,
+  sucursal_id INT NULL,
+  tipo VARCHAR(255) NULL,
+  activo TINYINT(1) NOT NULL DEFAULT 0
+);
+
+CREATE TABLE IF NOT EXISTS caja (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nro INT NULL,
+  nombre VARCHAR(255) NULL,
+  sucursal_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS caja_operacion (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  caja_id INT NULL,
+  usuario_id INT NULL,
+  apertura DATETIME NULL,
+  cierre DATETIME NULL
+);
+
+CREATE TABLE IF NOT EXISTS contrato (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  numero VARCHAR(255) NULL,
+  cliente_id INT NULL,
+  fecha DATETIME NULL
+);
+
+CREATE TABLE IF NOT EXISTS deposito (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(255) NULL,
+  descripcion VARCHAR(255) NULL,
+  sucursal_id INT NULL,
+  sector_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS parametro (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(255) NULL,
+  valor TEXT NULL,
+  descripcion TEXT NULL,
+  acceso VARCHAR(255) NULL,
+  modulo VARCHAR(255) NULL,
+  sucursal_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS cheque (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nro_cheque VARCHAR(255) NULL,
+  importe DECIMAL(18,4) NULL,
+  fecha DATETIME NULL,
+  vencimiento DATETIME NULL,
+  pertenece VARCHAR(255) NULL,
+  banco_sucursal_cuenta_id INT NULL,
+  tarjeta_liquidacion_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS empresa (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(255) NULL,
+  entidad_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS sucursal (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nro INT NULL,
+  nombre VARCHAR(255) NULL,
+  descripcion VARCHAR(255) NULL,
+  empresa_id INT NULL,
+  entidad_id INT NULL,
+  localidad_id INT NULL,
+  sucursal_grupo_id INT NULL,
+  direccion VARCHAR(255) NULL,
+  telefono VARCHAR(255) NULL,
+  activa TINYINT(1) NOT NULL DEFAULT 0,
+  conciliado TINYINT(1) NOT NULL DEFAULT 0,
+  adicionales TEXT NULL
+);
+
+CREATE TABLE IF NOT EXISTS proceso (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  fechahora DATETIME NULL,
+  usuario_id INT NULL,
+  sucursal_id INT NULL,
+  caja_operacion_id INT NULL,
+  observacion TEXT NULL
+);
+
+CREATE TABLE IF NOT EXISTS pago (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  importe DECIMAL(18,4) NULL,
+  forma_pago_id INT NULL,
+  factura_id INT NULL,
+  recibo_id INT NULL,
+  proceso_id INT NULL,
+  tarjeta_liquidacion_id INT NULL,
+  cotizacion DECIMAL(18,4) NULL
+);
+
+CREATE TABLE IF NOT EXISTS usuario (
+  entidad_id INT NOT NULL PRIMARY KEY,
+  activo TINYINT(1) NOT NULL DEFAULT 0,
+  ltj VARCHAR(255) NULL,
+  mem VARCHAR(255) NULL,
+  user_id INT NULL,
+  adicionales TEXT NULL
+);
+
+CREATE TABLE IF NOT EXISTS entidad (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(255) NULL,
+  apellido VARCHAR(255) NULL,
+  cuil VARCHAR(255) NULL,
+  estado_civil VARCHAR(255) NULL,
+  sexo VARCHAR(255) NULL,
+  domicilio VARCHAR(255) NULL,
+  fecha_nacimiento DATETIME NULL,
+  tipo_documento VARCHAR(255) NULL,
+  nro_documento INT UNSIGNED NULL,
+  mail VARCHAR(255) NULL,
+  observacion TEXT NULL,
+  iva VARCHAR(255) NULL,
+  condicion_iva_id INT NULL,
+  foto MEDIUMBLOB NULL,
+  localidad_id INT NULL,
+  banco_sucursal_id INT NULL,
+  baja TINYINT(1) NOT NULL DEFAULT 0
+);
+
 -- ===== end shared
 
 

@@ -1,0 +1,125 @@
+Imports MySql.Data.MySqlClient
+
+''' <summary>
+''' A town or city, with its postcode and province.
+''' </summary>
+Public Class localidad
+
+    Public Property id As Integer
+    Public Property nombre As String
+    Public Property cp As String
+    Public Property provincia_id As Integer
+    Public Property EstadoFila As Char
+
+    Private Shared ReadOnly Property tabla As String
+        Get
+            Return "localidad"
+        End Get
+    End Property
+    Private Shared ReadOnly Property prefijo As String
+        Get
+            Return dbTABLAS.prefijo(tabla)
+        End Get
+    End Property
+    Public Shared ReadOnly Property CAMPOS As String
+        Get
+            Return dbTABLAS.CAMPOS(tabla)
+        End Get
+    End Property
+
+    Public Sub New()
+        dbTABLAS.Nuevo(Me, tabla)
+    End Sub
+
+    Public Function Clone() As localidad
+        Dim Copia As New localidad
+        dbTABLAS.Clone(Me, tabla, Copia)
+        Return Copia
+    End Function
+
+    ''' <summary>
+    ''' Every row of the table, or the rows that the WHERE clause (with its parameters) selects.
+    ''' </summary>
+    Private Shared Function Listar(ByRef _Conexion As MySqlConnection, donde As String, ParamArray parametros() As MySqlParameter) As List(Of localidad)
+        Using cmd As New MySqlCommand
+            Dim lst As New List(Of localidad)
+            cmd.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & If(donde = "", "", " WHERE " & donde)
+            cmd.Parameters.AddRange(parametros)
+            cmd.Connection = _Conexion
+            Dim da As New MySqlDataAdapter(cmd)
+            Dim Dt As New DataTable
+            da.Fill(Dt)
+            For Each Fila As DataRow In Dt.Rows
+                Dim O As New localidad
+                dbTABLAS.CargarFila(O, tabla, Fila)
+                lst.Add(O)
+            Next
+            Return lst
+        End Using
+    End Function
+
+    Public Shared Function FillList(ByRef _Conexion As MySqlConnection) As List(Of localidad)
+        Return Listar(_Conexion, "")
+    End Function
+
+    ''' <summary>Loads the row with this key; with no such row the object keeps its values.</summary>
+    Public Sub FillBylocalidad(Id As Integer, ByRef _Conexion As MySqlConnection)
+        Dim lst = Listar(_Conexion, prefijo & ".id=?id", New MySqlParameter("?id", Id))
+        If lst.Count > 0 Then dbTABLAS.Clone(lst(0), tabla, Me)
+    End Sub
+
+    ''' <summary>The key that the table generates is stored in id.</summary>
+    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
+        Me.id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
+        Return Me.id
+    End Function
+
+    Public Function InsertUpdate(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
+        Dim Resultado = dbTABLAS.InsertUpdate(Me, tabla, _Conexion, _tran)
+        If Resultado > 0 Then Me.id = Resultado
+        Return Me.id
+    End Function
+
+    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
+        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
+    End Function
+
+    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
+        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
+    End Function
+
+
+    Private _Provincia As provincia
+    ''' <summary>Loaded on first read through the session connection; an empty provincia while provincia_id is 0.</summary>
+    Public Property Provincia As provincia
+        Get
+            If _Provincia Is Nothing Then
+                _Provincia = New provincia
+                If provincia_id > 0 Then _Provincia.FillByprovincia(provincia_id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _Provincia
+        End Get
+        Set(value As provincia)
+            _Provincia = value
+        End Set
+    End Property
+
+    Public ReadOnly Property v_provincia As String
+        Get
+            Return Provincia.nombre
+        End Get
+    End Property
+
+    ''' <summary>"Town (Province)".</summary>
+    Public ReadOnly Property vLocalidadProvincia As String
+        Get
+            Return nombre & " (" & v_provincia & ")"
+        End Get
+    End Property
+
+    ''' <summary>The localities that some entity lives in.</summary>
+    Public Shared Function FillListLocUsadas(ByRef _Conexion As MySqlConnection) As List(Of localidad)
+        Return Listar(_Conexion, prefijo & ".id IN (SELECT e.localidad_id FROM entidad e)")
+    End Function
+
+End Class

@@ -1,0 +1,132 @@
+Imports MySql.Data.MySqlClient
+
+''' <summary>
+''' A mail address of an entity. Its extra values (adicionales) hold its order ("orden").
+''' </summary>
+Public Class mail
+
+    Public Property id As Integer
+    Public Property entidad_id As Integer
+    Public Property direccion As String
+    Public Property adicionales As String
+    Public Property EstadoFila As Char
+
+    Private Shared ReadOnly Property tabla As String
+        Get
+            Return "mail"
+        End Get
+    End Property
+    Private Shared ReadOnly Property prefijo As String
+        Get
+            Return dbTABLAS.prefijo(tabla)
+        End Get
+    End Property
+    Public Shared ReadOnly Property CAMPOS As String
+        Get
+            Return dbTABLAS.CAMPOS(tabla)
+        End Get
+    End Property
+
+    Public Sub New()
+        dbTABLAS.Nuevo(Me, tabla)
+    End Sub
+
+    Public Function Clone() As mail
+        Dim Copia As New mail
+        dbTABLAS.Clone(Me, tabla, Copia)
+        Return Copia
+    End Function
+
+    ''' <summary>
+    ''' Every row of the table, or the rows that the WHERE clause (with its parameters) selects.
+    ''' </summary>
+    Private Shared Function Listar(ByRef _Conexion As MySqlConnection, donde As String, ParamArray parametros() As MySqlParameter) As List(Of mail)
+        Using cmd As New MySqlCommand
+            Dim lst As New List(Of mail)
+            cmd.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & If(donde = "", "", " WHERE " & donde)
+            cmd.Parameters.AddRange(parametros)
+            cmd.Connection = _Conexion
+            Dim da As New MySqlDataAdapter(cmd)
+            Dim Dt As New DataTable
+            da.Fill(Dt)
+            For Each Fila As DataRow In Dt.Rows
+                Dim O As New mail
+                dbTABLAS.CargarFila(O, tabla, Fila)
+                lst.Add(O)
+            Next
+            Return lst
+        End Using
+    End Function
+
+    Public Shared Function FillList(ByRef _Conexion As MySqlConnection) As List(Of mail)
+        Return Listar(_Conexion, "")
+    End Function
+
+    ''' <summary>Loads the row with this key; with no such row the object keeps its values.</summary>
+    Public Sub FillBymail(Id As Integer, ByRef _Conexion As MySqlConnection)
+        Dim lst = Listar(_Conexion, prefijo & ".id=?id", New MySqlParameter("?id", Id))
+        If lst.Count > 0 Then dbTABLAS.Clone(lst(0), tabla, Me)
+    End Sub
+
+    ''' <summary>The key that the table generates is stored in id.</summary>
+    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
+        Me.id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
+        Return Me.id
+    End Function
+
+    Public Function InsertUpdate(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
+        Dim Resultado = dbTABLAS.InsertUpdate(Me, tabla, _Conexion, _tran)
+        If Resultado > 0 Then Me.id = Resultado
+        Return Me.id
+    End Function
+
+    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
+        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
+    End Function
+
+    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
+        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
+    End Function
+
+
+    Public ReadOnly Property v_email As String
+        Get
+            Return direccion
+        End Get
+    End Property
+
+    ''' <summary>The order stored under "orden"; 0 when there is none.</summary>
+    Public ReadOnly Property vOrdenAdic As Integer
+        Get
+            Dim orden = getAdicional("orden")
+            Return If(IsNumeric(orden), CInt(orden), 0)
+        End Get
+    End Property
+
+    Public Shared Function FillListByEntidad(entidad_id As Integer, ByRef _Conexion As MySqlConnection) As List(Of mail)
+        Return Listar(_Conexion, prefijo & ".entidad_id=?entidad_id", New MySqlParameter("?entidad_id", entidad_id))
+    End Function
+
+#Region "Adicionales"
+    Private _adicional As New adicional(Me)
+    Public Function getAdicional(nombreAdicional As String) As String
+        Return _adicional.getAdicional(nombreAdicional)
+    End Function
+    Public Function getAdicionales(nombreAdicional As String) As List(Of String)
+        Return _adicional.getAdicionales(nombreAdicional)
+    End Function
+    Public Sub setAdicional(nombreAdicional As String, valor As String)
+        _adicional.setAdicional(nombreAdicional, valor)
+    End Sub
+    Public Sub setAdicional(nombreAdicional As String, valores() As String)
+        _adicional.setAdicional(nombreAdicional, valores)
+    End Sub
+    Public Function hasAdicional(nombreAdicional As String, unValor As String) As Boolean
+        Return _adicional.hasAdicional(nombreAdicional, unValor)
+    End Function
+    Public Function vLstNombresAdicionales() As List(Of String)
+        Return _adicional.vLstNombresAdicionales()
+    End Function
+#End Region
+
+End Class

@@ -1,0 +1,162 @@
+Imports MySql.Data.MySqlClient
+
+''' <summary>
+''' A payment of an invoice or receipt, in a way of paying.
+''' </summary>
+Public Class pago
+
+    Public Property id As Integer
+    Public Property importe As Decimal
+    Public Property forma_pago_id As Integer
+    Public Property factura_id As Integer
+    Public Property recibo_id As Integer
+    Public Property proceso_id As Integer
+    Public Property tarjeta_liquidacion_id As Integer
+    Public Property cotizacion As Decimal
+    Public Property EstadoFila As Char
+
+    Private Shared ReadOnly Property tabla As String
+        Get
+            Return "pago"
+        End Get
+    End Property
+    Private Shared ReadOnly Property prefijo As String
+        Get
+            Return dbTABLAS.prefijo(tabla)
+        End Get
+    End Property
+    Public Shared ReadOnly Property CAMPOS As String
+        Get
+            Return dbTABLAS.CAMPOS(tabla)
+        End Get
+    End Property
+
+    Public Sub New()
+        dbTABLAS.Nuevo(Me, tabla)
+    End Sub
+
+    Public Function Clone() As pago
+        Dim Copia As New pago
+        dbTABLAS.Clone(Me, tabla, Copia)
+        Return Copia
+    End Function
+
+    ''' <summary>
+    ''' Every row of the table, or the rows that the WHERE clause (with its parameters) selects.
+    ''' </summary>
+    Private Shared Function Listar(ByRef _Conexion As MySqlConnection, donde As String, ParamArray parametros() As MySqlParameter) As List(Of pago)
+        Using cmd As New MySqlCommand
+            Dim lst As New List(Of pago)
+            cmd.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & If(donde = "", "", " WHERE " & donde)
+            cmd.Parameters.AddRange(parametros)
+            cmd.Connection = _Conexion
+            Dim da As New MySqlDataAdapter(cmd)
+            Dim Dt As New DataTable
+            da.Fill(Dt)
+            For Each Fila As DataRow In Dt.Rows
+                Dim O As New pago
+                dbTABLAS.CargarFila(O, tabla, Fila)
+                lst.Add(O)
+            Next
+            Return lst
+        End Using
+    End Function
+
+    Public Shared Function FillList(ByRef _Conexion As MySqlConnection) As List(Of pago)
+        Return Listar(_Conexion, "")
+    End Function
+
+    ''' <summary>Loads the row with this key; with no such row the object keeps its values.</summary>
+    Public Sub FillBypago(Id As Integer, ByRef _Conexion As MySqlConnection)
+        Dim lst = Listar(_Conexion, prefijo & ".id=?id", New MySqlParameter("?id", Id))
+        If lst.Count > 0 Then dbTABLAS.Clone(lst(0), tabla, Me)
+    End Sub
+
+    ''' <summary>The key that the table generates is stored in id.</summary>
+    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
+        Me.id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
+        Return Me.id
+    End Function
+
+    Public Function InsertUpdate(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
+        Dim Resultado = dbTABLAS.InsertUpdate(Me, tabla, _Conexion, _tran)
+        If Resultado > 0 Then Me.id = Resultado
+        Return Me.id
+    End Function
+
+    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
+        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
+    End Function
+
+    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
+        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
+    End Function
+
+
+    Private _Forma_pago As forma_pago
+    ''' <summary>Loaded on first read through the session connection; an empty forma_pago while forma_pago_id is 0.</summary>
+    Public Property Forma_pago As forma_pago
+        Get
+            If _Forma_pago Is Nothing Then
+                _Forma_pago = New forma_pago
+                If forma_pago_id > 0 Then _Forma_pago.FillByforma_pago(forma_pago_id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _Forma_pago
+        End Get
+        Set(value As forma_pago)
+            _Forma_pago = value
+        End Set
+    End Property
+
+    Private _Proceso As proceso
+    ''' <summary>Loaded on first read through the session connection; an empty proceso while proceso_id is 0.</summary>
+    Public Property Proceso As proceso
+        Get
+            If _Proceso Is Nothing Then
+                _Proceso = New proceso
+                If proceso_id > 0 Then _Proceso.FillByproceso(proceso_id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _Proceso
+        End Get
+        Set(value As proceso)
+            _Proceso = value
+        End Set
+    End Property
+
+    Public ReadOnly Property NombreFormaPago As String
+        Get
+            Return Forma_pago.nombre
+        End Get
+    End Property
+    Public ReadOnly Property vFormaPago As String
+        Get
+            Return Forma_pago.nombre
+        End Get
+    End Property
+    ''' <summary>The amount in the base currency.</summary>
+    Public ReadOnly Property vImportePeso As Decimal
+        Get
+            Return If(cotizacion <> 0, importe * cotizacion, Forma_pago.Moneda.Cotizar(importe))
+        End Get
+    End Property
+    Public ReadOnly Property v_total As Decimal
+        Get
+            Return importe
+        End Get
+    End Property
+
+    ''' <summary>The rows whose id is in the list; an empty list asks nothing.</summary>
+    Public Shared Function FillListByIds(ids As List(Of Integer), ByRef _Conexion As MySqlConnection) As List(Of pago)
+        If ids Is Nothing OrElse ids.Count = 0 Then Return New List(Of pago)
+        Return Listar(_Conexion, prefijo & ".id IN (" & String.Join(",", ids) & ")")
+    End Function
+
+    Public Shared Function FillListByFactura(factura_id As Integer, ByRef _Conexion As MySqlConnection) As List(Of pago)
+        Return Listar(_Conexion, prefijo & ".factura_id=?factura_id", New MySqlParameter("?factura_id", factura_id))
+    End Function
+
+    Public Shared Function FillListByTarjeta_liquidacion(tarjeta_liquidacion_id As Integer, ByRef _Conexion As MySqlConnection) As List(Of pago)
+        Return Listar(_Conexion, prefijo & ".tarjeta_liquidacion_id=?tarjeta_liquidacion_id", New MySqlParameter("?tarjeta_liquidacion_id", tarjeta_liquidacion_id))
+    End Function
+
+End Class

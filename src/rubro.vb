@@ -1,0 +1,134 @@
+Imports MySql.Data.MySqlClient
+
+''' <summary>
+''' A product line; a line may hang from a parent line (rubro_padre_id).
+''' </summary>
+Public Class rubro
+
+    Public Property id As Integer
+    Public Property descripcion As String
+    Public Property cod_bar As String
+    Public Property rubro_padre_id As Integer
+    Public Property EstadoFila As Char
+
+    Private Shared ReadOnly Property tabla As String
+        Get
+            Return "rubro"
+        End Get
+    End Property
+    Private Shared ReadOnly Property prefijo As String
+        Get
+            Return dbTABLAS.prefijo(tabla)
+        End Get
+    End Property
+    Public Shared ReadOnly Property CAMPOS As String
+        Get
+            Return dbTABLAS.CAMPOS(tabla)
+        End Get
+    End Property
+
+    Public Sub New()
+        dbTABLAS.Nuevo(Me, tabla)
+    End Sub
+
+    Public Function Clone() As rubro
+        Dim Copia As New rubro
+        dbTABLAS.Clone(Me, tabla, Copia)
+        Return Copia
+    End Function
+
+    ''' <summary>
+    ''' Every row of the table, or the rows that the WHERE clause (with its parameters) selects.
+    ''' </summary>
+    Private Shared Function Listar(ByRef _Conexion As MySqlConnection, donde As String, ParamArray parametros() As MySqlParameter) As List(Of rubro)
+        Using cmd As New MySqlCommand
+            Dim lst As New List(Of rubro)
+            cmd.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & If(donde = "", "", " WHERE " & donde)
+            cmd.Parameters.AddRange(parametros)
+            cmd.Connection = _Conexion
+            Dim da As New MySqlDataAdapter(cmd)
+            Dim Dt As New DataTable
+            da.Fill(Dt)
+            For Each Fila As DataRow In Dt.Rows
+                Dim O As New rubro
+                dbTABLAS.CargarFila(O, tabla, Fila)
+                lst.Add(O)
+            Next
+            Return lst
+        End Using
+    End Function
+
+    Public Shared Function FillList(ByRef _Conexion As MySqlConnection) As List(Of rubro)
+        Return Listar(_Conexion, "")
+    End Function
+
+    ''' <summary>Loads the row with this key; with no such row the object keeps its values.</summary>
+    Public Sub FillByrubro(Id As Integer, ByRef _Conexion As MySqlConnection)
+        Dim lst = Listar(_Conexion, prefijo & ".id=?id", New MySqlParameter("?id", Id))
+        If lst.Count > 0 Then dbTABLAS.Clone(lst(0), tabla, Me)
+    End Sub
+
+    ''' <summary>The key that the table generates is stored in id.</summary>
+    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
+        Me.id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
+        Return Me.id
+    End Function
+
+    Public Function InsertUpdate(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
+        Dim Resultado = dbTABLAS.InsertUpdate(Me, tabla, _Conexion, _tran)
+        If Resultado > 0 Then Me.id = Resultado
+        Return Me.id
+    End Function
+
+    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
+        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
+    End Function
+
+    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
+        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
+    End Function
+
+
+    Private _RubroPadre As rubro
+    ''' <summary>Loaded on first read through the session connection; an empty rubro while rubro_padre_id is 0.</summary>
+    Public Property RubroPadre As rubro
+        Get
+            If _RubroPadre Is Nothing Then
+                _RubroPadre = New rubro
+                If rubro_padre_id > 0 Then _RubroPadre.FillByrubro(rubro_padre_id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _RubroPadre
+        End Get
+        Set(value As rubro)
+            _RubroPadre = value
+        End Set
+    End Property
+
+    ''' <summary>The line's parents, nearest first (a loop in the data ends the walk).</summary>
+    Public ReadOnly Property RubrosPadres As List(Of rubro)
+        Get
+            Dim lst As New List(Of rubro)
+            Dim r = Me
+            While r.rubro_padre_id > 0 AndAlso Not lst.Exists(Function(x) x.id = r.rubro_padre_id)
+                r = r.RubroPadre
+                lst.Add(r)
+            End While
+            Return lst
+        End Get
+    End Property
+
+    Private Shared _niveles As Dictionary(Of Integer, Integer)
+    ''' <summary>Drops the cached depth of every line, after the lines were changed.</summary>
+    Public Shared Sub ClearNiveles()
+        _niveles = Nothing
+    End Sub
+    ''' <summary>How deep the line hangs: 0 for a line with no parent.</summary>
+    Public ReadOnly Property nivel As Integer
+        Get
+            If _niveles Is Nothing Then _niveles = New Dictionary(Of Integer, Integer)
+            If Not _niveles.ContainsKey(id) Then _niveles(id) = RubrosPadres.Count
+            Return _niveles(id)
+        End Get
+    End Property
+
+End Class

@@ -1,0 +1,204 @@
+Imports MySql.Data.MySqlClient
+
+''' <summary>
+''' A branch of a company: its number, its entity (address, phones, mails) and locality.
+''' </summary>
+Public Class sucursal
+
+    Public Property id As Integer
+    Public Property nro As Integer
+    Public Property nombre As String
+    Public Property descripcion As String
+    Public Property empresa_id As Integer
+    Public Property entidad_id As Integer
+    Public Property localidad_id As Integer
+    Public Property sucursal_grupo_id As Integer
+    Public Property direccion As String
+    Public Property telefono As String
+    Public Property activa As Boolean
+    Public Property conciliado As Boolean
+    Public Property adicionales As String
+    Public Property EstadoFila As Char
+
+    Private Shared ReadOnly Property tabla As String
+        Get
+            Return "sucursal"
+        End Get
+    End Property
+    Private Shared ReadOnly Property prefijo As String
+        Get
+            Return dbTABLAS.prefijo(tabla)
+        End Get
+    End Property
+    Public Shared ReadOnly Property CAMPOS As String
+        Get
+            Return dbTABLAS.CAMPOS(tabla)
+        End Get
+    End Property
+
+    Public Sub New()
+        dbTABLAS.Nuevo(Me, tabla)
+    End Sub
+
+    Public Function Clone() As sucursal
+        Dim Copia As New sucursal
+        dbTABLAS.Clone(Me, tabla, Copia)
+        Return Copia
+    End Function
+
+    ''' <summary>
+    ''' Every row of the table, or the rows that the WHERE clause (with its parameters) selects.
+    ''' </summary>
+    Private Shared Function Listar(ByRef _Conexion As MySqlConnection, donde As String, ParamArray parametros() As MySqlParameter) As List(Of sucursal)
+        Using cmd As New MySqlCommand
+            Dim lst As New List(Of sucursal)
+            cmd.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & If(donde = "", "", " WHERE " & donde)
+            cmd.Parameters.AddRange(parametros)
+            cmd.Connection = _Conexion
+            Dim da As New MySqlDataAdapter(cmd)
+            Dim Dt As New DataTable
+            da.Fill(Dt)
+            For Each Fila As DataRow In Dt.Rows
+                Dim O As New sucursal
+                dbTABLAS.CargarFila(O, tabla, Fila)
+                lst.Add(O)
+            Next
+            Return lst
+        End Using
+    End Function
+
+    Public Shared Function FillList(ByRef _Conexion As MySqlConnection) As List(Of sucursal)
+        Return Listar(_Conexion, "")
+    End Function
+
+    ''' <summary>Loads the row with this key; with no such row the object keeps its values.</summary>
+    Public Sub FillBysucursal(Id As Integer, ByRef _Conexion As MySqlConnection)
+        Dim lst = Listar(_Conexion, prefijo & ".id=?id", New MySqlParameter("?id", Id))
+        If lst.Count > 0 Then dbTABLAS.Clone(lst(0), tabla, Me)
+    End Sub
+
+    ''' <summary>The key that the table generates is stored in id.</summary>
+    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
+        Me.id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
+        Return Me.id
+    End Function
+
+    Public Function InsertUpdate(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
+        Dim Resultado = dbTABLAS.InsertUpdate(Me, tabla, _Conexion, _tran)
+        If Resultado > 0 Then Me.id = Resultado
+        Return Me.id
+    End Function
+
+    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
+        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
+    End Function
+
+    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
+        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
+    End Function
+
+
+    Private _Entidad As entidad
+    ''' <summary>Loaded on first read through the session connection; an empty entidad while entidad_id is 0.</summary>
+    Public Property Entidad As entidad
+        Get
+            If _Entidad Is Nothing Then
+                _Entidad = New entidad
+                If entidad_id > 0 Then _Entidad.FillByEntidad(entidad_id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _Entidad
+        End Get
+        Set(value As entidad)
+            _Entidad = value
+        End Set
+    End Property
+
+    Private _Localidad As localidad
+    ''' <summary>Loaded on first read through the session connection; an empty localidad while localidad_id is 0.</summary>
+    Public Property Localidad As localidad
+        Get
+            If _Localidad Is Nothing Then
+                _Localidad = New localidad
+                If localidad_id > 0 Then _Localidad.FillBylocalidad(localidad_id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _Localidad
+        End Get
+        Set(value As localidad)
+            _Localidad = value
+        End Set
+    End Property
+
+    Private _Empresa As empresa
+    ''' <summary>Loaded on first read through the session connection; an empty empresa while empresa_id is 0.</summary>
+    Public Property Empresa As empresa
+        Get
+            If _Empresa Is Nothing Then
+                _Empresa = New empresa
+                If empresa_id > 0 Then _Empresa.FillByempresa(empresa_id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _Empresa
+        End Get
+        Set(value As empresa)
+            _Empresa = value
+        End Set
+    End Property
+
+    Private _Sucursal_Grupo As sucursal_grupo
+    ''' <summary>Loaded on first read through the session connection; an empty sucursal_grupo while sucursal_grupo_id is 0.</summary>
+    Public Property Sucursal_Grupo As sucursal_grupo
+        Get
+            If _Sucursal_Grupo Is Nothing Then
+                _Sucursal_Grupo = New sucursal_grupo
+                If sucursal_grupo_id > 0 Then _Sucursal_Grupo.FillBysucursal_grupo(sucursal_grupo_id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _Sucursal_Grupo
+        End Get
+        Set(value As sucursal_grupo)
+            _Sucursal_Grupo = value
+        End Set
+    End Property
+
+    ''' <summary>"Company - Branch".</summary>
+    Public ReadOnly Property v_EmpresaSucursal As String
+        Get
+            Return Empresa.nombre & " - " & nombre
+        End Get
+    End Property
+    ''' <summary>The ids of the branch's warehouses joined by commas ("0" when there are none).</summary>
+    Public ReadOnly Property StringIdsDeposito As String
+        Get
+            Using cmd As New MySqlCommand("SELECT GROUP_CONCAT(id) FROM deposito WHERE sucursal_id=?id", ClsVariablesSesion.Instancia.getConn)
+                cmd.Parameters.AddWithValue("?id", id)
+                Dim r = cmd.ExecuteScalar()
+                Return If(r Is Nothing OrElse r Is DBNull.Value, "0", r.ToString)
+            End Using
+        End Get
+    End Property
+
+    Public Shared Function FillListByEmpresa(empresa_id As Integer, ByRef _Conexion As MySqlConnection) As List(Of sucursal)
+        Return Listar(_Conexion, prefijo & ".empresa_id=?empresa_id", New MySqlParameter("?empresa_id", empresa_id))
+    End Function
+
+#Region "Adicionales"
+    Private _adicional As New adicional(Me)
+    Public Function getAdicional(nombreAdicional As String) As String
+        Return _adicional.getAdicional(nombreAdicional)
+    End Function
+    Public Function getAdicionales(nombreAdicional As String) As List(Of String)
+        Return _adicional.getAdicionales(nombreAdicional)
+    End Function
+    Public Sub setAdicional(nombreAdicional As String, valor As String)
+        _adicional.setAdicional(nombreAdicional, valor)
+    End Sub
+    Public Sub setAdicional(nombreAdicional As String, valores() As String)
+        _adicional.setAdicional(nombreAdicional, valores)
+    End Sub
+    Public Function hasAdicional(nombreAdicional As String, unValor As String) As Boolean
+        Return _adicional.hasAdicional(nombreAdicional, unValor)
+    End Function
+    Public Function vLstNombresAdicionales() As List(Of String)
+        Return _adicional.vLstNombresAdicionales()
+    End Function
+#End Region
+
+End Class

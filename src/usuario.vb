@@ -1,0 +1,165 @@
+Imports MySql.Data.MySqlClient
+
+''' <summary>
+''' An ERP user: an entity (its row of entidad) that signs in; keyed by entidad_id, which is also its id.
+''' </summary>
+Public Class usuario
+
+    Public Property entidad_id As Integer
+    Public Property activo As Boolean
+    Public Property ltj As String
+    Public Property mem As String
+    Public Property user_id As Integer
+    Public Property adicionales As String
+    Public Property EstadoFila As Char
+
+    Private Shared ReadOnly Property tabla As String
+        Get
+            Return "usuario"
+        End Get
+    End Property
+    Private Shared ReadOnly Property prefijo As String
+        Get
+            Return dbTABLAS.prefijo(tabla)
+        End Get
+    End Property
+    Public Shared ReadOnly Property CAMPOS As String
+        Get
+            Return dbTABLAS.CAMPOS(tabla)
+        End Get
+    End Property
+
+    Public Sub New()
+        dbTABLAS.Nuevo(Me, tabla)
+    End Sub
+
+    Public Function Clone() As usuario
+        Dim Copia As New usuario
+        dbTABLAS.Clone(Me, tabla, Copia)
+        Return Copia
+    End Function
+
+    ''' <summary>
+    ''' Every row of the table, or the rows that the WHERE clause (with its parameters) selects.
+    ''' </summary>
+    Private Shared Function Listar(ByRef _Conexion As MySqlConnection, donde As String, ParamArray parametros() As MySqlParameter) As List(Of usuario)
+        Using cmd As New MySqlCommand
+            Dim lst As New List(Of usuario)
+            cmd.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & If(donde = "", "", " WHERE " & donde)
+            cmd.Parameters.AddRange(parametros)
+            cmd.Connection = _Conexion
+            Dim da As New MySqlDataAdapter(cmd)
+            Dim Dt As New DataTable
+            da.Fill(Dt)
+            For Each Fila As DataRow In Dt.Rows
+                Dim O As New usuario
+                dbTABLAS.CargarFila(O, tabla, Fila)
+                lst.Add(O)
+            Next
+            Return lst
+        End Using
+    End Function
+
+    Public Shared Function FillList(ByRef _Conexion As MySqlConnection) As List(Of usuario)
+        Return Listar(_Conexion, "")
+    End Function
+
+    ''' <summary>Loads the row with this key; with no such row the object keeps its values.</summary>
+    Public Sub FillByusuario(Id As Integer, ByRef _Conexion As MySqlConnection)
+        Dim lst = Listar(_Conexion, prefijo & ".entidad_id=?id", New MySqlParameter("?id", Id))
+        If lst.Count > 0 Then dbTABLAS.Clone(lst(0), tabla, Me)
+    End Sub
+
+    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
+        dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
+        Return Me.entidad_id
+    End Function
+
+    Public Function InsertUpdate(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
+        dbTABLAS.InsertUpdate(Me, tabla, _Conexion, _tran)
+        Return Me.entidad_id
+    End Function
+
+    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
+        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
+    End Function
+
+    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
+        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
+    End Function
+
+
+    Private _Entidad As entidad
+    ''' <summary>Loaded on first read through the session connection; an empty entidad while entidad_id is 0.</summary>
+    Public Property Entidad As entidad
+        Get
+            If _Entidad Is Nothing Then
+                _Entidad = New entidad
+                If entidad_id > 0 Then _Entidad.FillByEntidad(entidad_id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _Entidad
+        End Get
+        Set(value As entidad)
+            _Entidad = value
+        End Set
+    End Property
+
+    Public Property id As Integer
+        Get
+            Return entidad_id
+        End Get
+        Set(value As Integer)
+            entidad_id = value
+        End Set
+    End Property
+    ''' <summary>"Surname, Name" of its entity.</summary>
+    Public ReadOnly Property vAyN As String
+        Get
+            Return Entidad.vAyN
+        End Get
+    End Property
+    Public ReadOnly Property ApeyNom As String
+        Get
+            Return Entidad.ApeyNom
+        End Get
+    End Property
+    ''' <summary>True while the user has a cash register open (an operation of it with no closing time).</summary>
+    Public ReadOnly Property CajaValida As Boolean
+        Get
+            Using cmd As New MySqlCommand("SELECT COUNT(*) FROM caja_operacion WHERE usuario_id=?id AND cierre IS NULL", ClsVariablesSesion.Instancia.getConn)
+                cmd.Parameters.AddWithValue("?id", id)
+                Return CInt(cmd.ExecuteScalar()) > 0
+            End Using
+        End Get
+    End Property
+    ''' <summary>Puts the user's id in the MySQL session of the shared connection (@usuario_id).</summary>
+    Public Sub setUsuarioIdMysqlSession()
+        Using cmd As New MySqlCommand("SET @usuario_id=?id", ClsVariablesSesion.Instancia.getConn)
+            cmd.Parameters.AddWithValue("?id", id)
+            cmd.ExecuteNonQuery()
+        End Using
+    End Sub
+
+#Region "Adicionales"
+    Private _adicional As New adicional(Me)
+    Public Function getAdicional(nombreAdicional As String) As String
+        Return _adicional.getAdicional(nombreAdicional)
+    End Function
+    Public Function getAdicionales(nombreAdicional As String) As List(Of String)
+        Return _adicional.getAdicionales(nombreAdicional)
+    End Function
+    Public Sub setAdicional(nombreAdicional As String, valor As String)
+        _adicional.setAdicional(nombreAdicional, valor)
+    End Sub
+    Public Sub setAdicional(nombreAdicional As String, valores() As String)
+        _adicional.setAdicional(nombreAdicional, valores)
+    End Sub
+    Public Function hasAdicional(nombreAdicional As String, unValor As String) As Boolean
+        Return _adicional.hasAdicional(nombreAdicional, unValor)
+    End Function
+    Public Function vLstNombresAdicionales() As List(Of String)
+        Return _adicional.vLstNombresAdicionales()
+    End Function
+#End Region
+
+End Class

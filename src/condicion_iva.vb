@@ -72,7 +72,7 @@ Public Class condicion_iva
     Private Shared Sub CargarFila(ByRef Fila As DataRow, ByRef O As condicion_iva)
         dbTABLAS.CargarFila(O, tabla, Fila)
     End Sub
-    Public Sub FillByprefactura(ByVal Id As Integer, ByRef _Conexion As MySqlConnection)
+    Public Sub FillBycondicion_iva(ByVal Id As Integer, ByRef _Conexion As MySqlConnection)
         Using Comando As New MySqlCommand
             With Comando
                 .CommandText = "SELECT " & CAMPOS & " FROM condicion_iva p WHERE id=?id"

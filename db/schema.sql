@@ -515,7 +515,7 @@ CREATE TABLE IF NOT EXISTS salutacion (
   asunto VARCHAR(255) NULL,
   mensaje TEXT NULL,
   salutacion_categoria_id INT NULL,
-  fecha_alta DATETIME NULL,
+  fecha_alta DATETIME NOT NULL DEFAULT '1900-01-01 00:00:00',
   usuario_id INT NULL,
   plantilla TINYINT(1) NOT NULL DEFAULT 0,
   activa TINYINT(1) NOT NULL DEFAULT 1,

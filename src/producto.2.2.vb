@@ -578,4 +578,90 @@ Partial Public Class producto
         End Using
     End Function
 
+    ''' <summary>
+    ''' Nothing for propios or baja leaves that column unfiltered; True for propios keeps
+    ''' non-external products only.
+    ''' </summary>
+    Public Shared Function FillListByMarcaRubro(ByRef _Conexion As MySql.Data.MySqlClient.MySqlConnection, ByVal lstMarcaIds As List(Of Integer), ByVal lstRubroIds As List(Of Integer), ByVal perteneceMarca As String, ByVal propios? As Boolean, Optional ByVal baja? As Boolean = Nothing, Optional UltimaActualizacion As DateTime = Nothing, Optional ByVal ProveedorCatalogo As proveedor = Nothing) As List(Of producto)
+        Using _Comm As New MySqlCommand
+            Dim listRetorno As List(Of producto) = New List(Of producto)
+
+            With _Comm
+                _Comm.CommandText = "SELECT " & CAMPOS & " FROM producto p" & vbCrLf
+
+                If (Not String.IsNullOrWhiteSpace(perteneceMarca)) Then
+                    ' The marca table is joined only when its pertenece column is filtered.
+                    _Comm.CommandText &= " JOIN marca m ON m.id=p.marca_id"
+                End If
+
+                If ProveedorCatalogo IsNot Nothing AndAlso ProveedorCatalogo.id > 0 Then
+                    ' Inner joins, so with a catalogue supplier only products with a calculation
+                    ' row for that supplier and company are listed.
+                    _Comm.CommandText &= " JOIN producto_calculo pc ON pc.producto_id=p.id AND pc.proveedor_id=?proveedor_id AND pc.empresa_id=?empresa_id" & vbCrLf &
+                    " JOIN tipo_producto_calculo tpc on tpc.id=pc.tipo_producto_calculo_id" & vbCrLf
+                    _Comm.Parameters.AddWithValue("?proveedor_id", ProveedorCatalogo.id)
+                    _Comm.Parameters.AddWithValue("?empresa_id", ClsVariablesSesion.Instancia.Empresa.id)
+                End If
+
+                _Comm.CommandText &= " WHERE 1=1"
+
+                If (lstMarcaIds IsNot Nothing AndAlso lstMarcaIds.Any) Then
+                    ' The ids are Integers, so only numbers are written into the IN list.
+                    Dim strIds As String = String.Join(",", lstMarcaIds)
+                    _Comm.CommandText &= String.Format(" AND marca_id IN ({0})", strIds)
+                End If
+
+                If (lstRubroIds IsNot Nothing AndAlso lstRubroIds.Any) Then
+                    Dim strIds As String = String.Join(",", lstRubroIds)
+                    _Comm.CommandText &= String.Format(" AND rubro_id IN ({0})", strIds)
+                End If
+
+                If Not String.IsNullOrWhiteSpace(perteneceMarca) Then
+                    Dim ip As Integer = 0
+
+                    ' Each comma-separated term must appear in the brand's pertenece; terms are
+                    ' not trimmed.
+                    For Each mp In perteneceMarca.Split(","c)
+                        _Comm.CommandText &= String.Format(" AND m.pertenece LIKE ?p{0}", ip)
+                        _Comm.Parameters.AddWithValue(String.Format("p{0}", ip), "%" & mp & "%")
+                        ip += 1
+                    Next
+                End If
+
+                If UltimaActualizacion <> Nothing Then
+                    ' Only the date part is compared, so products updated anytime on that day are
+                    ' included.
+                    _Comm.CommandText &= " AND DATE(p.updated_at) >= ?ultimaAct"
+                    _Comm.Parameters.AddWithValue("?ultimaAct", UltimaActualizacion.Date)
+                End If
+
+                If propios IsNot Nothing Then
+                    If propios Then
+                        _Comm.CommandText &= " And Not p.externo"
+                    Else
+                        _Comm.CommandText &= " And p.externo"
+                    End If
+                End If
+
+                If baja IsNot Nothing Then
+                    If baja Then
+                        _Comm.CommandText &= " And Not ISNULL(p.baja) "
+                    Else
+                        _Comm.CommandText &= " And ISNULL(p.baja) "
+                    End If
+                End If
+
+                .Connection = _Conexion
+
+                Dim da As New MySqlDataAdapter(_Comm)
+
+                Dim dt As New Data.DataTable
+                da.Fill(dt)
+                CargarLista(dt, listRetorno)
+
+                FillListByMarcaRubro = listRetorno
+
+            End With
+        End Using
+    End Function
 End Class

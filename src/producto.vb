@@ -127,6 +127,31 @@ Partial Public Class producto
         End Get
     End Property
 
+    ''' <summary>
+    ''' The code this supplier gives the product: the texto of its CODIGO calculation row, else
+    ''' cod_bar_proveedor.
+    ''' </summary>
+    Default Public Overridable ReadOnly Property vCodBarProv(Proveedor As proveedor) As String
+        Get
+            Dim pc As producto_calculo = Nothing
+            If Proveedor IsNot Nothing Then pc = lstProductoCalculo.Find(Function(x) x.proveedor_id = Proveedor.id AndAlso x.Tipo_producto_calculo.tipo = "CODIGO")
+            If pc IsNot Nothing Then Return pc.texto
+            Return cod_bar_proveedor
+        End Get
+    End Property
+
+    Public Overridable ReadOnly Property vCodBarProveedores As String
+        Get
+            Return String.Join(" / ", lstProductoCalculo.FindAll(Function(x) x.Tipo_producto_calculo.tipo = "CODIGO").Select(Function(x) x.texto).Distinct)
+        End Get
+    End Property
+
+    Public Overridable ReadOnly Property vCodigoLegajoProveedores As String
+        Get
+            Return String.Join(" / ", lstProductoCalculo.FindAll(Function(x) x.Tipo_producto_calculo.tipo = "CODIGO" AndAlso x.proveedor_id > 0).Select(Function(x) x.Proveedor.legajo & ": " & x.texto).Distinct)
+        End Get
+    End Property
+
     Public ReadOnly Property v_UltimoProductoStock() As producto_stk
         Get
             ' When the shared cache holds anything, only the cache is searched, and a product

@@ -1,0 +1,2 @@
+Public Class calendario
+End Class

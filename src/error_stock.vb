@@ -1,0 +1,2 @@
+Public Class error_stock
+End Class

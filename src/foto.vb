@@ -1,0 +1,2 @@
+Public Class foto
+End Class

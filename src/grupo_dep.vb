@@ -1,0 +1,2 @@
+Public Class grupo_dep
+End Class

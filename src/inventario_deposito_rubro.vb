@@ -1,0 +1,2 @@
+Public Class inventario_deposito_rubro
+End Class

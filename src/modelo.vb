@@ -1,0 +1,2 @@
+Public Class modelo
+End Class

@@ -1,0 +1,2 @@
+Public Class movimiento_estado
+End Class

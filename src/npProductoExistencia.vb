@@ -1,0 +1,2 @@
+Public Class npProductoExistencia
+End Class

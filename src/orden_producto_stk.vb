@@ -1,0 +1,2 @@
+Public Class orden_producto_stk
+End Class

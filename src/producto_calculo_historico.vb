@@ -1,0 +1,2 @@
+Public Class producto_calculo_historico
+End Class

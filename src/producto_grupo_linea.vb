@@ -1,0 +1,2 @@
+Public Class producto_grupo_linea
+End Class

@@ -1,0 +1,2 @@
+Public Class producto_lote
+End Class

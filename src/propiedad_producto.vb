@@ -1,0 +1,2 @@
+Public Class propiedad_producto
+End Class

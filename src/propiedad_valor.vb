@@ -1,0 +1,2 @@
+Public Class propiedad_valor
+End Class

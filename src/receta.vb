@@ -1,0 +1,2 @@
+Public Class receta
+End Class

@@ -1,0 +1,2 @@
+Public Class receta_producto
+End Class

@@ -1,0 +1,2 @@
+Public Class trabajo
+End Class

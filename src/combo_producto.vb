@@ -126,7 +126,7 @@ Public Class combo_producto
     End Property
     Public Shared ReadOnly Property CAMPOS() As String
         Get
-            Return dbTABLAS.misCampos(tabla)
+            Return dbTABLAS.CAMPOS(tabla)
         End Get
     End Property
 

@@ -1,2 +1,145 @@
+Imports MySql.Data.MySqlClient
+Imports modFunciones
+
+''' <summary>
+''' A past value of a price component of a product (see producto_calculo), as it stood at fechahora;
+''' producto.ObtenerPrecioFinalHistorico rebuilds the price from these rows.
+''' </summary>
 Public Class producto_calculo_historico
+    Public Property id As Integer
+    Public Property producto_id As Integer
+    Public Property tipo_producto_calculo_id As Integer
+    Public Property proveedor_id As Integer
+    Public Property empresa_id As Integer
+    Public Property moneda_id As Integer
+    Public Property lista_precio_id As Integer
+    Public Property importe As Decimal
+    Public Property texto As String
+    Public Property fechahora As Date
+    Public Property EstadoFila As Char
+    Private _Tipo_Producto_Calculo As tipo_producto_calculo
+    Public Property Tipo_Producto_Calculo As tipo_producto_calculo
+        Get
+            If _Tipo_Producto_Calculo Is Nothing Then
+                _Tipo_Producto_Calculo = ClsEnumerados.Instancia.lstTipoProductoCalculo.Find(Function(x) x.id = tipo_producto_calculo_id)
+                If _Tipo_Producto_Calculo Is Nothing Then _Tipo_Producto_Calculo = New tipo_producto_calculo
+            End If
+            Return _Tipo_Producto_Calculo
+        End Get
+        Set(value As tipo_producto_calculo)
+            _Tipo_Producto_Calculo = value
+        End Set
+    End Property
+    Private _Moneda As moneda
+    Public Property Moneda As moneda
+        Get
+            If _Moneda Is Nothing Then
+                _Moneda = ClsEnumerados.Instancia.lst_Moneda.Find(Function(x) x.id = moneda_id)
+                If _Moneda Is Nothing Then _Moneda = New moneda
+            End If
+            Return _Moneda
+        End Get
+        Set(value As moneda)
+            _Moneda = value
+        End Set
+    End Property
+    Public ReadOnly Property vImportePeso As Decimal
+        Get
+            Return Moneda.Cotizar(importe)
+        End Get
+    End Property
+
+    Private Shared ReadOnly Property tabla As String
+        Get
+            Return "producto_calculo_historico"
+        End Get
+    End Property
+    Protected Shared ReadOnly Property prefijo As String
+        Get
+            Return dbTABLAS.prefijo(tabla)
+        End Get
+    End Property
+    Protected Shared ReadOnly Property lstColumnas As List(Of dbCOLUMNS)
+        Get
+            Return dbTABLAS.lstColumnas(tabla)
+        End Get
+    End Property
+    Protected Shared ReadOnly Property misColumnas(Optional esPrimary As Boolean? = Nothing, Optional esAutoIncrement As Boolean? = Nothing) As List(Of String)
+        Get
+            Return dbTABLAS.misColumnas(tabla, esPrimary, esAutoIncrement, True)
+        End Get
+    End Property
+    Public Shared ReadOnly Property CAMPOS As String
+        Get
+            Return dbTABLAS.CAMPOS(tabla)
+        End Get
+    End Property
+
+    Public Sub New()
+        dbTABLAS.Nuevo(Me, tabla)
+    End Sub
+    Public Function Clone() As producto_calculo_historico
+        Dim O As New producto_calculo_historico
+        dbTABLAS.Clone(Me, tabla, O)
+        Return O
+    End Function
+
+    Public Shared Function FillList(ByRef _Conexion As MySqlConnection) As List(Of producto_calculo_historico)
+        Dim Lista As New List(Of producto_calculo_historico)
+        CargarLista(Consultar("", _Conexion), Lista)
+        Return Lista
+    End Function
+    Public Shared Function FillListByProducto(ByVal producto_id As Integer, ByRef _Conexion As MySqlConnection) As List(Of producto_calculo_historico)
+        Dim Lista As New List(Of producto_calculo_historico)
+        CargarLista(Consultar("producto_id=?producto_id", _Conexion, New MySqlParameter("?producto_id", producto_id)), Lista)
+        Return Lista
+    End Function
+    ''' <summary>
+    ''' The filter goes after WHERE (none when empty); its values come as parameters.
+    ''' </summary>
+    Private Shared Function Consultar(ByVal filtro As String, ByRef _Conexion As MySqlConnection, ParamArray parametros() As MySqlParameter) As DataTable
+        Using cmd As New MySqlCommand
+            Dim Dt As New DataTable
+            With cmd
+                .CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo
+                If filtro <> "" Then .CommandText &= " WHERE " & filtro
+                .Parameters.AddRange(parametros)
+                .Connection = _Conexion
+                Dim da As New MySqlDataAdapter(cmd)
+                da.Fill(Dt)
+            End With
+            Return Dt
+        End Using
+    End Function
+    Private Shared Sub CargarLista(ByRef Dt As DataTable, ByRef Lista As List(Of producto_calculo_historico))
+        For Each Fila As DataRow In Dt.Rows
+            Dim O As New producto_calculo_historico
+            CargarFila(Fila, O)
+            Lista.Add(O)
+        Next
+    End Sub
+    Private Shared Sub CargarFila(ByRef Fila As DataRow, ByRef O As producto_calculo_historico)
+        dbTABLAS.CargarFila(O, tabla, Fila)
+    End Sub
+
+    Public Sub FillByproducto_calculo_historico(ByVal Id As Integer, ByRef _Conexion As MySqlConnection)
+        Dim Dt As DataTable = Consultar("id=?id", _Conexion, New MySqlParameter("?id", Id))
+        If Dt.Rows.Count > 0 Then CargarFila(Dt.Rows(0), Me)
+    End Sub
+
+    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
+        id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
+        Return id
+    End Function
+    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
+        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
+    End Function
+    Public Function InsertUpdate(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
+        Dim nuevoId As Integer = dbTABLAS.InsertUpdate(Me, tabla, _Conexion, _tran)
+        If nuevoId > 0 Then id = nuevoId
+        Return id
+    End Function
+    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
+        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
+    End Function
 End Class

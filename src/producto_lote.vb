@@ -1,2 +1,109 @@
+Imports MySql.Data.MySqlClient
+Imports modFunciones
+
+''' <summary>
+''' A lot of a product in a depot: its quantity and expiry date (producto.FillListByProductosAVencer
+''' lists the lots about to expire).
+''' </summary>
 Public Class producto_lote
+    Public Property id As Integer
+    Public Property producto_id As Integer
+    Public Property deposito_id As Integer
+    Public Property cantidad As Decimal
+    Public Property vencimiento As Date
+    Public Property EstadoFila As Char
+
+    Private Shared ReadOnly Property tabla As String
+        Get
+            Return "producto_lote"
+        End Get
+    End Property
+    Protected Shared ReadOnly Property prefijo As String
+        Get
+            Return dbTABLAS.prefijo(tabla)
+        End Get
+    End Property
+    Protected Shared ReadOnly Property lstColumnas As List(Of dbCOLUMNS)
+        Get
+            Return dbTABLAS.lstColumnas(tabla)
+        End Get
+    End Property
+    Protected Shared ReadOnly Property misColumnas(Optional esPrimary As Boolean? = Nothing, Optional esAutoIncrement As Boolean? = Nothing) As List(Of String)
+        Get
+            Return dbTABLAS.misColumnas(tabla, esPrimary, esAutoIncrement, True)
+        End Get
+    End Property
+    Public Shared ReadOnly Property CAMPOS As String
+        Get
+            Return dbTABLAS.CAMPOS(tabla)
+        End Get
+    End Property
+
+    Public Sub New()
+        dbTABLAS.Nuevo(Me, tabla)
+    End Sub
+    Public Function Clone() As producto_lote
+        Dim O As New producto_lote
+        dbTABLAS.Clone(Me, tabla, O)
+        Return O
+    End Function
+
+    Public Shared Function FillList(ByRef _Conexion As MySqlConnection) As List(Of producto_lote)
+        Dim Lista As New List(Of producto_lote)
+        CargarLista(Consultar("", _Conexion), Lista)
+        Return Lista
+    End Function
+    Public Shared Function FillListByProducto(ByVal producto_id As Integer, ByRef _Conexion As MySqlConnection) As List(Of producto_lote)
+        Dim Lista As New List(Of producto_lote)
+        CargarLista(Consultar("producto_id=?producto_id", _Conexion, New MySqlParameter("?producto_id", producto_id)), Lista)
+        Return Lista
+    End Function
+    ''' <summary>
+    ''' The filter goes after WHERE (none when empty); its values come as parameters.
+    ''' </summary>
+    Private Shared Function Consultar(ByVal filtro As String, ByRef _Conexion As MySqlConnection, ParamArray parametros() As MySqlParameter) As DataTable
+        Using cmd As New MySqlCommand
+            Dim Dt As New DataTable
+            With cmd
+                .CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo
+                If filtro <> "" Then .CommandText &= " WHERE " & filtro
+                .Parameters.AddRange(parametros)
+                .Connection = _Conexion
+                Dim da As New MySqlDataAdapter(cmd)
+                da.Fill(Dt)
+            End With
+            Return Dt
+        End Using
+    End Function
+    Private Shared Sub CargarLista(ByRef Dt As DataTable, ByRef Lista As List(Of producto_lote))
+        For Each Fila As DataRow In Dt.Rows
+            Dim O As New producto_lote
+            CargarFila(Fila, O)
+            Lista.Add(O)
+        Next
+    End Sub
+    Private Shared Sub CargarFila(ByRef Fila As DataRow, ByRef O As producto_lote)
+        dbTABLAS.CargarFila(O, tabla, Fila)
+    End Sub
+
+    Public Sub FillByproducto_lote(ByVal Id As Integer, ByRef _Conexion As MySqlConnection)
+        Dim Dt As DataTable = Consultar("id=?id", _Conexion, New MySqlParameter("?id", Id))
+        If Dt.Rows.Count > 0 Then CargarFila(Dt.Rows(0), Me)
+    End Sub
+
+    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
+        id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
+        Return id
+    End Function
+    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
+        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
+    End Function
+    Public Function InsertUpdate(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
+        Dim nuevoId As Integer = dbTABLAS.InsertUpdate(Me, tabla, _Conexion, _tran)
+        If nuevoId > 0 Then id = nuevoId
+        Return id
+    End Function
+    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
+        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
+    End Function
 End Class

@@ -261,7 +261,7 @@ Partial Public Class producto_stk
                     ' pair. Because the values go through LIKE, % and _ inside them act as
                     ' wildcards. The counter starts at 1 to give each pair its own parameter
                     ' names.
-                    For Each pv In lst_FiltroPropiedadValor
+                    For Each pv As propiedad_valor In lst_FiltroPropiedadValor
                         i += 1
                         .CommandText += vbCrLf
                         .CommandText &= " AND p.id IN (SELECT pp.producto_id FROM propiedad_producto pp" & vbCrLf &

@@ -174,7 +174,7 @@ Public Class propiedad
     Public ReadOnly Property vValores_Remove As String
         Get
             Dim vRes As String = ""
-            For Each x In Me.lst_propiedad_valor_remove
+            For Each x As propiedad_valor In Me.lst_propiedad_valor_remove
                 vRes = vRes & x.nombre & ", "
             Next
             ' Drops the trailing ", " left by the loop. Example: "A, B, " becomes "A, B". With an
@@ -245,7 +245,7 @@ Public Class propiedad
     Public Sub RemoverValorPropiedades()
         ' Each queued value is deleted on the session connection inside the session transaction.
         ' The list is then cleared so a second call does not delete the same rows again.
-        For Each x In _lst_propiedad_valor_remove
+        For Each x As propiedad_valor In _lst_propiedad_valor_remove
             x.Delete(ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn)
         Next
         _lst_propiedad_valor_remove.Clear()

@@ -1,2 +1,129 @@
+Imports MySql.Data.MySqlClient
+Imports modFunciones
+
+''' <summary>
+''' The recipe of a product, keyed by the product: its ingredients are the receta_producto rows
+''' whose receta_id is this producto_id.
+''' </summary>
 Public Class receta
+    Public Property producto_id As Integer
+    Public Property descripcion As String
+    Public Property EstadoFila As Char
+    Private _lstRecetaProducto As List(Of receta_producto)
+    Public Property lstRecetaProducto As List(Of receta_producto)
+        Get
+            If _lstRecetaProducto Is Nothing Then
+                _lstRecetaProducto = New List(Of receta_producto)
+                If producto_id > 0 Then _lstRecetaProducto = receta_producto.FillListByReceta(producto_id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _lstRecetaProducto
+        End Get
+        Set(value As List(Of receta_producto))
+            _lstRecetaProducto = value
+        End Set
+    End Property
+    ''' <summary>
+    ''' The cost of the recipe: each ingredient's quantity times its own recipe or gross cost.
+    ''' </summary>
+    Public ReadOnly Property vCostoTotal As Decimal
+        Get
+            Return lstRecetaProducto.Sum(Function(x) x.cantidad * x.Producto.vCostoRecetaOBruto())
+        End Get
+    End Property
+    ''' <summary>
+    ''' The ingredients that are flour, by their product's category.
+    ''' </summary>
+    Public ReadOnly Property vlstRecetaProductoHarina As List(Of receta_producto)
+        Get
+            Return lstRecetaProducto.FindAll(Function(x) x.Producto.Rubro.descripcion.ToUpper.Contains("HARINA"))
+        End Get
+    End Property
+
+    Private Shared ReadOnly Property tabla As String
+        Get
+            Return "receta"
+        End Get
+    End Property
+    Protected Shared ReadOnly Property prefijo As String
+        Get
+            Return dbTABLAS.prefijo(tabla)
+        End Get
+    End Property
+    Protected Shared ReadOnly Property lstColumnas As List(Of dbCOLUMNS)
+        Get
+            Return dbTABLAS.lstColumnas(tabla)
+        End Get
+    End Property
+    Protected Shared ReadOnly Property misColumnas(Optional esPrimary As Boolean? = Nothing, Optional esAutoIncrement As Boolean? = Nothing) As List(Of String)
+        Get
+            Return dbTABLAS.misColumnas(tabla, esPrimary, esAutoIncrement, True)
+        End Get
+    End Property
+    Public Shared ReadOnly Property CAMPOS As String
+        Get
+            Return dbTABLAS.CAMPOS(tabla)
+        End Get
+    End Property
+
+    Public Sub New()
+        dbTABLAS.Nuevo(Me, tabla)
+    End Sub
+    Public Function Clone() As receta
+        Dim O As New receta
+        dbTABLAS.Clone(Me, tabla, O)
+        Return O
+    End Function
+
+    Public Shared Function FillList(ByRef _Conexion As MySqlConnection) As List(Of receta)
+        Dim Lista As New List(Of receta)
+        CargarLista(Consultar("", _Conexion), Lista)
+        Return Lista
+    End Function
+    ''' <summary>
+    ''' The filter goes after WHERE (none when empty); its values come as parameters.
+    ''' </summary>
+    Private Shared Function Consultar(ByVal filtro As String, ByRef _Conexion As MySqlConnection, ParamArray parametros() As MySqlParameter) As DataTable
+        Using cmd As New MySqlCommand
+            Dim Dt As New DataTable
+            With cmd
+                .CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo
+                If filtro <> "" Then .CommandText &= " WHERE " & filtro
+                .Parameters.AddRange(parametros)
+                .Connection = _Conexion
+                Dim da As New MySqlDataAdapter(cmd)
+                da.Fill(Dt)
+            End With
+            Return Dt
+        End Using
+    End Function
+    Private Shared Sub CargarLista(ByRef Dt As DataTable, ByRef Lista As List(Of receta))
+        For Each Fila As DataRow In Dt.Rows
+            Dim O As New receta
+            CargarFila(Fila, O)
+            Lista.Add(O)
+        Next
+    End Sub
+    Private Shared Sub CargarFila(ByRef Fila As DataRow, ByRef O As receta)
+        dbTABLAS.CargarFila(O, tabla, Fila)
+    End Sub
+
+    Public Sub FillByreceta(ByVal Id As Integer, ByRef _Conexion As MySqlConnection)
+        Dim Dt As DataTable = Consultar("producto_id=?id", _Conexion, New MySqlParameter("?id", Id))
+        If Dt.Rows.Count > 0 Then CargarFila(Dt.Rows(0), Me)
+    End Sub
+
+    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
+        dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
+        Return producto_id
+    End Function
+    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
+        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
+    End Function
+    Public Function InsertUpdate(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
+        dbTABLAS.InsertUpdate(Me, tabla, _Conexion, _tran)
+        Return producto_id
+    End Function
+    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
+        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
+    End Function
 End Class

@@ -346,6 +346,14 @@ Public Class costo_material
             Return Me.cantidad * Me.Material.v_Precio
         End Get
     End Property
+    ''' <summary>
+    ''' The material and the cost of cant units in its currency, e.g. "CUERO U$S 25".
+    ''' </summary>
+    Public ReadOnly Property v_costoSubtotal(ByVal cant As Integer) As String
+        Get
+            Return Material.mej & " " & Material.v_moneda & " " & Math.Round(v_costo * cant, 2)
+        End Get
+    End Property
     Public ReadOnly Property v_monedaDescripcion As String
         Get
             Return Me.Material.Moneda.nombre

@@ -2,8 +2,8 @@ Imports MySql.Data.MySqlClient
 Imports modFunciones
 
 ''' <summary>
-''' A line of the inventory of a depot: the count (fisico) against the system's stock (sistema) of a
-''' product, or of a workshop order sitting in the depot (orden_id).
+''' A line of the inventory of a depot: the count (fisico), loaded at fecha_carga, against the system's
+''' stock (sistema) of a product, or of a workshop order sitting in the depot (orden_id).
 ''' </summary>
 Public Class inventario_deposito_producto
     Public Property id As Integer
@@ -13,6 +13,7 @@ Public Class inventario_deposito_producto
     Public Property orden_id As Integer
     Public Property fisico As Integer
     Public Property sistema As Integer
+    Public Property fecha_carga As Date
     Public Property EstadoFila As Char
     Private _InventarioDeposito As inventario_deposito
     Public Property InventarioDeposito As inventario_deposito
@@ -162,6 +163,14 @@ Public Class inventario_deposito_producto
         If lstInventarioDeposito Is Nothing OrElse Not lstInventarioDeposito.Any Then Return Lista
         CargarLista(Consultar("FIND_IN_SET(CONCAT(inventario_id,'-',deposito_id),?ids)", _Conexion, New MySqlParameter("?ids", String.Join(",", lstInventarioDeposito.Select(Function(x) x.inventario_id & "-" & x.deposito_id)))), Lista)
         Return Lista
+    End Function
+    ''' <summary>
+    ''' The product's last counted line (the last control of its stock), or an empty line.
+    ''' </summary>
+    Public Shared Function FillUltimoByProducto(ByVal producto_id As Integer, ByRef _Conexion As MySqlConnection) As inventario_deposito_producto
+        Dim Lista As New List(Of inventario_deposito_producto)
+        CargarLista(Consultar("producto_id=?producto_id ORDER BY fecha_carga DESC LIMIT 1", _Conexion, New MySqlParameter("?producto_id", producto_id)), Lista)
+        Return If(Lista.FirstOrDefault, New inventario_deposito_producto)
     End Function
 
     Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer

@@ -16,11 +16,11 @@ Public Class movimiento_comprobante
     Public Property proceso_id As Integer
     Public Property caja_operacion_id As Integer
     Public Property EstadoFila As Char
-    Private _Sucursal As enumerador.sucursal
-    Public Property Sucursal As enumerador.sucursal
+    Private _Sucursal As sucursal
+    Public Property Sucursal As sucursal
         Get
             If _Sucursal Is Nothing Then
-                _Sucursal = New enumerador.sucursal
+                _Sucursal = New sucursal
                 If Me._sucursal_id > 0 Then
                     Dim Buscado = ClsEnumerados.Instancia.lst_Sucursal.Find(Function(x) x.id = Me._sucursal_id)
                     If Not Buscado Is Nothing Then _Sucursal = Buscado
@@ -28,15 +28,15 @@ Public Class movimiento_comprobante
             End If
             Return _Sucursal
         End Get
-        Set(value As enumerador.sucursal)
+        Set(value As sucursal)
             _Sucursal = value
         End Set
     End Property
-    Private _Movimiento_estado As enumerador.movimiento_estado
-    Public Property Movimiento_estado As enumerador.movimiento_estado
+    Private _Movimiento_estado As movimiento_estado
+    Public Property Movimiento_estado As movimiento_estado
         Get
             If _Movimiento_estado Is Nothing Then
-                _Movimiento_estado = New enumerador.movimiento_estado
+                _Movimiento_estado = New movimiento_estado
                 If Me._movimiento_estado_id > 0 Then
                     Dim Buscado = ClsEnumerados.Instancia.lst_Movimiento_Estado.Find(Function(x) x.id = Me._movimiento_estado_id)
                     If Not Buscado Is Nothing Then _Movimiento_estado = Buscado
@@ -44,7 +44,7 @@ Public Class movimiento_comprobante
             End If
             Return _Movimiento_estado
         End Get
-        Set(value As enumerador.movimiento_estado)
+        Set(value As movimiento_estado)
             _Movimiento_estado = value
         End Set
     End Property
@@ -99,11 +99,11 @@ Public Class movimiento_comprobante
             _PagoCuenta = value
         End Set
     End Property
-    Private _Usuario As enumerador.usuario
-    Public Property Usuario As enumerador.usuario
+    Private _Usuario As usuario
+    Public Property Usuario As usuario
         Get
             If _Usuario Is Nothing Then
-                _Usuario = New enumerador.usuario
+                _Usuario = New usuario
                 If Me._usuario_id > 0 Then
                     Dim Buscado = ClsEnumerados.Instancia.lst_Usuario.Find(Function(x) x.id = Me._usuario_id)
                     If Not Buscado Is Nothing Then _Usuario = Buscado
@@ -111,7 +111,7 @@ Public Class movimiento_comprobante
             End If
             Return _Usuario
         End Get
-        Set(value As enumerador.usuario)
+        Set(value As usuario)
             _Usuario = value
         End Set
     End Property

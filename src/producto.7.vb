@@ -663,6 +663,28 @@ Partial Public Class producto
         Public Property vStrProductoCalculo As String
         Public Property vCostoBruto As Decimal
         Public Property vPrecioVta As Decimal
+        Public Property lista_precio_id As Integer
+
+        ''' <summary>
+        ''' A row of the product's price grid for the price list LP: its codes (with the code that
+        ''' ProveedorCodigo gives it), its components of supplier intProveedorCodigoId, cost and price.
+        ''' </summary>
+        Public Sub New(ByVal prod As producto, ByVal LP As lista_precio, ByVal ProveedorCodigo As proveedor, ByVal intProveedorCodigoId As Integer, ByVal strTipoCalculo As String, ByVal mostrarListaPrecios As Boolean)
+            id = prod.id
+            vProducto = prod
+            lista_precio_id = LP.id
+            vCodBar = prod.cod_bar
+            vCodBarProv = prod.vCodBarProv(ProveedorCodigo)
+            vCodBarProveedores = prod.vCodBarProveedores
+            vDescripcion = prod.descripcion
+            vGrupo = prod.StringRubro
+            vCodDesc = prod.cod_bar & " - " & prod.descripcion
+            detalles = prod.detalles
+            cant_fotos = prod.lst_Foto.Count
+            vStrProductoCalculo = prod.vStrProductoCalculo(intProveedorCodigoId, strTipoCalculo, LP.id, mostrarListaPrecios)
+            vCostoBruto = prod.ObtenerCostoBruto(prod.lstProductoCalculo.FindAll(Function(x) x.empresa_id = ClsVariablesSesion.Instancia.Empresa.id), False, intProveedorCodigoId, Date.MinValue, LP.id, 0)
+            vPrecioVta = prod.ObtenerPrecioVta(prod.lstProductoCalculo.FindAll(Function(x) x.empresa_id = ClsVariablesSesion.Instancia.Empresa.id), False, 0, LP.id)
+        End Sub
     End Class
 
 End Class

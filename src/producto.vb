@@ -19,7 +19,179 @@ Partial Public Class producto
     Private _v_PrecioMayorista As Decimal
 #End Region
 
+#Region "Relaciones y adicionales"
+    Public Property stockminimo As Integer
+
+    Public Function getAdicional(ByVal nombreAdicional As String) As String
+        Return _adicional.getAdicional(nombreAdicional)
+    End Function
+    Public Sub setAdicional(ByVal nombreAdicional As String, ByVal valor As String)
+        _adicional.setAdicional(nombreAdicional, valor)
+    End Sub
+    Public Sub setAdicional(ByVal nombreAdicional As String, ByVal valor As Decimal)
+        _adicional.setAdicional(nombreAdicional, valor)
+    End Sub
+    Public Function hasAdicional(ByVal nombreAdicional As String, ByVal unValor As String) As Boolean
+        Return _adicional.hasAdicional(nombreAdicional, unValor)
+    End Function
+
+    ''' <summary>
+    ''' The price components of the product, of every company; loaded once, empty for an unsaved product.
+    ''' </summary>
+    Private _lstProductoCalculo As List(Of producto_calculo)
+    Public Property lstProductoCalculo As List(Of producto_calculo)
+        Get
+            If _lstProductoCalculo Is Nothing Then
+                _lstProductoCalculo = New List(Of producto_calculo)
+                If id > 0 Then _lstProductoCalculo = producto_calculo.FillListByProducto(id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _lstProductoCalculo
+        End Get
+        Set(value As List(Of producto_calculo))
+            _lstProductoCalculo = value
+        End Set
+    End Property
+
+    Private _lstProductoCalculoProgramacion As List(Of producto_calculo_programacion)
+    Public Property lstProductoCalculoProgramacion As List(Of producto_calculo_programacion)
+        Get
+            If _lstProductoCalculoProgramacion Is Nothing Then
+                _lstProductoCalculoProgramacion = New List(Of producto_calculo_programacion)
+                If id > 0 Then _lstProductoCalculoProgramacion = producto_calculo_programacion.FillListByProducto(id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _lstProductoCalculoProgramacion
+        End Get
+        Set(value As List(Of producto_calculo_programacion))
+            _lstProductoCalculoProgramacion = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' The promotion lines that apply to the product.
+    ''' </summary>
+    Private _lst_Promocion_linea As List(Of promocion_linea)
+    Public Property lst_Promocion_linea As List(Of promocion_linea)
+        Get
+            If _lst_Promocion_linea Is Nothing Then
+                _lst_Promocion_linea = New List(Of promocion_linea)
+                If id > 0 Then _lst_Promocion_linea = promocion_linea.FillListByProducto(id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _lst_Promocion_linea
+        End Get
+        Set(value As List(Of promocion_linea))
+            _lst_Promocion_linea = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' The last count of the product in a depot inventory (the stock control), or an empty line.
+    ''' </summary>
+    Private _npUltimoControlStock As inventario_deposito_producto
+    Private ReadOnly Property npUltimoControlStock As inventario_deposito_producto
+        Get
+            If _npUltimoControlStock Is Nothing Then _npUltimoControlStock = inventario_deposito_producto.FillUltimoByProducto(id, ClsVariablesSesion.Instancia.getConn)
+            Return _npUltimoControlStock
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The supplier whose catalogue the product is seen in (an empty proveedor when none).
+    ''' </summary>
+    Private _ProveedorCatalogo As proveedor
+    Public Property ProveedorCatalogo As proveedor
+        Get
+            If _ProveedorCatalogo Is Nothing Then _ProveedorCatalogo = New proveedor
+            Return _ProveedorCatalogo
+        End Get
+        Set(value As proveedor)
+            _ProveedorCatalogo = value
+        End Set
+    End Property
+    Public ReadOnly Property vCodBarProvCatalogo As String
+        Get
+            Return vCodBarProv(ProveedorCatalogo)
+        End Get
+    End Property
+
+    Public ReadOnly Property v_Marca As String
+        Get
+            Return MarKa.descripcion
+        End Get
+    End Property
+    Public ReadOnly Property DescMarc As String
+        Get
+            Return (descripcion & " " & v_Marca).Trim
+        End Get
+    End Property
+    Public ReadOnly Property StringRubro As String
+        Get
+            Return ArmarStringRubro(Rubro)
+        End Get
+    End Property
+    Public ReadOnly Property v_Propiedades As String
+        Get
+            Return String.Join(", ", lst_PropiedadProducto.Select(Function(x) x.vNombreValor))
+        End Get
+    End Property
+    ''' <summary>
+    ''' The unit of magnitud shortened to its first three letters, in lower case ("KILOGRAMO" gives "kil").
+    ''' </summary>
+    Public ReadOnly Property vMagnitudAbreviada As String
+        Get
+            Return Left(magnitud, 3).ToLower
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The product's quantity rows in the depots of the session's branch.
+    ''' </summary>
+    Public ReadOnly Property v_lstProductoCantidadSucursal As List(Of producto_cantidad)
+        Get
+            Dim depositos = ClsEnumerados.Instancia.lst_DepositoSucursal.Select(Function(d) d.id).ToList
+            Return lst_Producto_cantidad.FindAll(Function(x) depositos.Contains(x.deposito_id))
+        End Get
+    End Property
+    ''' <summary>
+    ''' The stock of the product in the session's branch: its units in stock, or for a product kept by
+    ''' quantity the sum of its quantities.
+    ''' </summary>
+    Public ReadOnly Property vSucursalStock As Decimal
+        Get
+            If es_producto_stk Then
+                Return producto_stk.BuscarStockEnDepositos(id, ClsEnumerados.Instancia.lst_DepositoSucursal.Select(Function(d) d.id).ToList, 0).Count
+            End If
+            Return v_lstProductoCantidadSucursal.Sum(Function(x) x.cantidad)
+        End Get
+    End Property
+    ''' <summary>
+    ''' The gross cost of cant units, as currency text.
+    ''' </summary>
+    Public ReadOnly Property vStrCostoEstrategicoSubtotal(ByVal cant As Integer) As String
+        Get
+            Return String.Format("{0:c}", vCostoBruto * cant)
+        End Get
+    End Property
+#End Region
+
 #Region "Propiedades"
+
+    Public ReadOnly Property vPrecioMayoristaPc As Decimal
+        Get
+            Return vPrecioMayoristaPc(0)
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The sale price of the product from the session company's rows and its listaPrecioId, rounded
+    ''' like the wholesale price when PRECIO_REDONDO is 1.
+    ''' </summary>
+    Public ReadOnly Property vPrecioVta As Decimal
+        Get
+            Dim precio = Me.ObtenerPrecioVta(lstProductoCalculo.FindAll(Function(x) x.empresa_id = ClsVariablesSesion.Instancia.Empresa.id), False, 0, listaPrecioId)
+            If CBool(parametro.GetValor("PRECIO_REDONDO", "0", "Indica si los precios seran redondeados 1=SI 0=NO")) Then precio = Math.Round(precio, 0)
+            Return precio
+        End Get
+    End Property
 
     Public ReadOnly Property vPrecioMayoristaPc(ByVal idProv As Integer) As Decimal
         Get
@@ -494,7 +666,7 @@ Partial Public Class producto
         Dim lstMovimientos = New List(Of movimiento)
         lstMovimientos = movimiento.FillListByProductoStkIds(lstProdStk.Select(Function(ps) ps.id).Distinct.ToList, ClsVariablesSesion.Instancia.getConn)
         For Each Prod_Stk As producto_stk In lstProdStk
-            Prod_Stk.lst_Movimiento = lstMovimientos.FindAll(Function(x) x.producto_stock_id = Prod_Stk.id)
+            Prod_Stk.lst_Movimiento = lstMovimientos.FindAll(Function(x) x.producto_stk_id = Prod_Stk.id)
         Next
     End Sub
 

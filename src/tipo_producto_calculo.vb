@@ -27,6 +27,7 @@ Public Class tipo_producto_calculo
     Public Property tipo As String
     Public Property orden As Integer
     Public Property adicionales As String
+    Public Property clientes_categoria_id As Integer
     Public Property EstadoFila As Char
     Private _lstProductoCalculo As List(Of producto_calculo)
     Public Property lstProductoCalculo As List(Of producto_calculo)

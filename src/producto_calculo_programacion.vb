@@ -1,0 +1,126 @@
+Imports MySql.Data.MySqlClient
+Imports modFunciones
+
+''' <summary>
+''' A price component of a product scheduled to take effect at fecha_programacion, with the columns of
+''' producto_calculo; its grid text is that of producto_calculo.
+''' </summary>
+Public Class producto_calculo_programacion
+    Public Property id As Integer
+    Public Property producto_id As Integer
+    Public Property tipo_producto_calculo_id As Integer
+    Public Property proveedor_id As Integer
+    Public Property empresa_id As Integer
+    Public Property moneda_id As Integer
+    Public Property lista_precio_id As Integer
+    Public Property importe As Decimal
+    Public Property texto As String
+    Public Property fecha_programacion As Date
+    Public Property EstadoFila As Char
+    ''' <summary>
+    ''' The component as a producto_calculo row (not saved).
+    ''' </summary>
+    Public ReadOnly Property vProductoCalculo As producto_calculo
+        Get
+            Return New producto_calculo With {.producto_id = producto_id, .tipo_producto_calculo_id = tipo_producto_calculo_id, .proveedor_id = proveedor_id,
+                                              .empresa_id = empresa_id, .moneda_id = moneda_id, .lista_precio_id = lista_precio_id, .importe = importe, .texto = texto}
+        End Get
+    End Property
+
+    Private Shared ReadOnly Property tabla As String
+        Get
+            Return "producto_calculo_programacion"
+        End Get
+    End Property
+    Protected Shared ReadOnly Property prefijo As String
+        Get
+            Return dbTABLAS.prefijo(tabla)
+        End Get
+    End Property
+    Protected Shared ReadOnly Property lstColumnas As List(Of dbCOLUMNS)
+        Get
+            Return dbTABLAS.lstColumnas(tabla)
+        End Get
+    End Property
+    Protected Shared ReadOnly Property misColumnas(Optional esPrimary As Boolean? = Nothing, Optional esAutoIncrement As Boolean? = Nothing) As List(Of String)
+        Get
+            Return dbTABLAS.misColumnas(tabla, esPrimary, esAutoIncrement, True)
+        End Get
+    End Property
+    Public Shared ReadOnly Property CAMPOS As String
+        Get
+            Return dbTABLAS.CAMPOS(tabla)
+        End Get
+    End Property
+
+    Public Sub New()
+        dbTABLAS.Nuevo(Me, tabla)
+    End Sub
+    Public Function Clone() As producto_calculo_programacion
+        Dim O As New producto_calculo_programacion
+        dbTABLAS.Clone(Me, tabla, O)
+        Return O
+    End Function
+
+    Public Shared Function FillList(ByRef _Conexion As MySqlConnection) As List(Of producto_calculo_programacion)
+        Dim Lista As New List(Of producto_calculo_programacion)
+        CargarLista(Consultar("", _Conexion), Lista)
+        Return Lista
+    End Function
+    Public Shared Function FillListByProducto(ByVal producto_id As Integer, ByRef _Conexion As MySqlConnection) As List(Of producto_calculo_programacion)
+        Dim Lista As New List(Of producto_calculo_programacion)
+        CargarLista(Consultar("producto_id=?producto_id", _Conexion, New MySqlParameter("?producto_id", producto_id)), Lista)
+        Return Lista
+    End Function
+    ''' <summary>
+    ''' The filter goes after WHERE (none when empty); its values come as parameters.
+    ''' </summary>
+    Private Shared Function Consultar(ByVal filtro As String, ByRef _Conexion As MySqlConnection, ParamArray parametros() As MySqlParameter) As DataTable
+        Using cmd As New MySqlCommand
+            Dim Dt As New DataTable
+            With cmd
+                .CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo
+                If filtro <> "" Then .CommandText &= " WHERE " & filtro
+                .Parameters.AddRange(parametros)
+                .Connection = _Conexion
+                Dim da As New MySqlDataAdapter(cmd)
+                da.Fill(Dt)
+            End With
+            Return Dt
+        End Using
+    End Function
+    Private Shared Sub CargarLista(ByRef Dt As DataTable, ByRef Lista As List(Of producto_calculo_programacion))
+        For Each Fila As DataRow In Dt.Rows
+            Dim O As New producto_calculo_programacion
+            CargarFila(Fila, O)
+            Lista.Add(O)
+        Next
+    End Sub
+    Private Shared Sub CargarFila(ByRef Fila As DataRow, ByRef O As producto_calculo_programacion)
+        dbTABLAS.CargarFila(O, tabla, Fila)
+    End Sub
+
+    Public Sub FillByproducto_calculo_programacion(ByVal Id As Integer, ByRef _Conexion As MySqlConnection)
+        Dim Dt As DataTable = Consultar("id=?id", _Conexion, New MySqlParameter("?id", Id))
+        If Dt.Rows.Count > 0 Then CargarFila(Dt.Rows(0), Me)
+    End Sub
+    Public Shared Function getStrProductoCalculoProgramacionSubtotal(ByVal lst As List(Of producto_calculo_programacion), ByVal idProv As Integer, ByVal cantidad As Integer, Optional ByVal strTipoCalculo As String = "", Optional ByVal listaPrecioId As Integer = 0, Optional ByVal mostrarListaPrecios As Boolean = False) As String
+        Return producto_calculo.getStrProductoCalculoSubtotal(lst.Select(Function(x) x.vProductoCalculo).ToList, idProv, cantidad, strTipoCalculo, listaPrecioId, mostrarListaPrecios)
+    End Function
+
+    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
+        id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
+        Return id
+    End Function
+    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
+        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
+    End Function
+    Public Function InsertUpdate(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
+        Dim nuevoId As Integer = dbTABLAS.InsertUpdate(Me, tabla, _Conexion, _tran)
+        If nuevoId > 0 Then id = nuevoId
+        Return id
+    End Function
+    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
+        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
+    End Function
+End Class

@@ -131,7 +131,514 @@ CREATE TABLE IF NOT EXISTS ordencompra_linea_comprobante_linea (
 
 -- ===== stock: products, stock, materials, inventory, depots, movements
 
+-- Products and their price components, properties, groups, models, recipes, lots and photos
+CREATE TABLE IF NOT EXISTS producto (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  descripcion VARCHAR(255) NULL,
+  marca VARCHAR(100) NULL,
+  cod_bar VARCHAR(100) NULL,
+  cod_bar_proveedor VARCHAR(100) NULL,
+  detalles TEXT NULL,
+  detalles_html TEXT NULL,
+  garantia INT NULL,
+  magnitud VARCHAR(50) NULL,
+  externo TINYINT(1) NOT NULL DEFAULT 0,
+  adicionales TEXT NULL,
+  seo_titulo VARCHAR(255) NULL,
+  seo_descripcion VARCHAR(255) NULL,
+  tags VARCHAR(255) NULL,
+  rubro_id INT NULL,
+  marca_id INT NULL,
+  padre_producto_id INT NULL,
+  id_web INT NULL,
+  stockminimo INT NULL,
+  es_producto_stk TINYINT(1) NOT NULL DEFAULT 0,
+  control_lote TINYINT(1) NOT NULL DEFAULT 0,
+  dias_aviso_lote INT NULL,
+  baja DATETIME NULL,
+  updated_at DATETIME NULL
+);
 
+CREATE TABLE IF NOT EXISTS tipo_producto_calculo (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  descripcion VARCHAR(100) NULL,
+  formacalculo VARCHAR(20) NULL,
+  tipo VARCHAR(50) NULL,
+  orden INT NULL,
+  adicionales TEXT NULL,
+  clientes_categoria_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS producto_calculo (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  producto_id INT NOT NULL,
+  tipo_producto_calculo_id INT NOT NULL,
+  proveedor_id INT NULL,
+  empresa_id INT NULL,
+  moneda_id INT NULL,
+  lista_precio_id INT NULL,
+  importe DECIMAL(18,4) NULL,
+  texto VARCHAR(255) NULL,
+  cotizado_a_fecha DATETIME NULL,
+  fechahora DATETIME NULL,
+  KEY (producto_id)
+);
+
+CREATE TABLE IF NOT EXISTS producto_calculo_historico LIKE producto_calculo;
+
+CREATE TABLE IF NOT EXISTS producto_calculo_programacion (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  producto_id INT NOT NULL,
+  tipo_producto_calculo_id INT NOT NULL,
+  proveedor_id INT NULL,
+  empresa_id INT NULL,
+  moneda_id INT NULL,
+  lista_precio_id INT NULL,
+  importe DECIMAL(18,4) NULL,
+  texto VARCHAR(255) NULL,
+  fecha_programacion DATETIME NULL,
+  KEY (producto_id)
+);
+
+CREATE TABLE IF NOT EXISTS propiedad (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(100) NULL,
+  tipo VARCHAR(50) NULL,
+  orden INT NULL,
+  obligatorio TINYINT(1) NOT NULL DEFAULT 0,
+  pertenece VARCHAR(50) NULL,
+  rubro_id INT NULL,
+  visibilidad VARCHAR(100) NULL,
+  codifica TINYINT(1) NOT NULL DEFAULT 0,
+  fecha_baja DATETIME NULL,
+  adicionales TEXT NULL
+);
+
+CREATE TABLE IF NOT EXISTS propiedad_valor (
+  propiedad_id INT NOT NULL,
+  id INT NOT NULL,
+  nombre VARCHAR(100) NULL,
+  codigo VARCHAR(50) NULL,
+  orden INT NULL,
+  PRIMARY KEY (propiedad_id, id)
+);
+
+CREATE TABLE IF NOT EXISTS propiedad_producto (
+  producto_id INT NOT NULL,
+  propiedad_id INT NOT NULL,
+  propiedad_valor_id INT NULL,
+  valor VARCHAR(255) NULL,
+  PRIMARY KEY (producto_id, propiedad_id)
+);
+
+CREATE TABLE IF NOT EXISTS producto_grupo (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(100) NULL,
+  detalle VARCHAR(255) NULL,
+  tipo VARCHAR(50) NULL,
+  producto_id INT NULL,
+  fecha_baja DATETIME NULL
+);
+
+CREATE TABLE IF NOT EXISTS producto_grupo_linea (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  producto_grupo_id INT NOT NULL,
+  producto_id INT NOT NULL
+);
+
+CREATE TABLE IF NOT EXISTS modelo (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(100) NULL,
+  descripcion VARCHAR(255) NULL
+);
+
+CREATE TABLE IF NOT EXISTS producto_modelo (
+  producto_id INT NOT NULL,
+  modelo_id INT NOT NULL,
+  PRIMARY KEY (producto_id, modelo_id)
+);
+
+CREATE TABLE IF NOT EXISTS producto_sucursal (
+  producto_id INT NOT NULL,
+  sucursal_id INT NOT NULL,
+  stockminimo DECIMAL(18,4) NULL,
+  stockmaximo DECIMAL(18,4) NULL,
+  stock_reserva DECIMAL(18,4) NULL,
+  cantidad_limite DECIMAL(18,4) NULL,
+  PRIMARY KEY (producto_id, sucursal_id)
+);
+
+CREATE TABLE IF NOT EXISTS producto_stock_objetivo_deposito (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  producto_id INT NOT NULL,
+  deposito_id INT NOT NULL,
+  stock_objetivo DECIMAL(18,4) NULL,
+  activo TINYINT(1) NOT NULL DEFAULT 1,
+  fecha_alta DATETIME NULL,
+  fecha_modificacion DATETIME NULL,
+  usuario_id_modificacion INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS producto_lote (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  producto_id INT NOT NULL,
+  deposito_id INT NULL,
+  cantidad DECIMAL(18,4) NULL,
+  vencimiento DATETIME NULL
+);
+
+CREATE TABLE IF NOT EXISTS foto (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  producto_id INT NULL,
+  tramite_id INT NULL,
+  fechahora DATETIME NULL
+);
+
+CREATE TABLE IF NOT EXISTS receta (
+  producto_id INT NOT NULL PRIMARY KEY,
+  descripcion VARCHAR(255) NULL
+);
+
+CREATE TABLE IF NOT EXISTS receta_producto (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  receta_id INT NOT NULL,
+  producto_id INT NOT NULL,
+  cantidad DECIMAL(18,4) NULL,
+  adicionales TEXT NULL
+);
+
+CREATE TABLE IF NOT EXISTS combo (
+  producto_id INT NOT NULL PRIMARY KEY,
+  tipo_descuento VARCHAR(20) NULL,
+  valor_descuento DECIMAL(18,4) NULL,
+  baja DATETIME NULL
+);
+
+CREATE TABLE IF NOT EXISTS combo_producto (
+  combo_id INT NOT NULL,
+  producto_id INT NOT NULL,
+  cantidad DECIMAL(18,4) NULL,
+  ponderacion DECIMAL(18,4) NULL,
+  adicionales TEXT NULL,
+  PRIMARY KEY (combo_id, producto_id)
+);
+
+CREATE TABLE IF NOT EXISTS lista_precio_marca (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  lista_precio_id INT NULL,
+  marca_id INT NULL,
+  rubro_id INT NULL,
+  porcentaje DECIMAL(18,4) NULL
+);
+
+CREATE TABLE IF NOT EXISTS calendario (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY
+);
+
+CREATE TABLE IF NOT EXISTS calendario_producto (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  menu_plato_id INT NULL,
+  calendario_id INT NULL,
+  producto_id INT NULL
+);
+
+-- Stock items, their movements between depots and their states
+CREATE TABLE IF NOT EXISTS producto_stk (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  costo DECIMAL(18,4) NULL,
+  precio DECIMAL(18,4) NULL,
+  utilidad DECIMAL(18,4) NULL,
+  vendido TINYINT(1) NOT NULL DEFAULT 0,
+  propio TINYINT(1) NOT NULL DEFAULT 1,
+  conciliado TINYINT(1) NOT NULL DEFAULT 0,
+  suntuario TINYINT(1) NOT NULL DEFAULT 0,
+  iva DECIMAL(18,4) NULL,
+  producto_id INT NOT NULL,
+  proveedor_id INT NULL,
+  factura_linea_id INT NULL,
+  KEY (producto_id)
+);
+
+CREATE TABLE IF NOT EXISTS movimiento_estado (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(50) NULL,
+  efecto VARCHAR(20) NULL
+);
+
+CREATE TABLE IF NOT EXISTS movimiento (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  fechahora DATETIME NULL,
+  estado VARCHAR(50) NULL,
+  producto_stk_id INT NOT NULL,
+  deposito_id INT NULL,
+  usuario_id INT NULL,
+  factura_id INT NULL,
+  orden_linea_id INT NULL,
+  prefactura_id INT NULL,
+  movimiento_estado_id INT NULL,
+  remito_id INT NULL,
+  propio TINYINT(1) NOT NULL DEFAULT 1,
+  KEY (producto_stk_id, fechahora)
+);
+
+-- The last movement of each stock item, read instead of a subquery when the parameter
+-- USA STRAIGHT JOIN PRODSTK is on.
+CREATE TABLE IF NOT EXISTS producto_stk_ultimo_mov (
+  producto_stk_id INT NOT NULL PRIMARY KEY,
+  movimiento_id INT NOT NULL
+);
+
+CREATE TABLE IF NOT EXISTS movimiento_comprobante (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  fechahora DATETIME NULL,
+  pago_tarjeta_id INT NULL,
+  pago_vale_id INT NULL,
+  pago_cuenta_id INT NULL,
+  usuario_id INT NULL,
+  movimiento_estado_id INT NULL,
+  sucursal_id INT NULL,
+  proceso_id INT NULL,
+  caja_operacion_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS producto_stk_conversion (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  fechahora DATETIME NULL,
+  producto_stk_alta_id INT NULL,
+  producto_stk_baja_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS producto_stk_datos (
+  producto_stk_id INT NOT NULL PRIMARY KEY,
+  mac VARCHAR(100) NULL,
+  version VARCHAR(100) NULL,
+  numeroserie VARCHAR(100) NULL
+);
+
+CREATE TABLE IF NOT EXISTS propiedad_producto_stk (
+  producto_stk_id INT NOT NULL,
+  propiedad_id INT NOT NULL,
+  fecha_hora DATETIME NOT NULL,
+  valor VARCHAR(255) NULL,
+  observaciones VARCHAR(255) NULL,
+  PRIMARY KEY (producto_stk_id, propiedad_id, fecha_hora)
+);
+
+CREATE TABLE IF NOT EXISTS variacion_precio (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  tipo VARCHAR(20) NULL,
+  valor DECIMAL(18,4) NULL,
+  costo_ant DECIMAL(18,4) NULL,
+  precio_ant DECIMAL(18,4) NULL,
+  prodcuto_stk_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS garantia (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nro_garantia INT NULL,
+  fechahora DATETIME NULL,
+  fechafin DATETIME NULL,
+  observaciones VARCHAR(250) NULL,
+  linea_factura_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS orden_producto_stk (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  orden_id INT NULL,
+  producto_stk_id INT NULL,
+  tipo VARCHAR(20) NULL,
+  descripcion VARCHAR(255) NULL,
+  presupuesto_linea_id INT NULL,
+  promocion_linea_id INT NULL,
+  bonificacion DECIMAL(18,4) NULL,
+  adicionales TEXT NULL
+);
+
+-- Transfers between branches (their lines are transferencia_linea)
+CREATE TABLE IF NOT EXISTS transferencia (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nro_transferencia INT NULL,
+  fechahora_origen DATETIME NULL,
+  fechahora_recibido DATETIME NULL,
+  sucursal_origen INT NULL,
+  sucursal_destino INT NULL,
+  caja_destino_id INT NULL,
+  proceso_id INT NULL,
+  usuario_registro INT NULL,
+  usuario_recibio INT NULL,
+  proceso_recibido_id INT NULL
+);
+
+-- Depot groups, depot checks and inventories
+CREATE TABLE IF NOT EXISTS grupo_dep (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  descripcion VARCHAR(100) NULL,
+  pertenece VARCHAR(50) NULL,
+  sucursal_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS grupo_dep_deposito (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  grupo_dep_id INT NULL,
+  deposito_id INT NULL,
+  rubro_id INT NULL,
+  activo TINYINT(1) NOT NULL DEFAULT 1,
+  orden INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS error_stock (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  tipo VARCHAR(50) NULL,
+  descripcion VARCHAR(255) NULL
+);
+
+CREATE TABLE IF NOT EXISTS control_deposito (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  fecha DATETIME NULL,
+  fisico INT NULL,
+  registrado INT NULL,
+  sistema INT NULL,
+  iniciado DATETIME NULL,
+  confirmado DATETIME NULL,
+  usuario_id INT NULL,
+  grupo_dep_id INT NULL,
+  deposito_id INT NULL,
+  grupo_linea_id INT NULL,
+  responsable_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS control_deposito_diferencia (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  fecha_correccion DATE NULL,
+  situacion VARCHAR(200) NULL,
+  solucion VARCHAR(200) NULL,
+  notificacion_diferencia DATETIME NULL,
+  notificacion_coordinador DATETIME NULL,
+  control_deposito_id INT NULL,
+  usuario_correccion_id INT NULL,
+  error_stock_id INT NULL,
+  usuario_diferencia_id INT NULL,
+  usuario_coordinador_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS inventario (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  fechahora DATETIME NULL,
+  pertenece VARCHAR(50) NULL,
+  sucursal_id INT NULL,
+  grupo_dep_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS inventario_deposito (
+  inventario_id INT NOT NULL,
+  deposito_id INT NOT NULL,
+  registrado INT NULL,
+  iniciado DATETIME NULL,
+  controlado DATETIME NULL,
+  adicionales TEXT NULL,
+  usuario_id INT NULL,
+  responsable_id INT NULL,
+  PRIMARY KEY (inventario_id, deposito_id)
+);
+
+CREATE TABLE IF NOT EXISTS inventario_deposito_rubro (
+  inventario_id INT NOT NULL,
+  deposito_id INT NOT NULL,
+  rubro_id INT NOT NULL,
+  PRIMARY KEY (inventario_id, deposito_id, rubro_id)
+);
+
+CREATE TABLE IF NOT EXISTS inventario_deposito_producto (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  inventario_id INT NOT NULL,
+  deposito_id INT NOT NULL,
+  producto_id INT NULL,
+  orden_id INT NULL,
+  fisico INT NULL,
+  sistema INT NULL,
+  fecha_carga DATETIME NULL
+);
+
+CREATE TABLE IF NOT EXISTS inventario_diferencia (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  fechahora DATETIME NULL,
+  situacion VARCHAR(255) NULL,
+  solucion VARCHAR(255) NULL,
+  notificacion_diferencia DATETIME NULL,
+  notificacion_coordinador DATETIME NULL,
+  inventario_deposito_producto_id INT NULL,
+  dep_inventario_id INT NULL,
+  dep_deposito_id INT NULL,
+  usuario_correccion_id INT NULL,
+  usuario_diferencia_id INT NULL,
+  usuario_coordinador_id INT NULL,
+  error_stock_id INT NULL
+);
+
+-- Materials priced in a currency, their margin by quantity, and their cost in a stock item
+CREATE TABLE IF NOT EXISTS material (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  mej VARCHAR(100) NULL,
+  tipo VARCHAR(50) NULL,
+  moneda_id INT NULL,
+  codifica TINYINT(1) NOT NULL DEFAULT 0,
+  adicionales TEXT NULL
+);
+
+CREATE TABLE IF NOT EXISTS material_utilidad (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  cantidad_hasta DECIMAL(18,4) NULL,
+  utilidad DECIMAL(18,4) NULL,
+  material_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS costo_material (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  cantidad DECIMAL(18,4) NULL,
+  producto_stk_id INT NULL,
+  material_id INT NULL
+);
+
+-- Workshop jobs, their categories, models and parts
+CREATE TABLE IF NOT EXISTS trabajo_categoria (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(50) NULL,
+  descripcion VARCHAR(100) NULL,
+  baja TINYINT(1) NOT NULL DEFAULT 0,
+  trabajo_categoria_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS trabajo (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  mel VARCHAR(100) NULL,
+  grupo VARCHAR(100) NULL,
+  trabajo_categoria_id INT NULL,
+  rubro_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS trabajo_modelo (
+  trabajo_precio_id INT NOT NULL,
+  modelo_id INT NOT NULL,
+  PRIMARY KEY (trabajo_precio_id, modelo_id)
+);
+
+CREATE TABLE IF NOT EXISTS fornitura (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  descripcion VARCHAR(80) NULL,
+  costo DECIMAL(18,4) NULL,
+  precio DECIMAL(18,4) NULL
+);
+
+CREATE TABLE IF NOT EXISTS trabajo_fornitura (
+  trabajo_precio_id INT NOT NULL,
+  fornitura_id INT NOT NULL,
+  PRIMARY KEY (trabajo_precio_id, fornitura_id)
+);
+
+CREATE TABLE IF NOT EXISTS proceso_cat (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  descripcion VARCHAR(80) NULL
+);
 
 -- ===== end stock
 

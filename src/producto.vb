@@ -164,6 +164,29 @@ Partial Public Class producto
         End Get
     End Property
     ''' <summary>
+    ''' The number held by the product's property of that name (PESO, VOLUMEN, BULTO), or 0.
+    ''' </summary>
+    Private Function ValorPropiedadNumerica(ByVal nombre As String) As Decimal
+        Dim pp As propiedad_producto = lst_PropiedadProducto.Find(Function(x) x.Propiedad.nombre.ToUpper = nombre)
+        If pp IsNot Nothing AndAlso IsNumeric(pp.valor) Then Return CDec(pp.valor)
+        Return 0
+    End Function
+    Public ReadOnly Property vPropiedadProductoPesoValor As Decimal
+        Get
+            Return ValorPropiedadNumerica(propiedad.VALOR_PESO)
+        End Get
+    End Property
+    Public ReadOnly Property vPropiedadProductoVolumenValor As Decimal
+        Get
+            Return ValorPropiedadNumerica(propiedad.VALOR_VOLUMEN)
+        End Get
+    End Property
+    Public ReadOnly Property vPropiedadProductoBultoValor As Decimal
+        Get
+            Return ValorPropiedadNumerica("BULTO")
+        End Get
+    End Property
+    ''' <summary>
     ''' The gross cost of cant units, as currency text.
     ''' </summary>
     Public ReadOnly Property vStrCostoEstrategicoSubtotal(ByVal cant As Integer) As String

@@ -757,4 +757,73 @@ ORDER BY m.fechahora DESC LIMIT 1"
     End Function
 
     
+    ''' <summary>
+    ''' An id of 0 is sent as NULL so the database assigns a new one. A nonzero id that already
+    ''' exists takes the ON DUPLICATE KEY UPDATE path and overwrites that row with these values.
+    ''' </summary>
+    Public Function InsertUpdate(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
+        Dim Param As New MySqlParameter
+        Dim Transaccion As MySqlTransaction
+        Using cmd As New MySqlCommand
+            With cmd
+
+                If (_Conexion.State = ConnectionState.Closed) Then _Conexion.Open()
+
+
+                If _tran Is Nothing Then
+                    Transaccion = _Conexion.BeginTransaction
+                Else
+                    Transaccion = _tran
+                End If
+                .Transaction = Transaccion
+                .Connection = _Conexion
+                Try
+
+                    .CommandText = "INSERT INTO producto_stk (id,costo,precio,utilidad,vendido,propio,conciliado,suntuario,iva,producto_id,factura_linea_id,proveedor_id) VALUES (?id,?costo,?precio,?utilidad,?vendido,?propio,?conciliado,?suntuario,?iva,?producto_id,?factura_linea_id,?proveedor_id) ON DUPLICATE KEY UPDATE costo=?costo,precio=?precio,utilidad=?utilidad,vendido=?vendido,propio=?propio,conciliado=?conciliado,suntuario=?suntuario,iva=?iva,producto_id=?producto_id,factura_linea_id=?factura_linea_id,proveedor_id=?proveedor_id"
+                    Param = .Parameters.Add("?id", MySqlDbType.UInt32, 10)
+                    If id = 0 Then Param.Value = DBNull.Value Else Param.Value = id
+                    Param = .Parameters.Add("?costo", MySqlDbType.Decimal, 7)
+                    Param.Value = costo
+                    Param = .Parameters.Add("?precio", MySqlDbType.Decimal, 7)
+                    Param.Value = precio
+                    Param = .Parameters.Add("?utilidad", MySQLdbtype.decimal, 4)
+                    Param.Value = utilidad
+                    Param = .Parameters.Add("?vendido", MySQLdbtype.bit, 1)
+                    Param.Value = vendido
+                    Param = .Parameters.Add("?propio", MySQLdbtype.bit, 1)
+                    Param.Value = propio
+                    Param = .Parameters.Add("?conciliado", MySqlDbType.Bit, 1)
+                    Param.Value = conciliado
+                    Param = .Parameters.Add("?suntuario", MySqlDbType.Bit, 1)
+                    Param.Value = suntuario
+                    Param = .Parameters.Add("?iva", MySQLdbtype.decimal, 7)
+                    Param.Value = iva
+
+                    Param = .Parameters.Add("?producto_id", MySqlDbType.UInt32, 10)
+                    Param.Value = producto_id
+                    Param = .Parameters.Add("?factura_linea_id", MySqlDbType.UInt32, 10)
+                    If factura_linea_id = 0 Then Param.Value = DBNull.Value Else Param.Value = factura_linea_id
+                    Param = .Parameters.Add("?proveedor_id", MySqlDbType.UInt32, 10)
+                    If proveedor_id = 0 Then Param.Value = DBNull.Value Else Param.Value = proveedor_id
+
+                    .ExecuteNonQuery()
+                    If _tran Is Nothing Then Transaccion.Commit()
+
+                Catch ex As Exception
+                    If _tran Is Nothing Then Transaccion.Rollback()
+                    Throw New Exception(ex.Message)
+                End Try
+                ' Only a positive generated id replaces the current one. When no new row is
+                ' generated, the existing id is kept and returned.
+                If .LastInsertedId > 0 Then
+                    ' CInt throws OverflowException if the generated id exceeds Int32.MaxValue.
+                    id = CInt(.LastInsertedId)
+                End If
+
+                Return id
+
+            End With
+        End Using
+
+    End Function
 End Class

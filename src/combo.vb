@@ -161,8 +161,8 @@ Public Class combo
             End With
         End Using
     End Sub
-    Public Function Clone() As cheque
-        Clone = New cheque
+    Public Function Clone() As combo
+        Clone = New combo
         dbTABLAS.Clone(Me, tabla, Clone)
     End Function
     ' guarda ============ actualiza ============ inserta ============ elimina ==========

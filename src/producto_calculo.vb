@@ -18,15 +18,31 @@ Public Class producto_calculo
     Public Property lista_precio_id As Integer
     Public Property importe As Decimal
     Public Property texto As String
-    Public Property cotizado_a_fecha As Date
     Public Property fechahora As Date
     Public Property EstadoFila As Char
+    ''' <summary>
+    ''' The quote date; no date (NULL, which loads as 1900-01-01) is Nothing, as ObtenerCalculo compares it.
+    ''' </summary>
+    Private _cotizado_a_fecha As Date
+    Public Property cotizado_a_fecha As Date
+        Get
+            Return _cotizado_a_fecha
+        End Get
+        Set(value As Date)
+            If value = dbCOLUMNS.getDefaultValue(GetType(Date)) Then value = Nothing
+            _cotizado_a_fecha = value
+        End Set
+    End Property
     Private _Tipo_producto_calculo As tipo_producto_calculo
     Public Property Tipo_producto_calculo As tipo_producto_calculo
         Get
             If _Tipo_producto_calculo Is Nothing Then
                 _Tipo_producto_calculo = ClsEnumerados.Instancia.lstTipoProductoCalculo.Find(Function(x) x.id = tipo_producto_calculo_id)
-                If _Tipo_producto_calculo Is Nothing Then _Tipo_producto_calculo = New tipo_producto_calculo
+                If _Tipo_producto_calculo Is Nothing Then
+                    ' A type added after the list was loaded is read from the database.
+                    _Tipo_producto_calculo = New tipo_producto_calculo
+                    If tipo_producto_calculo_id > 0 Then _Tipo_producto_calculo.FillBytipo_producto_calculo(tipo_producto_calculo_id, ClsVariablesSesion.Instancia.getConn)
+                End If
             End If
             Return _Tipo_producto_calculo
         End Get

@@ -22,7 +22,11 @@ Public Class producto_calculo_historico
         Get
             If _Tipo_Producto_Calculo Is Nothing Then
                 _Tipo_Producto_Calculo = ClsEnumerados.Instancia.lstTipoProductoCalculo.Find(Function(x) x.id = tipo_producto_calculo_id)
-                If _Tipo_Producto_Calculo Is Nothing Then _Tipo_Producto_Calculo = New tipo_producto_calculo
+                If _Tipo_Producto_Calculo Is Nothing Then
+                    ' A type added after the list was loaded is read from the database.
+                    _Tipo_Producto_Calculo = New tipo_producto_calculo
+                    If tipo_producto_calculo_id > 0 Then _Tipo_Producto_Calculo.FillBytipo_producto_calculo(tipo_producto_calculo_id, ClsVariablesSesion.Instancia.getConn)
+                End If
             End If
             Return _Tipo_Producto_Calculo
         End Get

@@ -15,8 +15,12 @@ Public Class propiedad_producto
     Public Property Propiedad As propiedad
         Get
             If _Propiedad Is Nothing Then
-                _Propiedad = New propiedad
-                If propiedad_id > 0 Then _Propiedad = ClsEnumerados.Instancia.lst_Propiedad.Find(Function(p) p.id = propiedad_id)
+                _Propiedad = ClsEnumerados.Instancia.lst_Propiedad.Find(Function(p) p.id = propiedad_id)
+                If _Propiedad Is Nothing Then
+                    ' A property added after the list was loaded is read from the database.
+                    _Propiedad = New propiedad
+                    If propiedad_id > 0 Then _Propiedad.FillBypropiedad(propiedad_id, ClsVariablesSesion.Instancia.getConn)
+                End If
             End If
             Return _Propiedad
         End Get

@@ -695,11 +695,15 @@ CREATE TABLE IF NOT EXISTS transferencia (
 );
 
 -- Depot groups, depot checks and inventories
+-- A group of pertenece ALARMA warns of items left in its depots more than horas_alarma hours.
 CREATE TABLE IF NOT EXISTS grupo_dep (
   id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
   descripcion VARCHAR(100) NULL,
   pertenece VARCHAR(50) NULL,
-  sucursal_id INT NULL
+  sucursal_id INT NULL,
+  horas_alarma INT NULL,
+  baja TINYINT(1) NOT NULL DEFAULT 0,
+  adicionales TEXT NULL
 );
 
 CREATE TABLE IF NOT EXISTS grupo_dep_deposito (

@@ -191,7 +191,7 @@ Partial Public Class producto_stk
             Dim lst As New List(Of producto_stk)
             cmd.CommandText = "SELECT " & CAMPOS & " FROM producto_stk ps
 JOIN producto p ON p.id=ps.producto_id
- JOIN orden_producto_u opu ON ps.id = opu.producto_stk_id 
+ JOIN orden_producto_stk opu ON ps.id = opu.producto_stk_id 
 "
             cmd.CommandText += "WHERE opu.orden_id = ?orden_id "
             cmd.Parameters.AddWithValue("?orden_id", orden_id)

@@ -82,7 +82,119 @@ GRANT EXECUTE ON PROCEDURE erp.sp_erp_activar_puesto TO 'erp_login'@'%', 'erp_lo
 
 -- ===== security: users, groups, permissions, access, authorisations, audit
 
+-- sf_guard_user stands in the session section.
 
+CREATE TABLE IF NOT EXISTS sf_guard_group (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  name VARCHAR(255) NULL,
+  description TEXT NULL,
+  created_at DATETIME NULL,
+  updated_at DATETIME NULL
+);
+
+CREATE TABLE IF NOT EXISTS sf_guard_permission (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  name VARCHAR(255) NULL,
+  description TEXT NULL,
+  created_at DATETIME NULL,
+  updated_at DATETIME NULL
+);
+
+CREATE TABLE IF NOT EXISTS sf_guard_group_permission (
+  group_id INT NOT NULL,
+  permission_id INT NOT NULL,
+  created_at DATETIME NULL,
+  updated_at DATETIME NULL,
+  PRIMARY KEY (group_id, permission_id)
+);
+
+CREATE TABLE IF NOT EXISTS sf_guard_user_group (
+  user_id INT NOT NULL,
+  group_id INT NOT NULL,
+  created_at DATETIME NULL,
+  updated_at DATETIME NULL,
+  PRIMARY KEY (user_id, group_id)
+);
+
+CREATE TABLE IF NOT EXISTS sf_guard_user_permission (
+  user_id INT NOT NULL,
+  permission_id INT NOT NULL,
+  created_at DATETIME NULL,
+  updated_at DATETIME NULL,
+  PRIMARY KEY (user_id, permission_id)
+);
+
+CREATE TABLE IF NOT EXISTS sf_guard_remember_key (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  user_id INT NULL,
+  remember_key VARCHAR(32) NULL,
+  ip_address VARCHAR(50) NULL,
+  created_at DATETIME NULL,
+  updated_at DATETIME NULL
+);
+
+CREATE TABLE IF NOT EXISTS sf_guard_forgot_password (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  user_id INT NOT NULL,
+  unique_key VARCHAR(255) NULL,
+  expires_at DATETIME NULL,
+  created_at DATETIME NULL,
+  updated_at DATETIME NULL
+);
+
+CREATE TABLE IF NOT EXISTS acceso (
+  id INT UNSIGNED NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  usuario VARCHAR(40) NULL,
+  clave VARCHAR(40) NULL,
+  senal INT NULL,
+  ruido INT NULL,
+  transferencia VARCHAR(100) NULL,
+  observacion VARCHAR(200) NULL,
+  nodo_id INT UNSIGNED NOT NULL DEFAULT 0,
+  estado_enlace_id INT UNSIGNED NOT NULL DEFAULT 0,
+  punto_id INT UNSIGNED NOT NULL DEFAULT 0,
+  producto_id INT UNSIGNED NULL,
+  contrato_servicio_id INT UNSIGNED NOT NULL DEFAULT 0,
+  KEY (contrato_servicio_id),
+  KEY (nodo_id)
+);
+
+CREATE TABLE IF NOT EXISTS autorizacion (
+  id INT UNSIGNED NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(60) NOT NULL,
+  descripcion VARCHAR(200) NULL,
+  activo BIT(1) NOT NULL DEFAULT b'0'
+);
+
+CREATE TABLE IF NOT EXISTS autorizaciones (
+  id INT UNSIGNED NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  fechahora DATETIME NULL,
+  usuario_id INT UNSIGNED NOT NULL,
+  autorizado_id INT UNSIGNED NOT NULL,
+  KEY (usuario_id)
+);
+
+CREATE TABLE IF NOT EXISTS auditoria (
+  id INT UNSIGNED NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  fecha_hora DATETIME NULL,
+  detalle VARCHAR(250) NULL,
+  valoracion VARCHAR(10) NULL,
+  entidad_id INT UNSIGNED NULL,
+  usuario_id INT UNSIGNED NOT NULL DEFAULT 0,
+  comunicacion_id INT UNSIGNED NULL,
+  KEY (usuario_id),
+  KEY (entidad_id),
+  KEY (comunicacion_id)
+);
+
+CREATE TABLE IF NOT EXISTS rol_restriccion_linea (
+  id INT UNSIGNED NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  rol_restriccion_id MEDIUMINT UNSIGNED NOT NULL,
+  rol_restriccion_seccion_id MEDIUMINT UNSIGNED NULL,
+  proveedor_categoria_id INT UNSIGNED NULL,
+  cliente_categoria_id INT UNSIGNED NULL,
+  KEY (rol_restriccion_id)
+);
 
 -- ===== end security
 

@@ -98,6 +98,10 @@ Public Class sf_guard_user_permission
        End If
    End Sub
 
+   ''' <summary>
+   ''' Loads the row named by this object's own user_id and permission_id, the pair that Update and
+   ''' Delete match on; Id takes no part.
+   ''' </summary>
    Public Sub FillBysf_guard_user_permission(ByVal Id As Integer, ByRef _Conexion As MySql.Data.MySqlClient.MySqlConnection)
        Using comm As New MySql.Data.MySqlClient.MySqlCommand
            Dim Da As New MySql.Data.MySqlClient.MySqlDataAdapter
@@ -105,7 +109,8 @@ Public Class sf_guard_user_permission
 
            comm.CommandText = "SELECT " + CAMPOS + " FROM sf_guard_user_permission s WHERE user_id=?user_id AND permission_id=?permission_id"
            comm.Connection = _Conexion
-           comm.Parameters.AddWithValue("id", Id)
+           comm.Parameters.AddWithValue("user_id", Me.user_id)
+           comm.Parameters.AddWithValue("permission_id", Me.permission_id)
            Da.SelectCommand = comm
            Dt = New DataTable
            Da.Fill(Dt)

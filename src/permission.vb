@@ -149,7 +149,8 @@ Public Class sf_guard_group_permission
 
     End Sub
     ''' <summary>
-    ''' The object is left unchanged when no row comes back.
+    ''' Loads the row named by this object's own group_id and permission_id, the pair that Update
+    ''' and Delete match on; Id takes no part. The object is left unchanged when no row comes back.
     ''' </summary>
     Sub FillBysf_guard_group_permission(ByVal Id As Integer, ByRef _Conexion As MySql.Data.MySqlClient.MySqlConnection)
         Using _Comando As New MySql.Data.MySqlClient.MySqlCommand
@@ -157,7 +158,8 @@ Public Class sf_guard_group_permission
             With _Comando
                 .CommandText = "SELECT " & CAMPOS & " FROM sf_guard_group_permission s WHERE group_id=?group_id AND permission_id=?permission_id"
                 .Connection = _Conexion
-                .Parameters.AddWithValue("id", Id)
+                .Parameters.AddWithValue("group_id", Me.group_id)
+                .Parameters.AddWithValue("permission_id", Me.permission_id)
                 Dim _Da As New MySql.Data.MySqlClient.MySqlDataAdapter(_Comando)
 
 

@@ -133,13 +133,16 @@ Partial Public Class sf_guard_user_group
     End Sub
 
     ''' <summary>
-    ''' If no row is returned, the current field values are left as they are.
+    ''' Loads the link named by this object's own user_id and group_id, the pair that Update and
+    ''' Delete match on; Id takes no part. If no row is returned, the current field values are left
+    ''' as they are.
     ''' </summary>
     Public Sub FillBysf_guard_user_group(Id As Integer, ByRef _Conexion As MySqlConnection)
         Using _comando As New MySqlCommand
             _comando.CommandText = "SELECT " + CAMPOS + " FROM sf_guard_user_group s WHERE user_id=?user_id AND group_id=?group_id"
             _comando.Connection = _Conexion
-            _comando.Parameters.AddWithValue("id", Id)
+            _comando.Parameters.AddWithValue("user_id", user_id)
+            _comando.Parameters.AddWithValue("group_id", group_id)
             Dim _Da As New MySqlDataAdapter(_comando)
             Dim Dt As New DataTable
             _Da.Fill(Dt)

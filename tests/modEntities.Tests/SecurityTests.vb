@@ -1,6 +1,3 @@
-Imports System.Security.Cryptography
-Imports System.Text
-
 ''' <summary>
 ''' Part security: users, groups, permissions, remember and forgot-password keys, access records,
 ''' authorisations, audit rows and role restriction lines, on the session's connection.
@@ -173,8 +170,8 @@ Public Class SecurityTests
     End Sub
 
     Private Shared Function Sha1Hex(texto As String) As String
-        Using sha As SHA1 = SHA1.Create()
-            Return String.Concat(sha.ComputeHash(Encoding.UTF8.GetBytes(texto)).Select(Function(b) b.ToString("x2")))
+        Using sha = System.Security.Cryptography.SHA1.Create()
+            Return String.Concat(sha.ComputeHash(System.Text.Encoding.UTF8.GetBytes(texto)).Select(Function(b) b.ToString("x2")))
         End Using
     End Function
 

@@ -248,24 +248,22 @@ Public Class SecurityTests
     <Fact>
     Public Sub UnaFilaDeAuditoriaMuestraLosNombresDeSuUsuarioYDeSuEntidad()
         Dim cn = Sesion.Conn()
-        Dim ent As New entidad With {.apellido = "Auditada"}
+        Dim ent As New entidad With {.apellido = "Auditada", .nombre = "Ana"}
         ent.Insert(cn)
-        Dim usr As New usuario With {.id = ent.id}
+        Dim per As New entidad With {.apellido = "Operador", .nombre = "Luis"}
+        per.Insert(cn)
+        Dim usr As New usuario With {.id = per.id}
         usr.Insert(cn)
         Dim ad As New auditoria With {.fecha_hora = Fecha, .detalle = "baja de cliente", .entidad_id = ent.id, .usuario_id = usr.id}
         ad.Insert(cn)
         Try
             Dim leida = auditoria.FillListByEntidad(ent.id, cn).Single()
-            Dim e2 As New entidad
-            e2.FillByEntidad(ent.id, cn)
-            Dim u2 As New usuario
-            u2.FillByUsuario(usr.id, cn)
-            Assert.Contains("Auditada", leida.EntidadAyN)
-            Assert.Equal(e2.vAyN, leida.EntidadAyN)
-            Assert.Equal(u2.vAyN, leida.UsuarioAyN)
+            Assert.Equal("Auditada, Ana", leida.EntidadAyN)
+            Assert.Equal("Operador, Luis", leida.UsuarioAyN)
         Finally
             ad.Delete(cn)
             usr.Delete(cn)
+            per.Delete(cn)
             ent.Delete(cn)
         End Try
     End Sub

@@ -30,7 +30,7 @@ Public Class CoreEnumeradosTests
                 Assert.DoesNotContain(.lst_ComunicacionCat, Function(c) c.descripcion = "PRUEBA CORE 2")
                 .lstComunicacionCat_Refresh()
                 Assert.Contains(.lst_ComunicacionCat, Function(c) c.descripcion = "PRUEBA CORE 2")
-                Assert.Equal({"CLIENTE", "PROVEEDOR", "INTERNA"}, .lst_Comunicacion_Pertenece)
+                Assert.Equal("CLIENTE|PROVEEDOR|INTERNA", String.Join("|", .lst_Comunicacion_Pertenece))
             End With
         Finally
             Ejecutar("DELETE FROM comunicacion_cat WHERE descripcion LIKE 'PRUEBA CORE %'")
@@ -42,7 +42,7 @@ Public Class CoreEnumeradosTests
     Public Sub LosValoresDeUnEnumYLasTablasSeLeenDeLaBase()
         Sesion.Conn()
         With ClsEnumerados.Instancia
-            Assert.Equal({"CLIENTE", "PROVEEDOR", "INTERNA"}, .BuscarEnumeradoEnBD("motivo", "pertenece"))
+            Assert.Equal("CLIENTE|PROVEEDOR|INTERNA", String.Join("|", .BuscarEnumeradoEnBD("motivo", "pertenece")))
             Assert.Empty(.BuscarEnumeradoEnBD("motivo", "descripcion"))
             Assert.Empty(.BuscarEnumeradoEnBD("motivo", "no_existe"))
             Assert.Contains(.lstTables, Function(t) t.name = "convenio_archivo_procesado")
@@ -242,11 +242,11 @@ Public Class CoreArchivoProcesadoTests
                 Dim dgv = uc.Controls.OfType(Of DataGridView)().First()
                 Esperar(Function() dgv.Rows.Count > 0)
                 Dim fila = DirectCast(dgv.Rows(0).DataBoundItem, DataRowView)
-                Assert.Equal("banco-prueba-core.txt", fila("nombre_archivo"))
+                Assert.Equal("banco-prueba-core.txt", CStr(fila("nombre_archivo")))
                 Assert.Equal(2, CInt(fila("cant_aceptadas")))
                 Assert.Equal(1, CInt(fila("cant_rechazadas")))
                 Assert.Equal(130.5D, CDec(fila("total_cobrado")))
-                Assert.Equal("DD", fila("formato"))
+                Assert.Equal("DD", CStr(fila("formato")))
                 frm.Close()
             End Using
         Finally
@@ -355,7 +355,7 @@ Public Class CoreJsonTests
         Assert.Equal(4, leida.usuario_id)
 
         Dim listas As New npJsonListasEquiposAire("{""lstRango"":[{""nombre"":""ALTO""},{""nombre"":""BAJO""}],""lstEstadoGeneralEquipo"":[{""nombre"":""BUENO""}]}")
-        Assert.Equal({"ALTO", "BAJO"}, listas.lstRango.Select(Function(r) r.nombre))
+        Assert.Equal("ALTO|BAJO", String.Join("|", listas.lstRango.Select(Function(r) r.nombre)))
         Assert.Equal("BUENO", listas.lstEstadoGeneralEquipo.Single.nombre)
     End Sub
 
@@ -409,7 +409,7 @@ Public Class CoreListadosTests
 
             l.lstListadoParametro.Single.vValor = 1
             dt = listado.EjecutarConsulta(l, ClsVariablesSesion.Instancia.getConn)
-            Assert.Equal("PRUEBA CORE A", Assert.Single(dt.Rows.Cast(Of DataRow)).Item("nombre"))
+            Assert.Equal("PRUEBA CORE A", CStr(Assert.Single(dt.Rows.Cast(Of DataRow)).Item("nombre")))
         Finally
             Limpiar()
         End Try
@@ -426,7 +426,7 @@ Public Class CoreListadosTests
             Assert.Contains("No se indicó el valor del parámetro meses", ex.Message)
             l.lstListadoParametro.Single.vValor = New List(Of Integer) From {1, 3}
             Dim dt = listado.EjecutarConsulta(l, ClsVariablesSesion.Instancia.getConn)
-            Assert.Equal({"PRUEBA CORE A", "PRUEBA CORE C"}, dt.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("nombre"))))
+            Assert.Equal("PRUEBA CORE A|PRUEBA CORE C", String.Join("|", dt.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("nombre")))))
         Finally
             Limpiar()
         End Try

@@ -305,7 +305,7 @@ Public Class CoreAsteriskTests
     <Fact>
     Public Sub LasLlamadasDeUnInternoSeListanConSuDuracion()
         Dim cn = Cdr()
-        Assert.Equal(My.MySettings.Default.CdrDb, ClsAsterisk.Instancia.getDbName)
+        Assert.Equal(Global.modEntities.My.MySettings.Default.CdrDb, ClsAsterisk.Instancia.getDbName)
         Limpiar(cn)
         Try
             Llamada(cn, "201", 125, "ANSWERED")

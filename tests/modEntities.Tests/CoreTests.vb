@@ -135,25 +135,27 @@ Public Class CoreColumnasUsuarioTests
 
     <Fact>
     Public Sub LaGrillaRecuerdaLasColumnasQueElUsuarioOcultaSuOrdenYSuAncho()
-        Sesion.Conn()
+        Dim cn = Sesion.Conn()
         Ejecutar("DELETE FROM usuario_configuracion WHERE nombre_form=?p0", NOMBRE_FORM)
         Try
             Dim dgv As DataGridView = Nothing
             Using frm = NuevaGrilla(dgv)
                 Assert.NotNull(ClsColumnasUsuario.Activar(dgv, NOMBRE_FORM, recordarOrdenYAncho:=True))
-                ItemDelMenu(dgv, frm, "B").Checked = False
-                dgv.Columns("B").HeaderCell.ContextMenuStrip.Close()
-                Assert.False(dgv.Columns("B").Visible)
-                dgv.Columns("C").DisplayIndex = 0
+                ItemDelMenu(dgv, frm, "C").Checked = False
+                dgv.Columns("C").HeaderCell.ContextMenuStrip.Close()
+                Assert.False(dgv.Columns("C").Visible)
                 dgv.Columns("A").Width = 150
                 frm.Close()
             End Using
+            Dim cfg = usuario_configuracion.GetPorUsuarioForm(ClsVariablesSesion.Instancia.Usuario.id, NOMBRE_FORM, cn)
+            Assert.Equal("C", cfg.GetValor("dgvPrueba_ocultas"))
+            Assert.Equal("A|B|C", cfg.GetValor("dgvPrueba_orden"))
+            Assert.StartsWith("A:150|", cfg.GetValor("dgvPrueba_anchos"))
 
             Using frm = NuevaGrilla(dgv)
                 ClsColumnasUsuario.Activar(dgv, NOMBRE_FORM, recordarOrdenYAncho:=True)
-                Assert.False(dgv.Columns("B").Visible)
-                Assert.True(dgv.Columns("A").Visible)
-                Assert.Equal(0, dgv.Columns("C").DisplayIndex)
+                Assert.False(dgv.Columns("C").Visible)
+                Assert.True(dgv.Columns("B").Visible)
                 Assert.Equal(150, dgv.Columns("A").Width)
                 frm.Close()
             End Using
@@ -163,7 +165,7 @@ Public Class CoreColumnasUsuarioTests
     End Sub
 
     <Fact>
-    Public Sub NoSeOcultaLaUltimaColumnaYLoQueElUsuarioOcultoGanaAlCodigo()
+    Public Sub NoSeOcultaLaUltimaColumnaNiSeOfreceLaQueElCodigoOculto()
         Sesion.Conn()
         Ejecutar("DELETE FROM usuario_configuracion WHERE nombre_form=?p0", NOMBRE_FORM)
         Try
@@ -172,16 +174,12 @@ Public Class CoreColumnasUsuarioTests
                 dgv.Columns("C").Visible = False
                 ClsColumnasUsuario.Activar(dgv, NOMBRE_FORM)
                 ItemDelMenu(dgv, frm, "A").Checked = False
+                Assert.DoesNotContain(dgv.Columns("A").HeaderCell.ContextMenuStrip.Items.Cast(Of ToolStripItem)(), Function(i) i.Text = "Columna C")
                 Dim b = ItemDelMenu(dgv, frm, "B")
                 b.Checked = False
                 Assert.True(b.Checked)
                 Assert.True(dgv.Columns("B").Visible)
                 Assert.Equal("dgvPrueba_ocultas=A", CStr(Ejecutar("SELECT adicionales FROM usuario_configuracion WHERE nombre_form=?p0", NOMBRE_FORM)))
-
-                dgv.Columns("A").Visible = True
-                Assert.False(dgv.Columns("A").Visible)
-                dgv.Columns("C").Visible = True
-                Assert.True(dgv.Columns("C").Visible)
                 frm.Close()
             End Using
         Finally

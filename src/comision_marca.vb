@@ -216,7 +216,7 @@ Public Class comision_marca
         Dim _Item As New MySqlParameter
         Using Comando As New MySqlCommand
             'Abre la conexion que viene por parametro
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
 
             'Indica si comienza la transaccion
             Dim Transaccion As MySqlTransaction
@@ -258,7 +258,7 @@ Public Class comision_marca
         Dim _Item As New MySqlParameter
         Using Comando As New MySqlCommand
             'Abre la conexion que viene por parametro
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
 
             'Indica si comienza la transaccion
             Dim Transaccion As MySqlTransaction
@@ -297,7 +297,7 @@ Public Class comision_marca
 
         Using Comando As New MySqlCommand
             'Abre la conexion que viene por parametro
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
 
             'Indica si comienza la transaccion
             Dim Transaccion As MySqlTransaction
@@ -344,7 +344,7 @@ Public Class comision_marca
         Dim _Item As New MySqlParameter
         Using Comando As New MySqlCommand
             'Abre la conexion que viene por parametro
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
 
             'Indica si comienza la transaccion
             Dim Transaccion As MySqlTransaction

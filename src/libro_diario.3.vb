@@ -504,4 +504,58 @@ Partial Public Class libro_diario
         End Using
     End Function
 
+#Region "Deuda Pendiente Prov."
+    Public Shared Function FillListDeudaPendienteProv(ByVal entidad_id As Integer, Optional ByVal desde As DateTime = Nothing, Optional ByVal hasta As DateTime = Nothing, Optional ByVal reg_real As Boolean? = Nothing, Optional ByVal conciliado As Boolean? = Nothing, Optional cuentaProvId As Integer = 0) As List(Of libro_diario)
+        Using Comando As New MySqlCommand
+            Dim lst As New List(Of libro_diario)
+            With Comando
+                .Connection = ClsVariablesSesion.Instancia.getConn
+                ' debe and haber are summed per group defined below.
+                Dim CAMP = CAMPOS.Replace("l.debe", "sum(l.debe) as debe").Replace("l.haber", "sum(l.haber) as haber")
+                ' Each group reports the process of an invoice found for its lines. Only when none
+                ' has one does it fall back to the line's own process.
+                CAMP = CAMP.Replace("l.proceso_id", "IFNULL(MAX(IF(NOT ISNULL(f.id),f.proceso_id,NULL)),l.proceso_id) as proceso_id")
+                .CommandText = "SELECT " & CAMP & " FROM libro_diario l" & vbCrLf &
+                    " JOIN cuenta c ON c.id=l.cuenta_id" & vbCrLf &
+                    " JOIN moneda m ON m.id=l.moneda_id " & vbCrLf &
+                    " JOIN sucursal s ON s.id=l.sucursal_id" & vbCrLf &
+                    " LEFT JOIN factura f ON f.proceso_id=l.proceso_id" & vbCrLf
+                ' Branches are limited through sucursal to the session company.
+                .CommandText += " WHERE  l.entidad_id=?entidad_id " &
+                    " AND (l.moneda_id=c.moneda_id OR m.moneda_base_id=c.moneda_id) AND s.empresa_id=?empresa_id" & vbCrLf
+                ' Accounts are restricted to the ids from get_lstCuentasHijasProveedorIds for
+                ' cuentaProvId.
+                .CommandText += " AND l.cuenta_id IN (" & String.Join(",", get_lstCuentasHijasProveedorIds(cuentaProvId)) & ")" & vbCrLf
+                ' Here both date bounds are inclusive, unlike the strict hasta of the balance
+                ' queries.
+                If desde <> Nothing Then
+                    .CommandText += " AND l.vencimiento>=?desde"
+                    .Parameters.AddWithValue("?desde", desde.Date)
+                End If
+                If hasta <> Nothing Then
+                    .CommandText += " AND l.vencimiento<=?hasta"
+                    .Parameters.AddWithValue("?hasta", hasta.Date)
+                End If
+                ' Nothing includes both real and non-real entries.
+                If reg_real.HasValue Then
+                    .CommandText += " AND l.reg_real=?reg_real"
+                    .Parameters.AddWithValue("?reg_real", reg_real)
+                End If
+                ' One row per currency, voucher, due date, conciliado, reg_real and installment.
+                ' Lines of the same voucher with different due dates stay separate.
+                .CommandText += vbCrLf & " GROUP BY l.moneda_id,l.comprobante,l.vencimiento,l.conciliado,l.reg_real,l.cuota" & vbCrLf
+                ' HAVING tests the summed debe and haber aliases, so fully settled groups are
+                ' dropped: debe 500, haber 500 gives no row.
+                .CommandText += " HAVING debe-haber<>0"
+                .Parameters.AddWithValue("?entidad_id", entidad_id)
+                .Parameters.AddWithValue("?empresa_id", ClsVariablesSesion.Instancia.Empresa.id)
+                Dim adap As New MySqlDataAdapter(Comando)
+                Dim tbl As New DataTable
+                adap.Fill(tbl)
+                CargarLista(tbl, lst)
+            End With
+            Return lst
+        End Using
+    End Function
+#End Region
 End Class

@@ -2,6 +2,30 @@ Imports MySql.Data.MySqlClient
 Imports modEntities.dbTABLAS
 
 Partial Public Class libro_diario
+	''' <summary>
+	''' Rows returned by the Fill methods may stand for a group: debe and haber then hold sums, and
+	''' the other fields come from rows of that group.
+	''' </summary>
+	Private _id As Integer
+	Private _cuota As Integer
+	Private _cuotas As Integer
+	Private _debe As Decimal
+	Private _haber As Decimal
+	Private _conciliado As Boolean
+	Private _vencimiento As Date
+	Private _reg_real As Boolean
+	Private _comprobante As String
+	Private _cuenta_id As Integer
+	Private _proceso_id As Integer
+	Private _sucursal_id As Integer
+	Private _entidad_id As Integer
+	Private _moneda_id As Integer
+	Private _adicionales As String
+	Private _EstadoFila As Char
+	Private _Cuenta As cuenta
+	Private _Entidad As entidad
+	Private _Moneda As moneda
+	Private _Proceso As proceso
 	Dim _adicional As New adicional(Me)
 	Protected _group_concat_id As String = ""
 	Private _vComprobante As String = ""
@@ -251,6 +275,43 @@ Partial Public Class libro_diario
 		End Set
 	End Property
 
+	''' <summary>
+	''' Balance and process date of a statement row; the statement queries fill them, no column
+	''' holds them.
+	''' </summary>
+	Public Property saldo As Decimal
+	Public Property fechahora As Date
+	Public Property vImporteModificado As Decimal
+	Public Property vComprobante() As String
+		Get
+			Return _vComprobante
+		End Get
+		Set(ByVal Value As String)
+			_vComprobante = Value
+		End Set
+	End Property
+	''' <summary>
+	''' Signed amount of the line, debe minus haber.
+	''' </summary>
+	Public ReadOnly Property v_Importe() As Decimal
+		Get
+			Return debe - haber
+		End Get
+	End Property
+	Public ReadOnly Property cuota_cuotas() As String
+		Get
+			Return " " & cuota & "/" & cuotas
+		End Get
+	End Property
+	Public Shared ReadOnly Property vNombreAdicPagoProvID As String
+		Get
+			Return "pago_prov_id"
+		End Get
+	End Property
+	Public Sub setAdicional(ByVal nombreAdicional As String, ByVal valor As String)
+		_adicional.setAdicional(nombreAdicional, valor)
+	End Sub
+
 #End Region
 
 #Region " DECLARACIONES "
@@ -345,6 +406,107 @@ Partial Public Class libro_diario
 
 			Return Lista
 		End Using
+	End Function
+
+	Protected Shared Sub CargarLista(ByRef Dt As DataTable, ByRef Lista As List(Of libro_diario))
+		If Dt.Rows.Count > 0 Then
+			For Each Fila As DataRow In Dt.Rows
+				Dim O As New libro_diario
+				CargarFila(Fila, O)
+				Lista.Add(O)
+			Next
+		End If
+	End Sub
+	Protected Shared Sub CargarFila(ByRef Fila As DataRow, ByRef O As libro_diario)
+		dbTABLAS.CargarFila(O, tabla, Fila)
+	End Sub
+	Public Sub FillBylibro_diario(ByVal Id As Integer, ByRef _Conexion As MySqlConnection)
+		Using cmd As New MySqlCommand
+			With cmd
+				.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & " WHERE id=?id"
+				.Parameters.AddWithValue("?id", Id)
+				.Connection = _Conexion
+				Dim da As New MySqlDataAdapter(cmd)
+				Dim dt As New DataTable
+				da.Fill(dt)
+				If dt.Rows.Count > 0 Then CargarFila(dt.Rows(0), Me)
+			End With
+		End Using
+	End Sub
+	Public Function Clone() As libro_diario
+		Clone = New libro_diario
+		dbTABLAS.Clone(Me, tabla, Clone)
+	End Function
+	Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
+		id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
+		Return id
+	End Function
+	Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
+		Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
+	End Function
+	Public Function InsertUpdate(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
+		Dim iID As Integer = dbTABLAS.InsertUpdate(Me, tabla, _Conexion, _tran)
+		If iID > 0 Then id = iID
+		Return id
+	End Function
+	Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
+		Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
+	End Function
+
+	''' <summary>
+	''' Balance per account, up to the day before hasta, of an account and its child accounts.
+	''' Uses the session connection.
+	''' </summary>
+	Public Shared Function FillListSaldoAnterior(ByVal hasta As Date, ByVal cuenta_id As Integer, Optional ByVal entidad_id As Integer = 0, Optional ByVal conciliado As Nullable(Of Boolean) = Nothing, Optional ByVal reg_real As Nullable(Of Boolean) = Nothing, Optional ByVal lstSucursalIds As List(Of Integer) = Nothing, Optional ByVal todaLaEmpresa As Boolean = False) As List(Of libro_diario)
+		Using cmd As New MySqlCommand
+			Dim Lista As New List(Of libro_diario)
+			With cmd
+				.CommandText = "SELECT " & CAMPOS.Replace("l.debe", "SUM(l.debe) as debe").Replace("l.haber", "SUM(l.haber) as haber") & " FROM libro_diario l
+ JOIN cuenta c ON c.id=l.cuenta_id
+ JOIN moneda m ON m.id=l.moneda_id
+ WHERE (l.cuenta_id=?cuenta_id OR c.madre_id=?cuenta_id) AND (l.moneda_id=c.moneda_id OR m.moneda_base_id=c.moneda_id) AND DATE(l.vencimiento)<?hasta"
+				.Parameters.AddWithValue("?cuenta_id", cuenta_id)
+				.Parameters.AddWithValue("?hasta", hasta.Date)
+				If todaLaEmpresa Then
+					.CommandText &= " AND l.sucursal_id IN (" & ClsVariablesSesion.Instancia.Empresa.StringIdsSucursales & ")"
+				ElseIf lstSucursalIds IsNot Nothing AndAlso lstSucursalIds.Count > 0 Then
+					.CommandText &= " AND l.sucursal_id IN (" & String.Join(",", lstSucursalIds) & ")"
+				Else
+					.CommandText &= " AND l.sucursal_id=?sucursal_id"
+					.Parameters.AddWithValue("?sucursal_id", ClsVariablesSesion.Instancia.Sucursal.id)
+				End If
+				If entidad_id <> 0 Then
+					.CommandText &= " AND l.entidad_id=?entidad_id"
+					.Parameters.AddWithValue("?entidad_id", entidad_id)
+				End If
+				If conciliado IsNot Nothing Then
+					.CommandText &= " AND l.conciliado=?conciliado"
+					.Parameters.AddWithValue("?conciliado", conciliado)
+				End If
+				If reg_real IsNot Nothing Then
+					.CommandText &= " AND l.reg_real=?reg_real"
+					.Parameters.AddWithValue("?reg_real", reg_real)
+				End If
+				.CommandText &= vbCrLf & " GROUP BY l.cuenta_id"
+				.Connection = ClsVariablesSesion.Instancia.getConn
+				Dim da As New MySqlDataAdapter(cmd)
+				Dim dt As New DataTable
+				da.Fill(dt)
+				CargarLista(dt, Lista)
+			End With
+			Return Lista
+		End Using
+	End Function
+
+	''' <summary>
+	''' Ids of a supplier parent account and of its child accounts. With 0 the parent account comes
+	''' from the parameter "CUENTA MADRE PROVEEDOR".
+	''' </summary>
+	Public Shared Function get_lstCuentasHijasProveedorIds(ByVal cuentaProvId As Integer) As List(Of Integer)
+		If cuentaProvId = 0 Then cuentaProvId = CInt(parametro.GetValor("CUENTA MADRE PROVEEDOR", 21100000, "Cuenta madre de la deuda con proveedor (Pasivo)"))
+		Dim Ids As New List(Of Integer) From {cuentaProvId}
+		Ids.AddRange(ClsEnumerados.Instancia.Cuentas.Where(Function(c) c.madre_id = cuentaProvId).Select(Function(c) c.id))
+		Return Ids
 	End Function
 
 

@@ -4,30 +4,6 @@ Imports Newtonsoft.Json
 
 Partial Public Class libro_diario
 
-    ''' <summary>
-    ''' Rows returned by the Fill methods may stand for a group: debe and haber then hold sums, and
-    ''' the other fields come from rows of that group.
-    ''' </summary>
-    Private _id As Integer
-    Private _cuota As Integer
-    Private _cuotas As Integer
-    Private _debe As Decimal
-    Private _haber As Decimal
-    Private _conciliado As Boolean
-    Private _vencimiento As Date
-    Private _reg_real As Boolean
-    Private _comprobante As String
-    Private _cuenta_id As Integer
-    Private _proceso_id As Integer
-    Private _sucursal_id As Integer
-    Private _entidad_id As Integer
-    Private _moneda_id As Integer
-    Private _adicionales As String
-    Private _EstadoFila As Char
-    Private _Cuenta As cuenta
-    Private _Entidad As entidad
-    Private _Moneda As moneda
-    Private _Proceso As proceso
 
     Public Shared Function FillListAyudasEconomicas(ByRef _Conexion As MySqlConnection, _
                                                     Optional lstEntidadId As List(Of Integer) = Nothing, _

@@ -72,7 +72,7 @@ Partial Public Class libro_diario
 
                     If blackListId IsNot Nothing AndAlso blackListId.Any Then
                         Dim IdsInBlackList As String = ""
-                        For Each _id In blackListId
+                        For Each _id As Integer In blackListId
                             IdsInBlackList &= _id & ","
                         Next
                         If IdsInBlackList.Length > 0 Then
@@ -397,7 +397,7 @@ WHERE cuenta_id=?cuenta_id AND moneda_id=?moneda_id AND sucursal_id=?sucursal_id
                 ' leaves at least one id.
                 If IdBlackList IsNot Nothing AndAlso IdBlackList.Count > 0 Then
                     Dim idsblacklist As String = ""
-                    For Each _id In IdBlackList
+                    For Each _id As Integer In IdBlackList
                         idsblacklist &= _id & ","
                     Next
                     idsblacklist = idsblacklist.Remove(idsblacklist.Length - 1)

@@ -117,6 +117,346 @@ GRANT EXECUTE ON PROCEDURE erp.sp_erp_activar_puesto TO 'erp_login'@'%', 'erp_lo
 
 -- ===== accounting: journal, ledgers, VAT book, accounts, loans, commissions
 
+-- Keys that the code reads back through LastInsertedId are AUTO_INCREMENT, also where the caller
+-- gives the key (an explicit value comes back as given). Columns bound as MySqlDbType.Enum whose
+-- values the code does not name are VARCHAR.
+
+CREATE TABLE IF NOT EXISTS libro_diario (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  cuota INT NULL DEFAULT 0,
+  cuotas INT NULL DEFAULT 0,
+  debe DECIMAL(15,4) NULL DEFAULT 0,
+  haber DECIMAL(15,4) NULL DEFAULT 0,
+  conciliado TINYINT(1) NULL DEFAULT 0,
+  vencimiento DATETIME NULL,
+  reg_real TINYINT(1) NULL DEFAULT 1,
+  comprobante VARCHAR(60) NULL,
+  cuenta_id INT NULL,
+  proceso_id INT NULL,
+  sucursal_id INT NULL,
+  entidad_id INT NULL,
+  moneda_id INT NULL,
+  adicionales TEXT NULL,
+  KEY (cuenta_id), KEY (proceso_id), KEY (entidad_id), KEY (comprobante)
+);
+
+CREATE TABLE IF NOT EXISTS asiento_linea (
+  id SMALLINT UNSIGNED NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  asiento_id MEDIUMINT UNSIGNED NULL,
+  orden SMALLINT UNSIGNED NULL,
+  imputa VARCHAR(20) NULL,
+  cuenta_id INT UNSIGNED NULL,
+  entidad_id INT UNSIGNED NULL,
+  moneda_id MEDIUMINT UNSIGNED NULL
+);
+
+CREATE TABLE IF NOT EXISTS centro_costo (
+  entidad_id INT UNSIGNED NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(80) NULL,
+  descripcion VARCHAR(250) NULL
+);
+
+CREATE TABLE IF NOT EXISTS libro_iva (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  empresa_id INT NULL,
+  periodo DATE NULL
+);
+
+CREATE TABLE IF NOT EXISTS libro_iva_linea (
+  libro_diario_id INT UNSIGNED NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  fechahora DATETIME NULL,
+  conciliado TINYINT(1) NULL DEFAULT 0,
+  excluir TINYINT(1) NULL DEFAULT 0,
+  libro_iva_id INT UNSIGNED NULL,
+  usuario_id INT UNSIGNED NULL
+);
+
+-- Bank expenses: the VAT purchase list checks whether a process has one.
+CREATE TABLE IF NOT EXISTS banco_gasto (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  proceso_id INT NULL,
+  KEY (proceso_id)
+);
+
+CREATE TABLE IF NOT EXISTS entidad_cuenta (
+  id INT UNSIGNED NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  descripcion VARCHAR(60) NULL,
+  tipo VARCHAR(20) NULL,
+  banco VARCHAR(60) NULL,
+  cbu VARCHAR(30) NULL,
+  cuit VARCHAR(13) NULL,
+  entidad_id INT UNSIGNED NULL
+);
+
+CREATE TABLE IF NOT EXISTS entidad_caracteristica (
+  id INT UNSIGNED NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  entidad_id INT UNSIGNED NULL,
+  caracteristica_id MEDIUMINT UNSIGNED NULL,
+  inicio DATETIME NULL,
+  fin DATETIME NULL,
+  usuario_inicio_id INT NULL,
+  usuario_fin_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS bienes_uso (
+  id INT UNSIGNED NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  bien_uso_mejora_id INT UNSIGNED NULL,
+  fechaalta DATETIME NULL,
+  nro_serie VARCHAR(20) NULL,
+  descripcion VARCHAR(150) NULL,
+  valor_nuevo DECIMAL(12,2) NULL,
+  vida_util INT NULL,
+  amortizacion DECIMAL(12,2) NULL,
+  fechabaja DATE NULL,
+  rubro_id MEDIUMINT UNSIGNED NULL,
+  proceso_id INT UNSIGNED NULL
+);
+
+CREATE TABLE IF NOT EXISTS prestamo (
+  id INT UNSIGNED NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nro_prestamo VARCHAR(20) NULL,
+  fecha DATE NULL,
+  vencimiento DATE NULL,
+  cuotas SMALLINT UNSIGNED NULL,
+  interes DECIMAL(7,2) NULL,
+  tipo VARCHAR(20) NULL,
+  sucursal_id MEDIUMINT UNSIGNED NULL,
+  proceso_id INT UNSIGNED NULL,
+  proceso_recibido_id INT UNSIGNED NULL,
+  entidad_id INT UNSIGNED NULL
+);
+
+CREATE TABLE IF NOT EXISTS dato_crediticio (
+  entidad_id INT NOT NULL PRIMARY KEY,
+  habita_desde DATETIME NULL,
+  estado_propiedad VARCHAR(60) NULL,
+  propietario VARCHAR(100) NULL,
+  pago_propiedad VARCHAR(60) NULL,
+  fecha_fin DATETIME NULL,
+  relacion_laboral VARCHAR(60) NULL,
+  jubilado_caja VARCHAR(60) NULL,
+  nro_beneficiario INT NULL,
+  ingresos DECIMAL(12,2) NULL,
+  ingresos_demostrables DECIMAL(12,2) NULL,
+  otros_ingresos DECIMAL(12,2) NULL,
+  tipopropiedad VARCHAR(60) NULL,
+  tipo_propietario VARCHAR(60) NULL,
+  domicilio_propiedad VARCHAR(150) NULL,
+  domicilio_propiedad2 VARCHAR(150) NULL,
+  valor_propiedad DECIMAL(12,2) NULL,
+  valor_propiedad2 DECIMAL(12,2) NULL,
+  renta_mensual DECIMAL(12,2) NULL,
+  renta_mensual2 DECIMAL(12,2) NULL,
+  gravamen DECIMAL(12,2) NULL,
+  gravamen2 DECIMAL(12,2) NULL,
+  ayn_acreedor_hipotecario VARCHAR(100) NULL,
+  rodado_marca VARCHAR(60) NULL,
+  rodado_modelo VARCHAR(60) NULL,
+  patente VARCHAR(20) NULL,
+  valor DECIMAL(12,2) NULL,
+  tipo_propietario_rodado VARCHAR(60) NULL,
+  referenciascomerciales TEXT NULL,
+  autoriza_referencia TINYINT(1) NULL DEFAULT 0,
+  lugar_trabajo VARCHAR(150) NULL,
+  fecha_ingreso DATETIME NULL,
+  observaciones TEXT NULL,
+  adicionales TEXT NULL
+);
+
+CREATE TABLE IF NOT EXISTS ayuda_economica_tipo (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  descripcion VARCHAR(100) NULL,
+  cuota_min INT NULL,
+  cuota_max INT NULL,
+  gastos_fijo DECIMAL(12,2) NULL,
+  gastos_porc DECIMAL(7,2) NULL,
+  tasa_interes DECIMAL(7,2) NULL,
+  tasa_minima DECIMAL(7,2) NULL,
+  tasa_maxima DECIMAL(7,2) NULL,
+  capital_minimo DECIMAL(12,2) NULL,
+  capital_maximo DECIMAL(12,2) NULL,
+  margen DECIMAL(7,2) NULL,
+  vigencia DATETIME NULL,
+  edad_maxima INT NULL,
+  punitorio DECIMAL(7,2) NULL,
+  punitorio_quita_max DECIMAL(7,2) NULL,
+  dia_vencimiento INT NULL,
+  orden INT NULL,
+  gasto_cuota_fijo DECIMAL(12,2) NULL,
+  gasto_cuota_porc DECIMAL(7,2) NULL,
+  impuesto_id INT NULL,
+  cuenta_capital_id INT NULL,
+  cuenta_interes_id INT NULL,
+  cuenta_iva_id INT NULL,
+  cuenta_punitorio_id INT NULL,
+  cuenta_iva_punitorio_id INT NULL,
+  cuenta_gasto_cuota_fijo_id INT NULL,
+  cuenta_gasto_cuota_porc_id INT NULL,
+  cuenta_iva_gastos_cuota_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS ayuda_economica (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  cupo_historico_id INT NULL,
+  proceso_id INT NULL,
+  proceso_anula_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS ayuda_renovacion (
+  ayuda_economica_id INT UNSIGNED NOT NULL PRIMARY KEY,
+  quita DECIMAL(10,2) NULL,
+  gastos DECIMAL(10,2) NULL,
+  recibo_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS ayuda_renovacion_linea (
+  ayuda_economica_id INT UNSIGNED NOT NULL,
+  libro_diario_id INT UNSIGNED NOT NULL,
+  importe DECIMAL(10,2) NULL,
+  PRIMARY KEY (ayuda_economica_id, libro_diario_id)
+);
+
+CREATE TABLE IF NOT EXISTS ayuda_cancela_ter (
+  ayuda_economica_id INT NOT NULL,
+  cancela_ter_id INT NOT NULL,
+  monto DECIMAL(10,2) NULL,
+  libera_cupo DECIMAL(10,2) NULL,
+  entidad_id INT NULL,
+  pago_id INT NULL,
+  PRIMARY KEY (ayuda_economica_id, cancela_ter_id)
+);
+
+CREATE TABLE IF NOT EXISTS convenio (
+  entidad_id INT UNSIGNED NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(60) NULL,
+  alta_convenio DATETIME NULL,
+  baja_convenio DATETIME NULL,
+  comision DECIMAL(7,2) NULL,
+  tipo_comprobante VARCHAR(20) NULL,
+  cuenta_id INT NULL,
+  centro_costo_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS cupo_historico (
+  id INT UNSIGNED NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  fechahora DATETIME NULL,
+  cupo_ley DECIMAL(10,2) NULL,
+  utilizado DECIMAL(10,2) NULL,
+  html_ecom TEXT NULL,
+  entidad_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS comision (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(60) NULL,
+  periodo ENUM('DIARIO','SEMANAL','QUINCENAL','MENSUAL') NULL,
+  fijo DECIMAL(12,2) NULL DEFAULT 0,
+  porcentaje DECIMAL(10,2) NULL DEFAULT 0,
+  cuenta_id INT NULL,
+  proceso_cat_id INT NULL,
+  fecha_vigencia DATE NULL,
+  tipo VARCHAR(20) NULL,
+  fecha_hasta_vigencia DATE NULL
+);
+
+CREATE TABLE IF NOT EXISTS comision_condicion (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  descripcion VARCHAR(100) NULL,
+  tipo VARCHAR(40) NULL,
+  limite_inf DECIMAL(12,2) NULL,
+  limite_sup DECIMAL(12,2) NULL,
+  sucursal_id INT NULL,
+  producto_id INT NULL,
+  rubro_id INT NULL,
+  marca_id INT NULL,
+  cliente_categoria_id INT NULL,
+  cuotas INT NULL,
+  objetivo DECIMAL(12,2) NULL
+);
+
+CREATE TABLE IF NOT EXISTS comision_comision_condicion (
+  comision_condicion_id INT NOT NULL,
+  comision_id INT NOT NULL,
+  orden INT NULL,
+  PRIMARY KEY (comision_condicion_id, comision_id)
+);
+
+CREATE TABLE IF NOT EXISTS comision_devengada (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  fecha DATETIME NULL,
+  importe DECIMAL(12,2) NULL,
+  total_calculo DECIMAL(12,2) NULL,
+  comision_id INT NULL,
+  rubro_id INT NULL,
+  servicio_id INT NULL,
+  usuario_id INT NULL,
+  proceso_id INT NULL,
+  devengado_proceso_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS comision_forma_pago (
+  comision_id SMALLINT UNSIGNED NOT NULL,
+  forma_pago_id INT UNSIGNED NOT NULL,
+  PRIMARY KEY (comision_id, forma_pago_id)
+);
+
+CREATE TABLE IF NOT EXISTS comision_marca (
+  comision_id SMALLINT UNSIGNED NOT NULL,
+  marca_id INT UNSIGNED NOT NULL,
+  PRIMARY KEY (comision_id, marca_id)
+);
+
+CREATE TABLE IF NOT EXISTS comision_producto (
+  comision_id SMALLINT UNSIGNED NOT NULL,
+  producto_id INT UNSIGNED NOT NULL,
+  PRIMARY KEY (comision_id, producto_id)
+);
+
+CREATE TABLE IF NOT EXISTS comision_rubro (
+  rubro_id MEDIUMINT UNSIGNED NOT NULL,
+  comision_id SMALLINT UNSIGNED NOT NULL,
+  PRIMARY KEY (rubro_id, comision_id)
+);
+
+CREATE TABLE IF NOT EXISTS comision_sucursal (
+  comision_id SMALLINT UNSIGNED NOT NULL,
+  sucursal_id MEDIUMINT UNSIGNED NOT NULL,
+  PRIMARY KEY (comision_id, sucursal_id)
+);
+
+CREATE TABLE IF NOT EXISTS comision_servicio (
+  comision_id INT NOT NULL,
+  servicio_id INT NOT NULL,
+  PRIMARY KEY (comision_id, servicio_id)
+);
+
+CREATE TABLE IF NOT EXISTS comision_lista_precio (
+  comision_id INT NOT NULL,
+  lista_precio_id INT NOT NULL,
+  PRIMARY KEY (comision_id, lista_precio_id)
+);
+
+CREATE TABLE IF NOT EXISTS comision_cliente_categoria (
+  comision_id INT NOT NULL,
+  cliente_categoria_id INT NOT NULL,
+  PRIMARY KEY (comision_id, cliente_categoria_id)
+);
+
+CREATE TABLE IF NOT EXISTS usuario_comision (
+  usuario_id INT NOT NULL,
+  comision_id INT NOT NULL,
+  PRIMARY KEY (usuario_id, comision_id)
+);
+
+-- spCotizar(moneda, importe): the amount in pesos at the currency's latest rate in
+-- moneda_historico; an amount with no rate stays as it is.
+DELIMITER //
+CREATE OR REPLACE FUNCTION spCotizar(p_moneda_id INT, p_importe DECIMAL(20,4)) RETURNS DECIMAL(20,4)
+  READS SQL DATA
+BEGIN
+  RETURN p_importe * IFNULL((SELECT cotizacion FROM moneda_historico WHERE moneda_id = p_moneda_id ORDER BY fechahora DESC LIMIT 1), 1);
+END //
+DELIMITER ;
 
 
 -- ===== end accounting

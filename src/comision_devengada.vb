@@ -139,8 +139,8 @@ Public Class comision_devengada
         dbTABLAS.Nuevo(Me, tabla)
     End Sub
 
-    Public Function Clone() As factura_linea
-        Dim NewObj As New factura_linea
+    Public Function Clone() As comision_devengada
+        Dim NewObj As New comision_devengada
         dbTABLAS.Clone(Me, tabla, NewObj)
         Return NewObj
     End Function

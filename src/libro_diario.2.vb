@@ -125,10 +125,10 @@ Partial Public Class libro_diario
         Dim Dif As Decimal = DiferenciaDebeHaber(Lst)
         Dim TOLERANCIA As String = parametro.GetValor("TOLERANCIA AJUSTE CONTABLE", "0.99", "Margen de tolerancia aceptada como diferencia en un asiento contable. Se registrará una ajuste por el valor.", ClsEnumerados.Acceso.ALTO, "SISTEMA")
 
-        ' Tolerance is stored with a dot, and the dot is swapped for a comma before CDec, so
-        ' "0.99" is read as 0,99. A nonzero gap within it is balanced by an extra line instead of
-        ' failing.
-        If Dif <> 0 AndAlso IsNumeric(TOLERANCIA) AndAlso Math.Abs(Dif) <= CDec(TOLERANCIA.Replace(".", ",")) Then
+        ' Tolerance is stored with a dot; a comma is read as the decimal mark too, so "0.99" and
+        ' "0,99" are both 0.99 whatever the culture. A nonzero gap within it is balanced by an
+        ' extra line instead of failing.
+        If Dif <> 0 AndAlso IsNumeric(TOLERANCIA) AndAlso Math.Abs(Dif) <= Decimal.Parse(TOLERANCIA.Replace(",", "."), Globalization.CultureInfo.InvariantCulture) Then
             Dim cntAjuste = parametro.GetValor("cuenta_ajuste_redondeo", "", "Cuenta para ajustes por redondeo en diferencias menores a 0.03", ClsEnumerados.Acceso.ALTO)
             ' Both checks throw before anything is written, so a bad cuenta_ajuste_redondeo
             ' parameter blocks only entries that need an adjustment.

@@ -156,21 +156,23 @@ CREATE TABLE IF NOT EXISTS ordencompra_linea_comprobante_linea (
 -- gives the key (an explicit value comes back as given). Columns bound as MySqlDbType.Enum whose
 -- values the code does not name are VARCHAR.
 
+-- The journal's amounts, flags and ids are NOT NULL DEFAULT 0: its queries add and compare them in
+-- SQL, and dbTABLAS writes a 0 as NULL where a column allows NULL.
 CREATE TABLE IF NOT EXISTS libro_diario (
   id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
-  cuota INT NULL DEFAULT 0,
-  cuotas INT NULL DEFAULT 0,
-  debe DECIMAL(15,4) NULL DEFAULT 0,
-  haber DECIMAL(15,4) NULL DEFAULT 0,
-  conciliado TINYINT(1) NULL DEFAULT 0,
+  cuota INT NOT NULL DEFAULT 0,
+  cuotas INT NOT NULL DEFAULT 0,
+  debe DECIMAL(15,4) NOT NULL DEFAULT 0,
+  haber DECIMAL(15,4) NOT NULL DEFAULT 0,
+  conciliado TINYINT(1) NOT NULL DEFAULT 0,
   vencimiento DATETIME NULL,
-  reg_real TINYINT(1) NULL DEFAULT 1,
-  comprobante VARCHAR(60) NULL,
-  cuenta_id INT NULL,
-  proceso_id INT NULL,
-  sucursal_id INT NULL,
-  entidad_id INT NULL,
-  moneda_id INT NULL,
+  reg_real TINYINT(1) NOT NULL DEFAULT 1,
+  comprobante VARCHAR(60) NOT NULL DEFAULT '',
+  cuenta_id INT NOT NULL DEFAULT 0,
+  proceso_id INT NOT NULL DEFAULT 0,
+  sucursal_id INT NOT NULL DEFAULT 0,
+  entidad_id INT NOT NULL DEFAULT 0,
+  moneda_id INT NOT NULL DEFAULT 0,
   adicionales TEXT NULL,
   KEY (cuenta_id), KEY (proceso_id), KEY (entidad_id), KEY (comprobante)
 );

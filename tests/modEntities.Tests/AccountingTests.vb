@@ -136,8 +136,10 @@ Public Class AccountingTests
 
     <Fact>
     Public Sub ExportarATxt_EscribeUnaLineaPorAsiento()
-        Dim escritorio = My.Computer.FileSystem.SpecialDirectories.Desktop
-        Dim antes = If(IO.Directory.Exists(escritorio), IO.Directory.GetFiles(escritorio, "libro_diario*.txt"), New String() {})
+        ' The export goes to the desktop folder, which a test machine may not have yet.
+        Dim escritorio = Environment.GetFolderPath(Environment.SpecialFolder.Desktop, Environment.SpecialFolderOption.DoNotVerify)
+        IO.Directory.CreateDirectory(escritorio)
+        Dim antes = IO.Directory.GetFiles(escritorio, "libro_diario*.txt")
         Dim l1 = Linea(CTA_A, 12.5D, 0D, "PRUEBA-TXT", Today)
         Dim l2 = Linea(CTA_B, 0D, 12.5D, "PRUEBA-TXT", Today)
         For Each l In {l1, l2}

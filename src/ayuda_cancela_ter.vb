@@ -283,7 +283,7 @@ Public Class ayuda_cancela_ter
                 Param = cmd.Parameters.Add("?cancela_ter_id", MySqlDbType.Int32, 10)
                 Param.Value = cancela_ter_id
 
-                Param = cmd.Parameters.Add("?monto ", MySqlDbType.Decimal, 10)
+                Param = cmd.Parameters.Add("?monto", MySqlDbType.Decimal, 10)
                 Param.Value = monto
 
                 Param = cmd.Parameters.Add("?libera_cupo", MySqlDbType.Decimal, 10)
@@ -338,7 +338,7 @@ Public Class ayuda_cancela_ter
                 Param = cmd.Parameters.Add("?cancela_ter_id", MySqlDbType.Int32, 10)
                 Param.Value = cancela_ter_id
 
-                Param = cmd.Parameters.Add("?monto ", MySqlDbType.Decimal, 10)
+                Param = cmd.Parameters.Add("?monto", MySqlDbType.Decimal, 10)
                 Param.Value = monto
 
                 Param = cmd.Parameters.Add("?libera_cupo", MySqlDbType.Decimal, 10)

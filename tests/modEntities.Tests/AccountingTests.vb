@@ -135,6 +135,28 @@ Public Class AccountingTests
     End Sub
 
     <Fact>
+    Public Sub PlanillaCaja_MovimientosYSaldoDelDia()
+        PrepararCuentas()
+        BorrarLineas()
+        Ejecutar("INSERT INTO proceso (id, fechahora) VALUES (?p0,?p1),(?p2,?p3) ON DUPLICATE KEY UPDATE fechahora=VALUES(fechahora)",
+                 99000001, #5/4/2020 10:00:00 AM#, 99000002, #5/5/2020 9:00:00 AM#)
+        Dim lineas = {Linea(CTA_A, 50D, 0D, "PRUEBA-CAJA", #5/4/2020#), Linea(CTA_A, 0D, 20D, "PRUEBA-CAJA", #5/4/2020#), Linea(CTA_A, 5D, 0D, "PRUEBA-CAJA", #5/5/2020#)}
+        lineas(0).proceso_id = 99000001 : lineas(1).proceso_id = 99000001 : lineas(2).proceso_id = 99000002
+        For Each l In lineas
+            l.Insert(Conn())
+        Next
+        Dim suc = ClsVariablesSesion.Instancia.Sucursal.id
+        ' The day is that of the process; one row per process and account, dated with the process.
+        Dim movimiento = Assert.Single(libro_diario.FillListPlanillaCaja(Conn(), New List(Of Integer) From {CTA_A}, #5/4/2020#, #5/4/2020#, suc))
+        Assert.Equal(#5/4/2020 10:00:00 AM#, movimiento.vencimiento)
+        Assert.Equal(30D, movimiento.debe - movimiento.haber)
+        Dim saldo = Assert.Single(libro_diario.FillListPlanillaCaja(Conn(), New List(Of Integer) From {CTA_A}, #5/4/2020#, #5/5/2020#, suc, agruparSaldos:=True))
+        Assert.Equal(35D, saldo.debe - saldo.haber)
+        BorrarLineas()
+        Ejecutar("DELETE FROM proceso WHERE id IN (?p0,?p1)", 99000001, 99000002)
+    End Sub
+
+    <Fact>
     Public Sub ExportarATxt_EscribeUnaLineaPorAsiento()
         ' The export goes to the desktop folder, which a test machine may not have yet.
         Dim escritorio = Environment.GetFolderPath(Environment.SpecialFolder.Desktop, Environment.SpecialFolderOption.DoNotVerify)

@@ -315,8 +315,8 @@ Public Class orden_pago
     Public ReadOnly Property v_totalNeto As Decimal
         Get
             If _v_totalNeto Is Nothing Then
-                Dim orden_total_Iva As Integer = 0
-                Dim orden_total_suntuario As Integer = 0
+                Dim orden_total_Iva As Decimal = 0
+                Dim orden_total_suntuario As Decimal = 0
                 ' Invoice lines use the invoice tax totals, and expense lines add up the tax lines
                 ' in the IVA and SUNTUARIO groups. Work-order lines and plain lines subtract
                 ' nothing.

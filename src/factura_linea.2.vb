@@ -21,7 +21,7 @@ Partial Public Class factura_linea
     ''' M, and price lines are summed as stored, filtered by currency. Interest is added and
     ''' bonificacion subtracted only on the line's own part.
     ''' </summary>
-    Overloads ReadOnly Property v_Subtotal(M As moneda) As Decimal
+    Public ReadOnly Property v_Subtotal(M As moneda) As Decimal
         Get
             Return IIf(Me.moneda_id = M.id, (cantidad * precio) - bonificacion + interes, 0) +
                 lst_Factura_Linea_Precio.Where(
@@ -35,7 +35,7 @@ Partial Public Class factura_linea
     ''' not match. The conciliado test gates only the line's own amount; price lines in currency M
     ''' are added whatever the invoice's state.
     ''' </summary>
-    Overloads ReadOnly Property v_Subtotal(M As moneda, conciliado As Boolean) As Decimal
+    Public ReadOnly Property v_Subtotal(M As moneda, conciliado As Boolean) As Decimal
         Get
             Return IIf(Me.moneda_id = M.id And Me.Factura.conciliado = conciliado, (cantidad * precio) - bonificacion + interes, 0) +
                 lst_Factura_Linea_Precio.Where(

@@ -547,4 +547,114 @@ SELECT {CAMPOS},p.cod_bar AS codigo,p.descripcion,ps.id AS producto_stk_id
         End Set
     End Property
 
+
+#Region "Propiedades fijas"
+    Private Shared ReadOnly Property tabla As String
+        Get
+            Return "remito"
+        End Get
+    End Property
+    Protected Shared ReadOnly Property prefijo() As String
+        Get
+            Return get_prefijo(tabla)
+        End Get
+    End Property
+    Protected Shared ReadOnly Property CAMPOS() As String
+        Get
+            Return get_CAMPOS(tabla)
+        End Get
+    End Property
+#End Region
+
+#Region "Listas relacionadas"
+    Private _lst_RemitoLinea As List(Of remito_linea)
+    Public Property lst_RemitoLinea As List(Of remito_linea)
+        Get
+            If _lst_RemitoLinea Is Nothing Then
+                _lst_RemitoLinea = New List(Of remito_linea)
+                If id > 0 Then _lst_RemitoLinea = New remito_linea().FillListByRemito(id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _lst_RemitoLinea
+        End Get
+        Set(value As List(Of remito_linea))
+            _lst_RemitoLinea = value
+        End Set
+    End Property
+    Private _lstMovimientos As List(Of movimiento)
+    Public ReadOnly Property lstMovimientos As List(Of movimiento)
+        Get
+            If _lstMovimientos Is Nothing Then _lstMovimientos = movimiento.FillListByRemito(id, ClsVariablesSesion.Instancia.getConn)
+            Return _lstMovimientos
+        End Get
+    End Property
+    Private _Sucursal_origen As sucursal
+    Public ReadOnly Property Sucursal_origen As sucursal
+        Get
+            If _Sucursal_origen Is Nothing Then
+                _Sucursal_origen = New sucursal
+                If sucursal_origen_id > 0 Then _Sucursal_origen.FillBysucursal(sucursal_origen_id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _Sucursal_origen
+        End Get
+    End Property
+    Private _Sucursal_destino As sucursal
+    Public ReadOnly Property Sucursal_destino As sucursal
+        Get
+            If _Sucursal_destino Is Nothing Then
+                _Sucursal_destino = New sucursal
+                If sucursal_destino_id > 0 Then _Sucursal_destino.FillBysucursal(sucursal_destino_id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _Sucursal_destino
+        End Get
+    End Property
+#End Region
+
+#Region "Ententes"
+    Public Sub New()
+        Nuevo(Me, tabla)
+    End Sub
+    Public Shared Sub CargarLista(ByRef Dt As DataTable, ByRef Lista As List(Of remito))
+        For Each Fila As DataRow In Dt.Rows
+            Dim O As New remito
+            CargarFila(Fila, O)
+            Lista.Add(O)
+        Next
+    End Sub
+    Private Shared Sub CargarFila(ByRef Fila As DataRow, ByRef O As remito)
+        dbTABLAS.CargarFila(O, tabla, Fila)
+    End Sub
+    Public Sub FillByremito(ByVal Id As Integer, ByRef _Conexion As MySqlConnection)
+        Dim lst = FillListByIds(New List(Of Integer) From {Id}, _Conexion)
+        If lst.Count > 0 Then dbTABLAS.Clone(lst(0), tabla, Me)
+    End Sub
+    Public Shared Function FillListByIds(ByVal Ids As List(Of Integer), ByRef _Conexion As MySqlConnection) As List(Of remito)
+        Dim Lista As New List(Of remito)
+        If Ids.Count = 0 Then Return Lista
+        Using cmd As New MySqlCommand
+            cmd.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & vbCrLf & " WHERE id IN (" & String.Join(",", Ids) & ")"
+            cmd.Connection = _Conexion
+            Dim Dt As New DataTable
+            Dim da As New MySqlDataAdapter(cmd)
+            da.Fill(Dt)
+            CargarLista(Dt, Lista)
+        End Using
+        Return Lista
+    End Function
+    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
+        Me.id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
+        Return Me.id
+    End Function
+    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
+        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
+    End Function
+    Public Function InsertUpdate(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
+        Dim idInsUpd As Integer = dbTABLAS.InsertUpdate(Me, tabla, _Conexion, _tran)
+        If idInsUpd > 0 Then Me.id = idInsUpd
+        Return Me.id
+    End Function
+    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
+        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
+    End Function
+#End Region
+
 End Class

@@ -684,4 +684,345 @@ Partial Public Class factura
             Return _lista
         End Using
     End Function
+
+#Region "Columnas"
+    Private _id As Integer
+    Public Property id() As Integer
+        Get
+            Return Me._id
+        End Get
+        Set(ByVal Value As Integer)
+            Me._id = Value
+        End Set
+    End Property
+
+    Private _fecha As DateTime
+    Public Property fecha() As DateTime
+        Get
+            Return Me._fecha
+        End Get
+        Set(ByVal Value As DateTime)
+            Me._fecha = Value
+        End Set
+    End Property
+
+    Private _tipo As String
+    Public Property tipo() As String
+        Get
+            Return Me._tipo
+        End Get
+        Set(ByVal Value As String)
+            Me._tipo = Value
+        End Set
+    End Property
+
+    Private _tipo_factura As String
+    Public Property tipo_factura() As String
+        Get
+            Return Me._tipo_factura
+        End Get
+        Set(ByVal Value As String)
+            Me._tipo_factura = Value
+        End Set
+    End Property
+
+    Private _nro_factura As String
+    Public Property nro_factura() As String
+        Get
+            Return Me._nro_factura
+        End Get
+        Set(ByVal Value As String)
+            Me._nro_factura = Value
+        End Set
+    End Property
+
+    Private _entidad_id As Integer
+    Public Property entidad_id() As Integer
+        Get
+            Return Me._entidad_id
+        End Get
+        Set(ByVal Value As Integer)
+            Me._entidad_id = Value
+        End Set
+    End Property
+
+    Private _cliente_sucursal_id As Integer
+    Public Property cliente_sucursal_id() As Integer
+        Get
+            Return Me._cliente_sucursal_id
+        End Get
+        Set(ByVal Value As Integer)
+            Me._cliente_sucursal_id = Value
+        End Set
+    End Property
+
+    Private _proveedor_id As Integer
+    Public Property proveedor_id() As Integer
+        Get
+            Return Me._proveedor_id
+        End Get
+        Set(ByVal Value As Integer)
+            Me._proveedor_id = Value
+        End Set
+    End Property
+
+    Private _sucursal_id As Integer
+    Public Property sucursal_id() As Integer
+        Get
+            Return Me._sucursal_id
+        End Get
+        Set(ByVal Value As Integer)
+            Me._sucursal_id = Value
+        End Set
+    End Property
+
+    Private _pto_vta_id As Integer
+    Public Property pto_vta_id() As Integer
+        Get
+            Return Me._pto_vta_id
+        End Get
+        Set(ByVal Value As Integer)
+            Me._pto_vta_id = Value
+        End Set
+    End Property
+
+    Private _usuario_id As Integer
+    Public Property usuario_id() As Integer
+        Get
+            Return Me._usuario_id
+        End Get
+        Set(ByVal Value As Integer)
+            Me._usuario_id = Value
+        End Set
+    End Property
+
+    Private _comunicacion_linea_id As Integer
+    Public Property comunicacion_linea_id() As Integer
+        Get
+            Return Me._comunicacion_linea_id
+        End Get
+        Set(ByVal Value As Integer)
+            Me._comunicacion_linea_id = Value
+        End Set
+    End Property
+
+    Private _proceso_id As Integer
+    Public Property proceso_id() As Integer
+        Get
+            Return Me._proceso_id
+        End Get
+        Set(ByVal Value As Integer)
+            Me._proceso_id = Value
+        End Set
+    End Property
+
+    Private _factura_id As Integer
+    Public Property factura_id() As Integer
+        Get
+            Return Me._factura_id
+        End Get
+        Set(ByVal Value As Integer)
+            Me._factura_id = Value
+        End Set
+    End Property
+
+    Private _anulado As Integer
+    Public Property anulado() As Integer
+        Get
+            Return Me._anulado
+        End Get
+        Set(ByVal Value As Integer)
+            Me._anulado = Value
+        End Set
+    End Property
+
+    Private _marcado As Boolean
+    Public Property marcado() As Boolean
+        Get
+            Return Me._marcado
+        End Get
+        Set(ByVal Value As Boolean)
+            Me._marcado = Value
+        End Set
+    End Property
+
+    Private _conciliado As Boolean
+    Public Property conciliado() As Boolean
+        Get
+            Return Me._conciliado
+        End Get
+        Set(ByVal Value As Boolean)
+            Me._conciliado = Value
+        End Set
+    End Property
+
+    Private _pagado As Boolean
+    Public Property pagado() As Boolean
+        Get
+            Return Me._pagado
+        End Get
+        Set(ByVal Value As Boolean)
+            Me._pagado = Value
+        End Set
+    End Property
+
+    Private _modo_cotizacion As Boolean
+    Public Property modo_cotizacion() As Boolean
+        Get
+            Return Me._modo_cotizacion
+        End Get
+        Set(ByVal Value As Boolean)
+            Me._modo_cotizacion = Value
+        End Set
+    End Property
+
+    Private _entrega_local As Boolean
+    Public Property entrega_local() As Boolean
+        Get
+            Return Me._entrega_local
+        End Get
+        Set(ByVal Value As Boolean)
+            Me._entrega_local = Value
+        End Set
+    End Property
+
+    Private _nro_cuotas As Integer
+    Public Property nro_cuotas() As Integer
+        Get
+            Return Me._nro_cuotas
+        End Get
+        Set(ByVal Value As Integer)
+            Me._nro_cuotas = Value
+        End Set
+    End Property
+
+    Private _vencimiento As DateTime
+    Public Property vencimiento() As DateTime
+        Get
+            Return Me._vencimiento
+        End Get
+        Set(ByVal Value As DateTime)
+            Me._vencimiento = Value
+        End Set
+    End Property
+
+    Private _observacion As String
+    Public Property observacion() As String
+        Get
+            Return Me._observacion
+        End Get
+        Set(ByVal Value As String)
+            Me._observacion = Value
+        End Set
+    End Property
+
+    Private _adicionales As String
+    Public Property adicionales() As String
+        Get
+            Return Me._adicionales
+        End Get
+        Set(ByVal Value As String)
+            Me._adicionales = Value
+        End Set
+    End Property
+
+    Private _reg_real As Boolean
+    Public Property reg_real() As Boolean
+        Get
+            Return Me._reg_real
+        End Get
+        Set(ByVal Value As Boolean)
+            Me._reg_real = Value
+        End Set
+    End Property
+
+    Private _EstadoFila As Char
+    Public Property EstadoFila() As Char
+        Get
+            Return Me._EstadoFila
+        End Get
+        Set(ByVal Value As Char)
+            Me._EstadoFila = Value
+        End Set
+    End Property
+
+#End Region
+
+#Region "Ententes"
+    Public Shared Sub CargarLista(ByRef Dt As DataTable, ByRef Lista As List(Of factura))
+        For Each Fila As DataRow In Dt.Rows
+            Dim O As New factura
+            CargarFila(Fila, O)
+            Lista.Add(O)
+        Next
+    End Sub
+    Private Shared Sub CargarFila(ByRef Fila As DataRow, ByRef O As factura)
+        dbTABLAS.CargarFila(O, tabla, Fila)
+    End Sub
+    Public Sub FillByfactura(ByVal Id As Integer, ByRef _Conexion As MySqlConnection)
+        FillByCampo("id", Id, _Conexion)
+    End Sub
+    Public Sub FillByComunicacion_linea(ByVal comunicacion_linea_id As Integer, ByRef _Conexion As MySqlConnection)
+        FillByCampo("comunicacion_linea_id", comunicacion_linea_id, _Conexion)
+    End Sub
+    Private Sub FillByCampo(ByVal campo As String, ByVal valor As Integer, ByRef _Conexion As MySqlConnection)
+        Using _Cmd As New MySqlCommand
+            _Cmd.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & vbCrLf & " WHERE " & campo & " = ?valor"
+            _Cmd.Parameters.AddWithValue("?valor", valor)
+            _Cmd.Connection = _Conexion
+            Dim dt As New DataTable
+            Dim da As New MySqlDataAdapter(_Cmd)
+            da.Fill(dt)
+            If dt.Rows.Count > 0 Then CargarFila(dt.Rows(0), Me)
+        End Using
+    End Sub
+    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
+        Me.id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
+        Return Me.id
+    End Function
+    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
+        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
+    End Function
+    Public Function InsertUpdate(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
+        Dim idInsUpd As Integer = dbTABLAS.InsertUpdate(Me, tabla, _Conexion, _tran)
+        If idInsUpd > 0 Then Me.id = idInsUpd
+        Return Me.id
+    End Function
+    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
+        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
+    End Function
+
+    Public Function getAdicional(ByVal nombreAdicional As String) As String
+        Return _adicional.getAdicional(nombreAdicional)
+    End Function
+    Public Sub setAdicional(ByVal nombreAdicional As String, ByVal valor As String)
+        _adicional.setAdicional(nombreAdicional, valor)
+    End Sub
+    Public Function hasAdicional(ByVal nombreAdicional As String, ByVal unValor As String) As Boolean
+        Return _adicional.hasAdicional(nombreAdicional, unValor)
+    End Function
+#End Region
+
+#Region "Totales"
+    ''' <summary>
+    ''' Sum of the lines' subtotals in pesos at today's rate: price times quantity, less discount,
+    ''' plus interest and the extra prices of each line.
+    ''' </summary>
+    Public ReadOnly Property v_TotalFactura() As Decimal
+        Get
+            Return lst_FacturaLinea.Sum(Function(fl) fl.v_Subtotal)
+        End Get
+    End Property
+    Public ReadOnly Property v_TotalIva() As Decimal
+        Get
+            Return lst_FacturaLinea.Sum(Function(fl) fl.v_montoIvaPeso)
+        End Get
+    End Property
+    Public ReadOnly Property v_TotalSuntuario() As Decimal
+        Get
+            Return lst_FacturaLinea.Sum(Function(fl) fl.v_montoSuntuarioPeso)
+        End Get
+    End Property
+#End Region
+
 End Class

@@ -420,4 +420,167 @@ Partial Public Class orden
     End Function
 #End Region
 
+
+#Region "Columnas"
+    Private _id As Integer
+    Public Property id() As Integer
+        Get
+            Return Me._id
+        End Get
+        Set(ByVal Value As Integer)
+            Me._id = Value
+        End Set
+    End Property
+
+    Private _nro_orden As String
+    Public Property nro_orden() As String
+        Get
+            Return Me._nro_orden
+        End Get
+        Set(ByVal Value As String)
+            Me._nro_orden = Value
+        End Set
+    End Property
+
+    Private _fecha_hora As DateTime
+    Public Property fecha_hora() As DateTime
+        Get
+            Return Me._fecha_hora
+        End Get
+        Set(ByVal Value As DateTime)
+            Me._fecha_hora = Value
+        End Set
+    End Property
+
+    Private _fecha_trabajo As DateTime
+    Public Property fecha_trabajo() As DateTime
+        Get
+            Return Me._fecha_trabajo
+        End Get
+        Set(ByVal Value As DateTime)
+            Me._fecha_trabajo = Value
+        End Set
+    End Property
+
+    Private _fecha_compromiso As DateTime
+    Public Property fecha_compromiso() As DateTime
+        Get
+            Return Me._fecha_compromiso
+        End Get
+        Set(ByVal Value As DateTime)
+            Me._fecha_compromiso = Value
+        End Set
+    End Property
+
+    Private _cliente_id As Integer
+    Public Property cliente_id() As Integer
+        Get
+            Return Me._cliente_id
+        End Get
+        Set(ByVal Value As Integer)
+            Me._cliente_id = Value
+        End Set
+    End Property
+
+    Private _cliente_sucursal_id As Integer
+    Public Property cliente_sucursal_id() As Integer
+        Get
+            Return Me._cliente_sucursal_id
+        End Get
+        Set(ByVal Value As Integer)
+            Me._cliente_sucursal_id = Value
+        End Set
+    End Property
+
+    Private _vehiculo_id As Integer
+    Public Property vehiculo_id() As Integer
+        Get
+            Return Me._vehiculo_id
+        End Get
+        Set(ByVal Value As Integer)
+            Me._vehiculo_id = Value
+        End Set
+    End Property
+
+    Private _equipo_id As Integer
+    Public Property equipo_id() As Integer
+        Get
+            Return Me._equipo_id
+        End Get
+        Set(ByVal Value As Integer)
+            Me._equipo_id = Value
+        End Set
+    End Property
+
+    Private _proveedor_id As Integer
+    Public Property proveedor_id() As Integer
+        Get
+            Return Me._proveedor_id
+        End Get
+        Set(ByVal Value As Integer)
+            Me._proveedor_id = Value
+        End Set
+    End Property
+
+    Private _sucursal_id As Integer
+    Public Property sucursal_id() As Integer
+        Get
+            Return Me._sucursal_id
+        End Get
+        Set(ByVal Value As Integer)
+            Me._sucursal_id = Value
+        End Set
+    End Property
+
+    Private _proceso_id As Integer
+    Public Property proceso_id() As Integer
+        Get
+            Return Me._proceso_id
+        End Get
+        Set(ByVal Value As Integer)
+            Me._proceso_id = Value
+        End Set
+    End Property
+
+    Private _observaciones As String
+    Public Property observaciones() As String
+        Get
+            Return Me._observaciones
+        End Get
+        Set(ByVal Value As String)
+            Me._observaciones = Value
+        End Set
+    End Property
+
+    Private _observacion_proveedor As String
+    Public Property observacion_proveedor() As String
+        Get
+            Return Me._observacion_proveedor
+        End Get
+        Set(ByVal Value As String)
+            Me._observacion_proveedor = Value
+        End Set
+    End Property
+
+    Private _adicionales As String
+    Public Property adicionales() As String
+        Get
+            Return Me._adicionales
+        End Get
+        Set(ByVal Value As String)
+            Me._adicionales = Value
+        End Set
+    End Property
+
+    Private _EstadoFila As Char
+    Public Property EstadoFila() As Char
+        Get
+            Return Me._EstadoFila
+        End Get
+        Set(ByVal Value As Char)
+            Me._EstadoFila = Value
+        End Set
+    End Property
+
+#End Region
 End Class

@@ -556,12 +556,12 @@ SELECT {CAMPOS},p.cod_bar AS codigo,p.descripcion,ps.id AS producto_stk_id
     End Property
     Protected Shared ReadOnly Property prefijo() As String
         Get
-            Return get_prefijo(tabla)
+            Return tabla.Substring(0, 1)
         End Get
     End Property
     Protected Shared ReadOnly Property CAMPOS() As String
         Get
-            Return get_CAMPOS(tabla)
+            Return dbTABLAS.get_CAMPOS(tabla)
         End Get
     End Property
 #End Region
@@ -611,7 +611,7 @@ SELECT {CAMPOS},p.cod_bar AS codigo,p.descripcion,ps.id AS producto_stk_id
 
 #Region "Ententes"
     Public Sub New()
-        Nuevo(Me, tabla)
+        dbTABLAS.Nuevo(Me, tabla)
     End Sub
     Public Shared Sub CargarLista(ByRef Dt As DataTable, ByRef Lista As List(Of remito))
         For Each Fila As DataRow In Dt.Rows
@@ -623,36 +623,36 @@ SELECT {CAMPOS},p.cod_bar AS codigo,p.descripcion,ps.id AS producto_stk_id
     Private Shared Sub CargarFila(ByRef Fila As DataRow, ByRef O As remito)
         dbTABLAS.CargarFila(O, tabla, Fila)
     End Sub
-    Public Sub FillByremito(ByVal Id As Integer, ByRef _Conexion As MySqlConnection)
+    Public Sub FillByremito(ByVal Id As Integer, ByRef _Conexion As MySql.Data.MySqlClient.MySqlConnection)
         Dim lst = FillListByIds(New List(Of Integer) From {Id}, _Conexion)
         If lst.Count > 0 Then dbTABLAS.Clone(lst(0), tabla, Me)
     End Sub
-    Public Shared Function FillListByIds(ByVal Ids As List(Of Integer), ByRef _Conexion As MySqlConnection) As List(Of remito)
+    Public Shared Function FillListByIds(ByVal Ids As List(Of Integer), ByRef _Conexion As MySql.Data.MySqlClient.MySqlConnection) As List(Of remito)
         Dim Lista As New List(Of remito)
         If Ids.Count = 0 Then Return Lista
-        Using cmd As New MySqlCommand
+        Using cmd As New MySql.Data.MySqlClient.MySqlCommand
             cmd.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & vbCrLf & " WHERE id IN (" & String.Join(",", Ids) & ")"
             cmd.Connection = _Conexion
             Dim Dt As New DataTable
-            Dim da As New MySqlDataAdapter(cmd)
+            Dim da As New MySql.Data.MySqlClient.MySqlDataAdapter(cmd)
             da.Fill(Dt)
             CargarLista(Dt, Lista)
         End Using
         Return Lista
     End Function
-    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
+    Public Function Insert(ByRef _Conexion As MySql.Data.MySqlClient.MySqlConnection, Optional ByRef _tran As MySql.Data.MySqlClient.MySqlTransaction = Nothing) As Integer
         Me.id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
         Return Me.id
     End Function
-    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
+    Public Function Update(ByRef _Conexion As MySql.Data.MySqlClient.MySqlConnection, Optional ByRef _tran As MySql.Data.MySqlClient.MySqlTransaction = Nothing) As Boolean
         Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
     End Function
-    Public Function InsertUpdate(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
+    Public Function InsertUpdate(ByRef _Conexion As MySql.Data.MySqlClient.MySqlConnection, Optional ByRef _tran As MySql.Data.MySqlClient.MySqlTransaction = Nothing) As Integer
         Dim idInsUpd As Integer = dbTABLAS.InsertUpdate(Me, tabla, _Conexion, _tran)
         If idInsUpd > 0 Then Me.id = idInsUpd
         Return Me.id
     End Function
-    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
+    Public Function Delete(ByRef _Conexion As MySql.Data.MySqlClient.MySqlConnection, Optional ByRef _tran As MySql.Data.MySqlClient.MySqlTransaction = Nothing) As Boolean
         Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
     End Function
 #End Region

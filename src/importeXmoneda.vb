@@ -1,0 +1,7 @@
+''' <summary>
+''' An amount in one currency, as the payment order sums its lines per currency.
+''' </summary>
+Public Class importeXmoneda
+    Public Property importe As Decimal
+    Public Property moneda As moneda
+End Class

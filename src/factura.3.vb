@@ -1025,4 +1025,28 @@ Partial Public Class factura
     End Property
 #End Region
 
+
+#Region "Tipos"
+    Public ReadOnly Property vEsVenta() As Boolean
+        Get
+            Return tipo_factura = TIPO_VENTA
+        End Get
+    End Property
+    Public ReadOnly Property vEsCompra() As Boolean
+        Get
+            Return tipo_factura = TIPO_COMPRA
+        End Get
+    End Property
+    Public ReadOnly Property vEsBajaStock() As Boolean
+        Get
+            Return tipo_factura = TIPO_BAJA_STOCK
+        End Get
+    End Property
+    Public ReadOnly Property vEsReingresoStock() As Boolean
+        Get
+            Return tipo_factura = TIPO_REINGRESO_STOCK
+        End Get
+    End Property
+#End Region
+
 End Class

@@ -583,4 +583,41 @@ Partial Public Class orden
     End Property
 
 #End Region
+
+#Region "Relacionados"
+    Private _Cliente As cliente
+    Public ReadOnly Property Cliente() As cliente
+        Get
+            If _Cliente Is Nothing Then
+                _Cliente = New cliente
+                If cliente_id > 0 Then _Cliente.FillBycliente(cliente_id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _Cliente
+        End Get
+    End Property
+    Private _Vehiculo As vehiculo
+    Public ReadOnly Property Vehiculo() As vehiculo
+        Get
+            If _Vehiculo Is Nothing Then
+                _Vehiculo = New vehiculo
+                If vehiculo_id > 0 Then _Vehiculo.FillByvehiculo(vehiculo_id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _Vehiculo
+        End Get
+    End Property
+    Public Shared Function FillListByIds(ByVal Ids As List(Of Integer), ByRef _Conexion As MySqlConnection) As List(Of orden)
+        Dim Lista As New List(Of orden)
+        If Ids.Count = 0 Then Return Lista
+        Using cmd As New MySqlCommand
+            cmd.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & vbCrLf & " WHERE id IN (" & String.Join(",", Ids) & ")"
+            cmd.Connection = _Conexion
+            Dim Dt As New DataTable
+            Dim da As New MySqlDataAdapter(cmd)
+            da.Fill(Dt)
+            CargarLista(Dt, Lista)
+        End Using
+        Return Lista
+    End Function
+#End Region
+
 End Class

@@ -1,4 +1,5 @@
 Imports System.Data.Common
+Imports MySql.Data.MySqlClient
 
 Partial Public Class remito
     Dim _vProveedorAdicional As proveedor
@@ -265,6 +266,47 @@ SELECT {CAMPOS},p.cod_bar AS codigo,p.descripcion,ps.id AS producto_stk_id
             End If
 
             Return retorno
+        End Using
+    End Function
+
+    Public Shared Function FillListByVNLFactOrRemLineaIds(factOrRemLineaIds As List(Of Integer), buscarPorFactLin As Boolean, ByRef _conexion As MySqlConnection) As List(Of remito)
+        ' An empty id list returns an empty list without any query. The join yields one row per
+        ' matching line, so a note with two matching lines comes back twice.
+        Using cmd As New MySqlCommand
+            Dim Lista As New List(Of remito)
+
+            If factOrRemLineaIds.Count > 0 Then
+                With cmd
+                    Dim cadenaIDs As String
+                    For Each uId As Integer In factOrRemLineaIds
+                        cadenaIDs += uId & ","
+                    Next
+                    ' Drops the trailing comma. For example, ids [3, 8] build "3,8," and end as
+                    ' "3,8". The ids are Integers, so the string holds only digits and commas.
+                    cadenaIDs = cadenaIDs.Remove(cadenaIDs.Length - 1)
+                    .CommandText = "SELECT " & CAMPOS & " FROM remito r 
+ JOIN remito_linea rl ON rl.remito_id = r.id" & vbCrLf
+                    If buscarPorFactLin Then
+                        .CommandText &= " WHERE rl.factura_linea_id IN (" & cadenaIDs & ")" & vbCrLf
+                    Else
+                        'buscar por remito_linea_id
+                        .CommandText &= " WHERE rl.remito_linea_id IN (" & cadenaIDs & ")" & vbCrLf
+                    End If
+                    ' This appends to whichever WHERE was chosen above. Only notes with pertenece
+                    ' 'VNL' are returned.
+                    .CommandText &= " AND r.pertenece = 'VNL'"
+                    .Connection = _conexion
+
+                    Dim da As New MySqlDataAdapter(cmd)
+                    Dim Dt As New DataTable
+
+                    da.Fill(Dt)
+                    CargarLista(Dt, Lista)
+                End With
+            End If
+
+            Return Lista
+
         End Using
     End Function
     ''' <summary>
@@ -655,6 +697,94 @@ SELECT {CAMPOS},p.cod_bar AS codigo,p.descripcion,ps.id AS producto_stk_id
     Public Function Delete(ByRef _Conexion As MySql.Data.MySqlClient.MySqlConnection, Optional ByRef _tran As MySql.Data.MySqlClient.MySqlTransaction = Nothing) As Boolean
         Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
     End Function
+#End Region
+
+#Region "Adicional"
+    ''' <summary>The extra values of the note, kept in its column adicionales.</summary>
+    Private _adicional As New adicional(Me)
+    Public Function getAdicional(ByVal nombreAdicional As String) As String
+        Return _adicional.getAdicional(nombreAdicional)
+    End Function
+
+    ''' <summary>The extra value that names the supplier a note of another owner is for.</summary>
+    Public Shared ReadOnly Property vNombreAdicProveedorId As String = "proveedor_id"
+    ''' <summary>The extra value that names the user who made out an internal note.</summary>
+    Public Shared ReadOnly Property vNombreAdicIdUsuarioConfecciono As String = "usuario_confecciono_id"
+
+    ''' <summary>The user who made out the note when it was not its registering user; 0 when none.</summary>
+    Public ReadOnly Property vIdUsuarioConfecionoAdic As Integer
+        Get
+            Dim v = getAdicional(vNombreAdicIdUsuarioConfecciono)
+            Return If(IsNumeric(v), CInt(v), 0)
+        End Get
+    End Property
+    ''' <summary>
+    ''' The supplier named by the extra value proveedor_id (CargarRelaciones sets it for a list); an
+    ''' empty one when there is none.
+    ''' </summary>
+    Public ReadOnly Property vProveedorAdicional As proveedor
+        Get
+            If _vProveedorAdicional Is Nothing Then
+                _vProveedorAdicional = New proveedor
+                Dim v = getAdicional(vNombreAdicProveedorId)
+                If IsNumeric(v) AndAlso CInt(v) > 0 Then _vProveedorAdicional.FillByproveedor(CInt(v), ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _vProveedorAdicional
+        End Get
+    End Property
+#End Region
+
+#Region "Relaciones"
+    Dim _Transporte As entidad
+    ''' <summary>The carrier (an entidad) named by transporte_id.</summary>
+    Public Property Transporte() As entidad
+        Get
+            If _Transporte Is Nothing Then
+                _Transporte = New entidad
+                If transporte_id > 0 Then _Transporte.FillByEntidad(transporte_id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _Transporte
+        End Get
+        Set(ByVal value As entidad)
+            _Transporte = value
+        End Set
+    End Property
+    Private _lst_MovimientoCantidad As List(Of movimiento_cantidad)
+    ''' <summary>The movements of products kept by quantity that the note made.</summary>
+    Public ReadOnly Property lst_MovimientoCantidad As List(Of movimiento_cantidad)
+        Get
+            If _lst_MovimientoCantidad Is Nothing Then
+                _lst_MovimientoCantidad = New List(Of movimiento_cantidad)
+                If id > 0 Then _lst_MovimientoCantidad = movimiento_cantidad.FillListByRemito(id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _lst_MovimientoCantidad
+        End Get
+    End Property
+    Private _ListaHojaRutaComprobante As List(Of hoja_ruta_comprobante)
+    ''' <summary>The entries of the note in route sheets (hoja_ruta_comprobante), oldest first.</summary>
+    Public ReadOnly Property ListaHojaRutaComprobante As List(Of hoja_ruta_comprobante)
+        Get
+            If _ListaHojaRutaComprobante Is Nothing Then
+                _ListaHojaRutaComprobante = New List(Of hoja_ruta_comprobante)
+                If id > 0 Then _ListaHojaRutaComprobante = hoja_ruta_comprobante.FillListByRemito(id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _ListaHojaRutaComprobante
+        End Get
+    End Property
+
+    Public ReadOnly Property vEntidadOrigenNombre As String
+        Get
+            If entidad_origen_id > 0 Then Return EntidadOrigen.ApeyNom
+            Return ""
+        End Get
+    End Property
+    ''' <summary>The date and time the note was delivered; "" while it is not.</summary>
+    Public ReadOnly Property v_entregado As String
+        Get
+            If entregado = dbCOLUMNS.getDefaultValue(GetType(Date)) Then Return ""
+            Return entregado.ToString("g")
+        End Get
+    End Property
 #End Region
 
 End Class

@@ -1,7 +1,9 @@
 Imports MySql.Data.MySqlClient
 
 ''' <summary>
-''' One row of caracteristica. Written from its callers: the columns and loaders they use.
+''' A characteristic of a kind (tipo, e.g. PRESUPUESTO.SITUACION or ORDEN RETRASO.TALLER) that
+''' invoices, orders, quotes, receipts and entities are given; recordatorio is the number of days
+''' after which an order delay takes it. Written from its callers: the columns and loaders they use.
 ''' </summary>
 Public Class caracteristica
     Private _id As Integer
@@ -34,15 +36,37 @@ Public Class caracteristica
         End Set
     End Property
 
-    Private _EstadoFila As Char
-    Public Property EstadoFila() As Char
+    Private _recordatorio As Integer
+    Public Property recordatorio() As Integer
         Get
-            Return Me._EstadoFila
+            Return Me._recordatorio
         End Get
-        Set(ByVal Value As Char)
-            Me._EstadoFila = Value
+        Set(ByVal Value As Integer)
+            Me._recordatorio = Value
         End Set
     End Property
+
+    Private _baja As Boolean
+    Public Property baja() As Boolean
+        Get
+            Return Me._baja
+        End Get
+        Set(ByVal Value As Boolean)
+            Me._baja = Value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' The characteristics of the kind, from the session's list, without those removed (baja)
+    ''' unless incluirBajas, ordered by description when ordenar; incluirTodas puts first an
+    ''' entry "TODAS" with id 0, as the situation lists do.
+    ''' </summary>
+    Public Shared Function getCaracteristicas(ByVal tipo As String, Optional ByVal incluirTodas As Boolean = False, Optional ByVal incluirBajas As Boolean = False, Optional ByVal ordenar As Boolean = False) As List(Of caracteristica)
+        Dim lst = ClsEnumerados.Instancia.lstCaracteristica.FindAll(Function(x) x.tipo = tipo AndAlso (incluirBajas OrElse Not x.baja))
+        If ordenar Then lst = lst.OrderBy(Function(x) x.descripcion).ToList
+        If incluirTodas Then lst.Insert(0, New caracteristica With {.id = 0, .descripcion = "TODAS"})
+        Return lst
+    End Function
 
     Private Shared ReadOnly Property tabla() As String
         Get
@@ -63,17 +87,12 @@ Public Class caracteristica
     Public Sub New()
         Nuevo(Me, tabla)
     End Sub
-    Public Function Clone() As caracteristica
-        Dim T As New caracteristica
-        dbTABLAS.Clone(Me, tabla, T)
-        Return T
-    End Function
 
     Private Shared Function FillListWhere(ByVal where As String, ByVal valor As Object, ByRef _Conexion As MySqlConnection) As List(Of caracteristica)
         Using cmd As New MySqlCommand
             Dim lst As New List(Of caracteristica)
-            cmd.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & vbCrLf & " WHERE " & where
             If valor IsNot Nothing Then cmd.Parameters.AddWithValue("?valor", valor)
+            cmd.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & vbCrLf & " WHERE " & where
             cmd.Connection = _Conexion
             Dim da As New MySqlDataAdapter(cmd)
             Dim Dt As New DataTable
@@ -87,19 +106,11 @@ Public Class caracteristica
         End Using
     End Function
 
+    Public Shared Function FillList(ByRef _Conexion As MySqlConnection) As List(Of caracteristica)
+        Return FillListWhere("1 = 1", Nothing, _Conexion)
+    End Function
     Public Sub FillBycaracteristica(ByVal id As Integer, ByRef _Conexion As MySqlConnection)
         Dim lst = FillListWhere("id = ?valor", id, _Conexion)
         If lst.Count > 0 Then dbTABLAS.Clone(lst(0), tabla, Me)
     End Sub
-
-    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        Me.id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
-        Return Me.id
-    End Function
-    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
-    End Function
-    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
-    End Function
 End Class

@@ -1,7 +1,8 @@
 Imports MySql.Data.MySqlClient
 
 ''' <summary>
-''' One row of cliente_sucursal. Written from its callers: the columns and loaders they use.
+''' A branch (delivery address) of a customer, or of a supplier: cliente_id or proveedor_id names
+''' its owner. Written from its callers: the columns and loaders they use.
 ''' </summary>
 Public Class cliente_sucursal
     Private _id As Integer
@@ -11,6 +12,36 @@ Public Class cliente_sucursal
         End Get
         Set(ByVal Value As Integer)
             Me._id = Value
+        End Set
+    End Property
+
+    Private _cliente_id As Integer
+    Public Property cliente_id() As Integer
+        Get
+            Return Me._cliente_id
+        End Get
+        Set(ByVal Value As Integer)
+            Me._cliente_id = Value
+        End Set
+    End Property
+
+    Private _proveedor_id As Integer
+    Public Property proveedor_id() As Integer
+        Get
+            Return Me._proveedor_id
+        End Get
+        Set(ByVal Value As Integer)
+            Me._proveedor_id = Value
+        End Set
+    End Property
+
+    Private _nombre As String
+    Public Property nombre() As String
+        Get
+            Return Me._nombre
+        End Get
+        Set(ByVal Value As String)
+            Me._nombre = Value
         End Set
     End Property
 
@@ -24,13 +55,13 @@ Public Class cliente_sucursal
         End Set
     End Property
 
-    Private _punto As String
-    Public Property punto() As String
+    Private _observacion As String
+    Public Property observacion() As String
         Get
-            Return Me._punto
+            Return Me._observacion
         End Get
         Set(ByVal Value As String)
-            Me._punto = Value
+            Me._observacion = Value
         End Set
     End Property
 
@@ -44,6 +75,26 @@ Public Class cliente_sucursal
         End Set
     End Property
 
+    Private _latitud As Decimal
+    Public Property latitud() As Decimal
+        Get
+            Return Me._latitud
+        End Get
+        Set(ByVal Value As Decimal)
+            Me._latitud = Value
+        End Set
+    End Property
+
+    Private _longitud As Decimal
+    Public Property longitud() As Decimal
+        Get
+            Return Me._longitud
+        End Get
+        Set(ByVal Value As Decimal)
+            Me._longitud = Value
+        End Set
+    End Property
+
     Private _EstadoFila As Char
     Public Property EstadoFila() As Char
         Get
@@ -52,6 +103,73 @@ Public Class cliente_sucursal
         Set(ByVal Value As Char)
             Me._EstadoFila = Value
         End Set
+    End Property
+
+    Private _Cliente As cliente
+    Public ReadOnly Property Cliente() As cliente
+        Get
+            If _Cliente Is Nothing Then
+                _Cliente = New cliente
+                If cliente_id > 0 Then _Cliente.FillBycliente(cliente_id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _Cliente
+        End Get
+    End Property
+    Private _Proveedor As proveedor
+    Public ReadOnly Property Proveedor() As proveedor
+        Get
+            If _Proveedor Is Nothing Then
+                _Proveedor = New proveedor
+                If proveedor_id > 0 Then _Proveedor.FillByproveedor(proveedor_id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _Proveedor
+        End Get
+    End Property
+
+    ''' <summary>The place of the branch on the map.</summary>
+    Public ReadOnly Property punto() As punto
+        Get
+            Return New punto(latitud, longitud)
+        End Get
+    End Property
+    ''' <summary>The name of the customer, or of the supplier, that the branch belongs to.</summary>
+    Public ReadOnly Property vClienteProveedorApeyNom() As String
+        Get
+            If cliente_id > 0 Then Return Cliente.ApeyNom
+            If proveedor_id > 0 Then Return Proveedor.razon_social
+            Return ""
+        End Get
+    End Property
+    ''' <summary>The branch's own name, or "" when it only repeats its owner's name (apeyNom).</summary>
+    Public ReadOnly Property vNombreFantasia(ByVal apeyNom As String) As String
+        Get
+            If String.Equals(Trim(nombre), Trim(apeyNom), StringComparison.OrdinalIgnoreCase) Then Return ""
+            Return Trim(nombre)
+        End Get
+    End Property
+    Public ReadOnly Property vDireccion() As String
+        Get
+            Return direccion
+        End Get
+    End Property
+    ''' <summary>"name - address"; an empty part is left out.</summary>
+    Public ReadOnly Property v_NombreDireccion() As String
+        Get
+            Return String.Join(" - ", {nombre, direccion}.Where(Function(x) Not String.IsNullOrWhiteSpace(x)))
+        End Get
+    End Property
+    ''' <summary>The address followed by its remark in brackets, when there is one.</summary>
+    Public ReadOnly Property v_DireccionObservacion() As String
+        Get
+            If String.IsNullOrWhiteSpace(observacion) Then Return direccion
+            Return direccion & " (" & observacion & ")"
+        End Get
+    End Property
+    Public ReadOnly Property vZonaNombre() As String
+        Get
+            Dim z = ClsEnumerados.Instancia.lstZona.Find(Function(x) x.id = zona_id)
+            Return If(z Is Nothing, "", z.nombre)
+        End Get
     End Property
 
     Private Shared ReadOnly Property tabla() As String
@@ -73,11 +191,6 @@ Public Class cliente_sucursal
     Public Sub New()
         Nuevo(Me, tabla)
     End Sub
-    Public Function Clone() As cliente_sucursal
-        Dim T As New cliente_sucursal
-        dbTABLAS.Clone(Me, tabla, T)
-        Return T
-    End Function
 
     Private Shared Function FillListWhere(ByVal where As String, ByVal valor As Object, ByRef _Conexion As MySqlConnection) As List(Of cliente_sucursal)
         Using cmd As New MySqlCommand
@@ -103,16 +216,5 @@ Public Class cliente_sucursal
     End Sub
     Public Shared Function FillListByProveedor(ByVal proveedor_id As Integer, ByRef _Conexion As MySqlConnection) As List(Of cliente_sucursal)
         Return FillListWhere("proveedor_id = ?valor", proveedor_id, _Conexion)
-    End Function
-
-    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        Me.id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
-        Return Me.id
-    End Function
-    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
-    End Function
-    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
     End Function
 End Class

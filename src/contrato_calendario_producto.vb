@@ -1,7 +1,8 @@
 Imports MySql.Data.MySqlClient
 
 ''' <summary>
-''' One row of contrato_calendario_producto. Written from its callers: the columns and loaders they use.
+''' A product that a contract's calendar delivers, tied to the production line that makes it.
+''' Written from its callers: the columns and loaders they use.
 ''' </summary>
 Public Class contrato_calendario_producto
     Private _id As Integer
@@ -11,16 +12,6 @@ Public Class contrato_calendario_producto
         End Get
         Set(ByVal Value As Integer)
             Me._id = Value
-        End Set
-    End Property
-
-    Private _EstadoFila As Char
-    Public Property EstadoFila() As Char
-        Get
-            Return Me._EstadoFila
-        End Get
-        Set(ByVal Value As Char)
-            Me._EstadoFila = Value
         End Set
     End Property
 
@@ -43,11 +34,6 @@ Public Class contrato_calendario_producto
     Public Sub New()
         Nuevo(Me, tabla)
     End Sub
-    Public Function Clone() As contrato_calendario_producto
-        Dim T As New contrato_calendario_producto
-        dbTABLAS.Clone(Me, tabla, T)
-        Return T
-    End Function
 
     Private Shared Function FillListWhere(ByVal where As String, ByVal valor As Object, ByRef _Conexion As MySqlConnection) As List(Of contrato_calendario_producto)
         Using cmd As New MySqlCommand
@@ -69,16 +55,5 @@ Public Class contrato_calendario_producto
 
     Public Shared Function FillListByOrden_produccion_linea(ByVal orden_produccion_linea_id As Integer, ByRef _Conexion As MySqlConnection) As List(Of contrato_calendario_producto)
         Return FillListWhere("orden_produccion_linea_id = ?valor", orden_produccion_linea_id, _Conexion)
-    End Function
-
-    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        Me.id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
-        Return Me.id
-    End Function
-    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
-    End Function
-    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
     End Function
 End Class

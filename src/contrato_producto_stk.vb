@@ -387,7 +387,7 @@ Public Class contrato_producto_stk
                 With _Command
                     ' The ids are integers joined into the IN list. For example, {3, 7} builds
                     ' "3,7," and the trailing comma is then removed to give "3,7".
-                    For Each x In ContratoIDs
+                    For Each x As Integer In ContratoIDs
                         sb += x & ","
                     Next
                     sb = sb.Remove(sb.Length - 1)

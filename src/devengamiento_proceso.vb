@@ -1,7 +1,8 @@
 Imports MySql.Data.MySqlClient
 
 ''' <summary>
-''' One row of devengamiento_proceso. Written from its callers: the columns and loaders they use.
+''' The accrual that a proceso (of an invoice or a payment order) records. Written from its
+''' callers: the columns and loaders they use.
 ''' </summary>
 Public Class devengamiento_proceso
     Private _id As Integer
@@ -11,16 +12,6 @@ Public Class devengamiento_proceso
         End Get
         Set(ByVal Value As Integer)
             Me._id = Value
-        End Set
-    End Property
-
-    Private _EstadoFila As Char
-    Public Property EstadoFila() As Char
-        Get
-            Return Me._EstadoFila
-        End Get
-        Set(ByVal Value As Char)
-            Me._EstadoFila = Value
         End Set
     End Property
 
@@ -43,11 +34,6 @@ Public Class devengamiento_proceso
     Public Sub New()
         Nuevo(Me, tabla)
     End Sub
-    Public Function Clone() As devengamiento_proceso
-        Dim T As New devengamiento_proceso
-        dbTABLAS.Clone(Me, tabla, T)
-        Return T
-    End Function
 
     Private Shared Function FillListWhere(ByVal where As String, ByVal valor As Object, ByRef _Conexion As MySqlConnection) As List(Of devengamiento_proceso)
         Using cmd As New MySqlCommand
@@ -71,15 +57,4 @@ Public Class devengamiento_proceso
         Dim lst = FillListWhere("proceso_id = ?valor", proceso_id, _Conexion)
         If lst.Count > 0 Then dbTABLAS.Clone(lst(0), tabla, Me)
     End Sub
-
-    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        Me.id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
-        Return Me.id
-    End Function
-    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
-    End Function
-    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
-    End Function
 End Class

@@ -127,7 +127,6 @@ Partial Public Class factura
             Dim dt As New DataTable
             da.Fill(dt)
             CargarLista(dt, lst)
-            cmd = Nothing
             Return lst
         End Using
     End Function
@@ -178,7 +177,6 @@ Partial Public Class factura
                 Dim dt As New DataTable
                 da.Fill(dt)
                 CargarLista(dt, lst)
-                cmd = Nothing
             End If
             Return lst
         End Using
@@ -205,7 +203,6 @@ Partial Public Class factura
             If dt.Rows.Count > 0 Then
                 CargarFila(dt.Rows(0), Me)
             End If
-            cmd = Nothing
         End Using
 
     End Sub
@@ -236,7 +233,6 @@ Partial Public Class factura
                 Dim dt As New DataTable
                 da.Fill(dt)
                 CargarLista(dt, lst)
-                cmd = Nothing
             End If
             Return lst
         End Using
@@ -267,7 +263,6 @@ Partial Public Class factura
                 Dim dt As New DataTable
                 da.Fill(dt)
                 CargarLista(dt, lst)
-                cmd = Nothing
             End If
             Return lst
         End Using
@@ -297,7 +292,6 @@ Partial Public Class factura
             Dim dt As New DataTable
             da.Fill(dt)
             CargarLista(dt, lst)
-            cmd = Nothing
 
             Return lst
         End Using
@@ -338,7 +332,6 @@ Partial Public Class factura
             Dim dt As New DataTable
             da.Fill(dt)
             CargarLista(dt, lst)
-            cmd = Nothing
 
             Return lst
         End Using
@@ -378,7 +371,6 @@ Partial Public Class factura
             Dim dt As New DataTable
             da.Fill(dt)
             CargarLista(dt, lst)
-            cmd = Nothing
 
             Return lst
         End Using
@@ -410,7 +402,6 @@ Partial Public Class factura
             Dim dt As New DataTable
             da.Fill(dt)
             CargarLista(dt, lst)
-            cmd = Nothing
 
             Return lst
         End Using
@@ -463,7 +454,6 @@ Partial Public Class factura
                 If dt.Rows.Count > 0 Then
                     CargarLista(dt, lst)
                 End If
-                cmd = Nothing
             End If
 
             Return lst
@@ -497,7 +487,6 @@ Partial Public Class factura
                 Dim dt As New DataTable
                 da.Fill(dt)
                 CargarLista(dt, lst)
-                cmd = Nothing
             End If
             Return lst
         End Using
@@ -530,7 +519,6 @@ Partial Public Class factura
                 Dim dt As New DataTable
                 da.Fill(dt)
                 CargarLista(dt, lst)
-                cmd = Nothing
             End If
             Return lst
         End Using
@@ -586,7 +574,6 @@ Partial Public Class factura
             Dim dt As New DataTable
             da.Fill(dt)
             CargarLista(dt, lst)
-            cmd = Nothing
             Return lst
         End Using
 

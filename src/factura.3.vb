@@ -926,6 +926,26 @@ Partial Public Class factura
         End Set
     End Property
 
+    Private _ticket_proforma As String
+    Public Property ticket_proforma() As String
+        Get
+            Return Me._ticket_proforma
+        End Get
+        Set(ByVal Value As String)
+            Me._ticket_proforma = Value
+        End Set
+    End Property
+
+    Private _json As String
+    Public Property json() As String
+        Get
+            Return Me._json
+        End Get
+        Set(ByVal Value As String)
+            Me._json = Value
+        End Set
+    End Property
+
     Private _reg_real As Boolean
     Public Property reg_real() As Boolean
         Get
@@ -1013,14 +1033,37 @@ Partial Public Class factura
             Return lst_FacturaLinea.Sum(Function(fl) fl.v_Subtotal)
         End Get
     End Property
+    ''' <summary>
+    ''' The VAT of the lines as v_TotalFactura counts them: each line's VAT less the VAT in its
+    ''' discount plus the VAT in its interest (vMontoTotalIvaPeso). 0 for an invoice not conciliado.
+    ''' </summary>
     Public ReadOnly Property v_TotalIva() As Decimal
         Get
-            Return lst_FacturaLinea.Sum(Function(fl) fl.v_montoIvaPeso)
+            Return lst_FacturaLinea.Sum(Function(fl) fl.vMontoTotalIvaPeso)
         End Get
     End Property
+    ''' <summary>The luxury tax of the lines less the luxury tax in their discounts.</summary>
     Public ReadOnly Property v_TotalSuntuario() As Decimal
         Get
-            Return lst_FacturaLinea.Sum(Function(fl) fl.v_montoSuntuarioPeso)
+            Return lst_FacturaLinea.Sum(Function(fl) fl.v_montoSuntuarioPeso - fl.v_suntuario_bonificacion)
+        End Get
+    End Property
+    ''' <summary>
+    ''' The total in the currency the invoice was entered in (vMonedaCargaAdic), at the rate it was
+    ''' entered with (vCotizacionAdic); in pesos when no rate was kept.
+    ''' </summary>
+    Public ReadOnly Property v_TotalEnCambios() As Decimal
+        Get
+            Return moneda.CotizarDePeso(v_TotalFactura, vCotizacionAdic)
+        End Get
+    End Property
+    ''' <summary>
+    ''' The part of the invoice left on the customer's current account: its payments by a form of
+    ''' type CTA CTE, in pesos. A web payment not confirmed yet stands there.
+    ''' </summary>
+    Public ReadOnly Property vSaldoFCCtaCte() As Decimal
+        Get
+            Return lst_Pago.FindAll(Function(p) p.Forma_pago.tipo = "CTA CTE").Sum(Function(p) p.vImportePeso)
         End Get
     End Property
 #End Region
@@ -1045,6 +1088,77 @@ Partial Public Class factura
     Public ReadOnly Property vEsReingresoStock() As Boolean
         Get
             Return tipo_factura = TIPO_REINGRESO_STOCK
+        End Get
+    End Property
+#End Region
+
+#Region "Comprobante"
+    ''' <summary>The letter and the number: "B 0001-00000012".</summary>
+    Public ReadOnly Property vNroComprobante() As String
+        Get
+            Return Trim(tipo & " " & nro_factura)
+        End Get
+    End Property
+    ''' <summary>The number as the journal (libro_diario) records the invoice: nro_factura.</summary>
+    Public ReadOnly Property vNroComprobanteContable() As String
+        Get
+            Return nro_factura
+        End Get
+    End Property
+    ''' <summary>The kind of document, the letter and the number: "Fc B 0001-00000012", "Nc A ...".</summary>
+    Public ReadOnly Property v_PrefijoTipoNro() As String
+        Get
+            Return Trim(vAbreviacionTipoFac & " " & vNroComprobante)
+        End Get
+    End Property
+    ''' <summary>The kinds of operation (tipo_factura) that the column admits, in its order.</summary>
+    Public Shared Function EnumTipoFacturaOperacion() As List(Of String)
+        Return ClsEnumerados.Instancia.BuscarEnumeradoEnBD(tabla, "tipo_factura")
+    End Function
+
+    Private _JsonFactura As npJsonFactura
+    ''' <summary>The data kept as JSON in the column json.</summary>
+    Public ReadOnly Property JsonFactura() As npJsonFactura
+        Get
+            If _JsonFactura Is Nothing Then _JsonFactura = New npJsonFactura(json)
+            Return _JsonFactura
+        End Get
+    End Property
+#End Region
+
+#Region "Adicionales de carga y de pago web"
+    Public Shared ReadOnly Property vNombreAdicCotizacion As String = "cotizacion"
+    Public Shared ReadOnly Property vNombreAdicMonedaCarga As String = "moneda_carga_id"
+    Public Shared ReadOnly Property vNombreAdicIdPagoWeb As String = "id_pago_web"
+    Public Shared ReadOnly Property vNombreAdicMedioPagoWeb As String = "medio_pago_web"
+
+    ''' <summary>The rate the invoice was entered with; 0 when none was kept.</summary>
+    Public ReadOnly Property vCotizacionAdic() As Decimal
+        Get
+            Dim v = getAdicional(vNombreAdicCotizacion)
+            If IsNumeric(v) Then Return Decimal.Parse(v, Globalization.CultureInfo.InvariantCulture)
+            Return 0
+        End Get
+    End Property
+    ''' <summary>The currency the invoice was entered in; an empty one when none was kept.</summary>
+    Public ReadOnly Property vMonedaCargaAdic() As moneda
+        Get
+            Dim v = getAdicional(vNombreAdicMonedaCarga)
+            Dim m As moneda = Nothing
+            If IsNumeric(v) Then m = ClsEnumerados.Instancia.lst_Moneda.Find(Function(x) x.id = CInt(v))
+            Return If(m, New moneda)
+        End Get
+    End Property
+    ''' <summary>The id of the payment made on the web shop.</summary>
+    Public ReadOnly Property vIdPagoWebAdic() As String
+        Get
+            Return getAdicional(vNombreAdicIdPagoWeb)
+        End Get
+    End Property
+    ''' <summary>How the customer paid on the web shop.</summary>
+    Public ReadOnly Property vMedioPagoWeb() As String
+        Get
+            Return getAdicional(vNombreAdicMedioPagoWeb)
         End Get
     End Property
 #End Region

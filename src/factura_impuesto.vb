@@ -1,7 +1,7 @@
 Imports MySql.Data.MySqlClient
 
 ''' <summary>
-''' One row of factura_impuesto. Written from its callers: the columns and loaders they use.
+''' A tax of an invoice. Written from its callers: the columns and loaders they use.
 ''' </summary>
 Public Class factura_impuesto
     Private _id As Integer
@@ -11,16 +11,6 @@ Public Class factura_impuesto
         End Get
         Set(ByVal Value As Integer)
             Me._id = Value
-        End Set
-    End Property
-
-    Private _EstadoFila As Char
-    Public Property EstadoFila() As Char
-        Get
-            Return Me._EstadoFila
-        End Get
-        Set(ByVal Value As Char)
-            Me._EstadoFila = Value
         End Set
     End Property
 
@@ -43,11 +33,6 @@ Public Class factura_impuesto
     Public Sub New()
         Nuevo(Me, tabla)
     End Sub
-    Public Function Clone() As factura_impuesto
-        Dim T As New factura_impuesto
-        dbTABLAS.Clone(Me, tabla, T)
-        Return T
-    End Function
 
     Private Shared Function FillListWhere(ByVal where As String, ByVal valor As Object, ByRef _Conexion As MySqlConnection) As List(Of factura_impuesto)
         Using cmd As New MySqlCommand
@@ -69,16 +54,5 @@ Public Class factura_impuesto
 
     Public Shared Function FillListByFactura(ByVal factura_id As Integer, ByRef _Conexion As MySqlConnection) As List(Of factura_impuesto)
         Return FillListWhere("factura_id = ?valor", factura_id, _Conexion)
-    End Function
-
-    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        Me.id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
-        Return Me.id
-    End Function
-    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
-    End Function
-    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
     End Function
 End Class

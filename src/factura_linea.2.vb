@@ -162,9 +162,9 @@ Partial Public Class factura_linea
             ' price lines totalling 30, quantity 3 gives 50 + 10 = 60 and quantity 0 gives 80.
             ' Price lines whose EstadoFila is "D" are left out.
             If cantidad > 0 Then
-                Return vPrecioBrutoPesosAFecha(fechahora) + (lst_Factura_Linea_Precio.FindAll(Function(x) x.EstadoFila <> "D").Sum(Function(fp) fp.v_ImporteSinIva(fechahora)) / cantidad)
+                Return vPrecioBrutoPesosAFecha(fechahora) + (lst_Factura_Linea_Precio.FindAll(Function(x) x.EstadoFila <> "D").Sum(Function(fp) fp.v_importePesoSinIvaAFecha(fechahora)) / cantidad)
             Else
-                Return vPrecioBrutoPesosAFecha(fechahora) + lst_Factura_Linea_Precio.FindAll(Function(x) x.EstadoFila <> "D").Sum(Function(fp) fp.v_ImporteSinIva(fechahora))
+                Return vPrecioBrutoPesosAFecha(fechahora) + lst_Factura_Linea_Precio.FindAll(Function(x) x.EstadoFila <> "D").Sum(Function(fp) fp.v_importePesoSinIvaAFecha(fechahora))
             End If
 
         End Get

@@ -242,6 +242,56 @@ Partial Public Class factura_linea
     End Function
 
 
+    ''' <summary>
+    ''' The lines whose column is one of the ids, in one query (one parameter an id); an empty list
+    ''' gives no lines.
+    ''' </summary>
+    Private Shared Function FillListByColumnaIds(ByVal columna As String, ByVal ids As List(Of Integer), ByRef _Conexion As MySqlConnection) As List(Of factura_linea)
+        Dim _Tabla As New List(Of factura_linea)
+        If ids Is Nothing OrElse ids.Count = 0 Then Return _Tabla
+        Using _Comm As New MySqlCommand
+            With _Comm
+                .CommandText = "SELECT " & factura_linea.CAMPOS &
+                               " FROM " & factura_linea.tabla & " " & factura_linea.prefijo & vbCrLf &
+                               "WHERE " & columna & " IN (" & String.Join(",", ids.Select(Function(x, i) "?id" & i)) & ")"
+                For i = 0 To ids.Count - 1
+                    .Parameters.AddWithValue("?id" & i, ids(i))
+                Next
+                .Connection = _Conexion
+
+                Dim _Adaptador As New MySqlDataAdapter(_Comm)
+                Dim _Data As New DataTable
+                _Adaptador.Fill(_Data)
+
+                factura_linea.CargarLista(_Data, _Tabla)
+            End With
+        End Using
+        Return _Tabla
+    End Function
+    Public Shared Function FillListByFacturaLineaIDS(ByVal FacturaLineaIds As List(Of Integer), ByRef _Conexion As MySqlConnection) As List(Of factura_linea)
+        Return FillListByColumnaIds("id", FacturaLineaIds, _Conexion)
+    End Function
+    Public Shared Function FillListByOrdenIds(ByVal OrdenIds As List(Of Integer), ByRef _Conexion As MySqlConnection) As List(Of factura_linea)
+        Return FillListByColumnaIds("orden_id", OrdenIds, _Conexion)
+    End Function
+    ''' <summary>
+    ''' Like FillListByPresupuestoLinea, with the session connection, for several quote lines.
+    ''' </summary>
+    Public Shared Function FillListByPresupuestoLineaIDS(ByVal PresupuestoLineaIds As List(Of Integer)) As List(Of factura_linea)
+        Return FillListByColumnaIds("presupuesto_linea_id", PresupuestoLineaIds, ClsVariablesSesion.Instancia.getConn)
+    End Function
+
+    ''' <summary>
+    ''' Gives the lines their invoices, read in one query, so that lines of one invoice share it.
+    ''' </summary>
+    Public Shared Sub CargarRelaciones(ByVal lst As List(Of factura_linea))
+        Dim lstFactura = factura.FillListByIds(lst.Select(Function(x) x.factura_id).Where(Function(x) x > 0).Distinct.ToList, ClsVariablesSesion.Instancia.getConn)
+        For Each fl In lst
+            Dim f = lstFactura.Find(Function(x) x.id = fl.factura_id)
+            If f IsNot Nothing Then fl.Factura = f
+        Next
+    End Sub
+
     Public Shared Sub CargarLista(ByRef Dt As DataTable, ByRef Lista As List(Of factura_linea))
         ' Rows are appended, and entries already in Lista stay. An empty table leaves Lista
         ' unchanged.
@@ -773,6 +823,96 @@ Partial Public Class factura_linea
 
 #End Region
 
+#End Region
+
+#Region "Valores"
+    Public Property libro_diario_tmp As libro_diario
+        Get
+            Return _libro_diario_tmp
+        End Get
+        Set(value As libro_diario)
+            _libro_diario_tmp = value
+        End Set
+    End Property
+    Public Property v_deposito_id As Integer
+        Get
+            Return _v_deposito_id
+        End Get
+        Set(value As Integer)
+            _v_deposito_id = value
+        End Set
+    End Property
+
+    ''' <summary>The unit price converted at today's rate.</summary>
+    Public ReadOnly Property PrecioPeso As Decimal
+        Get
+            Return Moneda.Cotizar(precio)
+        End Get
+    End Property
+    ''' <summary>The number of the invoice, as v_PrefijoTipoNro shows it.</summary>
+    Public ReadOnly Property v_FacturaNro As String
+        Get
+            Return Factura.v_PrefijoTipoNro
+        End Get
+    End Property
+    Public ReadOnly Property v_ClienteAyN As String
+        Get
+            Return Factura.AyNentidad
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The credit or debit link of the line: the one that credits it (cred_deb.factura_linea_id is
+    ''' this line), or, for a line of a note, the one it belongs to (cred_deb_linea_id is this line).
+    ''' An empty link when there is none.
+    ''' </summary>
+    Public ReadOnly Property CredDeb As cred_deb
+        Get
+            If _CredDeb Is Nothing Then
+                _CredDeb = lst_CredDeb.FirstOrDefault
+                If _CredDeb Is Nothing AndAlso id > 0 Then _CredDeb = cred_deb.FillListByNotaCreditoLinea(id, ClsVariablesSesion.Instancia.getConn).FirstOrDefault
+                If _CredDeb Is Nothing Then _CredDeb = New cred_deb
+            End If
+            Return _CredDeb
+        End Get
+    End Property
+
+    ''' <summary>The delivery-order lines that deliver this line.</summary>
+    Public Property lst_OrdenEntregaLinea As List(Of orden_entrega_linea)
+        Get
+            If _lst_OrdenEntregaLinea Is Nothing Then
+                _lst_OrdenEntregaLinea = New List(Of orden_entrega_linea)
+                If id > 0 Then _lst_OrdenEntregaLinea = orden_entrega_linea.FillListByFactura_linea(id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _lst_OrdenEntregaLinea
+        End Get
+        Set(value As List(Of orden_entrega_linea))
+            _lst_OrdenEntregaLinea = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' The quantity no delivery note has carried yet: cantidad less the quantities of the links to
+    ''' delivery-note lines (factura_linea_remito_linea), or, with no links, of the delivery-note
+    ''' lines that point at this line directly. Links of 4 and 3 on 10 give 3.
+    ''' </summary>
+    Public ReadOnly Property v_CantidadPendienteRemitoLinea As Decimal
+        Get
+            If lst_factura_Linea_Remito_Linea.Count > 0 Then Return cantidad - lst_factura_Linea_Remito_Linea.Sum(Function(x) x.cantidad)
+            Return cantidad - lst_Remito_Linea.Sum(Function(x) x.cantidad)
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' For a line of a credit note whose delivery notes carry another quantity than it credits,
+    ''' both quantities ("NC: 3 / Remito: 2"); else "".
+    ''' </summary>
+    Public Function getDiferenciaLineaNCyRemito() As String
+        If Factura.tipo_factura <> factura.TIPO_NC_VENTA AndAlso Factura.tipo_factura <> factura.TIPO_NC_COMPRA Then Return ""
+        Dim cantidadRemito As Decimal = cantidad - v_CantidadPendienteRemitoLinea
+        If cantidadRemito = cantidad Then Return ""
+        Return String.Format("NC: {0:0.##} / Remito: {1:0.##}", cantidad, cantidadRemito)
+    End Function
 #End Region
 
 End Class

@@ -1,7 +1,8 @@
 Imports MySql.Data.MySqlClient
 
 ''' <summary>
-''' One row of habitacion. Written from its callers: the columns and loaders they use.
+''' A room of a branch (sucursal) that bookings (reserva) take. Written from its callers: the
+''' columns and loaders they use.
 ''' </summary>
 Public Class habitacion
     Private _id As Integer
@@ -14,14 +15,17 @@ Public Class habitacion
         End Set
     End Property
 
-    Private _EstadoFila As Char
-    Public Property EstadoFila() As Char
+    ''' <summary>
+    ''' "OCUPADA" while a booking of the room is checked in and neither checked out nor cancelled,
+    ''' else "DISPONIBLE".
+    ''' </summary>
+    Public ReadOnly Property vEstadoActual() As String
         Get
-            Return Me._EstadoFila
+            If reserva.FillListByHabitacion(id, ClsVariablesSesion.Instancia.getConn).Exists(Function(r) r.vHaveCheckIn AndAlso Not r.vHaveCheckOut AndAlso Not r.vCancelada) Then
+                Return "OCUPADA"
+            End If
+            Return "DISPONIBLE"
         End Get
-        Set(ByVal Value As Char)
-            Me._EstadoFila = Value
-        End Set
     End Property
 
     Private Shared ReadOnly Property tabla() As String
@@ -43,11 +47,6 @@ Public Class habitacion
     Public Sub New()
         Nuevo(Me, tabla)
     End Sub
-    Public Function Clone() As habitacion
-        Dim T As New habitacion
-        dbTABLAS.Clone(Me, tabla, T)
-        Return T
-    End Function
 
     Private Shared Function FillListWhere(ByVal where As String, ByVal valor As Object, ByRef _Conexion As MySqlConnection) As List(Of habitacion)
         Using cmd As New MySqlCommand
@@ -71,18 +70,8 @@ Public Class habitacion
         Dim lst = FillListWhere("id = ?valor", id, _Conexion)
         If lst.Count > 0 Then dbTABLAS.Clone(lst(0), tabla, Me)
     End Sub
-    Public Shared Function FillListBySucursal(ByVal sucursal_id As Integer, ByRef _Conexion As MySqlConnection) As List(Of habitacion)
-        Return FillListWhere("sucursal_id = ?valor", sucursal_id, _Conexion)
-    End Function
-
-    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        Me.id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
-        Return Me.id
-    End Function
-    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
-    End Function
-    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
+    ''' <summary>The rooms of the branch, without those taken out of use (baja) unless incluirBajas.</summary>
+    Public Shared Function FillListBySucursal(ByVal sucursal_id As Integer, ByRef _Conexion As MySqlConnection, Optional ByVal incluirBajas As Boolean = False) As List(Of habitacion)
+        Return FillListWhere("sucursal_id = ?valor" & If(incluirBajas, "", " AND NOT IFNULL(baja, 0)"), sucursal_id, _Conexion)
     End Function
 End Class

@@ -1,7 +1,8 @@
 Imports MySql.Data.MySqlClient
 
 ''' <summary>
-''' One row of lista_precio. Written from its callers: the columns and loaders they use.
+''' A price list. A list may be derived from another (lista_precio_depende_id): its prices are the
+''' parent's, raised by its percentages. Written from its callers: the columns and loaders they use.
 ''' </summary>
 Public Class lista_precio
     Private _id As Integer
@@ -11,6 +12,26 @@ Public Class lista_precio
         End Get
         Set(ByVal Value As Integer)
             Me._id = Value
+        End Set
+    End Property
+
+    Private _nombre As String
+    Public Property nombre() As String
+        Get
+            Return Me._nombre
+        End Get
+        Set(ByVal Value As String)
+            Me._nombre = Value
+        End Set
+    End Property
+
+    Private _baja As Boolean
+    Public Property baja() As Boolean
+        Get
+            Return Me._baja
+        End Get
+        Set(ByVal Value As Boolean)
+            Me._baja = Value
         End Set
     End Property
 
@@ -24,6 +45,16 @@ Public Class lista_precio
         End Set
     End Property
 
+    Private _porcentaje_depende_producto As Decimal
+    Public Property porcentaje_depende_producto() As Decimal
+        Get
+            Return Me._porcentaje_depende_producto
+        End Get
+        Set(ByVal Value As Decimal)
+            Me._porcentaje_depende_producto = Value
+        End Set
+    End Property
+
     Private _porcentaje_depende_trabajo As Decimal
     Public Property porcentaje_depende_trabajo() As Decimal
         Get
@@ -34,14 +65,40 @@ Public Class lista_precio
         End Set
     End Property
 
-    Private _EstadoFila As Char
-    Public Property EstadoFila() As Char
+    Private _ListaPrecioDepende As lista_precio
+    ''' <summary>The list this one is derived from (an empty list when none).</summary>
+    Public ReadOnly Property ListaPrecioDepende() As lista_precio
         Get
-            Return Me._EstadoFila
+            If _ListaPrecioDepende Is Nothing Then
+                _ListaPrecioDepende = ClsEnumerados.Instancia.lstListaPrecio.Find(Function(x) x.id = lista_precio_depende_id)
+                If _ListaPrecioDepende Is Nothing Then _ListaPrecioDepende = New lista_precio
+            End If
+            Return _ListaPrecioDepende
         End Get
-        Set(ByVal Value As Char)
-            Me._EstadoFila = Value
-        End Set
+    End Property
+    Private _lst_ListaPrecioMarca As List(Of lista_precio_marca)
+    Private ReadOnly Property lst_ListaPrecioMarca() As List(Of lista_precio_marca)
+        Get
+            If _lst_ListaPrecioMarca Is Nothing Then
+                _lst_ListaPrecioMarca = New List(Of lista_precio_marca)
+                If id > 0 Then _lst_ListaPrecioMarca = lista_precio_marca.FillListByLista_precio(id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _lst_ListaPrecioMarca
+        End Get
+    End Property
+    ''' <summary>
+    ''' The markup over the parent list for a product of the brand and category: the list's row in
+    ''' lista_precio_marca for both, else for the brand alone (rubro 0), else for the category alone
+    ''' (marca 0); with none, the list's porcentaje_depende_producto.
+    ''' </summary>
+    Public ReadOnly Property vPorcentajeDependeProducto(ByVal marca_id As Integer, ByVal rubro_id As Integer) As Decimal
+        Get
+            Dim lpm = lst_ListaPrecioMarca.Find(Function(x) x.marca_id = marca_id AndAlso x.rubro_id = rubro_id)
+            If lpm Is Nothing Then lpm = lst_ListaPrecioMarca.Find(Function(x) x.marca_id = marca_id AndAlso x.rubro_id = 0)
+            If lpm Is Nothing Then lpm = lst_ListaPrecioMarca.Find(Function(x) x.marca_id = 0 AndAlso x.rubro_id = rubro_id)
+            If lpm IsNot Nothing Then Return lpm.porcentaje
+            Return porcentaje_depende_producto
+        End Get
     End Property
 
     Private Shared ReadOnly Property tabla() As String
@@ -63,11 +120,6 @@ Public Class lista_precio
     Public Sub New()
         Nuevo(Me, tabla)
     End Sub
-    Public Function Clone() As lista_precio
-        Dim T As New lista_precio
-        dbTABLAS.Clone(Me, tabla, T)
-        Return T
-    End Function
 
     Private Shared Function FillListWhere(ByVal where As String, ByVal valor As Object, ByRef _Conexion As MySqlConnection) As List(Of lista_precio)
         Using cmd As New MySqlCommand
@@ -87,15 +139,7 @@ Public Class lista_precio
         End Using
     End Function
 
-
-    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        Me.id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
-        Return Me.id
-    End Function
-    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
-    End Function
-    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
+    Public Shared Function FillList(ByRef _Conexion As MySqlConnection) As List(Of lista_precio)
+        Return FillListWhere("1 = 1", Nothing, _Conexion)
     End Function
 End Class

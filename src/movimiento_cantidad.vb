@@ -1,7 +1,9 @@
 Imports MySql.Data.MySqlClient
 
 ''' <summary>
-''' One row of movimiento_cantidad. Written from its callers: the columns and loaders they use.
+''' A stock movement of a product kept by quantity (not by stock item): its quantity, its state
+''' (whose efecto tells an INGRESO) and the document that moved it (a delivery note, an invoice or
+''' an order line). Written from its callers: the columns and loaders they use.
 ''' </summary>
 Public Class movimiento_cantidad
     Private _id As Integer
@@ -14,14 +16,55 @@ Public Class movimiento_cantidad
         End Set
     End Property
 
-    Private _EstadoFila As Char
-    Public Property EstadoFila() As Char
+    Private _cantidad As Decimal
+    Public Property cantidad() As Decimal
         Get
-            Return Me._EstadoFila
+            Return Me._cantidad
         End Get
-        Set(ByVal Value As Char)
-            Me._EstadoFila = Value
+        Set(ByVal Value As Decimal)
+            Me._cantidad = Value
         End Set
+    End Property
+
+    Private _producto_id As Integer
+    Public Property producto_id() As Integer
+        Get
+            Return Me._producto_id
+        End Get
+        Set(ByVal Value As Integer)
+            Me._producto_id = Value
+        End Set
+    End Property
+
+    Private _movimiento_estado_id As Integer
+    Public Property movimiento_estado_id() As Integer
+        Get
+            Return Me._movimiento_estado_id
+        End Get
+        Set(ByVal Value As Integer)
+            Me._movimiento_estado_id = Value
+        End Set
+    End Property
+
+    Private _remito_id As Integer
+    Public Property remito_id() As Integer
+        Get
+            Return Me._remito_id
+        End Get
+        Set(ByVal Value As Integer)
+            Me._remito_id = Value
+        End Set
+    End Property
+
+    Private _Movimiento_estado As movimiento_estado
+    Public ReadOnly Property Movimiento_estado() As movimiento_estado
+        Get
+            If _Movimiento_estado Is Nothing Then
+                _Movimiento_estado = ClsEnumerados.Instancia.lst_Movimiento_Estado.Find(Function(x) x.id = movimiento_estado_id)
+                If _Movimiento_estado Is Nothing Then _Movimiento_estado = New movimiento_estado
+            End If
+            Return _Movimiento_estado
+        End Get
     End Property
 
     Private Shared ReadOnly Property tabla() As String
@@ -43,11 +86,6 @@ Public Class movimiento_cantidad
     Public Sub New()
         Nuevo(Me, tabla)
     End Sub
-    Public Function Clone() As movimiento_cantidad
-        Dim T As New movimiento_cantidad
-        dbTABLAS.Clone(Me, tabla, T)
-        Return T
-    End Function
 
     Private Shared Function FillListWhere(ByVal where As String, ByVal valor As Object, ByRef _Conexion As MySqlConnection) As List(Of movimiento_cantidad)
         Using cmd As New MySqlCommand
@@ -76,15 +114,7 @@ Public Class movimiento_cantidad
     Public Shared Function FillListByProducto(ByVal producto_id As Integer, ByRef _Conexion As MySqlConnection) As List(Of movimiento_cantidad)
         Return FillListWhere("producto_id = ?valor", producto_id, _Conexion)
     End Function
-
-    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        Me.id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
-        Return Me.id
-    End Function
-    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
-    End Function
-    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
+    Public Shared Function FillListByRemito(ByVal remito_id As Integer, ByRef _Conexion As MySqlConnection) As List(Of movimiento_cantidad)
+        Return FillListWhere("remito_id = ?valor", remito_id, _Conexion)
     End Function
 End Class

@@ -586,7 +586,7 @@ Partial Public Class orden
 
 #Region "Relacionados"
     Private _Cliente As cliente
-    Public ReadOnly Property Cliente() As cliente
+    Public Property Cliente() As cliente
         Get
             If _Cliente Is Nothing Then
                 _Cliente = New cliente
@@ -594,9 +594,12 @@ Partial Public Class orden
             End If
             Return _Cliente
         End Get
+        Set(value As cliente)
+            _Cliente = value
+        End Set
     End Property
     Private _Vehiculo As vehiculo
-    Public ReadOnly Property Vehiculo() As vehiculo
+    Public Property Vehiculo() As vehiculo
         Get
             If _Vehiculo Is Nothing Then
                 _Vehiculo = New vehiculo
@@ -604,12 +607,81 @@ Partial Public Class orden
             End If
             Return _Vehiculo
         End Get
+        Set(value As vehiculo)
+            _Vehiculo = value
+        End Set
     End Property
+    Private _ClienteSucursal As cliente_sucursal
+    Public ReadOnly Property ClienteSucursal() As cliente_sucursal
+        Get
+            If _ClienteSucursal Is Nothing Then
+                _ClienteSucursal = New cliente_sucursal
+                If cliente_sucursal_id > 0 Then _ClienteSucursal.FillBycliente_sucursal(cliente_sucursal_id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _ClienteSucursal
+        End Get
+    End Property
+    Private _vLstPresupuestos As List(Of presupuesto)
+    ''' <summary>The quotes whose lines the order's jobs and stock items come from.</summary>
+    Public ReadOnly Property vLstPresupuestos() As List(Of presupuesto)
+        Get
+            If _vLstPresupuestos Is Nothing Then
+                Dim idsLinea = lst_OrdenTrabajo.Select(Function(x) x.presupuesto_linea_id).
+                    Concat(lst_OrdenProducto_stk.Select(Function(x) x.presupuesto_linea_id)).Where(Function(x) x > 0).Distinct.ToList
+                Dim lineas = presupuesto_linea.FillListByIds(idsLinea, ClsVariablesSesion.Instancia.getConn)
+                _vLstPresupuestos = presupuesto.FillListByIds(lineas.Select(Function(x) x.presupuesto_id).Distinct.ToList, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _vLstPresupuestos
+        End Get
+    End Property
+
+    ''' <summary>The items of work (orden_extraordinaria) that the shipments to the workshop carried.</summary>
+    Private Function ExtraordinariasTaller(ByVal proveedor_id As Integer) As List(Of orden_extraordinaria)
+        Return v_lstOrdenLineaEnvios.Where(Function(l) l.proveedor_id = proveedor_id).
+            SelectMany(Function(l) l.lst_orden_extraordinaria).Where(Function(x) x.EstadoFila <> "D").ToList
+    End Function
+    ''' <summary>The cost of the jobs sent to the workshop, each job once.</summary>
+    Public Function CostoTrabajosTaller(ByVal proveedor_id As Integer) As Decimal
+        Return ExtraordinariasTaller(proveedor_id).Where(Function(x) x.orden_trabajo_id > 0).
+            GroupBy(Function(x) x.orden_trabajo_id).Sum(Function(g) g.First.Orden_trabajo.vSubTotalCosto)
+    End Function
+    ''' <summary>
+    ''' The cost of what was sent to the workshop: its jobs and the materials that belong to the
+    ''' workshop (TALLER), each once, as orden_linea.vCostoLinea counts a shipment.
+    ''' </summary>
+    Public Function CostoTaller(ByVal proveedor_id As Integer) As Decimal
+        Return CostoTrabajosTaller(proveedor_id) + ExtraordinariasTaller(proveedor_id).Where(Function(x) x.orden_material_id > 0 AndAlso x.Orden_material.pertenece = "TALLER").
+            GroupBy(Function(x) x.orden_material_id).Sum(Function(g) g.First.Orden_material.v_costo)
+    End Function
+
     Public Shared Function FillListByIds(ByVal Ids As List(Of Integer), ByRef _Conexion As MySqlConnection) As List(Of orden)
         Dim Lista As New List(Of orden)
         If Ids.Count = 0 Then Return Lista
         Using cmd As New MySqlCommand
-            cmd.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & vbCrLf & " WHERE id IN (" & String.Join(",", Ids) & ")"
+            cmd.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & vbCrLf & " WHERE id IN (" & String.Join(",", Ids.Select(Function(x, i) "?id" & i)) & ")"
+            For i = 0 To Ids.Count - 1
+                cmd.Parameters.AddWithValue("?id" & i, Ids(i))
+            Next
+            cmd.Connection = _Conexion
+            Dim Dt As New DataTable
+            Dim da As New MySqlDataAdapter(cmd)
+            da.Fill(Dt)
+            CargarLista(Dt, Lista)
+        End Using
+        Return Lista
+    End Function
+    ''' <summary>
+    ''' The orders that sit in the depot: the last movement of the last line of each (as
+    ''' v_DepositoId reads it) is in that depot.
+    ''' </summary>
+    Public Shared Function FillListOrdenesEnDeposito(ByRef _Conexion As MySqlConnection, ByVal deposito_id As Integer) As List(Of orden)
+        Dim Lista As New List(Of orden)
+        Using cmd As New MySqlCommand
+            cmd.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & vbCrLf &
+                " WHERE ?deposito_id = (SELECT m.deposito_id FROM movimiento m WHERE m.orden_linea_id =" & vbCrLf &
+                "   (SELECT ol.id FROM orden_linea ol WHERE ol.orden_id = " & prefijo & ".id ORDER BY ol.fechahora DESC, ol.id DESC LIMIT 1)" & vbCrLf &
+                "  ORDER BY m.fechahora DESC, m.id DESC LIMIT 1)"
+            cmd.Parameters.AddWithValue("?deposito_id", deposito_id)
             cmd.Connection = _Conexion
             Dim Dt As New DataTable
             Dim da As New MySqlDataAdapter(cmd)

@@ -1,7 +1,9 @@
 Imports MySql.Data.MySqlClient
 
 ''' <summary>
-''' One row of orden_entrega_linea. Written from its callers: the columns and loaders they use.
+''' A line of a delivery order (orden_entrega): the invoice line it delivers and its product, job
+''' or service and quantity. The lists leave out cancelled lines (anulada). Written from its
+''' callers: the columns and loaders they use.
 ''' </summary>
 Public Class orden_entrega_linea
     Private _id As Integer
@@ -44,6 +46,16 @@ Public Class orden_entrega_linea
         End Set
     End Property
 
+    Private _servicio_id As Integer
+    Public Property servicio_id() As Integer
+        Get
+            Return Me._servicio_id
+        End Get
+        Set(ByVal Value As Integer)
+            Me._servicio_id = Value
+        End Set
+    End Property
+
     Private _descripcion As String
     Public Property descripcion() As String
         Get
@@ -54,13 +66,13 @@ Public Class orden_entrega_linea
         End Set
     End Property
 
-    Private _EstadoFila As Char
-    Public Property EstadoFila() As Char
+    Private _cantidad As Decimal
+    Public Property cantidad() As Decimal
         Get
-            Return Me._EstadoFila
+            Return Me._cantidad
         End Get
-        Set(ByVal Value As Char)
-            Me._EstadoFila = Value
+        Set(ByVal Value As Decimal)
+            Me._cantidad = Value
         End Set
     End Property
 
@@ -74,7 +86,6 @@ Public Class orden_entrega_linea
             Return _Orden_entrega
         End Get
     End Property
-
     Private _Producto As producto
     Public ReadOnly Property Producto() As producto
         Get
@@ -85,7 +96,6 @@ Public Class orden_entrega_linea
             Return _Producto
         End Get
     End Property
-
     Private _Trabajo_Precio As trabajo_precio
     Public ReadOnly Property Trabajo_Precio() As trabajo_precio
         Get
@@ -94,6 +104,24 @@ Public Class orden_entrega_linea
                 If trabajo_precio_id > 0 Then _Trabajo_Precio.FillBytrabajo_precio(trabajo_precio_id, ClsVariablesSesion.Instancia.getConn)
             End If
             Return _Trabajo_Precio
+        End Get
+    End Property
+    Private _Servicio As servicio
+    Public ReadOnly Property Servicio() As servicio
+        Get
+            If _Servicio Is Nothing Then
+                _Servicio = New servicio
+                If servicio_id > 0 Then _Servicio.FillByservicio(servicio_id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _Servicio
+        End Get
+    End Property
+
+    ''' <summary>The quantity of the line not taken away yet: cantidad less what its pickups (orden_entrega_retiro_linea) delivered.</summary>
+    Public ReadOnly Property v_CantidadPendienteEntrega() As Decimal
+        Get
+            If id = 0 Then Return cantidad
+            Return cantidad - orden_entrega_retiro_linea.FillListByOrden_entrega_linea(id, ClsVariablesSesion.Instancia.getConn).Sum(Function(x) x.cantidad_entregada)
         End Get
     End Property
 
@@ -116,11 +144,6 @@ Public Class orden_entrega_linea
     Public Sub New()
         Nuevo(Me, tabla)
     End Sub
-    Public Function Clone() As orden_entrega_linea
-        Dim T As New orden_entrega_linea
-        dbTABLAS.Clone(Me, tabla, T)
-        Return T
-    End Function
 
     Private Shared Function FillListWhere(ByVal where As String, ByVal valor As Object, ByRef _Conexion As MySqlConnection) As List(Of orden_entrega_linea)
         Using cmd As New MySqlCommand
@@ -144,15 +167,10 @@ Public Class orden_entrega_linea
         Dim lst = FillListWhere("id = ?valor", id, _Conexion)
         If lst.Count > 0 Then dbTABLAS.Clone(lst(0), tabla, Me)
     End Sub
-
-    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        Me.id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
-        Return Me.id
+    Public Shared Function FillListByOrden_entrega(ByVal orden_entrega_id As Integer, ByRef _Conexion As MySqlConnection) As List(Of orden_entrega_linea)
+        Return FillListWhere("orden_entrega_id = ?valor AND ISNULL(anulada)", orden_entrega_id, _Conexion)
     End Function
-    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
-    End Function
-    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
+    Public Shared Function FillListByFactura_linea(ByVal factura_linea_id As Integer, ByRef _Conexion As MySqlConnection) As List(Of orden_entrega_linea)
+        Return FillListWhere("factura_linea_id = ?valor AND ISNULL(anulada)", factura_linea_id, _Conexion)
     End Function
 End Class

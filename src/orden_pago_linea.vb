@@ -535,22 +535,22 @@ Public Class orden_pago_linea
     End Property
     Protected Shared ReadOnly Property prefijo As String
         Get
-            Return dbTABLAS.getPrefijo(tabla)
+            Return dbTABLAS.get_prefijo(tabla)
         End Get
     End Property
     Protected Shared ReadOnly Property lstColumnas() As List(Of dbCOLUMNS)
         Get
-            Return dbTABLAS.getLstCOLUMNS(tabla)
+            Return dbTABLAS.get_lstColumnas(tabla)
         End Get
     End Property
     Protected Shared ReadOnly Property misColumnas(Optional esPrimary As Boolean? = Nothing, Optional esAutoIncrement As Boolean? = Nothing) As List(Of String)
         Get
-            Return dbTABLAS.getMisColumnas(tabla, esPrimary, esAutoIncrement)
+            Return dbTABLAS.get_misColumnas(tabla, esPrimary, esAutoIncrement)
         End Get
     End Property
     Protected Shared ReadOnly Property CAMPOS As String
         Get
-            Return dbTABLAS.getCAMPOS(tabla)
+            Return dbTABLAS.get_CAMPOS(tabla)
         End Get
     End Property
 #End Region

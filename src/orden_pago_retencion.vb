@@ -1,7 +1,8 @@
 Imports MySql.Data.MySqlClient
 
 ''' <summary>
-''' One row of orden_pago_retencion. Written from its callers: the columns and loaders they use.
+''' A withholding (retencion) made on a payment order, with its certificate number (nro_retencion).
+''' Written from its callers: the columns and loaders they use.
 ''' </summary>
 Public Class orden_pago_retencion
     Private _id As Integer
@@ -21,6 +22,16 @@ Public Class orden_pago_retencion
         End Get
         Set(ByVal Value As DateTime)
             Me._fecha = Value
+        End Set
+    End Property
+
+    Private _nro_retencion As String
+    Public Property nro_retencion() As String
+        Get
+            Return Me._nro_retencion
+        End Get
+        Set(ByVal Value As String)
+            Me._nro_retencion = Value
         End Set
     End Property
 
@@ -54,14 +65,54 @@ Public Class orden_pago_retencion
         End Set
     End Property
 
-    Private _EstadoFila As Char
-    Public Property EstadoFila() As Char
+    Private _Retencion As retencion
+    Public ReadOnly Property Retencion() As retencion
         Get
-            Return Me._EstadoFila
+            If _Retencion Is Nothing Then
+                _Retencion = ClsEnumerados.Instancia.lstRetencion.Find(Function(x) x.id = retencion_id)
+                If _Retencion Is Nothing Then _Retencion = New retencion
+            End If
+            Return _Retencion
         End Get
-        Set(ByVal Value As Char)
-            Me._EstadoFila = Value
-        End Set
+    End Property
+    Private _lst_PagoProvProceso As List(Of pago_prov_proceso)
+    ''' <summary>The assignments (pago_prov_proceso) of this withholding of this payment order.</summary>
+    Private ReadOnly Property lst_PagoProvProceso() As List(Of pago_prov_proceso)
+        Get
+            If _lst_PagoProvProceso Is Nothing Then
+                _lst_PagoProvProceso = pago_prov_proceso.FillListByRetencionIds(New List(Of Integer) From {orden_pago_id}, New List(Of Integer) From {retencion_id}, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _lst_PagoProvProceso
+        End Get
+    End Property
+
+    ''' <summary>The withholding and its certificate number: "Ganancias 0001-00000123".</summary>
+    Public ReadOnly Property v_RetencionComprobante() As String
+        Get
+            Return Trim(Retencion.nombre & " " & nro_retencion)
+        End Get
+    End Property
+    ''' <summary>As pago_prov's: the withheld amount not yet assigned to processes marked conciliado.</summary>
+    Public ReadOnly Property v_DisponibleC() As Decimal
+        Get
+            Return importe_retenido - v_AsignadoC
+        End Get
+    End Property
+    ''' <summary>Same as v_DisponibleC, but counting assignments marked reg_real.</summary>
+    Public ReadOnly Property v_DisponibleR() As Decimal
+        Get
+            Return importe_retenido - v_AsignadoR
+        End Get
+    End Property
+    Public ReadOnly Property v_AsignadoC() As Decimal
+        Get
+            Return lst_PagoProvProceso.FindAll(Function(x) x.conciliado).Sum(Function(x) x.importe)
+        End Get
+    End Property
+    Public ReadOnly Property v_AsignadoR() As Decimal
+        Get
+            Return lst_PagoProvProceso.FindAll(Function(x) x.reg_real).Sum(Function(x) x.importe)
+        End Get
     End Property
 
     Private Shared ReadOnly Property tabla() As String
@@ -83,17 +134,12 @@ Public Class orden_pago_retencion
     Public Sub New()
         Nuevo(Me, tabla)
     End Sub
-    Public Function Clone() As orden_pago_retencion
-        Dim T As New orden_pago_retencion
-        dbTABLAS.Clone(Me, tabla, T)
-        Return T
-    End Function
 
     Private Shared Function FillListWhere(ByVal where As String, ByVal valor As Object, ByRef _Conexion As MySqlConnection) As List(Of orden_pago_retencion)
         Using cmd As New MySqlCommand
             Dim lst As New List(Of orden_pago_retencion)
-            cmd.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & vbCrLf & " WHERE " & where
             If valor IsNot Nothing Then cmd.Parameters.AddWithValue("?valor", valor)
+            cmd.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & vbCrLf & " WHERE " & where
             cmd.Connection = _Conexion
             Dim da As New MySqlDataAdapter(cmd)
             Dim Dt As New DataTable
@@ -109,16 +155,5 @@ Public Class orden_pago_retencion
 
     Public Shared Function FillListByOrden_pago(ByVal orden_pago_id As Integer, ByRef _Conexion As MySqlConnection) As List(Of orden_pago_retencion)
         Return FillListWhere("orden_pago_id = ?valor", orden_pago_id, _Conexion)
-    End Function
-
-    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        Me.id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
-        Return Me.id
-    End Function
-    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
-    End Function
-    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
     End Function
 End Class

@@ -1,7 +1,8 @@
 Imports MySql.Data.MySqlClient
 
 ''' <summary>
-''' One row of orden_pickeo_entrega. Written from its callers: the columns and loaders they use.
+''' A delivery order (orden_entrega) that a picking order (orden_pickeo) gathers. Written from its
+''' callers: the columns and loaders they use.
 ''' </summary>
 Public Class orden_pickeo_entrega
     Private _id As Integer
@@ -21,16 +22,6 @@ Public Class orden_pickeo_entrega
         End Get
         Set(ByVal Value As Integer)
             Me._orden_entrega_id = Value
-        End Set
-    End Property
-
-    Private _EstadoFila As Char
-    Public Property EstadoFila() As Char
-        Get
-            Return Me._EstadoFila
-        End Get
-        Set(ByVal Value As Char)
-            Me._EstadoFila = Value
         End Set
     End Property
 
@@ -64,11 +55,6 @@ Public Class orden_pickeo_entrega
     Public Sub New()
         Nuevo(Me, tabla)
     End Sub
-    Public Function Clone() As orden_pickeo_entrega
-        Dim T As New orden_pickeo_entrega
-        dbTABLAS.Clone(Me, tabla, T)
-        Return T
-    End Function
 
     Private Shared Function FillListWhere(ByVal where As String, ByVal valor As Object, ByRef _Conexion As MySqlConnection) As List(Of orden_pickeo_entrega)
         Using cmd As New MySqlCommand
@@ -90,16 +76,5 @@ Public Class orden_pickeo_entrega
 
     Public Shared Function FillListByOrdenPickeo(ByVal orden_pickeo_id As Integer, ByRef _Conexion As MySqlConnection) As List(Of orden_pickeo_entrega)
         Return FillListWhere("orden_pickeo_id = ?valor", orden_pickeo_id, _Conexion)
-    End Function
-
-    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        Me.id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
-        Return Me.id
-    End Function
-    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
-    End Function
-    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
     End Function
 End Class

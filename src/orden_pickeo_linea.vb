@@ -1,7 +1,8 @@
 Imports MySql.Data.MySqlClient
 
 ''' <summary>
-''' One row of orden_pickeo_linea. Written from its callers: the columns and loaders they use.
+''' A line to pick. orden_pickeo_id is 0 (NULL) while no picking order has taken it yet. Written
+''' from its callers: the columns and loaders they use.
 ''' </summary>
 Public Class orden_pickeo_linea
     Private _id As Integer
@@ -24,16 +25,6 @@ Public Class orden_pickeo_linea
         End Set
     End Property
 
-    Private _EstadoFila As Char
-    Public Property EstadoFila() As Char
-        Get
-            Return Me._EstadoFila
-        End Get
-        Set(ByVal Value As Char)
-            Me._EstadoFila = Value
-        End Set
-    End Property
-
     Private Shared ReadOnly Property tabla() As String
         Get
             Return "orden_pickeo_linea"
@@ -53,17 +44,25 @@ Public Class orden_pickeo_linea
     Public Sub New()
         Nuevo(Me, tabla)
     End Sub
-    Public Function Clone() As orden_pickeo_linea
-        Dim T As New orden_pickeo_linea
-        dbTABLAS.Clone(Me, tabla, T)
-        Return T
-    End Function
 
+    ''' <summary>
+    ''' The rows under the condition, its ?valor bound to the value; a list of ids stands for
+    ''' "IN (?valor)" one parameter each, and an empty list gives no rows.
+    ''' </summary>
     Private Shared Function FillListWhere(ByVal where As String, ByVal valor As Object, ByRef _Conexion As MySqlConnection) As List(Of orden_pickeo_linea)
         Using cmd As New MySqlCommand
             Dim lst As New List(Of orden_pickeo_linea)
+            If TypeOf valor Is List(Of Integer) Then
+                Dim ids = DirectCast(valor, List(Of Integer))
+                If ids.Count = 0 Then Return lst
+                where = where.Replace("?valor", String.Join(",", ids.Select(Function(x, i) "?valor" & i)))
+                For i = 0 To ids.Count - 1
+                    cmd.Parameters.AddWithValue("?valor" & i, ids(i))
+                Next
+            ElseIf valor IsNot Nothing Then
+                cmd.Parameters.AddWithValue("?valor", valor)
+            End If
             cmd.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & vbCrLf & " WHERE " & where
-            If valor IsNot Nothing Then cmd.Parameters.AddWithValue("?valor", valor)
             cmd.Connection = _Conexion
             Dim da As New MySqlDataAdapter(cmd)
             Dim Dt As New DataTable
@@ -77,19 +76,8 @@ Public Class orden_pickeo_linea
         End Using
     End Function
 
-    Public Shared Function FillListByOrdenPickeoIds(ByVal Ids As List(Of Integer), ByRef _Conexion As MySqlConnection) As List(Of orden_pickeo_linea)
-        If Ids.Count = 0 Then Return New List(Of orden_pickeo_linea)
-        Return FillListWhere("orden_pickeo_id IN (" & String.Join(",", Ids) & ")", Nothing, _Conexion)
-    End Function
-
-    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        Me.id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
-        Return Me.id
-    End Function
-    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
-    End Function
-    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
+    ''' <summary>The lines of the picking orders; an id 0 among them brings the lines no order has taken yet.</summary>
+    Public Shared Function FillListByOrdenPickeoIds(ByVal orden_pickeo_ids As List(Of Integer), ByRef _Conexion As MySqlConnection) As List(Of orden_pickeo_linea)
+        Return FillListWhere("IFNULL(orden_pickeo_id, 0) IN (?valor)", orden_pickeo_ids, _Conexion)
     End Function
 End Class

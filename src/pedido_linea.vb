@@ -1,7 +1,8 @@
 Imports MySql.Data.MySqlClient
 
 ''' <summary>
-''' One row of pedido_linea. Written from its callers: the columns and loaders they use.
+''' A line of a customer's order (pedido): the quantity ordered and the invoice line that bills it.
+''' Written from its callers: the columns and loaders they use.
 ''' </summary>
 Public Class pedido_linea
     Private _id As Integer
@@ -14,14 +15,43 @@ Public Class pedido_linea
         End Set
     End Property
 
-    Private _EstadoFila As Char
-    Public Property EstadoFila() As Char
+    Private _pedido_id As Integer
+    Public Property pedido_id() As Integer
         Get
-            Return Me._EstadoFila
+            Return Me._pedido_id
         End Get
-        Set(ByVal Value As Char)
-            Me._EstadoFila = Value
+        Set(ByVal Value As Integer)
+            Me._pedido_id = Value
         End Set
+    End Property
+
+    Private _cantidad As Decimal
+    Public Property cantidad() As Decimal
+        Get
+            Return Me._cantidad
+        End Get
+        Set(ByVal Value As Decimal)
+            Me._cantidad = Value
+        End Set
+    End Property
+
+    Private _Pedido As pedido
+    Public ReadOnly Property Pedido() As pedido
+        Get
+            If _Pedido Is Nothing Then
+                _Pedido = New pedido
+                If pedido_id > 0 Then _Pedido.FillBypedido(pedido_id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _Pedido
+        End Get
+    End Property
+
+    ''' <summary>The quantity ordered that no delivery-note line (remito_linea.pedido_linea_id) has delivered yet.</summary>
+    Public ReadOnly Property v_PendienteEntrega() As Decimal
+        Get
+            If id = 0 Then Return cantidad
+            Return cantidad - remito_linea.FillListByPedidoLineaIds(New List(Of Integer) From {id}).Sum(Function(x) x.cantidad)
+        End Get
     End Property
 
     Private Shared ReadOnly Property tabla() As String
@@ -43,17 +73,12 @@ Public Class pedido_linea
     Public Sub New()
         Nuevo(Me, tabla)
     End Sub
-    Public Function Clone() As pedido_linea
-        Dim T As New pedido_linea
-        dbTABLAS.Clone(Me, tabla, T)
-        Return T
-    End Function
 
     Private Shared Function FillListWhere(ByVal where As String, ByVal valor As Object, ByRef _Conexion As MySqlConnection) As List(Of pedido_linea)
         Using cmd As New MySqlCommand
             Dim lst As New List(Of pedido_linea)
-            cmd.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & vbCrLf & " WHERE " & where
             If valor IsNot Nothing Then cmd.Parameters.AddWithValue("?valor", valor)
+            cmd.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & vbCrLf & " WHERE " & where
             cmd.Connection = _Conexion
             Dim da As New MySqlDataAdapter(cmd)
             Dim Dt As New DataTable
@@ -67,23 +92,12 @@ Public Class pedido_linea
         End Using
     End Function
 
-    Public Sub FillByFacturaLinea(ByVal factura_linea_id As Integer, ByRef _Conexion As MySqlConnection)
-        Dim lst = FillListWhere("factura_linea_id = ?valor", factura_linea_id, _Conexion)
-        If lst.Count > 0 Then dbTABLAS.Clone(lst(0), tabla, Me)
-    End Sub
     Public Sub FillBypedido_linea(ByVal id As Integer, ByRef _Conexion As MySqlConnection)
         Dim lst = FillListWhere("id = ?valor", id, _Conexion)
         If lst.Count > 0 Then dbTABLAS.Clone(lst(0), tabla, Me)
     End Sub
-
-    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        Me.id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
-        Return Me.id
-    End Function
-    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
-    End Function
-    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
+    ''' <summary>The order line that the invoice line bills, or Nothing when there is none.</summary>
+    Public Function FillByFacturaLinea(ByVal factura_linea_id As Integer, ByRef _Conexion As MySqlConnection) As pedido_linea
+        Return FillListWhere("factura_linea_id = ?valor", factura_linea_id, _Conexion).FirstOrDefault
     End Function
 End Class

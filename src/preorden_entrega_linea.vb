@@ -119,7 +119,7 @@ Public Class preorden_entrega_linea
             If _Prefactura_linea Is Nothing Then
                 _Prefactura_linea = New prefactura_linea()
                 If _prefactura_linea_id > 0 Then
-                    With Instancia
+                    With ClsVariablesSesion.Instancia
                         _Prefactura_linea.FillByprefactura_linea(_prefactura_linea_id, .getConn)
                     End With
                 End If
@@ -139,7 +139,7 @@ Public Class preorden_entrega_linea
             If _Preorden_entrega Is Nothing Then
                 _Preorden_entrega = New preorden_entrega()
                 If _preorden_entrega_id > 0 Then
-                    With Instancia
+                    With ClsVariablesSesion.Instancia
                         _Preorden_entrega.FillBypreorden_entrega(_preorden_entrega_id, .getConn)
                     End With
                 End If
@@ -159,7 +159,7 @@ Public Class preorden_entrega_linea
             If _Producto Is Nothing Then
                 _Producto = New producto()
                 If _producto_id > 0 Then
-                    With Instancia
+                    With ClsVariablesSesion.Instancia
                         _Producto.FillByproducto(_producto_id, .getConn)
                     End With
                 End If
@@ -179,7 +179,7 @@ Public Class preorden_entrega_linea
             If _Deposito Is Nothing Then
                 _Deposito = New deposito()
                 If _deposito_id > 0 Then
-                    With Instancia
+                    With ClsVariablesSesion.Instancia
                         _Deposito.FillBydeposito(_deposito_id, .getConn)
                     End With
                 End If

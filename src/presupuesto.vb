@@ -1,7 +1,8 @@
 Imports MySql.Data.MySqlClient
 
 ''' <summary>
-''' One row of presupuesto. Written from its callers: the columns and loaders they use.
+''' A quote to a customer (entidad_id), with its lines (presupuesto_linea) and characteristics; a
+''' procedure (tramite) follows it. Written from its callers: the columns and loaders they use.
 ''' </summary>
 Public Class presupuesto
     Private _id As Integer
@@ -11,16 +12,6 @@ Public Class presupuesto
         End Get
         Set(ByVal Value As Integer)
             Me._id = Value
-        End Set
-    End Property
-
-    Private _entidad_id As Integer
-    Public Property entidad_id() As Integer
-        Get
-            Return Me._entidad_id
-        End Get
-        Set(ByVal Value As Integer)
-            Me._entidad_id = Value
         End Set
     End Property
 
@@ -34,14 +25,104 @@ Public Class presupuesto
         End Set
     End Property
 
-    Private _EstadoFila As Char
-    Public Property EstadoFila() As Char
+    Private _entidad_id As Integer
+    Public Property entidad_id() As Integer
         Get
-            Return Me._EstadoFila
+            Return Me._entidad_id
         End Get
-        Set(ByVal Value As Char)
-            Me._EstadoFila = Value
+        Set(ByVal Value As Integer)
+            Me._entidad_id = Value
         End Set
+    End Property
+
+    Private _Cliente As cliente
+    ''' <summary>The customer quoted, by entidad_id.</summary>
+    Public Property Cliente() As cliente
+        Get
+            If _Cliente Is Nothing Then
+                _Cliente = New cliente
+                If entidad_id > 0 Then _Cliente.FillBycliente(entidad_id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _Cliente
+        End Get
+        Set(ByVal value As cliente)
+            _Cliente = value
+        End Set
+    End Property
+    Private _lstPresupuestoLinea As List(Of presupuesto_linea)
+    Public Property lstPresupuestoLinea() As List(Of presupuesto_linea)
+        Get
+            If _lstPresupuestoLinea Is Nothing Then
+                _lstPresupuestoLinea = New List(Of presupuesto_linea)
+                If id > 0 Then _lstPresupuestoLinea = presupuesto_linea.FillListByPresupuestoIds(New List(Of Integer) From {id}, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _lstPresupuestoLinea
+        End Get
+        Set(ByVal value As List(Of presupuesto_linea))
+            _lstPresupuestoLinea = value
+        End Set
+    End Property
+    Private _lst_PresupuestoCaracteristica As List(Of presupuesto_caracteristica)
+    Public Property lst_PresupuestoCaracteristica() As List(Of presupuesto_caracteristica)
+        Get
+            If _lst_PresupuestoCaracteristica Is Nothing Then
+                _lst_PresupuestoCaracteristica = New List(Of presupuesto_caracteristica)
+                If id > 0 Then _lst_PresupuestoCaracteristica = presupuesto_caracteristica.FillListByPresupuesto(id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _lst_PresupuestoCaracteristica
+        End Get
+        Set(ByVal value As List(Of presupuesto_caracteristica))
+            _lst_PresupuestoCaracteristica = value
+        End Set
+    End Property
+
+    Private _EquipoEstadoPresupuesto As equipo_estado_operacion
+    ''' <summary>The operation that ties the quote to a state of the customer's equipment.</summary>
+    Public ReadOnly Property EquipoEstadoPresupuesto() As equipo_estado_operacion
+        Get
+            If _EquipoEstadoPresupuesto Is Nothing Then
+                _EquipoEstadoPresupuesto = New equipo_estado_operacion
+                If id > 0 Then _EquipoEstadoPresupuesto.FillByPresupuesto(id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _EquipoEstadoPresupuesto
+        End Get
+    End Property
+
+    ''' <summary>The sum of the lines: quantity times price.</summary>
+    Public ReadOnly Property vPrecioTotal() As Decimal
+        Get
+            Return lstPresupuestoLinea.Sum(Function(l) l.cantidad * l.precio)
+        End Get
+    End Property
+    Public ReadOnly Property vCliente() As String
+        Get
+            Return Cliente.ApeyNom
+        End Get
+    End Property
+    ''' <summary>
+    ''' The situation the customer gave the quote (e.g. CONFIRMADO): the description of its
+    ''' PRESUPUESTO.SITUACION characteristic still in force (no end, not removed); "" when none.
+    ''' </summary>
+    Public ReadOnly Property v_TramiteClienteConfirmado() As String
+        Get
+            Dim sinFecha As Date = dbCOLUMNS.getDefaultValue(GetType(Date))
+            Dim pc = lst_PresupuestoCaracteristica.LastOrDefault(Function(x) Not x.baja AndAlso x.fin = sinFecha AndAlso x.Caracteristica.tipo = "PRESUPUESTO.SITUACION")
+            Return If(pc Is Nothing, "", pc.Caracteristica.descripcion)
+        End Get
+    End Property
+    ''' <summary>The numbers of the invoices that bill the lines, each once, joined by "/".</summary>
+    Public ReadOnly Property v_FacturasNro() As String
+        Get
+            Return String.Join("/", lstPresupuestoLinea.SelectMany(Function(l) l.lstFacturaLinea).Select(Function(fl) fl.Factura.vNroComprobante).Distinct)
+        End Get
+    End Property
+    ''' <summary>The numbers of the work orders that carry out the lines (work and parts), each once, joined by "/".</summary>
+    Public ReadOnly Property vOrdenesTrabajoNro() As String
+        Get
+            Dim ordenes = lstPresupuestoLinea.SelectMany(Function(l) l.lstOrdenTrabajo.Select(Function(ot) ot.Orden)).
+                Concat(lstPresupuestoLinea.SelectMany(Function(l) l.lstOrdenProducto.Select(Function(op) op.Orden)))
+            Return String.Join("/", ordenes.Select(Function(o) o.nro_orden).Distinct)
+        End Get
     End Property
 
     Private Shared ReadOnly Property tabla() As String
@@ -63,17 +144,25 @@ Public Class presupuesto
     Public Sub New()
         Nuevo(Me, tabla)
     End Sub
-    Public Function Clone() As presupuesto
-        Dim T As New presupuesto
-        dbTABLAS.Clone(Me, tabla, T)
-        Return T
-    End Function
 
+    ''' <summary>
+    ''' The rows under the condition, its ?valor bound to the value; a list of ids stands for
+    ''' "IN (?valor)" one parameter each, and an empty list gives no rows.
+    ''' </summary>
     Private Shared Function FillListWhere(ByVal where As String, ByVal valor As Object, ByRef _Conexion As MySqlConnection) As List(Of presupuesto)
         Using cmd As New MySqlCommand
             Dim lst As New List(Of presupuesto)
+            If TypeOf valor Is List(Of Integer) Then
+                Dim ids = DirectCast(valor, List(Of Integer))
+                If ids.Count = 0 Then Return lst
+                where = where.Replace("?valor", String.Join(",", ids.Select(Function(x, i) "?valor" & i)))
+                For i = 0 To ids.Count - 1
+                    cmd.Parameters.AddWithValue("?valor" & i, ids(i))
+                Next
+            ElseIf valor IsNot Nothing Then
+                cmd.Parameters.AddWithValue("?valor", valor)
+            End If
             cmd.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & vbCrLf & " WHERE " & where
-            If valor IsNot Nothing Then cmd.Parameters.AddWithValue("?valor", valor)
             cmd.Connection = _Conexion
             Dim da As New MySqlDataAdapter(cmd)
             Dim Dt As New DataTable
@@ -87,27 +176,15 @@ Public Class presupuesto
         End Using
     End Function
 
-    Public Sub FillBycomunicacion_linea(ByVal comunicacion_linea_id As Integer, ByRef _Conexion As MySqlConnection)
-        Dim lst = FillListWhere("comunicacion_linea_id = ?valor", comunicacion_linea_id, _Conexion)
-        If lst.Count > 0 Then dbTABLAS.Clone(lst(0), tabla, Me)
-    End Sub
     Public Sub FillBypresupuesto(ByVal id As Integer, ByRef _Conexion As MySqlConnection)
         Dim lst = FillListWhere("id = ?valor", id, _Conexion)
         If lst.Count > 0 Then dbTABLAS.Clone(lst(0), tabla, Me)
     End Sub
-    Public Shared Function FillListByIds(ByVal Ids As List(Of Integer), ByRef _Conexion As MySqlConnection) As List(Of presupuesto)
-        If Ids.Count = 0 Then Return New List(Of presupuesto)
-        Return FillListWhere("id IN (" & String.Join(",", Ids) & ")", Nothing, _Conexion)
-    End Function
-
-    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        Me.id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
-        Return Me.id
-    End Function
-    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
-    End Function
-    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
+    Public Sub FillBycomunicacion_linea(ByVal comunicacion_linea_id As Integer, ByRef _Conexion As MySqlConnection)
+        Dim lst = FillListWhere("comunicacion_linea_id = ?valor", comunicacion_linea_id, _Conexion)
+        If lst.Count > 0 Then dbTABLAS.Clone(lst(0), tabla, Me)
+    End Sub
+    Public Shared Function FillListByIds(ByVal ids As List(Of Integer), ByRef _Conexion As MySqlConnection) As List(Of presupuesto)
+        Return FillListWhere("id IN (?valor)", ids, _Conexion)
     End Function
 End Class

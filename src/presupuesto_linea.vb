@@ -1,7 +1,8 @@
 Imports MySql.Data.MySqlClient
 
 ''' <summary>
-''' One row of presupuesto_linea. Written from its callers: the columns and loaders they use.
+''' A line of a quote (presupuesto): its product, quantity and price, and the invoice lines and
+''' work orders that come from it. Written from its callers: the columns and loaders they use.
 ''' </summary>
 Public Class presupuesto_linea
     Private _id As Integer
@@ -14,13 +15,76 @@ Public Class presupuesto_linea
         End Set
     End Property
 
-    Private _EstadoFila As Char
-    Public Property EstadoFila() As Char
+    Private _presupuesto_id As Integer
+    Public Property presupuesto_id() As Integer
         Get
-            Return Me._EstadoFila
+            Return Me._presupuesto_id
         End Get
-        Set(ByVal Value As Char)
-            Me._EstadoFila = Value
+        Set(ByVal Value As Integer)
+            Me._presupuesto_id = Value
+        End Set
+    End Property
+
+    Private _cantidad As Decimal
+    Public Property cantidad() As Decimal
+        Get
+            Return Me._cantidad
+        End Get
+        Set(ByVal Value As Decimal)
+            Me._cantidad = Value
+        End Set
+    End Property
+
+    Private _precio As Decimal
+    Public Property precio() As Decimal
+        Get
+            Return Me._precio
+        End Get
+        Set(ByVal Value As Decimal)
+            Me._precio = Value
+        End Set
+    End Property
+
+    Private _lstFacturaLinea As List(Of factura_linea)
+    ''' <summary>The invoice lines that bill this line.</summary>
+    Public Property lstFacturaLinea() As List(Of factura_linea)
+        Get
+            If _lstFacturaLinea Is Nothing Then
+                _lstFacturaLinea = New List(Of factura_linea)
+                If id > 0 Then _lstFacturaLinea = factura_linea.FillListByPresupuestoLinea(id)
+            End If
+            Return _lstFacturaLinea
+        End Get
+        Set(ByVal value As List(Of factura_linea))
+            _lstFacturaLinea = value
+        End Set
+    End Property
+    Private _lstOrdenProducto As List(Of orden_producto_stk)
+    ''' <summary>The stock items of work orders that come from this line.</summary>
+    Public Property lstOrdenProducto() As List(Of orden_producto_stk)
+        Get
+            If _lstOrdenProducto Is Nothing Then
+                _lstOrdenProducto = New List(Of orden_producto_stk)
+                If id > 0 Then _lstOrdenProducto = orden_producto_stk.FillListByPresupuestoLineaIds(New List(Of Integer) From {id}, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _lstOrdenProducto
+        End Get
+        Set(ByVal value As List(Of orden_producto_stk))
+            _lstOrdenProducto = value
+        End Set
+    End Property
+    Private _lstOrdenTrabajo As List(Of orden_trabajo)
+    ''' <summary>The jobs of work orders that come from this line.</summary>
+    Public Property lstOrdenTrabajo() As List(Of orden_trabajo)
+        Get
+            If _lstOrdenTrabajo Is Nothing Then
+                _lstOrdenTrabajo = New List(Of orden_trabajo)
+                If id > 0 Then _lstOrdenTrabajo = orden_trabajo.FillListByPresupuestoLineaIds(New List(Of Integer) From {id}, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _lstOrdenTrabajo
+        End Get
+        Set(ByVal value As List(Of orden_trabajo))
+            _lstOrdenTrabajo = value
         End Set
     End Property
 
@@ -43,17 +107,25 @@ Public Class presupuesto_linea
     Public Sub New()
         Nuevo(Me, tabla)
     End Sub
-    Public Function Clone() As presupuesto_linea
-        Dim T As New presupuesto_linea
-        dbTABLAS.Clone(Me, tabla, T)
-        Return T
-    End Function
 
+    ''' <summary>
+    ''' The rows under the condition, its ?valor bound to the value; a list of ids stands for
+    ''' "IN (?valor)" one parameter each, and an empty list gives no rows.
+    ''' </summary>
     Private Shared Function FillListWhere(ByVal where As String, ByVal valor As Object, ByRef _Conexion As MySqlConnection) As List(Of presupuesto_linea)
         Using cmd As New MySqlCommand
             Dim lst As New List(Of presupuesto_linea)
+            If TypeOf valor Is List(Of Integer) Then
+                Dim ids = DirectCast(valor, List(Of Integer))
+                If ids.Count = 0 Then Return lst
+                where = where.Replace("?valor", String.Join(",", ids.Select(Function(x, i) "?valor" & i)))
+                For i = 0 To ids.Count - 1
+                    cmd.Parameters.AddWithValue("?valor" & i, ids(i))
+                Next
+            ElseIf valor IsNot Nothing Then
+                cmd.Parameters.AddWithValue("?valor", valor)
+            End If
             cmd.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & vbCrLf & " WHERE " & where
-            If valor IsNot Nothing Then cmd.Parameters.AddWithValue("?valor", valor)
             cmd.Connection = _Conexion
             Dim da As New MySqlDataAdapter(cmd)
             Dim Dt As New DataTable
@@ -71,22 +143,13 @@ Public Class presupuesto_linea
         Dim lst = FillListWhere("id = ?valor", id, _Conexion)
         If lst.Count > 0 Then dbTABLAS.Clone(lst(0), tabla, Me)
     End Sub
-    Public Shared Function FillListByPresupuestoIds(ByVal Ids As List(Of Integer), ByRef _Conexion As MySqlConnection) As List(Of presupuesto_linea)
-        If Ids.Count = 0 Then Return New List(Of presupuesto_linea)
-        Return FillListWhere("presupuesto_id IN (" & String.Join(",", Ids) & ")", Nothing, _Conexion)
+    Public Shared Function FillListByIds(ByVal ids As List(Of Integer), ByRef _Conexion As MySqlConnection) As List(Of presupuesto_linea)
+        Return FillListWhere("id IN (?valor)", ids, _Conexion)
+    End Function
+    Public Shared Function FillListByPresupuestoIds(ByVal presupuesto_ids As List(Of Integer), ByRef _Conexion As MySqlConnection) As List(Of presupuesto_linea)
+        Return FillListWhere("presupuesto_id IN (?valor)", presupuesto_ids, _Conexion)
     End Function
     Public Shared Function FillListByProducto(ByVal producto_id As Integer, ByRef _Conexion As MySqlConnection) As List(Of presupuesto_linea)
         Return FillListWhere("producto_id = ?valor", producto_id, _Conexion)
-    End Function
-
-    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        Me.id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
-        Return Me.id
-    End Function
-    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
-    End Function
-    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
     End Function
 End Class

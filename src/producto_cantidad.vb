@@ -1,7 +1,8 @@
 Imports MySql.Data.MySqlClient
 
 ''' <summary>
-''' One row of producto_cantidad. Written from its callers: the columns and loaders they use.
+''' The quantity of a product kept by quantity (not by stock item) in a depot. Written from its
+''' callers: the columns and loaders they use.
 ''' </summary>
 Public Class producto_cantidad
     Private _id As Integer
@@ -44,16 +45,6 @@ Public Class producto_cantidad
         End Set
     End Property
 
-    Private _EstadoFila As Char
-    Public Property EstadoFila() As Char
-        Get
-            Return Me._EstadoFila
-        End Get
-        Set(ByVal Value As Char)
-            Me._EstadoFila = Value
-        End Set
-    End Property
-
     Private Shared ReadOnly Property tabla() As String
         Get
             Return "producto_cantidad"
@@ -73,17 +64,12 @@ Public Class producto_cantidad
     Public Sub New()
         Nuevo(Me, tabla)
     End Sub
-    Public Function Clone() As producto_cantidad
-        Dim T As New producto_cantidad
-        dbTABLAS.Clone(Me, tabla, T)
-        Return T
-    End Function
 
     Private Shared Function FillListWhere(ByVal where As String, ByVal valor As Object, ByRef _Conexion As MySqlConnection) As List(Of producto_cantidad)
         Using cmd As New MySqlCommand
             Dim lst As New List(Of producto_cantidad)
-            cmd.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & vbCrLf & " WHERE " & where
             If valor IsNot Nothing Then cmd.Parameters.AddWithValue("?valor", valor)
+            cmd.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & vbCrLf & " WHERE " & where
             cmd.Connection = _Conexion
             Dim da As New MySqlDataAdapter(cmd)
             Dim Dt As New DataTable
@@ -99,16 +85,5 @@ Public Class producto_cantidad
 
     Public Shared Function FillListByProducto(ByVal producto_id As Integer, ByRef _Conexion As MySqlConnection) As List(Of producto_cantidad)
         Return FillListWhere("producto_id = ?valor", producto_id, _Conexion)
-    End Function
-
-    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        Me.id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
-        Return Me.id
-    End Function
-    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
-    End Function
-    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
     End Function
 End Class

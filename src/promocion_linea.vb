@@ -1,7 +1,9 @@
 Imports MySql.Data.MySqlClient
 
 ''' <summary>
-''' One row of promocion_linea. Written from its callers: the columns and loaders they use.
+''' The discount of a promotion (promocion) on a product: a percentage when tipo is PORCENTAJE,
+''' else an amount. A line with no product is generic: it applies to any product sold to the
+''' promotion's customer category. Written from its callers: the columns and loaders they use.
 ''' </summary>
 Public Class promocion_linea
     Private _id As Integer
@@ -11,6 +13,16 @@ Public Class promocion_linea
         End Get
         Set(ByVal Value As Integer)
             Me._id = Value
+        End Set
+    End Property
+
+    Private _promocion_id As Integer
+    Public Property promocion_id() As Integer
+        Get
+            Return Me._promocion_id
+        End Get
+        Set(ByVal Value As Integer)
+            Me._promocion_id = Value
         End Set
     End Property
 
@@ -44,14 +56,15 @@ Public Class promocion_linea
         End Set
     End Property
 
-    Private _EstadoFila As Char
-    Public Property EstadoFila() As Char
+    Private _Promocion As promocion
+    Public ReadOnly Property Promocion() As promocion
         Get
-            Return Me._EstadoFila
+            If _Promocion Is Nothing Then
+                _Promocion = New promocion
+                If promocion_id > 0 Then _Promocion.FillBypromocion(promocion_id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _Promocion
         End Get
-        Set(ByVal Value As Char)
-            Me._EstadoFila = Value
-        End Set
     End Property
 
     Private Shared ReadOnly Property tabla() As String
@@ -73,17 +86,25 @@ Public Class promocion_linea
     Public Sub New()
         Nuevo(Me, tabla)
     End Sub
-    Public Function Clone() As promocion_linea
-        Dim T As New promocion_linea
-        dbTABLAS.Clone(Me, tabla, T)
-        Return T
-    End Function
 
+    ''' <summary>
+    ''' The rows under the condition, its ?valor bound to the value; a list of ids stands for
+    ''' "IN (?valor)" one parameter each, and an empty list gives no rows.
+    ''' </summary>
     Private Shared Function FillListWhere(ByVal where As String, ByVal valor As Object, ByRef _Conexion As MySqlConnection) As List(Of promocion_linea)
         Using cmd As New MySqlCommand
             Dim lst As New List(Of promocion_linea)
+            If TypeOf valor Is List(Of Integer) Then
+                Dim ids = DirectCast(valor, List(Of Integer))
+                If ids.Count = 0 Then Return lst
+                where = where.Replace("?valor", String.Join(",", ids.Select(Function(x, i) "?valor" & i)))
+                For i = 0 To ids.Count - 1
+                    cmd.Parameters.AddWithValue("?valor" & i, ids(i))
+                Next
+            ElseIf valor IsNot Nothing Then
+                cmd.Parameters.AddWithValue("?valor", valor)
+            End If
             cmd.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & vbCrLf & " WHERE " & where
-            If valor IsNot Nothing Then cmd.Parameters.AddWithValue("?valor", valor)
             cmd.Connection = _Conexion
             Dim da As New MySqlDataAdapter(cmd)
             Dim Dt As New DataTable
@@ -97,15 +118,18 @@ Public Class promocion_linea
         End Using
     End Function
 
-
-    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        Me.id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
-        Return Me.id
+    Public Shared Function FillList(ByRef _Conexion As MySqlConnection) As List(Of promocion_linea)
+        Return FillListWhere("1 = 1", Nothing, _Conexion)
     End Function
-    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
+    Public Shared Function FillListByProducto(ByVal producto_id As Integer, ByRef _Conexion As MySqlConnection) As List(Of promocion_linea)
+        Return FillListWhere("producto_id = ?valor", producto_id, _Conexion)
     End Function
-    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
+    ''' <summary>
+    ''' The generic lines (no product) of the promotions in force for the customer categories, from
+    ''' the session's connection.
+    ''' </summary>
+    Public Shared Function FindPromoGenerica(ByVal cliente_categoria_ids As List(Of Integer)) As List(Of promocion_linea)
+        Return FillListWhere("IFNULL(producto_id, 0) = 0 AND promocion_id IN (SELECT id FROM promocion WHERE cliente_categoria_id IN (?valor))",
+                             cliente_categoria_ids, ClsVariablesSesion.Instancia.getConn).FindAll(Function(x) x.Promocion.vPromocionActiva)
     End Function
 End Class

@@ -645,7 +645,7 @@ Public Class remito_linea
             End If
 
             If vprodCalc.Count > 0 Then
-                Return Convert.ToDouble(Me.Producto.ObtenerUtilidad(Me.Producto.lstProductoCalculo.FindAll(Function(x) x.empresa_id = ClsVariablesSesion.Instancia.Empresa.id)))
+                Return Convert.ToDouble(Me.Producto.ObtenerUtilidad(Me.Producto.lstProductoCalculo.FindAll(Function(x) x.empresa_id = ClsVariablesSesion.Instancia.Empresa.id), True))
             Else
                 Return 0
             End If

@@ -1,7 +1,8 @@
 Imports MySql.Data.MySqlClient
 
 ''' <summary>
-''' One row of rendicion_proceso. Written from its callers: the columns and loaders they use.
+''' The settlement (rendicion) that a proceso of an invoice records. Written from its callers: the
+''' columns and loaders they use.
 ''' </summary>
 Public Class rendicion_proceso
     Private _id As Integer
@@ -11,16 +12,6 @@ Public Class rendicion_proceso
         End Get
         Set(ByVal Value As Integer)
             Me._id = Value
-        End Set
-    End Property
-
-    Private _EstadoFila As Char
-    Public Property EstadoFila() As Char
-        Get
-            Return Me._EstadoFila
-        End Get
-        Set(ByVal Value As Char)
-            Me._EstadoFila = Value
         End Set
     End Property
 
@@ -43,11 +34,6 @@ Public Class rendicion_proceso
     Public Sub New()
         Nuevo(Me, tabla)
     End Sub
-    Public Function Clone() As rendicion_proceso
-        Dim T As New rendicion_proceso
-        dbTABLAS.Clone(Me, tabla, T)
-        Return T
-    End Function
 
     Private Shared Function FillListWhere(ByVal where As String, ByVal valor As Object, ByRef _Conexion As MySqlConnection) As List(Of rendicion_proceso)
         Using cmd As New MySqlCommand
@@ -67,18 +53,8 @@ Public Class rendicion_proceso
         End Using
     End Function
 
-    Public Shared Function FillListByFactura(ByVal factura_id As Integer, ByRef _Conexion As MySqlConnection) As List(Of rendicion_proceso)
-        Return FillListWhere("factura_id = ?valor", factura_id, _Conexion)
-    End Function
-
-    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        Me.id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
-        Return Me.id
-    End Function
-    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
-    End Function
-    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
+    ''' <summary>The caller passes no connection: the session's is used.</summary>
+    Public Shared Function FillListByFactura(ByVal factura_id As Integer) As List(Of rendicion_proceso)
+        Return FillListWhere("factura_id = ?valor", factura_id, ClsVariablesSesion.Instancia.getConn)
     End Function
 End Class

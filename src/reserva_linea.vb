@@ -1,7 +1,8 @@
 Imports MySql.Data.MySqlClient
 
 ''' <summary>
-''' One row of reserva_linea. Written from its callers: the columns and loaders they use.
+''' A line of a booking (reserva): what is charged, its quantity and price, and the invoice line
+''' that bills it. Written from its callers: the columns and loaders they use.
 ''' </summary>
 Public Class reserva_linea
     Private _id As Integer
@@ -24,14 +25,47 @@ Public Class reserva_linea
         End Set
     End Property
 
-    Private _EstadoFila As Char
-    Public Property EstadoFila() As Char
+    Private _cantidad As Decimal
+    Public Property cantidad() As Decimal
         Get
-            Return Me._EstadoFila
+            Return Me._cantidad
         End Get
-        Set(ByVal Value As Char)
-            Me._EstadoFila = Value
+        Set(ByVal Value As Decimal)
+            Me._cantidad = Value
         End Set
+    End Property
+
+    Private _precio As Decimal
+    Public Property precio() As Decimal
+        Get
+            Return Me._precio
+        End Get
+        Set(ByVal Value As Decimal)
+            Me._precio = Value
+        End Set
+    End Property
+
+    Private _FacturaLinea As factura_linea
+    Private ReadOnly Property FacturaLinea() As factura_linea
+        Get
+            If _FacturaLinea Is Nothing Then
+                _FacturaLinea = New factura_linea
+                If factura_linea_id > 0 Then _FacturaLinea.FillByfactura_linea(factura_linea_id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _FacturaLinea
+        End Get
+    End Property
+
+    Public ReadOnly Property vSubTotal() As Decimal
+        Get
+            Return cantidad * precio
+        End Get
+    End Property
+    ''' <summary>The invoice that bills the line (an empty one when none does).</summary>
+    Public ReadOnly Property vFactura() As factura
+        Get
+            Return FacturaLinea.Factura
+        End Get
     End Property
 
     Private Shared ReadOnly Property tabla() As String
@@ -53,17 +87,12 @@ Public Class reserva_linea
     Public Sub New()
         Nuevo(Me, tabla)
     End Sub
-    Public Function Clone() As reserva_linea
-        Dim T As New reserva_linea
-        dbTABLAS.Clone(Me, tabla, T)
-        Return T
-    End Function
 
     Private Shared Function FillListWhere(ByVal where As String, ByVal valor As Object, ByRef _Conexion As MySqlConnection) As List(Of reserva_linea)
         Using cmd As New MySqlCommand
             Dim lst As New List(Of reserva_linea)
-            cmd.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & vbCrLf & " WHERE " & where
             If valor IsNot Nothing Then cmd.Parameters.AddWithValue("?valor", valor)
+            cmd.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & vbCrLf & " WHERE " & where
             cmd.Connection = _Conexion
             Dim da As New MySqlDataAdapter(cmd)
             Dim Dt As New DataTable
@@ -79,16 +108,5 @@ Public Class reserva_linea
 
     Public Shared Function FillListByReserva(ByVal reserva_id As Integer, ByRef _Conexion As MySqlConnection) As List(Of reserva_linea)
         Return FillListWhere("reserva_id = ?valor", reserva_id, _Conexion)
-    End Function
-
-    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        Me.id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
-        Return Me.id
-    End Function
-    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
-    End Function
-    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
     End Function
 End Class

@@ -1,7 +1,8 @@
 Imports MySql.Data.MySqlClient
 
 ''' <summary>
-''' One row of trabajo_precio. Written from its callers: the columns and loaders they use.
+''' The price list entry of a job (trabajo): its number, variation and currency. Written from its
+''' callers: the columns and loaders they use.
 ''' </summary>
 Public Class trabajo_precio
     Private _id As Integer
@@ -24,14 +25,58 @@ Public Class trabajo_precio
         End Set
     End Property
 
-    Private _EstadoFila As Char
-    Public Property EstadoFila() As Char
+    Private _variacion As String
+    Public Property variacion() As String
         Get
-            Return Me._EstadoFila
+            Return Me._variacion
         End Get
-        Set(ByVal Value As Char)
-            Me._EstadoFila = Value
+        Set(ByVal Value As String)
+            Me._variacion = Value
         End Set
+    End Property
+
+    Private _trabajo_id As Integer
+    Public Property trabajo_id() As Integer
+        Get
+            Return Me._trabajo_id
+        End Get
+        Set(ByVal Value As Integer)
+            Me._trabajo_id = Value
+        End Set
+    End Property
+
+    Private _moneda_id As Integer
+    Public Property moneda_id() As Integer
+        Get
+            Return Me._moneda_id
+        End Get
+        Set(ByVal Value As Integer)
+            Me._moneda_id = Value
+        End Set
+    End Property
+
+    Private _Trabajo As trabajo
+    Public Property Trabajo() As trabajo
+        Get
+            If _Trabajo Is Nothing Then
+                _Trabajo = New trabajo
+                If trabajo_id > 0 Then _Trabajo.FillBytrabajo(trabajo_id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _Trabajo
+        End Get
+        Set(ByVal value As trabajo)
+            _Trabajo = value
+        End Set
+    End Property
+    Private _Moneda As moneda
+    Public ReadOnly Property Moneda() As moneda
+        Get
+            If _Moneda Is Nothing Then
+                _Moneda = ClsEnumerados.Instancia.lst_Moneda.Find(Function(x) x.id = moneda_id)
+                If _Moneda Is Nothing Then _Moneda = New moneda
+            End If
+            Return _Moneda
+        End Get
     End Property
 
     Private Shared ReadOnly Property tabla() As String
@@ -53,17 +98,25 @@ Public Class trabajo_precio
     Public Sub New()
         Nuevo(Me, tabla)
     End Sub
-    Public Function Clone() As trabajo_precio
-        Dim T As New trabajo_precio
-        dbTABLAS.Clone(Me, tabla, T)
-        Return T
-    End Function
 
+    ''' <summary>
+    ''' The rows under the condition, its ?valor bound to the value; a list of ids stands for
+    ''' "IN (?valor)" one parameter each, and an empty list gives no rows.
+    ''' </summary>
     Private Shared Function FillListWhere(ByVal where As String, ByVal valor As Object, ByRef _Conexion As MySqlConnection) As List(Of trabajo_precio)
         Using cmd As New MySqlCommand
             Dim lst As New List(Of trabajo_precio)
+            If TypeOf valor Is List(Of Integer) Then
+                Dim ids = DirectCast(valor, List(Of Integer))
+                If ids.Count = 0 Then Return lst
+                where = where.Replace("?valor", String.Join(",", ids.Select(Function(x, i) "?valor" & i)))
+                For i = 0 To ids.Count - 1
+                    cmd.Parameters.AddWithValue("?valor" & i, ids(i))
+                Next
+            ElseIf valor IsNot Nothing Then
+                cmd.Parameters.AddWithValue("?valor", valor)
+            End If
             cmd.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & vbCrLf & " WHERE " & where
-            If valor IsNot Nothing Then cmd.Parameters.AddWithValue("?valor", valor)
             cmd.Connection = _Conexion
             Dim da As New MySqlDataAdapter(cmd)
             Dim Dt As New DataTable
@@ -82,18 +135,25 @@ Public Class trabajo_precio
         If lst.Count > 0 Then dbTABLAS.Clone(lst(0), tabla, Me)
     End Sub
     Public Shared Function FillListByIds(ByVal Ids As List(Of Integer), ByRef _Conexion As MySqlConnection) As List(Of trabajo_precio)
-        If Ids.Count = 0 Then Return New List(Of trabajo_precio)
-        Return FillListWhere("id IN (" & String.Join(",", Ids) & ")", Nothing, _Conexion)
+        Return FillListWhere("id IN (?valor)", Ids, _Conexion)
     End Function
-
-    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        Me.id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
-        Return Me.id
+    ''' <summary>The variations in use, each once and in order, without the empty one.</summary>
+    Public Shared Function FillListStringVariacion(ByRef _Conexion As MySqlConnection) As List(Of String)
+        Using cmd As New MySqlCommand("SELECT DISTINCT variacion FROM " & tabla & " WHERE IFNULL(variacion, '') <> '' ORDER BY variacion", _Conexion)
+            Dim Dt As New DataTable
+            Dim da As New MySqlDataAdapter(cmd)
+            da.Fill(Dt)
+            Return Dt.Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString).ToList
+        End Using
     End Function
-    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
-    End Function
-    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
-    End Function
+    ''' <summary>Gives the prices of the list their jobs, each job read once.</summary>
+    Public Shared Sub CargarRelaciones(ByVal lst As List(Of trabajo_precio))
+        For Each grupo In lst.Where(Function(x) x.trabajo_id > 0).GroupBy(Function(x) x.trabajo_id)
+            Dim t As New trabajo
+            t.FillBytrabajo(grupo.Key, ClsVariablesSesion.Instancia.getConn)
+            For Each tp In grupo
+                tp.Trabajo = t
+            Next
+        Next
+    End Sub
 End Class

@@ -1,0 +1,70 @@
+Imports MySql.Data.MySqlClient
+
+''' <summary>
+''' A customer's order; its lines are pedido_linea. Written from its callers: the columns and
+''' loaders they use.
+''' </summary>
+Public Class pedido
+    Private _id As Integer
+    Public Property id() As Integer
+        Get
+            Return Me._id
+        End Get
+        Set(ByVal Value As Integer)
+            Me._id = Value
+        End Set
+    End Property
+
+    Private _nro As String
+    Public Property nro() As String
+        Get
+            Return Me._nro
+        End Get
+        Set(ByVal Value As String)
+            Me._nro = Value
+        End Set
+    End Property
+
+    Private Shared ReadOnly Property tabla() As String
+        Get
+            Return "pedido"
+        End Get
+    End Property
+    Private Shared ReadOnly Property prefijo() As String
+        Get
+            Return tabla.Substring(0, 1)
+        End Get
+    End Property
+    Public Shared ReadOnly Property CAMPOS() As String
+        Get
+            Return get_CAMPOS(tabla)
+        End Get
+    End Property
+
+    Public Sub New()
+        Nuevo(Me, tabla)
+    End Sub
+
+    Private Shared Function FillListWhere(ByVal where As String, ByVal valor As Object, ByRef _Conexion As MySqlConnection) As List(Of pedido)
+        Using cmd As New MySqlCommand
+            Dim lst As New List(Of pedido)
+            If valor IsNot Nothing Then cmd.Parameters.AddWithValue("?valor", valor)
+            cmd.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & vbCrLf & " WHERE " & where
+            cmd.Connection = _Conexion
+            Dim da As New MySqlDataAdapter(cmd)
+            Dim Dt As New DataTable
+            da.Fill(Dt)
+            For Each Fila As DataRow In Dt.Rows
+                Dim O As New pedido
+                dbTABLAS.CargarFila(O, tabla, Fila)
+                lst.Add(O)
+            Next
+            Return lst
+        End Using
+    End Function
+
+    Public Sub FillBypedido(ByVal id As Integer, ByRef _Conexion As MySqlConnection)
+        Dim lst = FillListWhere("id = ?valor", id, _Conexion)
+        If lst.Count > 0 Then dbTABLAS.Clone(lst(0), tabla, Me)
+    End Sub
+End Class

@@ -735,6 +735,17 @@ SELECT {CAMPOS},p.cod_bar AS codigo,p.descripcion,ps.id AS producto_stk_id
 #End Region
 
 #Region "Relaciones"
+    Dim _Usuario As usuario
+    ''' <summary>The user who registered the note, from the session's list; an empty one when not there.</summary>
+    Public ReadOnly Property Usuario() As usuario
+        Get
+            If _Usuario Is Nothing Then
+                _Usuario = ClsEnumerados.Instancia.lst_Usuario.Find(Function(x) x.id = usuario_id)
+                If _Usuario Is Nothing Then _Usuario = New usuario
+            End If
+            Return _Usuario
+        End Get
+    End Property
     Dim _Transporte As entidad
     ''' <summary>The carrier (an entidad) named by transporte_id.</summary>
     Public Property Transporte() As entidad

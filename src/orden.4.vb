@@ -611,6 +611,16 @@ Partial Public Class orden
             _Vehiculo = value
         End Set
     End Property
+    Private _Equipo As equipo
+    Public ReadOnly Property Equipo() As equipo
+        Get
+            If _Equipo Is Nothing Then
+                _Equipo = New equipo
+                If equipo_id > 0 Then _Equipo.FillByequipo(equipo_id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _Equipo
+        End Get
+    End Property
     Private _ClienteSucursal As cliente_sucursal
     Public ReadOnly Property ClienteSucursal() As cliente_sucursal
         Get

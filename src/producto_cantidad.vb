@@ -45,6 +45,23 @@ Public Class producto_cantidad
         End Set
     End Property
 
+    Private _Producto As producto
+    Private ReadOnly Property Producto() As producto
+        Get
+            If _Producto Is Nothing Then
+                _Producto = New producto
+                If producto_id > 0 Then _Producto.FillByproducto(producto_id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _Producto
+        End Get
+    End Property
+    ''' <summary>The unit the product is counted in, shortened as the product shows it.</summary>
+    Public ReadOnly Property vMagnitudAbreviada() As String
+        Get
+            Return Producto.vMagnitudAbreviada
+        End Get
+    End Property
+
     Private Shared ReadOnly Property tabla() As String
         Get
             Return "producto_cantidad"

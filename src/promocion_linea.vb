@@ -56,6 +56,16 @@ Public Class promocion_linea
         End Set
     End Property
 
+    Private _aplicable_a As String
+    Public Property aplicable_a() As String
+        Get
+            Return Me._aplicable_a
+        End Get
+        Set(ByVal Value As String)
+            Me._aplicable_a = Value
+        End Set
+    End Property
+
     Private _Promocion As promocion
     Public ReadOnly Property Promocion() As promocion
         Get

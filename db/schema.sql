@@ -141,17 +141,25 @@ CREATE TABLE IF NOT EXISTS caracteristica (
   id INT NOT NULL AUTO_INCREMENT,
   descripcion VARCHAR(255) NULL,
   tipo VARCHAR(255) NULL,
+  recordatorio INT NULL,
+  baja TINYINT(1) NULL,
   PRIMARY KEY (id)
 );
 CREATE TABLE IF NOT EXISTS cliente_sucursal (
   id INT NOT NULL AUTO_INCREMENT,
+  cliente_id INT NULL,
+  proveedor_id INT NULL,
+  nombre VARCHAR(255) NULL,
   direccion VARCHAR(255) NULL,
-  punto VARCHAR(255) NULL,
+  observacion VARCHAR(255) NULL,
   zona_id INT NULL,
+  latitud DECIMAL(10,6) NULL,
+  longitud DECIMAL(10,6) NULL,
   PRIMARY KEY (id)
 );
 CREATE TABLE IF NOT EXISTS contrato_calendario_producto (
   id INT NOT NULL AUTO_INCREMENT,
+  orden_produccion_linea_id INT NULL,
   PRIMARY KEY (id)
 );
 CREATE TABLE IF NOT EXISTS contrato_entrega (
@@ -165,16 +173,16 @@ CREATE TABLE IF NOT EXISTS contrato_entrega (
   PRIMARY KEY (id)
 );
 CREATE TABLE IF NOT EXISTS contrato_excepcion (
-  fecha VARCHAR(255) NULL,
-  cantidad VARCHAR(255) NULL,
-  importe_entrega VARCHAR(255) NULL,
-  importe_servicio VARCHAR(255) NULL,
-  horario VARCHAR(255) NULL,
+  id INT NOT NULL AUTO_INCREMENT,
+  fecha DATETIME NULL,
+  cantidad INT NULL,
+  importe_entrega DECIMAL(18,4) NULL,
+  importe_servicio DECIMAL(18,4) NULL,
+  horario DATETIME NULL,
   tipo_pago VARCHAR(255) NULL,
-  contrato_id VARCHAR(255) NULL,
-  servicio_id VARCHAR(255) NULL,
-  cliente_sucursal_id VARCHAR(255) NULL,
-  id VARCHAR(255) NOT NULL,
+  contrato_id INT NULL,
+  servicio_id INT NULL,
+  cliente_sucursal_id INT NULL,
   PRIMARY KEY (id)
 );
 CREATE TABLE IF NOT EXISTS contrato_producto_stk (
@@ -189,13 +197,14 @@ CREATE TABLE IF NOT EXISTS contrato_producto_stk (
 );
 CREATE TABLE IF NOT EXISTS devengamiento_proceso (
   id INT NOT NULL AUTO_INCREMENT,
+  proceso_id INT NULL,
   PRIMARY KEY (id)
 );
 CREATE TABLE IF NOT EXISTS factura (
   id INT NOT NULL AUTO_INCREMENT,
   fecha DATETIME NULL,
   tipo VARCHAR(255) NULL,
-  tipo_factura VARCHAR(255) NULL,
+  tipo_factura ENUM('VENTA','NOTA DE CREDITO','NOTA DE DEBITO','COMPRA','NC COMPRA','ND COMPRA','ORDEN BENEFICIO','BAJA STOCK','REINGRESO STOCK','PAGO IMPUESTO') NULL,
   nro_factura VARCHAR(255) NULL,
   entidad_id INT NULL,
   cliente_sucursal_id INT NULL,
@@ -217,6 +226,8 @@ CREATE TABLE IF NOT EXISTS factura (
   observacion VARCHAR(255) NULL,
   adicionales VARCHAR(255) NULL,
   reg_real TINYINT(1) NULL,
+  ticket_proforma VARCHAR(255) NULL,
+  json TEXT NULL,
   PRIMARY KEY (id)
 );
 CREATE TABLE IF NOT EXISTS factura_caracteristica (
@@ -241,6 +252,7 @@ CREATE TABLE IF NOT EXISTS factura_extra (
 );
 CREATE TABLE IF NOT EXISTS factura_impuesto (
   id INT NOT NULL AUTO_INCREMENT,
+  factura_id INT NULL,
   PRIMARY KEY (id)
 );
 CREATE TABLE IF NOT EXISTS factura_linea (
@@ -309,7 +321,7 @@ CREATE TABLE IF NOT EXISTS fiscal (
   nombre VARCHAR(255) NULL,
   numero INT NULL,
   baja TINYINT(1) NULL,
-  sucursal_id VARCHAR(255) NULL,
+  sucursal_id INT NULL,
   marca VARCHAR(255) NULL,
   modelo INT NULL,
   baudios INT NULL,
@@ -342,11 +354,28 @@ CREATE TABLE IF NOT EXISTS forma_pago_sucursal (
 );
 CREATE TABLE IF NOT EXISTS habitacion (
   id INT NOT NULL AUTO_INCREMENT,
+  sucursal_id INT NULL,
+  baja TINYINT(1) NULL,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS hoja_ruta (
+  id INT NOT NULL AUTO_INCREMENT,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS hoja_ruta_comprobante (
+  id INT NOT NULL AUTO_INCREMENT,
+  hoja_ruta_id INT NULL,
+  remito_id INT NULL,
+  factura_id INT NULL,
+  estado VARCHAR(255) NULL,
   PRIMARY KEY (id)
 );
 CREATE TABLE IF NOT EXISTS lista_precio (
   id INT NOT NULL AUTO_INCREMENT,
+  nombre VARCHAR(255) NULL,
+  baja TINYINT(1) NULL,
   lista_precio_depende_id INT NULL,
+  porcentaje_depende_producto DECIMAL(18,4) NULL,
   porcentaje_depende_trabajo DECIMAL(18,4) NULL,
   PRIMARY KEY (id)
 );
@@ -356,6 +385,8 @@ CREATE TABLE IF NOT EXISTS mesa_entrada_linea (
 );
 CREATE TABLE IF NOT EXISTS mesa_entrada_seguimiento (
   id INT NOT NULL AUTO_INCREMENT,
+  factura_id INT NULL,
+  remito_id INT NULL,
   PRIMARY KEY (id)
 );
 CREATE TABLE IF NOT EXISTS modelo_imp_fiscal (
@@ -366,6 +397,12 @@ CREATE TABLE IF NOT EXISTS modelo_imp_fiscal (
 );
 CREATE TABLE IF NOT EXISTS movimiento_cantidad (
   id INT NOT NULL AUTO_INCREMENT,
+  cantidad DECIMAL(18,4) NULL,
+  producto_id INT NULL,
+  movimiento_estado_id INT NULL,
+  remito_id INT NULL,
+  factura_id INT NULL,
+  orden_linea_id INT NULL,
   PRIMARY KEY (id)
 );
 CREATE TABLE IF NOT EXISTS nota_contenido (
@@ -443,14 +480,27 @@ CREATE TABLE IF NOT EXISTS orden_costo_material (
 );
 CREATE TABLE IF NOT EXISTS orden_entrega (
   id INT NOT NULL AUTO_INCREMENT,
+  nro_orden VARCHAR(255) NULL,
+  tipo VARCHAR(255) NULL,
+  sucursal_id INT NULL,
+  fecha_entrega DATETIME NULL,
+  horario VARCHAR(255) NULL,
+  direccion VARCHAR(255) NULL,
+  localidad_id INT NULL,
+  anulada DATETIME NULL,
   PRIMARY KEY (id)
 );
 CREATE TABLE IF NOT EXISTS orden_entrega_linea (
   id INT NOT NULL AUTO_INCREMENT,
   orden_entrega_id INT NULL,
+  factura_linea_id INT NULL,
   producto_id INT NULL,
   trabajo_precio_id INT NULL,
+  servicio_id INT NULL,
   descripcion VARCHAR(255) NULL,
+  cantidad DECIMAL(18,4) NULL,
+  tipo_entrega VARCHAR(255) NULL,
+  anulada DATETIME NULL,
   PRIMARY KEY (id)
 );
 CREATE TABLE IF NOT EXISTS orden_entrega_retiro (
@@ -475,6 +525,7 @@ CREATE TABLE IF NOT EXISTS orden_extraordinaria (
   orden_linea_id INT NULL,
   orden_trabajo_id INT NULL,
   orden_material_id INT NULL,
+  proveedor_id INT NULL,
   PRIMARY KEY (id)
 );
 CREATE TABLE IF NOT EXISTS orden_fornitura (
@@ -488,7 +539,7 @@ CREATE TABLE IF NOT EXISTS orden_fornitura (
 CREATE TABLE IF NOT EXISTS orden_linea (
   id INT NOT NULL AUTO_INCREMENT,
   fechahora DATETIME NULL,
-  estado VARCHAR(255) NULL,
+  estado ENUM('INGRESADA','EN LOGISTICA','ENVIADA','RECIBIDA','LISTA PARA ENTREGA','ENTREGADA','REINGRESADA') NULL,
   recibida TINYINT(1) NULL,
   nro_comprobante INT NULL,
   proveedor_id INT NULL,
@@ -527,14 +578,26 @@ CREATE TABLE IF NOT EXISTS orden_pago (
 );
 CREATE TABLE IF NOT EXISTS orden_pago_linea (
   id INT NOT NULL AUTO_INCREMENT,
+  orden_pago_id INT NULL,
+  fecha DATETIME NULL,
+  descripcion VARCHAR(255) NULL,
+  importe DECIMAL(18,4) NULL,
+  adicionales VARCHAR(255) NULL,
+  factura_id INT NULL,
+  gasto_id INT NULL,
+  orden_id INT NULL,
+  libro_diario_id INT NULL,
+  cuenta_id INT NULL,
   PRIMARY KEY (id)
 );
 CREATE TABLE IF NOT EXISTS orden_pago_retencion (
   id INT NOT NULL AUTO_INCREMENT,
   fecha DATETIME NULL,
+  nro_retencion VARCHAR(255) NULL,
   importe_retenido DECIMAL(18,4) NULL,
   orden_pago_id INT NULL,
   retencion_id INT NULL,
+  proceso_id INT NULL,
   PRIMARY KEY (id)
 );
 CREATE TABLE IF NOT EXISTS orden_pickeo (
@@ -549,6 +612,7 @@ CREATE TABLE IF NOT EXISTS orden_pickeo (
 );
 CREATE TABLE IF NOT EXISTS orden_pickeo_entrega (
   id INT NOT NULL AUTO_INCREMENT,
+  orden_pickeo_id INT NULL,
   orden_entrega_id INT NULL,
   PRIMARY KEY (id)
 );
@@ -572,11 +636,14 @@ CREATE TABLE IF NOT EXISTS orden_produccion_linea (
 );
 CREATE TABLE IF NOT EXISTS orden_trabajo (
   id INT NOT NULL AUTO_INCREMENT,
+  orden_id INT NULL,
   trabajo_precio_id INT NULL,
-  anulado TINYINT(1) NULL,
+  presupuesto_linea_id INT NULL,
+  promocion_linea_cliente_id INT NULL,
+  precio_pactado DECIMAL(18,4) NULL,
   bonificacion_cliente DECIMAL(18,4) NULL,
   costo_pactado DECIMAL(18,4) NULL,
-  orden_id INT NULL,
+  anulado DATETIME NULL,
   PRIMARY KEY (id)
 );
 CREATE TABLE IF NOT EXISTS ordencompra (
@@ -585,7 +652,7 @@ CREATE TABLE IF NOT EXISTS ordencompra (
   nro_orden VARCHAR(255) NULL,
   tipo_orden VARCHAR(255) NULL,
   fecha_entrega DATETIME NULL,
-  tipo VARCHAR(255) NULL,
+  tipo ENUM('COMPRA','NC COMPRA','ND COMPRA') NULL,
   observaciones VARCHAR(255) NULL,
   fechahora_auth DATETIME NULL,
   estado VARCHAR(255) NULL,
@@ -606,14 +673,46 @@ CREATE TABLE IF NOT EXISTS ordencompra (
 );
 CREATE TABLE IF NOT EXISTS ordencompra_linea (
   id INT NOT NULL AUTO_INCREMENT,
+  descripcion VARCHAR(255) NULL,
+  cantidad DECIMAL(18,4) NULL,
+  importe DECIMAL(18,4) NULL,
+  vencimiento DATETIME NULL,
+  iva DECIMAL(18,4) NULL,
+  bonif1 DECIMAL(18,4) NULL,
+  bonif2 DECIMAL(18,4) NULL,
+  bonif3 DECIMAL(18,4) NULL,
+  bonif4 DECIMAL(18,4) NULL,
+  ordencompra_id INT NULL,
+  producto_id INT NULL,
+  gasto_tipo_id INT NULL,
+  entidad_id INT NULL,
+  sucursal_id INT NULL,
+  impuesto_id INT NULL,
+  servicio_id INT NULL,
   PRIMARY KEY (id)
 );
 CREATE TABLE IF NOT EXISTS pago_prov_proceso (
   id INT NOT NULL AUTO_INCREMENT,
+  pago_prov_id INT NULL,
+  orden_pago_id INT NULL,
+  retencion_id INT NULL,
+  proceso_id INT NULL,
+  importe DECIMAL(18,4) NULL,
+  conciliado TINYINT(1) NULL,
+  reg_real TINYINT(1) NULL,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS pedido (
+  id INT NOT NULL AUTO_INCREMENT,
+  nro VARCHAR(255) NULL,
+  cliente_sucursal_id INT NULL,
   PRIMARY KEY (id)
 );
 CREATE TABLE IF NOT EXISTS pedido_linea (
   id INT NOT NULL AUTO_INCREMENT,
+  pedido_id INT NULL,
+  factura_linea_id INT NULL,
+  cantidad DECIMAL(18,4) NULL,
   PRIMARY KEY (id)
 );
 CREATE TABLE IF NOT EXISTS prefactura_impuesto (
@@ -657,8 +756,9 @@ CREATE TABLE IF NOT EXISTS preorden_entrega_linea (
 );
 CREATE TABLE IF NOT EXISTS presupuesto (
   id INT NOT NULL AUTO_INCREMENT,
-  entidad_id INT NULL,
   nro_presupuesto VARCHAR(255) NULL,
+  entidad_id INT NULL,
+  comunicacion_linea_id INT NULL,
   PRIMARY KEY (id)
 );
 CREATE TABLE IF NOT EXISTS presupuesto_caracteristica (
@@ -676,6 +776,10 @@ CREATE TABLE IF NOT EXISTS presupuesto_caracteristica (
 );
 CREATE TABLE IF NOT EXISTS presupuesto_linea (
   id INT NOT NULL AUTO_INCREMENT,
+  presupuesto_id INT NULL,
+  producto_id INT NULL,
+  cantidad DECIMAL(18,4) NULL,
+  precio DECIMAL(18,4) NULL,
   PRIMARY KEY (id)
 );
 CREATE TABLE IF NOT EXISTS producto_cantidad (
@@ -685,11 +789,24 @@ CREATE TABLE IF NOT EXISTS producto_cantidad (
   producto_id INT NULL,
   PRIMARY KEY (id)
 );
+CREATE TABLE IF NOT EXISTS promocion (
+  id INT NOT NULL AUTO_INCREMENT,
+  descripcion VARCHAR(255) NULL,
+  tipo VARCHAR(255) NULL,
+  cliente_categoria_id INT NULL,
+  marketing_id INT NULL,
+  desde DATETIME NULL,
+  hasta DATETIME NULL,
+  PRIMARY KEY (id)
+);
 CREATE TABLE IF NOT EXISTS promocion_linea (
   id INT NOT NULL AUTO_INCREMENT,
+  promocion_id INT NULL,
+  producto_id INT NULL,
   descripcion VARCHAR(255) NULL,
   descuento DECIMAL(18,4) NULL,
   tipo VARCHAR(255) NULL,
+  aplicable_a VARCHAR(255) NULL,
   PRIMARY KEY (id)
 );
 CREATE TABLE IF NOT EXISTS pto_vta_fiscal (
@@ -704,6 +821,14 @@ CREATE TABLE IF NOT EXISTS pto_vta_fiscal (
 );
 CREATE TABLE IF NOT EXISTS recibo (
   id INT NOT NULL AUTO_INCREMENT,
+  nro_recibo VARCHAR(255) NULL,
+  fechahora DATETIME NULL,
+  entidad_id INT NULL,
+  usuario_id INT NULL,
+  proceso_id INT NULL,
+  anulado INT NULL,
+  conciliado TINYINT(1) NULL,
+  comunicacion_linea_id INT NULL,
   PRIMARY KEY (id)
 );
 CREATE TABLE IF NOT EXISTS recibo_caracteristica (
@@ -717,10 +842,6 @@ CREATE TABLE IF NOT EXISTS recibo_caracteristica (
   recibo_id INT NULL,
   usuario_inicio_id INT NULL,
   usuario_fin_id INT NULL,
-  PRIMARY KEY (id)
-);
-CREATE TABLE IF NOT EXISTS recibo_linea (
-  id INT NOT NULL AUTO_INCREMENT,
   PRIMARY KEY (id)
 );
 CREATE TABLE IF NOT EXISTS remito (
@@ -770,6 +891,11 @@ CREATE TABLE IF NOT EXISTS remito_linea (
 );
 CREATE TABLE IF NOT EXISTS rendicion_proceso (
   id INT NOT NULL AUTO_INCREMENT,
+  factura_id INT NULL,
+  proceso_id INT NULL,
+  entidad_id INT NULL,
+  respuesta VARCHAR(255) NULL,
+  adicionales VARCHAR(255) NULL,
   PRIMARY KEY (id)
 );
 CREATE TABLE IF NOT EXISTS reserva (
@@ -789,12 +915,18 @@ CREATE TABLE IF NOT EXISTS reserva (
 );
 CREATE TABLE IF NOT EXISTS reserva_linea (
   id INT NOT NULL AUTO_INCREMENT,
+  reserva_id INT NULL,
   factura_linea_id INT NULL,
+  cantidad DECIMAL(18,4) NULL,
+  precio DECIMAL(18,4) NULL,
   PRIMARY KEY (id)
 );
 CREATE TABLE IF NOT EXISTS trabajo_precio (
   id INT NOT NULL AUTO_INCREMENT,
   nro_trabajo VARCHAR(255) NULL,
+  variacion VARCHAR(255) NULL,
+  trabajo_id INT NULL,
+  moneda_id INT NULL,
   PRIMARY KEY (id)
 );
 -- ===== end sales

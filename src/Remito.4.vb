@@ -673,7 +673,10 @@ SELECT {CAMPOS},p.cod_bar AS codigo,p.descripcion,ps.id AS producto_stk_id
         Dim Lista As New List(Of remito)
         If Ids.Count = 0 Then Return Lista
         Using cmd As New MySql.Data.MySqlClient.MySqlCommand
-            cmd.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & vbCrLf & " WHERE id IN (" & String.Join(",", Ids) & ")"
+            cmd.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & vbCrLf & " WHERE id IN (" & String.Join(",", Ids.Select(Function(x, i) "?id" & i)) & ")"
+            For i = 0 To Ids.Count - 1
+                cmd.Parameters.AddWithValue("?id" & i, Ids(i))
+            Next
             cmd.Connection = _Conexion
             Dim Dt As New DataTable
             Dim da As New MySql.Data.MySqlClient.MySqlDataAdapter(cmd)

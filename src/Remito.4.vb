@@ -1,4 +1,5 @@
 Imports System.Data.Common
+Imports MySql.Data.MySqlClient
 
 Partial Public Class remito
     Dim _vProveedorAdicional As proveedor
@@ -265,6 +266,47 @@ SELECT {CAMPOS},p.cod_bar AS codigo,p.descripcion,ps.id AS producto_stk_id
             End If
 
             Return retorno
+        End Using
+    End Function
+
+    Public Shared Function FillListByVNLFactOrRemLineaIds(factOrRemLineaIds As List(Of Integer), buscarPorFactLin As Boolean, ByRef _conexion As MySqlConnection) As List(Of remito)
+        ' An empty id list returns an empty list without any query. The join yields one row per
+        ' matching line, so a note with two matching lines comes back twice.
+        Using cmd As New MySqlCommand
+            Dim Lista As New List(Of remito)
+
+            If factOrRemLineaIds.Count > 0 Then
+                With cmd
+                    Dim cadenaIDs As String
+                    For Each uId As Integer In factOrRemLineaIds
+                        cadenaIDs += uId & ","
+                    Next
+                    ' Drops the trailing comma. For example, ids [3, 8] build "3,8," and end as
+                    ' "3,8". The ids are Integers, so the string holds only digits and commas.
+                    cadenaIDs = cadenaIDs.Remove(cadenaIDs.Length - 1)
+                    .CommandText = "SELECT " & CAMPOS & " FROM remito r 
+ JOIN remito_linea rl ON rl.remito_id = r.id" & vbCrLf
+                    If buscarPorFactLin Then
+                        .CommandText &= " WHERE rl.factura_linea_id IN (" & cadenaIDs & ")" & vbCrLf
+                    Else
+                        'buscar por remito_linea_id
+                        .CommandText &= " WHERE rl.remito_linea_id IN (" & cadenaIDs & ")" & vbCrLf
+                    End If
+                    ' This appends to whichever WHERE was chosen above. Only notes with pertenece
+                    ' 'VNL' are returned.
+                    .CommandText &= " AND r.pertenece = 'VNL'"
+                    .Connection = _conexion
+
+                    Dim da As New MySqlDataAdapter(cmd)
+                    Dim Dt As New DataTable
+
+                    da.Fill(Dt)
+                    CargarLista(Dt, Lista)
+                End With
+            End If
+
+            Return Lista
+
         End Using
     End Function
     ''' <summary>
@@ -546,5 +588,217 @@ SELECT {CAMPOS},p.cod_bar AS codigo,p.descripcion,ps.id AS producto_stk_id
             _ClienteSucursal = value
         End Set
     End Property
+
+
+#Region "Propiedades fijas"
+    Private Shared ReadOnly Property tabla As String
+        Get
+            Return "remito"
+        End Get
+    End Property
+    Protected Shared ReadOnly Property prefijo() As String
+        Get
+            Return tabla.Substring(0, 1)
+        End Get
+    End Property
+    Protected Shared ReadOnly Property CAMPOS() As String
+        Get
+            Return dbTABLAS.get_CAMPOS(tabla)
+        End Get
+    End Property
+#End Region
+
+#Region "Listas relacionadas"
+    Private _lst_RemitoLinea As List(Of remito_linea)
+    Public Property lst_RemitoLinea As List(Of remito_linea)
+        Get
+            If _lst_RemitoLinea Is Nothing Then
+                _lst_RemitoLinea = New List(Of remito_linea)
+                If id > 0 Then _lst_RemitoLinea = New remito_linea().FillListByRemito(id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _lst_RemitoLinea
+        End Get
+        Set(value As List(Of remito_linea))
+            _lst_RemitoLinea = value
+        End Set
+    End Property
+    Private _lstMovimientos As List(Of movimiento)
+    Public ReadOnly Property lstMovimientos As List(Of movimiento)
+        Get
+            If _lstMovimientos Is Nothing Then _lstMovimientos = movimiento.FillListByRemito(id, ClsVariablesSesion.Instancia.getConn)
+            Return _lstMovimientos
+        End Get
+    End Property
+    Private _Sucursal_origen As sucursal
+    Public ReadOnly Property Sucursal_origen As sucursal
+        Get
+            If _Sucursal_origen Is Nothing Then
+                _Sucursal_origen = New sucursal
+                If sucursal_origen_id > 0 Then _Sucursal_origen.FillBysucursal(sucursal_origen_id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _Sucursal_origen
+        End Get
+    End Property
+    Private _Sucursal_destino As sucursal
+    Public ReadOnly Property Sucursal_destino As sucursal
+        Get
+            If _Sucursal_destino Is Nothing Then
+                _Sucursal_destino = New sucursal
+                If sucursal_destino_id > 0 Then _Sucursal_destino.FillBysucursal(sucursal_destino_id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _Sucursal_destino
+        End Get
+    End Property
+#End Region
+
+#Region "Ententes"
+    Public Sub New()
+        dbTABLAS.Nuevo(Me, tabla)
+    End Sub
+    Public Shared Sub CargarLista(ByRef Dt As DataTable, ByRef Lista As List(Of remito))
+        For Each Fila As DataRow In Dt.Rows
+            Dim O As New remito
+            CargarFila(Fila, O)
+            Lista.Add(O)
+        Next
+    End Sub
+    Private Shared Sub CargarFila(ByRef Fila As DataRow, ByRef O As remito)
+        dbTABLAS.CargarFila(O, tabla, Fila)
+    End Sub
+    Public Sub FillByremito(ByVal Id As Integer, ByRef _Conexion As MySql.Data.MySqlClient.MySqlConnection)
+        Dim lst = FillListByIds(New List(Of Integer) From {Id}, _Conexion)
+        If lst.Count > 0 Then dbTABLAS.Clone(lst(0), tabla, Me)
+    End Sub
+    Public Shared Function FillListByIds(ByVal Ids As List(Of Integer), ByRef _Conexion As MySql.Data.MySqlClient.MySqlConnection) As List(Of remito)
+        Dim Lista As New List(Of remito)
+        If Ids.Count = 0 Then Return Lista
+        Using cmd As New MySql.Data.MySqlClient.MySqlCommand
+            cmd.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & vbCrLf & " WHERE id IN (" & String.Join(",", Ids.Select(Function(x, i) "?id" & i)) & ")"
+            For i = 0 To Ids.Count - 1
+                cmd.Parameters.AddWithValue("?id" & i, Ids(i))
+            Next
+            cmd.Connection = _Conexion
+            Dim Dt As New DataTable
+            Dim da As New MySql.Data.MySqlClient.MySqlDataAdapter(cmd)
+            da.Fill(Dt)
+            CargarLista(Dt, Lista)
+        End Using
+        Return Lista
+    End Function
+    Public Function Insert(ByRef _Conexion As MySql.Data.MySqlClient.MySqlConnection, Optional ByRef _tran As MySql.Data.MySqlClient.MySqlTransaction = Nothing) As Integer
+        Me.id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
+        Return Me.id
+    End Function
+    Public Function Update(ByRef _Conexion As MySql.Data.MySqlClient.MySqlConnection, Optional ByRef _tran As MySql.Data.MySqlClient.MySqlTransaction = Nothing) As Boolean
+        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
+    End Function
+    Public Function InsertUpdate(ByRef _Conexion As MySql.Data.MySqlClient.MySqlConnection, Optional ByRef _tran As MySql.Data.MySqlClient.MySqlTransaction = Nothing) As Integer
+        Dim idInsUpd As Integer = dbTABLAS.InsertUpdate(Me, tabla, _Conexion, _tran)
+        If idInsUpd > 0 Then Me.id = idInsUpd
+        Return Me.id
+    End Function
+    Public Function Delete(ByRef _Conexion As MySql.Data.MySqlClient.MySqlConnection, Optional ByRef _tran As MySql.Data.MySqlClient.MySqlTransaction = Nothing) As Boolean
+        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
+    End Function
+#End Region
+
+#Region "Adicional"
+    ''' <summary>The extra values of the note, kept in its column adicionales.</summary>
+    Private _adicional As New adicional(Me)
+    Public Function getAdicional(ByVal nombreAdicional As String) As String
+        Return _adicional.getAdicional(nombreAdicional)
+    End Function
+
+    ''' <summary>The extra value that names the supplier a note of another owner is for.</summary>
+    Public Shared ReadOnly Property vNombreAdicProveedorId As String = "proveedor_id"
+    ''' <summary>The extra value that names the user who made out an internal note.</summary>
+    Public Shared ReadOnly Property vNombreAdicIdUsuarioConfecciono As String = "usuario_confecciono_id"
+
+    ''' <summary>The user who made out the note when it was not its registering user; 0 when none.</summary>
+    Public ReadOnly Property vIdUsuarioConfecionoAdic As Integer
+        Get
+            Dim v = getAdicional(vNombreAdicIdUsuarioConfecciono)
+            Return If(IsNumeric(v), CInt(v), 0)
+        End Get
+    End Property
+    ''' <summary>
+    ''' The supplier named by the extra value proveedor_id (CargarRelaciones sets it for a list); an
+    ''' empty one when there is none.
+    ''' </summary>
+    Public ReadOnly Property vProveedorAdicional As proveedor
+        Get
+            If _vProveedorAdicional Is Nothing Then
+                _vProveedorAdicional = New proveedor
+                Dim v = getAdicional(vNombreAdicProveedorId)
+                If IsNumeric(v) AndAlso CInt(v) > 0 Then _vProveedorAdicional.FillByproveedor(CInt(v), ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _vProveedorAdicional
+        End Get
+    End Property
+#End Region
+
+#Region "Relaciones"
+    Dim _Usuario As usuario
+    ''' <summary>The user who registered the note, from the session's list; an empty one when not there.</summary>
+    Public ReadOnly Property Usuario() As usuario
+        Get
+            If _Usuario Is Nothing Then
+                _Usuario = ClsEnumerados.Instancia.lst_Usuario.Find(Function(x) x.id = usuario_id)
+                If _Usuario Is Nothing Then _Usuario = New usuario
+            End If
+            Return _Usuario
+        End Get
+    End Property
+    Dim _Transporte As entidad
+    ''' <summary>The carrier (an entidad) named by transporte_id.</summary>
+    Public Property Transporte() As entidad
+        Get
+            If _Transporte Is Nothing Then
+                _Transporte = New entidad
+                If transporte_id > 0 Then _Transporte.FillByEntidad(transporte_id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _Transporte
+        End Get
+        Set(ByVal value As entidad)
+            _Transporte = value
+        End Set
+    End Property
+    Private _lst_MovimientoCantidad As List(Of movimiento_cantidad)
+    ''' <summary>The movements of products kept by quantity that the note made.</summary>
+    Public ReadOnly Property lst_MovimientoCantidad As List(Of movimiento_cantidad)
+        Get
+            If _lst_MovimientoCantidad Is Nothing Then
+                _lst_MovimientoCantidad = New List(Of movimiento_cantidad)
+                If id > 0 Then _lst_MovimientoCantidad = movimiento_cantidad.FillListByRemito(id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _lst_MovimientoCantidad
+        End Get
+    End Property
+    Private _ListaHojaRutaComprobante As List(Of hoja_ruta_comprobante)
+    ''' <summary>The entries of the note in route sheets (hoja_ruta_comprobante), oldest first.</summary>
+    Public ReadOnly Property ListaHojaRutaComprobante As List(Of hoja_ruta_comprobante)
+        Get
+            If _ListaHojaRutaComprobante Is Nothing Then
+                _ListaHojaRutaComprobante = New List(Of hoja_ruta_comprobante)
+                If id > 0 Then _ListaHojaRutaComprobante = hoja_ruta_comprobante.FillListByRemito(id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _ListaHojaRutaComprobante
+        End Get
+    End Property
+
+    Public ReadOnly Property vEntidadOrigenNombre As String
+        Get
+            If entidad_origen_id > 0 Then Return EntidadOrigen.ApeyNom
+            Return ""
+        End Get
+    End Property
+    ''' <summary>The date and time the note was delivered; "" while it is not.</summary>
+    Public ReadOnly Property v_entregado As String
+        Get
+            If entregado = dbCOLUMNS.getDefaultValue(GetType(Date)) Then Return ""
+            Return entregado.ToString("g")
+        End Get
+    End Property
+#End Region
 
 End Class

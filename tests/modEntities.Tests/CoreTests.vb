@@ -245,6 +245,13 @@ Public Class CoreArchivoProcesadoTests
                 Assert.Equal(1, CInt(fila("cant_rechazadas")))
                 Assert.Equal(130.5D, CDec(fila("total_cobrado")))
                 Assert.Equal("DD", CStr(fila("formato")))
+
+                dgv.CurrentCell = dgv.Rows(0).Cells(0)
+                dgv.ContextMenuStrip.Items.Cast(Of ToolStripItem)().First(Function(i) i.Text = "Ver detalle").PerformClick()
+                Dim detalle = Application.OpenForms.Cast(Of Form)().First(Function(f) f.Text.StartsWith("banco-prueba-core.txt - procesado el"))
+                Assert.Equal(3, detalle.Controls.OfType(Of DataGridView)().First().Rows.Count)
+                Assert.Contains("3 registros", detalle.Controls.OfType(Of Label)().First().Text)
+                detalle.Close()
                 frm.Close()
             End Using
         Finally

@@ -295,7 +295,7 @@ Public Class pago_prov
 
         Cheque = p.Cheque
         ChequeMovimiento = p.ChequeMovimiento
-        Pago_prov_cuenta = Pago_prov_cuenta
+        Pago_prov_cuenta = p.Pago_prov_cuenta
 
         v_lst_Billete = p.v_lst_Billete
     End Sub

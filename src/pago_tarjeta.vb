@@ -193,7 +193,7 @@ Public Class pago_tarjeta
                         Return GetProxFecha(GetProxFecha(fechaBase, Cobro.dia_cierre), Cobro.dia_cobro)
                     Case "DIAS Y FECHA CIERRE"
                         Return GetProxFecha(GetProxFecha(fechaBase, Cobro.dia_cierre).AddDays(Cobro.pago_dias), Cobro.dia_cobro)
-                    Case "'DIAS HABILES Y FECHA CIERRE"
+                    Case "DIAS HABILES Y FECHA CIERRE"
                         Return GetProxFecha(feriado.IncrementarDiasHabiles(GetProxFecha(fechaBase, Cobro.dia_cierre), Cobro.pago_dias), Cobro.dia_cobro)
                 End Select
             End If

@@ -394,9 +394,9 @@ Public Class tarjeta_promocion_plan
 
 			Try
 
-				' Every plan row of this promotion is removed, whatever tarjeta_cobro_id holds.
-				' True is returned even when no row matched.
-				Com.CommandText = "DELETE FROM tarjeta_promocion_plan WHERE tarjeta_promocion_id=?tarjeta_promocion_id"
+				' Only this plan row is removed: both ids must match. True is returned even when no
+				' row matched.
+				Com.CommandText = "DELETE FROM tarjeta_promocion_plan WHERE tarjeta_promocion_id=?tarjeta_promocion_id AND tarjeta_cobro_id=?tarjeta_cobro_id"
 
 				Com.Parameters.Add("?tarjeta_promocion_id", MySqlDbType.UInt24, 5).Value = tarjeta_promocion_id
 				Com.Parameters.Add("?tarjeta_cobro_id", MySqlDbType.UInt24, 5).Value = tarjeta_cobro_id

@@ -933,6 +933,13 @@ Public Class proveedor
         End Using
     End Sub
 
+    ''' <summary>
+    ''' The supplier with this id from the cached list, or an empty proveedor when none has it.
+    ''' </summary>
+    Public Function getFirstOrDefault(proveedor_id As Integer) As proveedor
+        Return If(ClsEnumerados.Instancia.lst_Proveedor.Find(Function(x) x.id = proveedor_id), New proveedor)
+    End Function
+
     Public Sub FillByEntidad(ByVal Id As Integer, ByRef _Conexion As MySql.Data.MySqlClient.MySqlConnection)
         Using comm As New MySql.Data.MySqlClient.MySqlCommand
             With comm

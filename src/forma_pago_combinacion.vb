@@ -1,0 +1,107 @@
+Imports MySql.Data.MySqlClient
+
+''' <summary>
+''' Links an agreement (convenio) or a card promotion to a payment method it can be combined with.
+''' CaracterIncompatible marks, in a name list, an agreement that cannot be combined.
+''' </summary>
+Public Class forma_pago_combinacion
+
+#Region "Propiedades"
+    Private Shared ReadOnly Property tabla As String
+        Get
+            Return "forma_pago_combinacion"
+        End Get
+    End Property
+    Private Shared ReadOnly Property prefijo As String
+        Get
+            Return dbTABLAS.prefijo(tabla)
+        End Get
+    End Property
+    Public Shared ReadOnly Property CAMPOS As String
+        Get
+            Return dbTABLAS.CAMPOS(tabla)
+        End Get
+    End Property
+#End Region
+
+#Region "Campos"
+    Public Property id As Integer
+    Public Property convenio_id As Integer
+    Public Property tarjeta_promocion_id As Integer
+    Public Property forma_pago_id As Integer
+    Public Property EstadoFila As Char
+#End Region
+
+    Public Const CaracterIncompatible As String = "*"
+
+#Region "Metodos"
+    Public Sub New()
+        dbTABLAS.Nuevo(Me, tabla)
+    End Sub
+
+    Public Shared Function FillListByConvenio(convenio_id As Integer, ByRef _Conexion As MySqlConnection) As List(Of forma_pago_combinacion)
+        Using cmd As New MySqlCommand
+            Dim Lista As New List(Of forma_pago_combinacion)
+            cmd.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & vbCrLf
+            cmd.CommandText &= "WHERE convenio_id = ?convenio_id"
+            cmd.Parameters.AddWithValue("?convenio_id", convenio_id)
+            cmd.Connection = _Conexion
+            Dim da As New MySqlDataAdapter(cmd)
+            Dim Dt As New DataTable
+            da.Fill(Dt)
+            CargarLista(Dt, Lista)
+            Return Lista
+        End Using
+    End Function
+
+    Public Shared Function FillListByTarjetaPromocion(tarjeta_promocion_id As Integer, ByRef _Conexion As MySqlConnection) As List(Of forma_pago_combinacion)
+        Using cmd As New MySqlCommand
+            Dim Lista As New List(Of forma_pago_combinacion)
+            cmd.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & vbCrLf
+            cmd.CommandText &= "WHERE tarjeta_promocion_id = ?tarjeta_promocion_id"
+            cmd.Parameters.AddWithValue("?tarjeta_promocion_id", tarjeta_promocion_id)
+            cmd.Connection = _Conexion
+            Dim da As New MySqlDataAdapter(cmd)
+            Dim Dt As New DataTable
+            da.Fill(Dt)
+            CargarLista(Dt, Lista)
+            Return Lista
+        End Using
+    End Function
+
+    Private Shared Sub CargarLista(ByRef Dt As DataTable, ByRef Lista As List(Of forma_pago_combinacion))
+        For Each Fila As DataRow In Dt.Rows
+            Dim O As New forma_pago_combinacion
+            CargarFila(Fila, O)
+            Lista.Add(O)
+        Next
+    End Sub
+    Private Shared Sub CargarFila(ByRef Fila As DataRow, ByRef O As forma_pago_combinacion)
+        dbTABLAS.CargarFila(O, tabla, Fila)
+    End Sub
+
+    Public Sub FillByforma_pago_combinacion(Id As Integer, ByRef _Conexion As MySqlConnection)
+        Using cmd As New MySqlCommand
+            ' When no row matches, this object keeps its current values.
+            cmd.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & " WHERE " & prefijo & ".id=?id"
+            cmd.Parameters.AddWithValue("?id", Id)
+            cmd.Connection = _Conexion
+            Dim da As New MySqlDataAdapter(cmd)
+            Dim Dt As New DataTable
+            da.Fill(Dt)
+            If Dt.Rows.Count > 0 Then CargarFila(Dt.Rows(0), Me)
+        End Using
+    End Sub
+
+    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
+        Me.id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
+        Return Me.id
+    End Function
+    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
+        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
+    End Function
+    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
+        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
+    End Function
+#End Region
+End Class

@@ -145,7 +145,676 @@ CREATE TABLE IF NOT EXISTS ordencompra_linea_comprobante_linea (
 
 -- ===== treasury: banks, cheques, cards, payments, gift cards, suppliers, expenses
 
+-- Banks: banks, branches and their accounts, operations and their cheques and vouchers,
+-- reconciliations, bank notes.
+CREATE TABLE IF NOT EXISTS banco (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(100) NULL,
+  nro_banco INT NULL,
+  orden INT NULL
+);
+CREATE TABLE IF NOT EXISTS banco_sucursal (
+  banco_sucursal_id INT NOT NULL PRIMARY KEY,
+  numero INT NULL,
+  banco_id INT NULL,
+  nombre VARCHAR(80) NULL
+);
+CREATE TABLE IF NOT EXISTS banco_sucursal_cuenta (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  numero VARCHAR(50) NULL,
+  banco_sucursal_id INT NULL,
+  cuenta_id INT NULL,
+  moneda_id INT NULL,
+  empresa_id INT NULL,
+  baja DATETIME NULL
+);
+CREATE TABLE IF NOT EXISTS banco_operacion (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nro_referencia VARCHAR(15) NULL,
+  fechahora DATETIME NULL,
+  fecha_diferida DATE NULL,
+  tipo VARCHAR(50) NULL,
+  importe DECIMAL(18,2) NULL,
+  observacion VARCHAR(200) NULL,
+  usuario_id INT NULL,
+  banco_sucursal_cuenta_origen_id INT NULL,
+  banco_sucursal_cuenta_destino_id INT NULL,
+  proceso_id INT NULL,
+  cuenta_id INT NULL,
+  usuario_realiza_id INT NULL,
+  saldo DECIMAL(18,2) NULL
+);
+CREATE TABLE IF NOT EXISTS banco_operacion_cheque (
+  banco_operacion_id INT NOT NULL,
+  cheque_id INT NOT NULL,
+  PRIMARY KEY (banco_operacion_id, cheque_id)
+);
+CREATE TABLE IF NOT EXISTS banco_operacion_comprobante (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  banco_operacion_id INT NULL,
+  pago_cuenta_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS banco_conciliacion (
+  libro_diario_id INT NOT NULL PRIMARY KEY,
+  banco_conciliado DATETIME NULL,
+  observaciones VARCHAR(250) NULL,
+  usuario_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS billete (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nro_serie VARCHAR(18) NULL,
+  denominacion INT NULL,
+  moneda_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS billete_movimiento (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  tipo VARCHAR(50) NULL,
+  fechahora DATETIME NULL,
+  billete_id INT NULL,
+  proceso_id INT NULL,
+  sucursal_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS cheque_movimiento (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  fechahora DATETIME NULL,
+  movimiento_estado_id INT NULL,
+  cheque_id INT NULL,
+  sucursal_id INT NULL,
+  entidad_id INT NULL,
+  prestamo_linea_id INT NULL,
+  prestamo_id INT NULL,
+  pago_id INT NULL,
+  pago_prov_id INT NULL,
+  tarjeta_liquidacion_id INT NULL,
+  transferencia_linea_id INT NULL,
+  factura_linea_id INT NULL,
+  banco_operacion_id INT NULL,
+  libro_diario_id INT NULL,
+  caja_operacion_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS precheque (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  fecha_emision DATE NULL,
+  vencimiento DATE NULL,
+  nro_cheque VARCHAR(30) NULL,
+  banco VARCHAR(80) NULL,
+  importe DECIMAL(18,2) NULL,
+  pertenece VARCHAR(50) NULL,
+  conciliacion_banco TINYINT(1) NULL,
+  conciliacion_prov TINYINT(1) NULL,
+  pago_prov_id INT NULL,
+  pago_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS mesa_entrada_moneda (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  importe DECIMAL(18,2) NULL,
+  mesa_entrada_linea_id INT NULL,
+  moneda_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS moneda_historico (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  fechahora DATETIME NULL,
+  cotizacion DECIMAL(18,4) NULL,
+  moneda_id INT NULL,
+  usuario_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS operacion_moneda (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  fechahora DATETIME NULL,
+  proceso_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS operacion_moneda_linea (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  importe DECIMAL(18,2) NULL,
+  cotizacion DECIMAL(18,4) NULL,
+  operacion_moneda_id INT NULL,
+  pago_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS transferencia_linea (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  transferencia_id INT NULL,
+  importe DECIMAL(18,2) NULL,
+  moneda_id INT NULL,
+  cheque_id INT NULL,
+  pago_tarjeta_id INT NULL,
+  pago_vale_id INT NULL,
+  pago_cuenta_id INT NULL
+);
 
+-- Cards: plans, accounts and restrictions, shops and posnets, batches, promotions, perceptions,
+-- settlements with their lines, expenses and credits.
+CREATE TABLE IF NOT EXISTS tarjeta_banco (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  banco_id INT NULL,
+  tarjeta_id INT NULL,
+  codigo INT NULL,
+  adicionales TEXT NULL,
+  baja DATETIME NULL
+);
+CREATE TABLE IF NOT EXISTS tarjeta_cobro (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  tarjeta_id INT NULL,
+  plan VARCHAR(60) NULL,
+  cuota INT NULL,
+  tipo VARCHAR(50) NULL,
+  pago_dias INT NULL,
+  dia_cierre INT NULL,
+  dia_cobro INT NULL
+);
+CREATE TABLE IF NOT EXISTS tarjeta_cuenta (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  orden SMALLINT NULL,
+  desde DATE NULL,
+  hasta DATE NULL,
+  formula VARCHAR(250) NULL,
+  localidad_id INT NULL,
+  tarjeta_cobro_id INT NULL,
+  tarjeta_id INT NULL,
+  tarjeta_percepcion_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS tarjeta_restriccion (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(80) NULL,
+  condicion VARCHAR(50) NULL,
+  valor DECIMAL(18,2) NULL,
+  logico VARCHAR(50) NULL,
+  tarjeta_cuenta_id INT NULL,
+  tarjeta_restriccion_padre_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS tarjeta_comercio (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nro_comercio VARCHAR(30) NULL,
+  tarjeta_id INT NULL,
+  banco_sucursal_cuenta_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS tarjeta_comercio_posnet (
+  posnet_id INT NOT NULL,
+  tarjeta_comercio_id INT NOT NULL,
+  PRIMARY KEY (posnet_id, tarjeta_comercio_id)
+);
+CREATE TABLE IF NOT EXISTS tarjeta_empresa_banco (
+  tarjeta_id INT NOT NULL,
+  empresa_id INT NOT NULL,
+  banco_sucursal_cuenta_id INT NULL,
+  PRIMARY KEY (tarjeta_id, empresa_id)
+);
+CREATE TABLE IF NOT EXISTS lote (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  numero INT NULL,
+  fecha_cierre DATETIME NULL,
+  posnet_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS tarjeta_percepcion (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  fx_name VARCHAR(60) NULL,
+  descripcion VARCHAR(150) NULL,
+  tipo VARCHAR(50) NULL,
+  cuenta_id INT NULL,
+  centro_costo_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS tarjeta_promocion (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(100) NOT NULL,
+  desde DATE NOT NULL,
+  hasta DATE NOT NULL,
+  dias VARCHAR(20) NOT NULL,
+  porcentaje_comercio DECIMAL(18,2) NULL,
+  porcentaje_banco DECIMAL(18,2) NULL,
+  porcentaje_tarjeta DECIMAL(18,2) NULL,
+  tope_cliente DECIMAL(18,2) NULL,
+  tope_comercio DECIMAL(18,2) NULL,
+  detalle VARCHAR(255) NULL,
+  adicionales TEXT NULL
+);
+CREATE TABLE IF NOT EXISTS tarjeta_banco_promocion (
+  tarjeta_banco_id INT NOT NULL,
+  tarjeta_promocion_id INT NOT NULL,
+  PRIMARY KEY (tarjeta_banco_id, tarjeta_promocion_id)
+);
+CREATE TABLE IF NOT EXISTS tarjeta_promocion_comercio (
+  tarjeta_comercio_id INT NOT NULL,
+  tarjeta_promocion_id INT NOT NULL,
+  PRIMARY KEY (tarjeta_comercio_id, tarjeta_promocion_id)
+);
+CREATE TABLE IF NOT EXISTS tarjeta_promocion_percepcion (
+  tarjeta_promocion_id INT NOT NULL,
+  tarjeta_percepcion_id INT NOT NULL,
+  PRIMARY KEY (tarjeta_promocion_id, tarjeta_percepcion_id)
+);
+CREATE TABLE IF NOT EXISTS tarjeta_promocion_plan (
+  tarjeta_promocion_id INT NOT NULL,
+  tarjeta_cobro_id INT NOT NULL,
+  sin_percepcion TINYINT(1) NULL,
+  predeterminada TINYINT(1) NULL,
+  PRIMARY KEY (tarjeta_promocion_id, tarjeta_cobro_id)
+);
+CREATE TABLE IF NOT EXISTS tarjeta_promocion_sucursal (
+  sucursal_id INT NOT NULL,
+  tarjeta_promocion_id INT NOT NULL,
+  PRIMARY KEY (sucursal_id, tarjeta_promocion_id)
+);
+CREATE TABLE IF NOT EXISTS tarjeta_cupon_gastos (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  importe DECIMAL(18,2) NULL,
+  formula VARCHAR(250) NULL,
+  pago_tarjeta_id INT NULL,
+  tarjeta_percepcion_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS tarjeta_liquidacion (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  fecha DATE NULL,
+  fechapago DATE NULL,
+  tipo_pago VARCHAR(50) NULL,
+  nro_establecimiento VARCHAR(30) NULL,
+  nro_liquidacion VARCHAR(30) NULL,
+  tarjeta_id INT NULL,
+  proceso_id INT NULL,
+  tarjeta_comercio_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS tarjeta_liquidacion_linea (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  tarjeta_liquidacion_id INT NULL,
+  pago_tarjeta_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS tarjeta_liquidacion_gastos (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  importe DECIMAL(18,2) NULL,
+  formula VARCHAR(250) NULL,
+  tarjeta_liquidacion_id INT NULL,
+  tarjeta_percepcion_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS tarjeta_liquidacion_gastos_extra (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  importe DECIMAL(18,2) NULL,
+  tarjeta_liquidacion_id INT NULL,
+  gasto_tipo_id INT NULL,
+  impuesto_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS tarjeta_liquidacion_acreditacion (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  importe DECIMAL(18,2) NULL,
+  tarjeta_liquidacion_id INT NULL,
+  ingreso_tipo_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS ingreso_tipo (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  descripcion VARCHAR(60) NULL,
+  pertenece VARCHAR(50) NULL,
+  cuenta_id INT NULL,
+  centro_costo_id INT NULL
+);
+
+-- Payments of each kind, coupons, digital accounts, gift cards, credit and debit notes.
+CREATE TABLE IF NOT EXISTS pago_tarjeta (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  cupon INT NULL,
+  lote INT NULL,
+  cuotas INT NULL,
+  conciliado TINYINT(1) NULL,
+  fecha DATETIME NULL,
+  vencimiento DATE NULL,
+  controlado DATETIME NULL,
+  porcentaje_comercio DECIMAL(18,2) NULL,
+  porcentaje_banco DECIMAL(18,2) NULL,
+  porcentaje_tarjeta DECIMAL(18,2) NULL,
+  tope_cliente DECIMAL(18,2) NULL,
+  adicionales TEXT NULL,
+  pago_id INT NULL,
+  lote_id INT NULL,
+  tarjeta_cobro_id INT NULL,
+  tarjeta_banco_id INT NULL,
+  tarjeta_promocion_id INT NULL,
+  pago_tarjeta_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS pago_tarjeta_movimiento (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  fechahora DATETIME NULL,
+  pago_tarjeta_id INT NULL,
+  usuario_id INT NULL,
+  movimiento_estado_id INT NULL,
+  sucursal_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS pago_digital (
+  pago_id INT NOT NULL,
+  cuenta_digital_id INT NOT NULL,
+  nro_cupon VARCHAR(30) NULL,
+  cheksum VARCHAR(250) NULL,
+  fecha_pago DATE NULL,
+  importe_bruto DECIMAL(18,2) NULL,
+  importe_comision DECIMAL(18,2) NULL,
+  json VARCHAR(600) NULL,
+  PRIMARY KEY (pago_id, cuenta_digital_id)
+);
+CREATE TABLE IF NOT EXISTS cuenta_digital (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  fecha_alta DATE NULL,
+  usuario VARCHAR(30) NULL,
+  numero_cuenta VARCHAR(30) NULL,
+  cuenta_id INT NULL,
+  entidad_id INT NULL,
+  url VARCHAR(250) NULL
+);
+CREATE TABLE IF NOT EXISTS pago_vale (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  cuotas SMALLINT NULL,
+  entidad_id INT NULL,
+  pago_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS pago_vale_linea (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nro_comprobante VARCHAR(20) NULL,
+  cuota SMALLINT NULL,
+  importe DECIMAL(18,2) NULL,
+  vencimiento DATE NULL,
+  pago_vale_id INT NULL,
+  cobrado TINYINT(1) NULL
+);
+CREATE TABLE IF NOT EXISTS gift_card (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  codigo VARCHAR(10) NULL,
+  importe_inicial DECIMAL(18,2) NULL,
+  saldo DECIMAL(18,2) NULL,
+  estado VARCHAR(15) NULL,
+  fechahora DATETIME NULL,
+  vencimiento DATE NULL,
+  sucursal_id INT NULL,
+  usuario_id INT NULL,
+  factura_linea_id INT NULL,
+  observacion VARCHAR(255) NULL
+);
+CREATE TABLE IF NOT EXISTS gift_card_movimiento (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  gift_card_id INT NULL,
+  tipo VARCHAR(15) NULL,
+  importe DECIMAL(18,2) NULL,
+  saldo DECIMAL(18,2) NULL,
+  fechahora DATETIME NULL,
+  sucursal_id INT NULL,
+  usuario_id INT NULL,
+  proceso_id INT NULL,
+  pago_id INT NULL,
+  observacion VARCHAR(255) NULL
+);
+CREATE TABLE IF NOT EXISTS pago_gift_card (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  pago_id INT NULL,
+  gift_card_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS pago_cuenta (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nro_referencia VARCHAR(30) NULL,
+  fechahora DATETIME NULL,
+  banco_sucursal_cuenta_id INT NULL,
+  pago_id INT NULL,
+  orden_pago_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS pago_retencion (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  fecha DATE NULL,
+  nro_retencion VARCHAR(30) NULL,
+  importe_retenido DECIMAL(18,2) NULL,
+  importe_neto DECIMAL(18,2) NULL,
+  adicionales TEXT NULL,
+  pago_id INT NULL,
+  retencion_id INT NULL,
+  factura_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS pago_detalle (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  cuota SMALLINT NULL,
+  importe DECIMAL(18,2) NULL,
+  vencimiento DATE NULL,
+  forma_pago_id INT NULL,
+  gasto_id INT NULL,
+  factura_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS cupon (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  fecha_alta DATE NULL,
+  codigo VARCHAR(20) NULL,
+  contrato_id INT NULL,
+  factura_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS cupon_pago (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  fecha_pago DATE NULL,
+  fechahora DATETIME NULL,
+  importe DECIMAL(18,2) NULL,
+  controlsum VARCHAR(60) NULL,
+  cupon_id INT NULL,
+  factura_id INT NULL,
+  proceso_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS cred_deb (
+  cred_deb_linea_id INT NOT NULL PRIMARY KEY,
+  observaciones VARCHAR(200) NULL,
+  factura_linea_id INT NULL,
+  caracteristica_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS cred_deb_tipo (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  descripcion VARCHAR(120) NULL,
+  aplicable VARCHAR(50) NULL,
+  tipo_nota VARCHAR(50) NULL,
+  tipo VARCHAR(50) NULL,
+  tiene_gastos TINYINT(1) NULL,
+  cuenta_id INT NULL
+);
+
+-- Pre-payments announced on a pre-invoice.
+CREATE TABLE IF NOT EXISTS prefactura_pago (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  prefactura_id INT NULL,
+  forma_pago_id INT NULL,
+  importe DECIMAL(18,2) NULL
+);
+CREATE TABLE IF NOT EXISTS prepago_ctacte (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  cuotas SMALLINT NULL,
+  interes DECIMAL(18,2) NULL,
+  vencimiento DATE NULL,
+  pago_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS prepago_cuenta (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nro_referencia VARCHAR(15) NULL,
+  fechahora DATETIME NULL,
+  prefactura_pago_id INT NULL,
+  banco_sucursal_cuenta_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS prepago_retencion (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  fecha DATE NULL,
+  nro_retencion VARCHAR(20) NULL,
+  importe_retenido DECIMAL(18,2) NULL,
+  importe_neto DECIMAL(18,2) NULL,
+  prefactura_pago_id INT NULL,
+  retencion_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS prepago_tarjeta (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  cupon INT NULL,
+  lote INT NULL,
+  cuotas INT NULL,
+  conciliado TINYINT(1) NULL,
+  fecha DATETIME NULL,
+  vencimiento DATE NULL,
+  controlado DATETIME NULL,
+  porcentaje_comercio DECIMAL(18,2) NULL,
+  porcentaje_banco DECIMAL(18,2) NULL,
+  porcentaje_tarjeta DECIMAL(18,2) NULL,
+  tope_cliente DECIMAL(18,2) NULL,
+  adicionales TEXT NULL,
+  pago_id INT NULL,
+  lote_id INT NULL,
+  tarjeta_cobro_id INT NULL,
+  tarjeta_banco_id INT NULL,
+  tarjeta_promocion_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS prepago_vale (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  cuotas SMALLINT NULL,
+  entidad_id INT NULL,
+  prefactura_pago_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS prepago_vale_linea (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nro_comprobante VARCHAR(20) NULL,
+  cuota SMALLINT NULL,
+  importe DECIMAL(18,2) NULL,
+  vencimiento DATE NULL,
+  cobrado TINYINT(1) NULL,
+  prepago_vale_id INT NULL
+);
+
+-- Suppliers, their payments and withholdings, expenses, loans' payment lines.
+CREATE TABLE IF NOT EXISTS proveedor (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  razon_social VARCHAR(150) NULL,
+  fnombre VARCHAR(150) NULL,
+  condimpgan VARCHAR(50) NULL,
+  condicioniva VARCHAR(50) NULL,
+  legajo INT NULL,
+  direccion_empresa VARCHAR(150) NULL,
+  cupo DECIMAL(18,2) NULL,
+  codigo VARCHAR(30) NULL,
+  baja DATETIME NULL,
+  entidad_id INT NULL,
+  adicionales TEXT NULL
+);
+CREATE TABLE IF NOT EXISTS proveedor_categoria (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  categoria VARCHAR(70) NULL,
+  padre_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS proveedor_proveedor_categoria (
+  proveedor_id INT NOT NULL,
+  proveedor_categoria_id INT NOT NULL,
+  adicionales TEXT NULL,
+  PRIMARY KEY (proveedor_id, proveedor_categoria_id)
+);
+CREATE TABLE IF NOT EXISTS proveedor_cuenta (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  descripcion VARCHAR(60) NULL,
+  tipo VARCHAR(60) NULL,
+  banco VARCHAR(60) NULL,
+  cbu VARCHAR(30) NULL,
+  cuit VARCHAR(30) NULL,
+  proveedor_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS proveedor_moneda (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  proveedor_id INT NULL,
+  moneda_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS pago_prov (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  importe DECIMAL(18,2) NULL,
+  fecha DATE NULL,
+  apagar DECIMAL(18,2) NULL,
+  cotizacion DECIMAL(18,4) NULL,
+  deposito TINYINT(1) NULL,
+  anulado TINYINT(1) NULL,
+  orden_pago_id INT NULL,
+  forma_pago_id INT NULL,
+  proceso_id INT NULL,
+  apagar_moneda_id INT NULL,
+  conciliado TINYINT(1) NULL,
+  libro_diario_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS pago_prov_cuenta (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nro_referencia VARCHAR(30) NULL,
+  fechahora DATETIME NULL,
+  pago_prov_id INT NULL,
+  entidad_cuenta_id INT NULL,
+  banco_sucursal_cuenta_id INT NULL,
+  usuario_id INT NULL,
+  pago_cuenta_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS pago_prov_tarjeta (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  pago_prov_id INT NULL,
+  tarjeta_plastico_id INT NULL,
+  cupon VARCHAR(30) NULL,
+  cuotas INT NULL
+);
+CREATE TABLE IF NOT EXISTS retencion (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(100) NULL,
+  tipo VARCHAR(50) NULL,
+  tributo VARCHAR(50) NULL,
+  porc_inscripto DECIMAL(18,4) NULL,
+  porc_noinscripto DECIMAL(18,4) NULL,
+  minimo_inscripto DECIMAL(18,2) NULL,
+  minimo_noinscripto DECIMAL(18,2) NULL,
+  provincia_id INT NULL,
+  empresa_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS percepcion (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  descripcion VARCHAR(100) NULL,
+  codigo VARCHAR(30) NULL,
+  iibb VARCHAR(30) NULL,
+  impuesto_id INT NULL,
+  rubro_id INT NULL,
+  provincia_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS entidad_retencion_percepcion (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  retencion_id INT NULL,
+  entidad_id INT NULL,
+  alta DATETIME NULL,
+  baja DATETIME NULL,
+  percepcion_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS gasto (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  fecha DATE NULL,
+  tipo VARCHAR(50) NULL,
+  comprobante VARCHAR(30) NULL,
+  descripcion VARCHAR(100) NULL,
+  anulado TINYINT(1) NULL,
+  vencimiento DATE NULL,
+  recordatorio INT NULL,
+  conciliado TINYINT(1) NULL,
+  proveedor_id INT NULL,
+  proceso_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS gasto_linea (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  gasto_id INT NULL,
+  cantidad INT NULL,
+  descripcion VARCHAR(100) NULL,
+  importe DECIMAL(18,2) NULL,
+  iva DECIMAL(18,2) NULL,
+  sucursal_id INT NULL,
+  gasto_tipo_id INT NULL,
+  impuesto_id INT NULL,
+  moneda_id INT NULL,
+  vto DATE NULL,
+  libro_diario_id INT NULL
+);
+CREATE TABLE IF NOT EXISTS gasto_tipo (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  descripcion VARCHAR(100) NULL,
+  tipo VARCHAR(50) NULL,
+  pertenece VARCHAR(50) NULL,
+  cuenta_id INT NULL,
+  baja TINYINT(1) NULL
+);
+CREATE TABLE IF NOT EXISTS prestamo_linea (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  prestamo_id INT NULL,
+  forma_pago_id INT NULL,
+  importe DECIMAL(18,2) NULL
+);
+CREATE TABLE IF NOT EXISTS forma_pago_combinacion (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  convenio_id INT NULL,
+  tarjeta_promocion_id INT NULL,
+  forma_pago_id INT NULL
+);
 
 -- ===== end treasury
 

@@ -35,8 +35,8 @@ Public Class gift_card
         Me.importe_inicial = 0
         Me.saldo = 0
         Me.estado = ESTADO_ACTIVA
-        Me.fechahora = CDate(getDefaultValue(GetType(DateTime)))
-        Me.vencimiento = CDate(getDefaultValue(GetType(DateTime)))
+        Me.fechahora = CDate(dbCOLUMNS.getDefaultValue(GetType(DateTime)))
+        Me.vencimiento = CDate(dbCOLUMNS.getDefaultValue(GetType(DateTime)))
         Me.sucursal_id = 0
         Me.usuario_id = 0
         Me.factura_linea_id = 0
@@ -275,8 +275,8 @@ Public Class gift_card
         If Fila("importe_inicial") IsNot DBNull.Value Then O.importe_inicial = Fila("importe_inicial") Else O.importe_inicial = 0
         If Fila("saldo") IsNot DBNull.Value Then O.saldo = Fila("saldo") Else O.saldo = 0
         If Fila("estado") IsNot DBNull.Value Then O.estado = Fila("estado") Else O.estado = ESTADO_ACTIVA
-        If Fila("fechahora") IsNot DBNull.Value Then O.fechahora = Fila("fechahora") Else O.fechahora = CDate(getDefaultValue(GetType(DateTime)))
-        If Fila("vencimiento") IsNot DBNull.Value Then O.vencimiento = Fila("vencimiento") Else O.vencimiento = CDate(getDefaultValue(GetType(DateTime)))
+        If Fila("fechahora") IsNot DBNull.Value Then O.fechahora = Fila("fechahora") Else O.fechahora = CDate(dbCOLUMNS.getDefaultValue(GetType(DateTime)))
+        If Fila("vencimiento") IsNot DBNull.Value Then O.vencimiento = Fila("vencimiento") Else O.vencimiento = CDate(dbCOLUMNS.getDefaultValue(GetType(DateTime)))
         If Fila("sucursal_id") IsNot DBNull.Value Then O.sucursal_id = Fila("sucursal_id") Else O.sucursal_id = 0
         If Fila("usuario_id") IsNot DBNull.Value Then O.usuario_id = Fila("usuario_id") Else O.usuario_id = 0
         If Fila("factura_linea_id") IsNot DBNull.Value Then O.factura_linea_id = Fila("factura_linea_id") Else O.factura_linea_id = 0
@@ -388,7 +388,7 @@ Public Class gift_card
         sqlParam = cmd.Parameters.Add("?vencimiento", MySqlDbType.Date)
         ' The default DateTime means "no expiry" and is stored as NULL. CargarFila turns NULL back
         ' into the default, so the round trip preserves it.
-        If Me.vencimiento = getDefaultValue(GetType(DateTime)) Then
+        If Me.vencimiento = dbCOLUMNS.getDefaultValue(GetType(DateTime)) Then
             sqlParam.Value = DBNull.Value
         Else
             sqlParam.Value = Me.vencimiento

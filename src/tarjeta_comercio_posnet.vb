@@ -227,7 +227,7 @@ Public Class tarjeta_comercio_posnet
                 ' Callers receive a plain Exception that carries only the message text.
                 Throw New Exception(ex.Message)
             End Try
-            Me.posnet_id = cmd.LastInsertedId
+            If cmd.LastInsertedId > 0 Then Me.posnet_id = cmd.LastInsertedId
             Return cmd.LastInsertedId
         End Using
     End Function

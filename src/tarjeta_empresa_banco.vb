@@ -274,8 +274,8 @@ Public Class tarjeta_empresa_banco
                 ' error.
                 Throw New Exception(ex.Message)
             End Try
-            ' tarjeta_id is overwritten with the id the server reports for this insert.
-            tarjeta_id = CInt(Cmd.LastInsertedId)
+            ' tarjeta_id is overwritten only by a positive id the server reports for this insert.
+            If Cmd.LastInsertedId > 0 Then tarjeta_id = CInt(Cmd.LastInsertedId)
             Return CInt(Cmd.LastInsertedId)
         End Using
     End Function

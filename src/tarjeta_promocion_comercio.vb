@@ -219,7 +219,7 @@ Public Class tarjeta_promocion_comercio
                     End If
                     Throw New Exception(ex.Message)
                 End Try
-                tarjeta_comercio_id = .LastInsertedId
+                If .LastInsertedId > 0 Then tarjeta_comercio_id = .LastInsertedId
                 Return .LastInsertedId
             End With
         End Using

@@ -216,7 +216,7 @@ Public Class tarjeta_promocion_percepcion
             ' This runs only after the insert succeeded, because any failure has already been
             ' rethrown.
             Dim _Id As Integer = CInt(cmd.LastInsertedId)
-            tarjeta_promocion_id = _Id
+            If _Id > 0 Then tarjeta_promocion_id = _Id
             Insert = _Id
 
         End Using

@@ -1,0 +1,678 @@
+Imports System.Reflection
+
+''' <summary>
+''' Part treasury: banks, cheques, bank notes, cards and their settlements and promotions, the
+''' payments of each kind, gift cards, suppliers and expenses, on the session's connection.
+''' </summary>
+Public Class TreasuryTests
+
+    Private Shared ReadOnly Azar As New Random()
+    Private Shared ReadOnly Fecha As New Date(2024, 5, 6)
+
+    Private Shared Function Escalar(cn As MySqlConnection, sql As String, ParamArray valores() As Object) As Object
+        Using cmd As New MySqlCommand(sql, cn)
+            For i = 0 To valores.Length - 1
+                cmd.Parameters.AddWithValue("?p" & i, valores(i))
+            Next
+            Return cmd.ExecuteScalar()
+        End Using
+    End Function
+
+#Region "Ida y vuelta de las tablas con id"
+    ''' <summary>The member of the most derived class, where a class hides its base's.</summary>
+    Private Shared Function Metodo(tipo As Type, nombre As String, parametros As Integer) As MethodInfo
+        Return tipo.GetMethods(BindingFlags.Public Or BindingFlags.Instance Or BindingFlags.Static).
+            Where(Function(m) String.Equals(m.Name, nombre, StringComparison.OrdinalIgnoreCase) AndAlso m.GetParameters().Length = parametros).
+            OrderByDescending(Function(m) Profundidad(m.DeclaringType)).FirstOrDefault()
+    End Function
+    Private Shared Function Propiedad(tipo As Type, nombre As String) As PropertyInfo
+        Return tipo.GetProperties(BindingFlags.Public Or BindingFlags.Instance).
+            Where(Function(p) String.Equals(p.Name, nombre, StringComparison.OrdinalIgnoreCase) AndAlso p.GetIndexParameters().Length = 0).
+            OrderByDescending(Function(p) Profundidad(p.DeclaringType)).First()
+    End Function
+    Private Shared Function Profundidad(t As Type) As Integer
+        Dim n = 0
+        While t IsNot Nothing
+            n += 1
+            t = t.BaseType
+        End While
+        Return n
+    End Function
+
+    ''' <summary>
+    ''' Inserts a row with one column set, loads it by its id, changes the column and saves it,
+    ''' finds it in the full list, deletes it and sees that it is gone.
+    ''' </summary>
+    Private Shared Sub IdaYVuelta(cn As MySqlConnection, tipo As Type, columna As String, Optional cargar As String = Nothing)
+        Dim n = Azar.Next(1000, 999999)
+        Dim pCol = Propiedad(tipo, columna), pId = Propiedad(tipo, "id")
+        Dim valor = Function(k As Integer) If(pCol.PropertyType Is GetType(String), CObj("v" & k), CObj(k))
+        Dim fill = Metodo(tipo, If(cargar, "FillBy" & tipo.Name), 2)
+        Dim leer = Function(id As Integer)
+                       Dim o = Activator.CreateInstance(tipo)
+                       fill.Invoke(o, New Object() {id, cn})
+                       Return o
+                   End Function
+
+        Dim fila = Activator.CreateInstance(tipo)
+        pCol.SetValue(fila, valor(n), Nothing)
+        Dim nuevoId = CInt(Metodo(tipo, "Insert", 2).Invoke(fila, New Object() {cn, Nothing}))
+        Assert.True(nuevoId > 0, tipo.Name)
+        Assert.Equal(valor(n), pCol.GetValue(leer(nuevoId), Nothing))
+
+        Dim actualizar = Metodo(tipo, "Update", 2)
+        If actualizar IsNot Nothing Then
+            pCol.SetValue(fila, valor(n + 1), Nothing)
+            actualizar.Invoke(fila, New Object() {cn, Nothing})
+            Assert.Equal(valor(n + 1), pCol.GetValue(leer(nuevoId), Nothing))
+        End If
+
+        Dim listar = Metodo(tipo, "FillList", 1)
+        If listar IsNot Nothing Then
+            Dim lista = CType(listar.Invoke(Nothing, New Object() {cn}), IEnumerable)
+            Assert.Contains(nuevoId, lista.Cast(Of Object).Select(Function(o) CInt(pId.GetValue(o, Nothing))))
+        End If
+
+        Metodo(tipo, "Delete", 2).Invoke(fila, New Object() {cn, Nothing})
+        Assert.Equal(0, CInt(pId.GetValue(leer(nuevoId), Nothing)))
+    End Sub
+
+    <Fact>
+    Public Sub CadaTablaDeTesoreriaConIdInsertaCargaActualizaListaYBorra()
+        Dim cn = Sesion.Conn()
+        For Each t In {
+            ({GetType(banco), "orden"}), ({GetType(banco_sucursal_cuenta), "moneda_id"}), ({GetType(banco_operacion), "cuenta_id"}),
+            ({GetType(billete), "denominacion"}), ({GetType(billete_movimiento), "proceso_id"}), ({GetType(cheque_movimiento), "cheque_id"}),
+            ({GetType(precheque), "pago_id"}), ({GetType(mesa_entrada_moneda), "moneda_id"}), ({GetType(moneda_historico), "moneda_id"}),
+            ({GetType(operacion_moneda), "proceso_id"}), ({GetType(operacion_moneda_linea), "pago_id"}), ({GetType(transferencia_linea), "moneda_id"}),
+            ({GetType(tarjeta_banco), "codigo"}), ({GetType(tarjeta_cobro), "cuota"}), ({GetType(tarjeta_cuenta), "tarjeta_id"}),
+            ({GetType(tarjeta_restriccion), "tarjeta_cuenta_id"}), ({GetType(tarjeta_comercio), "tarjeta_id"}), ({GetType(lote), "posnet_id"}),
+            ({GetType(tarjeta_percepcion), "cuenta_id"}), ({GetType(tarjeta_cupon_gastos), "pago_tarjeta_id"}), ({GetType(tarjeta_liquidacion), "tarjeta_id"}),
+            ({GetType(tarjeta_liquidacion_linea), "pago_tarjeta_id"}), ({GetType(tarjeta_liquidacion_gastos), "tarjeta_liquidacion_id"}),
+            ({GetType(tarjeta_liquidacion_gastos_extra), "gasto_tipo_id"}), ({GetType(tarjeta_liquidacion_acreditacion), "ingreso_tipo_id"}),
+            ({GetType(ingreso_tipo), "cuenta_id"}), ({GetType(pago_tarjeta), "cuotas"}), ({GetType(pago_tarjeta_movimiento), "movimiento_estado_id"}),
+            ({GetType(cuenta_digital), "entidad_id"}), ({GetType(pago_vale), "entidad_id"}), ({GetType(pago_vale_linea), "pago_vale_id"}),
+            ({GetType(gift_card), "factura_linea_id"}), ({GetType(gift_card_movimiento), "pago_id"}), ({GetType(pago_gift_card), "gift_card_id"}),
+            ({GetType(pago_cuenta), "orden_pago_id"}), ({GetType(pago_retencion), "retencion_id"}), ({GetType(pago_detalle), "forma_pago_id"}),
+            ({GetType(cupon), "contrato_id"}), ({GetType(cupon_pago), "factura_id"}), ({GetType(cred_deb_tipo), "cuenta_id"}),
+            ({GetType(prefactura_pago), "forma_pago_id"}), ({GetType(prepago_ctacte), "pago_id"}), ({GetType(prepago_cuenta), "banco_sucursal_cuenta_id"}),
+            ({GetType(prepago_retencion), "retencion_id"}), ({GetType(prepago_tarjeta), "cuotas"}), ({GetType(prepago_vale), "entidad_id"}),
+            ({GetType(prepago_vale_linea), "prepago_vale_id"}), ({GetType(proveedor_categoria), "categoria"}), ({GetType(proveedor_cuenta), "proveedor_id"}),
+            ({GetType(proveedor_moneda), "moneda_id"}), ({GetType(pago_prov), "forma_pago_id"}), ({GetType(pago_prov_cuenta), "usuario_id"}),
+            ({GetType(retencion), "provincia_id"}), ({GetType(percepcion), "rubro_id"}), ({GetType(gasto), "proveedor_id"}),
+            ({GetType(gasto_tipo), "cuenta_id"}), ({GetType(forma_pago_combinacion), "convenio_id"})}
+            IdaYVuelta(cn, CType(t(0), Type), CStr(t(1)))
+        Next
+        IdaYVuelta(cn, GetType(entidad_retencion_percepcion), "entidad_id", "FillByentidad_retencion")
+    End Sub
+#End Region
+
+    <Fact>
+    Public Sub UnaOperacionBancariaGuardaChequesComprobantesYConciliacionYPasaSuImporteAPesos()
+        Dim cn = Sesion.Conn()
+        Dim n = Azar.Next(100000, 999999)
+        Dim dolar As New moneda With {.nombre = "Dolar " & n, .simbolo = "U$S", .cotizacion = 900D}
+        dolar.Insert(cn)
+        Dim cuenta As New banco_sucursal_cuenta With {.numero = "C" & n, .banco_sucursal_id = n, .moneda_id = dolar.id}
+        cuenta.Insert(cn)
+        ClsEnumerados.Instancia.lst_Moneda = Nothing
+        ClsEnumerados.Instancia.lst_banco_sucursal_cuenta = Nothing
+
+        Dim op As New banco_operacion With {.tipo = "DEPOSITO", .importe = 10D, .fechahora = Fecha, .banco_sucursal_cuenta_origen_id = cuenta.id}
+        op.Insert(cn)
+        Dim ch As New cheque With {.nro_cheque = "N" & n, .importe = 10D, .pertenece = "TERCERO"}
+        ch.Insert(cn)
+        Dim opCheque As New banco_operacion_cheque With {.banco_operacion_id = op.id, .cheque_id = ch.id}
+        opCheque.Insert(cn)
+        Dim comprobante As New banco_operacion_comprobante With {.banco_operacion_id = op.id, .pago_cuenta_id = n}
+        comprobante.Insert(cn)
+        Dim mov As New cheque_movimiento With {.cheque_id = ch.id, .banco_operacion_id = op.id}
+        mov.Insert(cn)
+        Dim pre As New precheque With {.nro_cheque = "P" & n, .importe = 5D, .pago_id = n}
+        pre.Insert(cn)
+        Dim conc As New banco_conciliacion With {.libro_diario_id = n, .banco_conciliado = Fecha, .observaciones = "conciliada", .usuario_id = 1}
+        conc.Insert(cn)
+
+        Dim leida As New banco_operacion
+        leida.FillBybanco_operacion(op.id, cn)
+        Assert.Equal(9000D, leida.v_importePeso)
+        Assert.Equal(ch.id, leida.lst_BancoOperacionCheque.Single().cheque_id)
+        Assert.Equal(n, banco_operacion_comprobante.FillListByBanco_operacion(op.id, cn).Single().pago_cuenta_id)
+        Assert.Equal(op.id, cheque_movimiento.FillListByCheque(ch.id, cn).Single().banco_operacion_id)
+        Assert.Equal("P" & n, precheque.FillListByPrefactura_pago(n, cn).Single().nro_cheque)
+        Assert.Equal(cuenta.id, banco_sucursal_cuenta.FillListByBanco_sucursal(n, cn).Single().id)
+        ' The reconciliation's key is its journal line, which the insert keeps.
+        Assert.Equal(n, conc.libro_diario_id)
+        Dim conc2 As New banco_conciliacion
+        conc2.FillBybanco_conciliacion(n, cn)
+        Assert.Equal("conciliada", conc2.observaciones)
+
+        For Each borrar As Action In {Sub() conc.Delete(cn), Sub() pre.Delete(cn), Sub() mov.Delete(cn), Sub() comprobante.Delete(cn),
+                                      Sub() opCheque.Delete(cn), Sub() ch.Delete(cn), Sub() op.Delete(cn), Sub() cuenta.Delete(cn), Sub() dolar.Delete(cn)}
+            borrar()
+        Next
+        Assert.Equal(0L, CLng(Escalar(cn, "SELECT (SELECT COUNT(*) FROM banco_conciliacion WHERE libro_diario_id=?p0) + (SELECT COUNT(*) FROM banco_operacion_cheque WHERE banco_operacion_id=?p1)", n, op.id)))
+    End Sub
+
+    <Fact>
+    Public Sub UnBilleteEstaDisponibleMientrasSuUltimoMovimientoEsUnIngresoEnLaSucursal()
+        Dim cn = Sesion.Conn()
+        Dim n = Azar.Next(100000, 999999)
+        ClsVariablesSesion.Instancia.Sucursal = New sucursal With {.id = n}
+        Dim moneda_id = n
+        Dim b As New billete With {.nro_serie = "S" & n, .denominacion = 500, .moneda_id = moneda_id}
+        b.Insert(cn)
+        Dim otro As New billete With {.nro_serie = "T" & n, .denominacion = 1000, .moneda_id = moneda_id}
+        otro.Insert(cn)
+        Dim entra As New billete_movimiento With {.tipo = "INGRESO", .billete_id = b.id, .proceso_id = n, .sucursal_id = n}
+        entra.Insert(cn)
+
+        Assert.Equal(b.id, billete.FillListDisponibles(cn, moneda_id).Single().id)
+        Assert.Equal({500, 1000}, billete.FillListDenominaciones(cn, moneda_id).Select(Function(x) x.denominacion).OrderBy(Function(d) d))
+        Assert.Equal(b.id, billete.FillListByProceso(n, cn).Single().id)
+
+        Dim sale As New billete_movimiento With {.tipo = "EGRESO", .billete_id = b.id, .proceso_id = n, .sucursal_id = n}
+        sale.Insert(cn)
+        Assert.Empty(billete.FillListDisponibles(cn, moneda_id))
+
+        For Each borrar As Action In {Sub() sale.Delete(cn), Sub() entra.Delete(cn), Sub() otro.Delete(cn), Sub() b.Delete(cn)}
+            borrar()
+        Next
+        ClsVariablesSesion.Instancia.Sucursal = Nothing
+    End Sub
+
+    ''' <summary>A card payment of the amount, with coupon expenses, saved under a new payment.</summary>
+    Private Shared Function Cupon(cn As MySqlConnection, importe As Decimal, ParamArray gastos() As tarjeta_cupon_gastos) As pago_tarjeta
+        Dim p As New pago With {.importe = importe}
+        p.Insert(cn)
+        Dim pt As New pago_tarjeta With {.pago_id = p.id, .cupon = 1, .fecha = Fecha}
+        pt.Insert(cn)
+        For Each g In gastos
+            g.pago_tarjeta_id = pt.id
+            g.Insert(cn)
+        Next
+        Return pt
+    End Function
+
+    <Fact>
+    Public Sub UnaLiquidacionDeTarjetaSumaBrutoGastosPercepcionesExtrasAcreditacionesYNeto()
+        Dim cn = Sesion.Conn()
+        Dim n = Azar.Next(100000, 999999)
+        Dim liq As New tarjeta_liquidacion With {.nro_liquidacion = "L" & n, .fecha = Fecha, .fechapago = Fecha.AddDays(2)}
+        liq.Insert(cn)
+        Dim c1 = Cupon(cn, 1000D, New tarjeta_cupon_gastos With {.importe = 20D, .tarjeta_percepcion_id = n})
+        Dim c2 = Cupon(cn, 500D, New tarjeta_cupon_gastos With {.importe = 7.5D})
+        For Each c In {c1, c2}
+            Dim l As New tarjeta_liquidacion_linea With {.tarjeta_liquidacion_id = liq.id, .pago_tarjeta_id = c.id}
+            l.Insert(cn)
+        Next
+        Dim gasto As New tarjeta_liquidacion_gastos With {.importe = 10D, .tarjeta_liquidacion_id = liq.id, .tarjeta_percepcion_id = n}
+        gasto.Insert(cn)
+        Dim extra As New tarjeta_liquidacion_gastos_extra With {.importe = 5D, .tarjeta_liquidacion_id = liq.id, .gasto_tipo_id = n}
+        extra.Insert(cn)
+        Dim acred As New tarjeta_liquidacion_acreditacion With {.importe = 2.5D, .tarjeta_liquidacion_id = liq.id}
+        acred.Insert(cn)
+
+        Dim leida As New tarjeta_liquidacion
+        leida.FillBytarjeta_liquidacion(liq.id, cn)
+        Assert.Equal(1500D, leida.v_Total)
+        Assert.Equal(42.5D, leida.v_TotalGastos)
+        Assert.Equal(30D, leida.v_TotalPercepcion(n))
+        Assert.Equal(5D, leida.v_TotalGastoExtra(n))
+        Assert.Equal(2.5D, leida.v_TotalAcreditaciones)
+        Assert.Equal(1460D, leida.v_TotalNeto)
+
+        For Each l In leida.lst_TarjetaLiquidacionLinea
+            l.Delete(cn)
+        Next
+        For Each c In {c1, c2}
+            For Each g In c.lst_TarjetaCuponGastos
+                g.Delete(cn)
+            Next
+            c.Delete(cn)
+            c.Pago.Delete(cn)
+        Next
+        For Each borrar As Action In {Sub() gasto.Delete(cn), Sub() extra.Delete(cn), Sub() acred.Delete(cn), Sub() liq.Delete(cn)}
+            borrar()
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' A card discount: below the customer's cap the percentage applies and is rounded, above it
+    ''' the cap is taken off; the coupon's net takes off its expenses.
+    ''' </summary>
+    <Fact>
+    Public Sub ElDescuentoDeUnCuponRespetaElTopeDelClienteYSuNetoDescuentaSusGastos()
+        Sesion.Conn()
+        Dim cupon As New pago_tarjeta With {.porcentaje_comercio = 3D}
+        cupon.Pago = New pago With {.importe = 1000D}
+        cupon.lst_TarjetaCuponGastos = New List(Of tarjeta_cupon_gastos) From {New tarjeta_cupon_gastos With {.importe = 12.5D}, New tarjeta_cupon_gastos With {.importe = 7.5D}}
+        Assert.Equal(970D, cupon.v_importe_descontado)
+        cupon.tope_cliente = 50D
+        Assert.Equal(970D, cupon.v_importe_descontado)
+        cupon.tope_cliente = 20D
+        Assert.Equal(980D, cupon.v_importe_descontado)
+        Assert.Equal(980D, cupon.v_importe_neto)
+    End Sub
+
+    <Fact>
+    Public Sub UnaPromocionAplicaHoyPorBancoPlanYSucursalConSuPorcentajeTotal()
+        Dim cn = Sesion.Conn()
+        Dim n = Azar.Next(100000, 999999)
+        Dim hoy = ClsMain.FechaHoy
+        Dim dias = {"DOMINGO", "LUNES", "MARTES", "MIERCOLES", "JUEVES", "VIERNES", "SABADO"}
+        Dim tarj As New tarjeta With {.nombre = "Tarjeta " & n, .tipo = "CREDITO"}
+        tarj.Insert(cn)
+        Dim plan As New tarjeta_cobro With {.tarjeta_id = tarj.id, .plan = "3 cuotas", .cuota = 3, .tipo = "DIAS", .pago_dias = 18}
+        plan.Insert(cn)
+        Dim bco As New tarjeta_banco With {.banco_id = n, .tarjeta_id = tarj.id}
+        bco.Insert(cn)
+        Dim promo As New tarjeta_promocion With {.nombre = "Promo " & n, .desde = hoy.AddDays(-1), .hasta = hoy.AddDays(1),
+            .dias = dias(hoy.DayOfWeek), .porcentaje_banco = 10D, .porcentaje_tarjeta = 5D, .porcentaje_comercio = 5D}
+        promo.Insert(cn)
+        Dim porBanco As New tarjeta_banco_promocion With {.tarjeta_banco_id = bco.id, .tarjeta_promocion_id = promo.id}
+        porBanco.Insert(cn)
+        Dim porPlan As New tarjeta_promocion_plan With {.tarjeta_promocion_id = promo.id, .tarjeta_cobro_id = plan.id, .predeterminada = True}
+        porPlan.Insert(cn)
+        Dim porSucursal As New tarjeta_promocion_sucursal With {.sucursal_id = n, .tarjeta_promocion_id = promo.id}
+        porSucursal.Insert(cn)
+
+        Dim vigente = tarjeta_promocion.FillListByTarjeta(cn, tarj.id).Single()
+        Assert.Equal(promo.id, vigente.id)
+        Assert.True(vigente.v_aplica_hoy)
+        Assert.True(vigente.vVigente(hoy))
+        Assert.False(vigente.vVigente(hoy.AddDays(2)))
+        Assert.False(vigente.v_aplicaDia(hoy.AddDays(1)))
+        Assert.Equal(20D, vigente.v_porcentaje_total)
+        Assert.Equal(bco.id, vigente.lst_TarjetaBancoPromocion.Single().tarjeta_banco_id)
+        Assert.Equal(plan.id, vigente.lst_TarjetaPromocionPlan.Single().tarjeta_cobro_id)
+        Assert.Equal(promo.id, tarjeta_promocion_sucursal.FillListBySucursal(n, cn).Single().tarjeta_promocion_id)
+        Assert.Equal(promo.id, tarjeta_banco_promocion.FillListByTarjeta_banco(bco.id, cn).Single().tarjeta_promocion_id)
+
+        For Each borrar As Action In {Sub() porSucursal.Delete(cn), Sub() porPlan.Delete(cn), Sub() porBanco.Delete(cn), Sub() promo.Delete(cn),
+                                      Sub() bco.Delete(cn), Sub() plan.Delete(cn), Sub() tarj.Delete(cn)}
+            borrar()
+        Next
+        Assert.Equal(0L, CLng(Escalar(cn, "SELECT (SELECT COUNT(*) FROM tarjeta_banco_promocion WHERE tarjeta_promocion_id=?p0)" &
+            " + (SELECT COUNT(*) FROM tarjeta_promocion_plan WHERE tarjeta_promocion_id=?p0) + (SELECT COUNT(*) FROM tarjeta_promocion_sucursal WHERE tarjeta_promocion_id=?p0)", promo.id)))
+    End Sub
+
+    ''' <summary>Deleting one link of a promotion leaves its other plans and banks in place.</summary>
+    <Fact>
+    Public Sub BorrarUnPlanOUnBancoDeUnaPromocionDejaLosDemas()
+        Dim cn = Sesion.Conn()
+        Dim n = Azar.Next(100000, 999999)
+        Dim planes = {New tarjeta_promocion_plan With {.tarjeta_promocion_id = n, .tarjeta_cobro_id = 1},
+                      New tarjeta_promocion_plan With {.tarjeta_promocion_id = n, .tarjeta_cobro_id = 2}}
+        Dim bancos = {New tarjeta_banco_promocion With {.tarjeta_banco_id = n, .tarjeta_promocion_id = 1},
+                      New tarjeta_banco_promocion With {.tarjeta_banco_id = n, .tarjeta_promocion_id = 2}}
+        For Each p In planes : p.Insert(cn) : Next
+        For Each b In bancos : b.Insert(cn) : Next
+        Assert.Equal(n, bancos(0).tarjeta_banco_id)
+
+        planes(0).Delete(cn)
+        bancos(0).Delete(cn)
+        Assert.Equal(2, tarjeta_promocion_plan.FillListByTarjeta_promocion(n, cn).Single().tarjeta_cobro_id)
+        Assert.Equal(2, tarjeta_banco_promocion.FillListByTarjeta_banco(n, cn).Single().tarjeta_promocion_id)
+        planes(1).Delete(cn)
+        bancos(1).Delete(cn)
+    End Sub
+
+    <Fact>
+    Public Sub UnaCuentaDeTarjetaLlevaSuFormulaRestriccionesComerciosYPosnets()
+        Dim cn = Sesion.Conn()
+        Dim n = Azar.Next(100000, 999999)
+        Dim cta As New tarjeta_cuenta With {.orden = 1, .desde = Fecha, .formula = "@importe*0.02", .tarjeta_id = n}
+        cta.Insert(cn)
+        ClsEnumerados.Instancia.lst_tarjeta_cuenta = Nothing
+        Dim padre As New tarjeta_restriccion With {.nombre = "Monto", .condicion = ">", .valor = 100D, .logico = "Y", .tarjeta_cuenta_id = cta.id}
+        padre.Insert(cn)
+        Dim hija As New tarjeta_restriccion With {.nombre = "Cuotas", .condicion = "<", .valor = 6D, .tarjeta_cuenta_id = cta.id, .tarjeta_restriccion_padre_id = padre.id}
+        hija.Insert(cn)
+        Dim comercio As New tarjeta_comercio With {.nro_comercio = "CO" & n, .tarjeta_id = n}
+        comercio.Insert(cn)
+        Dim posnet As New tarjeta_comercio_posnet With {.posnet_id = n, .tarjeta_comercio_id = comercio.id}
+        posnet.Insert(cn)
+
+        Dim leida As New tarjeta_restriccion
+        leida.FillBytarjeta_restriccion(hija.id, cn)
+        Assert.Equal("@importe*0.02", leida.v_formula)
+        Assert.Equal("Monto", leida.v_logico_recursivo)
+        Assert.Equal({padre.id, hija.id}, tarjeta_restriccion.FillListByTarjeta_cuenta(cta.id, cn).Select(Function(x) x.id).OrderBy(Function(i) i))
+        Assert.Equal("Σimporte*0.02", cta.v_formula)
+        Assert.True(cta.v_valido(0, Fecha.AddDays(30)))
+        Assert.False(cta.v_valido(0, Fecha.AddDays(-1)))
+        Assert.Equal(comercio.id, tarjeta_comercio.FillListByTarjeta(n, cn).Single().id)
+        Assert.Equal(n, posnet.posnet_id)
+        Assert.Equal(comercio.id, tarjeta_comercio_posnet.FillListByPosnet(n, cn).Single().tarjeta_comercio_id)
+
+        For Each borrar As Action In {Sub() posnet.Delete(cn), Sub() comercio.Delete(cn), Sub() hija.Delete(cn), Sub() padre.Delete(cn), Sub() cta.Delete(cn)}
+            borrar()
+        Next
+        Assert.Empty(tarjeta_comercio_posnet.FillListByPosnet(n, cn))
+    End Sub
+
+    <Fact>
+    Public Sub CadaClaseDePagoSeLeePorSuPago()
+        Dim cn = Sesion.Conn()
+        Dim n = Azar.Next(100000, 999999)
+        Dim p As New pago With {.importe = 300D}
+        p.Insert(cn)
+
+        Dim vale As New pago_vale With {.cuotas = 2, .entidad_id = n, .pago_id = p.id}
+        vale.Insert(cn)
+        Dim cuotas = {New pago_vale_linea With {.nro_comprobante = "V1", .cuota = 1, .importe = 150D, .pago_vale_id = vale.id},
+                      New pago_vale_linea With {.nro_comprobante = "V2", .cuota = 2, .importe = 150D, .pago_vale_id = vale.id}}
+        For Each c In cuotas : c.Insert(cn) : Next
+        Dim cuentaDig As New cuenta_digital With {.usuario = "u" & n, .numero_cuenta = "CD" & n, .entidad_id = n}
+        cuentaDig.Insert(cn)
+        Dim digital As New pago_digital With {.pago_id = p.id, .cuenta_digital_id = cuentaDig.id, .nro_cupon = "K" & n, .fecha_pago = Fecha,
+            .importe_bruto = 1000D, .importe_comision = 35D}
+        digital.Insert(cn)
+        Dim cta As New pago_cuenta With {.nro_referencia = "R" & n, .fechahora = Fecha, .pago_id = p.id}
+        cta.Insert(cn)
+        Dim ret As New pago_retencion With {.nro_retencion = "RT" & n, .importe_retenido = 12D, .pago_id = p.id, .fecha = Fecha}
+        ret.Insert(cn)
+        Dim tarj As New pago_tarjeta With {.pago_id = p.id, .lote = 7, .cupon = n, .fecha = Fecha}
+        tarj.Insert(cn)
+        Dim cup As New cupon With {.codigo = "CU" & n, .fecha_alta = Fecha, .contrato_id = n}
+        cup.Insert(cn)
+        Dim cupPago As New cupon_pago With {.importe = 80D, .fecha_pago = Fecha, .fechahora = Fecha, .cupon_id = cup.id}
+        cupPago.Insert(cn)
+
+        Dim v As New pago_vale
+        v.FillByPago(p.id, cn)
+        Assert.Equal(vale.id, v.id)
+        Assert.Equal(300D, v.lstPagoValeLinea.Sum(Function(x) x.importe))
+        Dim d = pago_digital.FillListByNroCupon("K" & n, cn).Single()
+        Assert.Equal(965D, d.vTotal)
+        Assert.Equal(cuentaDig.id, cuenta_digital.FillListByEntidad(n, cn).Single().id)
+        Dim c2 As New pago_cuenta
+        c2.FillBypago(p.id, cn)
+        Assert.Equal("R" & n, c2.nro_referencia)
+        Dim r2 As New pago_retencion
+        r2.FillByPago(p.id, cn)
+        Assert.Equal(12D, r2.importe_retenido)
+        Dim t2 As New pago_tarjeta
+        t2.FillByPago(p.id, cn)
+        Assert.Equal(n, t2.cupon)
+        Assert.Equal(300D, t2.importe)
+        Assert.Equal("7/" & n, t2.v_cuponLote)
+        Assert.Equal(80D, cup.lstCuponPago.Single().importe)
+
+        For Each borrar As Action In {Sub() cupPago.Delete(cn), Sub() cup.Delete(cn), Sub() tarj.Delete(cn), Sub() ret.Delete(cn), Sub() cta.Delete(cn),
+                                      Sub() digital.Delete(cn), Sub() cuentaDig.Delete(cn), Sub() cuotas(0).Delete(cn), Sub() cuotas(1).Delete(cn),
+                                      Sub() vale.Delete(cn), Sub() p.Delete(cn)}
+            borrar()
+        Next
+        Assert.Empty(pago_digital.FillListByNroCupon("K" & n, cn))
+    End Sub
+
+    <Fact>
+    Public Sub CadaClaseDePrepagoSeLeePorElPagoDeLaPrefactura()
+        Dim cn = Sesion.Conn()
+        Dim n = Azar.Next(100000, 999999)
+        Dim pp As New prefactura_pago With {.prefactura_id = n, .importe = 100D}
+        pp.Insert(cn)
+        Dim cta As New prepago_cuenta With {.nro_referencia = "R" & n, .fechahora = Fecha, .prefactura_pago_id = pp.id, .banco_sucursal_cuenta_id = n}
+        cta.Insert(cn)
+        Dim ret As New prepago_retencion With {.nro_retencion = "RT" & n, .importe_retenido = 4D, .prefactura_pago_id = pp.id, .fecha = Fecha}
+        ret.Insert(cn)
+        Dim vale As New prepago_vale With {.cuotas = 1, .entidad_id = n, .prefactura_pago_id = pp.id}
+        vale.Insert(cn)
+        Dim linea As New prepago_vale_linea With {.nro_comprobante = "V" & n, .cuota = 1, .importe = 96D, .prepago_vale_id = vale.id}
+        linea.Insert(cn)
+        Dim ctacte As New prepago_ctacte With {.cuotas = 3, .interes = 1.5D, .pago_id = pp.id}
+        ctacte.Insert(cn)
+        Dim tarj As New prepago_tarjeta With {.pago_id = pp.id, .cuotas = 6}
+        tarj.Insert(cn)
+        Dim ch As New precheque With {.nro_cheque = "P" & n, .importe = 10D, .pago_id = pp.id}
+        ch.Insert(cn)
+
+        Dim c2 As New prepago_cuenta
+        c2.FillByPrefactura_Pago(pp.id, cn)
+        Assert.Equal("R" & n, c2.nro_referencia)
+        Dim r2 As New prepago_retencion
+        r2.FillByPrefactura_Pago(pp.id, cn)
+        Assert.Equal(4D, r2.importe_retenido)
+        Dim v2 As New prepago_vale
+        v2.FillByPrefactura_Pago(pp.id, cn)
+        Assert.Equal(96D, v2.lstPrepagoValeLinea.Single().importe)
+        Assert.Equal(3, prepago_ctacte.FillListByPrefactura_pago(pp.id, cn).Single().cuotas)
+        Assert.Equal("P" & n, precheque.FillListByPrefactura_pago(pp.id, cn).Single().nro_cheque)
+        Dim t2 As New prepago_tarjeta
+        t2.FillByprepago_tarjeta(tarj.id, cn)
+        Assert.Equal(pp.id, t2.Prefactura_pago.id)
+
+        For Each borrar As Action In {Sub() ch.Delete(cn), Sub() tarj.Delete(cn), Sub() ctacte.Delete(cn), Sub() linea.Delete(cn), Sub() vale.Delete(cn),
+                                      Sub() ret.Delete(cn), Sub() cta.Delete(cn), Sub() pp.Delete(cn)}
+            borrar()
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub UnaNotaDeCreditoODebitoGuardaSusLineasYSuTipo()
+        Dim cn = Sesion.Conn()
+        Dim n = Azar.Next(100000, 999999)
+        Dim tipo As New cred_deb_tipo With {.descripcion = "Devolucion " & n, .aplicable = "CLIENTE", .tipo_nota = "CREDITO", .tipo = "DEVOLUCION", .tiene_gastos = True}
+        tipo.Insert(cn)
+        Dim nota As New cred_deb With {.cred_deb_linea_id = n, .factura_linea_id = n + 1, .observaciones = "parcial"}
+        nota.Insert(cn)
+        Assert.Equal("parcial", cred_deb.FillListByFactura_linea(n + 1, cn).Single().observaciones)
+        Assert.Equal(n + 1, cred_deb.FillListByNotaCreditoLinea(n, cn).Single().factura_linea_id)
+        Dim t2 As New cred_deb_tipo
+        t2.FillBycred_deb_tipo(tipo.id, cn)
+        Assert.True(t2.tiene_gastos)
+        nota.Delete(cn)
+        tipo.Delete(cn)
+        Assert.Empty(cred_deb.FillListByFactura_linea(n + 1, cn))
+    End Sub
+
+#Region "Gift cards"
+    Private Shared Sub SesionDePrueba()
+        ClsVariablesSesion.Instancia.Sucursal = New sucursal With {.id = 3}
+        ClsVariablesSesion.Instancia.Usuario = New usuario With {.id = 7}
+    End Sub
+
+    <Fact>
+    Public Sub UnaGiftCardSeEmiteConCodigoSeConsumeRevierteYAnulaConSusMovimientos()
+        Dim cn = Sesion.Conn()
+        SesionDePrueba()
+        Dim linea = Azar.Next(100000, 999999)
+        Dim gc = gift_card.Emitir(100D, linea, 1, Fecha, cn)
+        Assert.Equal(gift_card.LARGO_CODIGO, gc.codigo.Length)
+        Assert.Equal(1, gift_card.CantidadEmitidasPorLinea(linea, cn))
+
+        Dim leida As New gift_card
+        leida.FillByCodigo(gc.codigo.ToLower, cn)
+        Assert.Equal(gc.id, leida.id)
+        Assert.True(leida.vPuedeUsarse)
+        Assert.True(leida.Consumir(30D, 2, 9, Fecha, cn))
+        leida.Revertir(10D, 3, "devolucion", Fecha, cn)
+        Dim recargada As New gift_card
+        recargada.FillBygift_card(gc.id, cn)
+        Assert.Equal(80D, recargada.saldo)
+
+        recargada.Anular("vencida", Fecha, cn)
+        recargada.FillBygift_card(gc.id, cn)
+        Assert.Equal(gift_card.ESTADO_ANULADA, recargada.estado)
+        Assert.Equal(0D, recargada.saldo)
+        Assert.Equal("La gift card está anulada.", recargada.vMotivoNoUsable)
+
+        Dim movs = gift_card_movimiento.FillListByGiftCard(gc.id, cn).OrderBy(Function(m) m.id).ToList()
+        Assert.Equal({gift_card.MOV_EMISION, gift_card.MOV_CONSUMO, gift_card.MOV_REVERSA, gift_card.MOV_ANULACION}, movs.Select(Function(m) m.tipo))
+        Assert.Equal({100D, -30D, 10D, -80D}, movs.Select(Function(m) m.importe))
+        Assert.Equal({100D, 70D, 80D, 0D}, movs.Select(Function(m) m.saldo))
+        Assert.Equal(9, movs(1).pago_id)
+
+        For Each m In movs : m.Delete(cn) : Next
+        recargada.Delete(cn)
+    End Sub
+
+    ''' <summary>
+    ''' A consumption over the balance, or of a card that is not active, changes nothing and leaves
+    ''' no movement; consuming the whole balance marks the card used up, and a reversal revives it.
+    ''' </summary>
+    <Fact>
+    Public Sub UnConsumoMayorQueElSaldoSeRechazaYElSaldoCeroConsumeLaTarjeta()
+        Dim cn = Sesion.Conn()
+        SesionDePrueba()
+        Dim gc = gift_card.Emitir(50D, 0, 1, Fecha, cn)
+        Assert.False(gc.Consumir(50.01D, 1, 0, Fecha, cn))
+        Assert.Equal(50D, gc.saldo)
+        Assert.True(gc.Consumir(50D, 1, 0, Fecha, cn))
+        Dim leida As New gift_card
+        leida.FillBygift_card(gc.id, cn)
+        Assert.Equal(gift_card.ESTADO_CONSUMIDA, leida.estado)
+        Assert.False(leida.vPuedeUsarse)
+        Assert.False(leida.Consumir(1D, 1, 0, Fecha, cn))
+        leida.Revertir(5D, 1, "", Fecha, cn)
+        leida.FillBygift_card(gc.id, cn)
+        Assert.Equal(gift_card.ESTADO_ACTIVA, leida.estado)
+        Assert.Equal(5D, leida.saldo)
+        Assert.Equal(3, gift_card_movimiento.FillListByGiftCard(gc.id, cn).Count)
+        Assert.Throws(Of Exception)(Function() gc.Consumir(0D, 1, 0, Fecha, cn))
+
+        For Each m In gift_card_movimiento.FillListByGiftCard(gc.id, cn) : m.Delete(cn) : Next
+        gc.Delete(cn)
+    End Sub
+#End Region
+
+#Region "Proveedores"
+    <Fact>
+    Public Sub UnProveedorLlevaSusCuentasMonedasGastosYPagos()
+        Dim cn = Sesion.Conn()
+        Dim n = Azar.Next(100000, 999999)
+        Dim prov As New proveedor With {.razon_social = "Proveedor " & n, .legajo = n}
+        prov.Insert(cn)
+        Dim leido As New proveedor
+        leido.FillByproveedor(prov.id, cn)
+        Assert.Equal("Proveedor " & n, leido.razon_social)
+        ClsEnumerados.Instancia.lst_Proveedor = Nothing
+        Assert.Equal("Proveedor " & n, New proveedor().getFirstOrDefault(prov.id).razon_social)
+
+        Dim mon As New proveedor_moneda With {.proveedor_id = prov.id, .moneda_id = 2}
+        mon.Insert(cn)
+        Assert.Equal(2, leido.lstProveedorMoneda.Single().moneda_id)
+        Dim cta As New proveedor_cuenta With {.descripcion = "Cuenta sueldo", .cbu = "0" & n, .proveedor_id = prov.id}
+        cta.Insert(cn)
+
+        ' expenses: one header and two lines of the same description at two branches
+        Dim g As New gasto With {.fecha = Fecha, .tipo = "FACTURA", .comprobante = "0003-00000125", .descripcion = "Luz", .proveedor_id = prov.id}
+        g.Insert(cn)
+        Dim lineas = {New gasto_linea With {.gasto_id = g.id, .cantidad = 4, .descripcion = "Energia", .importe = 12.5D, .sucursal_id = 1},
+                      New gasto_linea With {.gasto_id = g.id, .cantidad = 1, .descripcion = "Energia", .importe = 121D, .iva = 21D, .sucursal_id = 2}}
+        For Each l In lineas : l.Insert(cn) : Next
+        Dim g2 As New gasto
+        g2.FillBygasto(g.id, cn)
+        Assert.Equal({50D, 121D}, g2.lst_GastoLinea.Select(Function(l) l.vSubtotal).OrderBy(Function(x) x))
+        Assert.Equal(100D, g2.lst_GastoLinea.Single(Function(l) l.iva > 0).vImporteSinIva)
+        Assert.Equal("0003-00000125", g2.lst_GastoLinea.First().comprobante)
+        Assert.Single(gasto_linea.FillListAgrupadoBySucursal(prov.id, 10, cn))
+        Assert.Equal(126, prov.getLastNroGasto(3))
+
+        ' a supplier payment: what is assigned and what is left of it
+        Dim pp As New pago_prov With {.importe = 1000D, .fecha = Fecha}
+        pp.lst_PagoProvProceso = New List(Of pago_prov_proceso) From {
+            New pago_prov_proceso With {.importe = 300D, .conciliado = True, .reg_real = True},
+            New pago_prov_proceso With {.importe = 200D, .conciliado = True},
+            New pago_prov_proceso With {.importe = 100D, .reg_real = True}}
+        Assert.Equal(500D, pp.v_AsignadoC)
+        Assert.Equal(500D, pp.v_DisponibleC)
+        Assert.Equal(400D, pp.v_AsignadoR)
+        Assert.Equal(600D, pp.v_DisponibleR)
+
+        For Each l In lineas : l.Delete(cn) : Next
+        For Each borrar As Action In {Sub() g.Delete(cn), Sub() cta.Delete(cn), Sub() mon.Delete(cn), Sub() prov.Delete(cn)}
+            borrar()
+        Next
+    End Sub
+
+    ''' <summary>CopiarDe hands on the payment's fields and its related objects, its account transfer among them.</summary>
+    <Fact>
+    Public Sub CopiarDeUnPagoAProveedorLlevaSusDatosYSuTransferencia()
+        Sesion.Conn()
+        Dim origen As New pago_prov With {.id = 5, .importe = 10D, .apagar = 12D, .cotizacion = 1.2D, .forma_pago_id = 3, .anulado = True}
+        origen.Pago_prov_cuenta = New pago_prov_cuenta With {.nro_referencia = "TRF-1"}
+        origen.Cheque = New cheque With {.nro_cheque = "123"}
+        Dim copia As New pago_prov
+        copia.CopiarDe(origen)
+        Assert.Equal({5D, 10D, 12D, 1.2D, 3D}, {CDec(copia.id), copia.importe, copia.apagar, copia.cotizacion, CDec(copia.forma_pago_id)})
+        Assert.True(copia.anulado)
+        Assert.Same(origen.Pago_prov_cuenta, copia.Pago_prov_cuenta)
+        Assert.Same(origen.Cheque, copia.Cheque)
+    End Sub
+
+    ''' <summary>A category cannot hang from itself nor from one of its descendants.</summary>
+    <Fact>
+    Public Sub UnaCategoriaDeProveedorNoPuedeColgarDeSiMismaNiDeUnaDescendiente()
+        Dim cn = Sesion.Conn()
+        Dim n = Azar.Next(100000, 999999)
+        Dim raiz As New proveedor_categoria With {.categoria = "Metales " & n}
+        raiz.Insert(cn)
+        Dim hija As New proveedor_categoria With {.categoria = "Tornillos " & n, .padre_id = raiz.id}
+        hija.Insert(cn)
+        Dim nieta As New proveedor_categoria With {.categoria = "Tuercas " & n, .padre_id = hija.id}
+        nieta.Insert(cn)
+        ClsEnumerados.Instancia.Proveedor_Categorias = Nothing
+
+        Assert.Equal({raiz.id, hija.id, nieta.id}, nieta.vLstPadres.Select(Function(c) c.id))
+        Assert.Equal(raiz.id, nieta.vRaiz.id)
+        raiz.padre_id = raiz.id
+        Assert.Throws(Of Exception)(Sub() raiz.ValidarJerarquia())
+        raiz.padre_id = nieta.id
+        Assert.Throws(Of Exception)(Sub() raiz.Update(cn))
+        raiz.padre_id = 0
+
+        For Each c In {nieta, hija, raiz} : c.Delete(cn) : Next
+    End Sub
+#End Region
+
+    <Fact>
+    Public Sub LosTiposDeIngresoYGastoYLaHistoriaDeUnaMonedaSeLeenPorSusClaves()
+        Dim cn = Sesion.Conn()
+        Dim n = Azar.Next(100000, 999999)
+        Dim ing As New ingreso_tipo With {.descripcion = "Intereses " & n, .pertenece = "TARJETA", .cuenta_id = n}
+        ing.Insert(cn)
+        Dim gt As New gasto_tipo With {.descripcion = "Arancel " & n, .tipo = "GASTOS TARJETA " & n, .cuenta_id = n}
+        gt.Insert(cn)
+        Dim h1 As New moneda_historico With {.fechahora = Fecha, .cotizacion = 900D, .moneda_id = n}
+        h1.Insert(cn)
+        Dim h2 As New moneda_historico With {.fechahora = Fecha.AddDays(1), .cotizacion = 950D, .moneda_id = n}
+        h2.Insert(cn)
+
+        Assert.Equal(ing.id, ingreso_tipo.FillListByCuenta(n, cn).Single().id)
+        Assert.Equal(gt.id, gasto_tipo.FillListByFilter("GASTOS TARJETA " & n, cn).Single().id)
+        Assert.Equal({900D, 950D}, moneda_historico.FillListByMoneda(n, cn).Select(Function(h) h.cotizacion).OrderBy(Function(c) c))
+        Assert.True(moneda_historico.UltimaFechaActualizacion(cn) >= Fecha.AddDays(1))
+
+        For Each borrar As Action In {Sub() h2.Delete(cn), Sub() h1.Delete(cn), Sub() gt.Delete(cn), Sub() ing.Delete(cn)}
+            borrar()
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' The collection date of a coupon, by its plan's rule, counted from the batch's closing or,
+    ''' with the batch open, from the coupon's own date.
+    ''' </summary>
+    <Fact>
+    Public Sub LaFechaDeCobroDeUnCuponSigueLaReglaDeSuPlan()
+        Dim cn = Sesion.Conn()
+        Dim n = Azar.Next(100000, 999999)
+        Dim plan As New tarjeta_cobro With {.tarjeta_id = n, .plan = "1 pago", .cuota = 1, .tipo = "FECHA CIERRE", .pago_dias = 10, .dia_cierre = 25, .dia_cobro = 5}
+        plan.Insert(cn)
+        ClsEnumerados.Instancia.lst_tarjeta_cobro = Nothing
+        Dim enLista = ClsEnumerados.Instancia.lst_tarjeta_cobro.Single(Function(x) x.id = plan.id)
+        Dim cup As New pago_tarjeta With {.fecha = New Date(2024, 5, 20), .tarjeta_cobro_id = plan.id}
+        Assert.Equal(New Date(2024, 6, 5), cup.FechadeCobro)
+        enLista.tipo = "DIAS"
+        Assert.Equal(New Date(2024, 5, 30), cup.FechadeCobro)
+        cup.Lote_ = New lote With {.fecha_cierre = New Date(2024, 5, 28)}
+        Assert.Equal(New Date(2024, 6, 7), cup.FechadeCobro)
+        enLista.tipo = "DIAS Y FECHA CIERRE"
+        Assert.Equal(New Date(2024, 7, 5), cup.FechadeCobro)
+        enLista.tipo = "DIAS HABILES Y FECHA CIERRE"
+        Assert.True(cup.FechadeCobro >= New Date(2024, 7, 5))
+        plan.Delete(cn)
+    End Sub
+End Class

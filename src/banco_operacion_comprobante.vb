@@ -161,8 +161,8 @@ Public Class banco_operacion_comprobante
     Private Shared Sub CargarFila(ByRef Fila As DataRow, ByRef O As banco_operacion_comprobante)
         dbTABLAS.CargarFila(O, tabla, Fila)
     End Sub
-    Function Clone() As cheque_movimiento
-        Dim Nuevo As New cheque_movimiento
+    Function Clone() As banco_operacion_comprobante
+        Dim Nuevo As New banco_operacion_comprobante
         dbTABLAS.Clone(Me, tabla, Nuevo)
         Return Nuevo
     End Function

@@ -101,8 +101,8 @@ Public Class tarjeta_banco
     Sub New()
         dbTABLAS.Nuevo(Me, tabla)
     End Sub
-    Public Function Clone() As promocion_linea
-        Dim neo As New promocion_linea
+    Public Function Clone() As tarjeta_banco
+        Dim neo As New tarjeta_banco
         dbTABLAS.Clone(Me, tabla, neo)
         Return neo
     End Function

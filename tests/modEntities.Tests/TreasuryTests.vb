@@ -104,6 +104,39 @@ Public Class TreasuryTests
             IdaYVuelta(cn, CType(t(0), Type), CStr(t(1)))
         Next
         IdaYVuelta(cn, GetType(entidad_retencion_percepcion), "entidad_id", "FillByentidad_retencion")
+
+        ' tables keyed otherwise
+        Dim n = Azar.Next(100000, 999999)
+        Dim teb As New tarjeta_empresa_banco With {.tarjeta_id = n, .empresa_id = n, .banco_sucursal_cuenta_id = 1}
+        teb.Insert(cn)
+        teb.banco_sucursal_cuenta_id = 2
+        teb.Update(cn)
+        Assert.Equal(2, tarjeta_empresa_banco.FillListByTarjeta(n, cn).Single().banco_sucursal_cuenta_id)
+        Dim tpc As New tarjeta_promocion_comercio With {.tarjeta_comercio_id = n, .tarjeta_promocion_id = n}
+        tpc.Insert(cn)
+        Assert.Equal(n, tarjeta_promocion_comercio.FillListByTarjeta_promocion(n, cn).Single().tarjeta_comercio_id)
+        Dim tpp As New tarjeta_promocion_percepcion With {.tarjeta_promocion_id = n, .tarjeta_percepcion_id = n + 1}
+        tpp.Insert(cn)
+        Assert.Equal(n + 1, tarjeta_promocion_percepcion.FillListByTarjeta_promocion(n, cn).Single().tarjeta_percepcion_id)
+        Dim pl As New prestamo_linea With {.prestamo_id = n, .importe = 250D}
+        pl.Insert(cn)
+        pl.importe = 300D
+        pl.Update(cn)
+        Dim pl2 As New prestamo_linea
+        pl2.FillByprestamo_linea(pl.id, n, cn)
+        Assert.Equal(300D, pl2.importe)
+        Assert.Equal(pl.id, prestamo_linea.FillListByPrestamo(n, cn).Single().id)
+        Dim ppt As New pago_prov_tarjeta With {.pago_prov_id = n, .cupon = "77", .cuotas = 3}
+        ppt.Insert(cn)
+        Dim ppt2 As New pago_prov_tarjeta
+        ppt2.FillByPagoProv(n, cn)
+        Assert.Equal("Cupón 77 en 3 cuotas", ppt2.vDetalle)
+        For Each borrar As Action In {Sub() teb.Delete(cn), Sub() tpc.Delete(cn), Sub() tpp.Delete(cn), Sub() pl.Delete(cn), Sub() ppt.Delete(cn)}
+            borrar()
+        Next
+        Assert.Equal(0L, CLng(Escalar(cn, "SELECT (SELECT COUNT(*) FROM tarjeta_empresa_banco WHERE tarjeta_id=?p0) + (SELECT COUNT(*) FROM tarjeta_promocion_comercio WHERE tarjeta_comercio_id=?p0)" &
+            " + (SELECT COUNT(*) FROM tarjeta_promocion_percepcion WHERE tarjeta_promocion_id=?p0) + (SELECT COUNT(*) FROM prestamo_linea WHERE prestamo_id=?p0)" &
+            " + (SELECT COUNT(*) FROM pago_prov_tarjeta WHERE pago_prov_id=?p0)", n)))
     End Sub
 #End Region
 
@@ -113,9 +146,16 @@ Public Class TreasuryTests
         Dim n = Azar.Next(100000, 999999)
         Dim dolar As New moneda With {.nombre = "Dolar " & n, .simbolo = "U$S", .cotizacion = 900D}
         dolar.Insert(cn)
-        Dim cuenta As New banco_sucursal_cuenta With {.numero = "C" & n, .banco_sucursal_id = n, .moneda_id = dolar.id}
+        Dim bco As New banco With {.nombre = "Banco " & n, .nro_banco = n Mod 1000}
+        bco.Insert(cn)
+        Dim ent As New entidad With {.nombre = "Centro " & n}
+        ent.Insert(cn)
+        Dim suc As New banco_sucursal With {.banco_sucursal_id = ent.id, .numero = 12, .banco_id = bco.id}
+        suc.Insert(cn)
+        Dim cuenta As New banco_sucursal_cuenta With {.numero = "C" & n, .banco_sucursal_id = ent.id, .moneda_id = dolar.id}
         cuenta.Insert(cn)
         ClsEnumerados.Instancia.lst_Moneda = Nothing
+        ClsEnumerados.Instancia.lst_Banco = Nothing
         ClsEnumerados.Instancia.lst_banco_sucursal_cuenta = Nothing
 
         Dim op As New banco_operacion With {.tipo = "DEPOSITO", .importe = 10D, .fechahora = Fecha, .banco_sucursal_cuenta_origen_id = cuenta.id}
@@ -140,7 +180,12 @@ Public Class TreasuryTests
         Assert.Equal(n, banco_operacion_comprobante.FillListByBanco_operacion(op.id, cn).Single().pago_cuenta_id)
         Assert.Equal(op.id, cheque_movimiento.FillListByCheque(ch.id, cn).Single().banco_operacion_id)
         Assert.Equal("P" & n, precheque.FillListByPrefactura_pago(n, cn).Single().nro_cheque)
-        Assert.Equal(cuenta.id, banco_sucursal_cuenta.FillListByBanco_sucursal(n, cn).Single().id)
+        ' the bank's branches and their accounts
+        Dim sucLeida = banco_sucursal.FillListByBanco(bco.id, cn).Single()
+        Assert.Equal(12, sucLeida.numero)
+        Assert.Equal("Banco " & n, sucLeida.vBanco)
+        Assert.Equal(cuenta.id, banco_sucursal_cuenta.FillListByBanco_sucursal(ent.id, cn).Single().id)
+        Assert.Equal("Banco " & n & " C" & n, leida.vBancoSucursalCuentaOrigen)
         ' The reconciliation's key is its journal line, which the insert keeps.
         Assert.Equal(n, conc.libro_diario_id)
         Dim conc2 As New banco_conciliacion
@@ -148,7 +193,7 @@ Public Class TreasuryTests
         Assert.Equal("conciliada", conc2.observaciones)
 
         For Each borrar As Action In {Sub() conc.Delete(cn), Sub() pre.Delete(cn), Sub() mov.Delete(cn), Sub() comprobante.Delete(cn),
-                                      Sub() opCheque.Delete(cn), Sub() ch.Delete(cn), Sub() op.Delete(cn), Sub() cuenta.Delete(cn), Sub() dolar.Delete(cn)}
+                                      Sub() opCheque.Delete(cn), Sub() ch.Delete(cn), Sub() op.Delete(cn), Sub() cuenta.Delete(cn), Sub() suc.Delete(cn), Sub() ent.Delete(cn), Sub() bco.Delete(cn), Sub() dolar.Delete(cn)}
             borrar()
         Next
         Assert.Equal(0L, CLng(Escalar(cn, "SELECT (SELECT COUNT(*) FROM banco_conciliacion WHERE libro_diario_id=?p0) + (SELECT COUNT(*) FROM banco_operacion_cheque WHERE banco_operacion_id=?p1)", n, op.id)))
@@ -556,6 +601,11 @@ Public Class TreasuryTests
         Assert.Equal(2, leido.lstProveedorMoneda.Single().moneda_id)
         Dim cta As New proveedor_cuenta With {.descripcion = "Cuenta sueldo", .cbu = "0" & n, .proveedor_id = prov.id}
         cta.Insert(cn)
+        Dim cat As New proveedor_categoria With {.categoria = "Servicios " & n}
+        cat.Insert(cn)
+        Dim enCat As New proveedor_proveedor_categoria With {.proveedor_id = prov.id, .proveedor_categoria_id = cat.id}
+        enCat.Insert(cn)
+        Assert.Equal(cat.id, proveedor_proveedor_categoria.FillListByProveedor(prov.id, cn).Single().proveedor_categoria_id)
 
         ' expenses: one header and two lines of the same description at two branches
         Dim g As New gasto With {.fecha = Fecha, .tipo = "FACTURA", .comprobante = "0003-00000125", .descripcion = "Luz", .proveedor_id = prov.id}
@@ -583,7 +633,7 @@ Public Class TreasuryTests
         Assert.Equal(600D, pp.v_DisponibleR)
 
         For Each l In lineas : l.Delete(cn) : Next
-        For Each borrar As Action In {Sub() g.Delete(cn), Sub() cta.Delete(cn), Sub() mon.Delete(cn), Sub() prov.Delete(cn)}
+        For Each borrar As Action In {Sub() g.Delete(cn), Sub() enCat.Delete(cn), Sub() cat.Delete(cn), Sub() cta.Delete(cn), Sub() mon.Delete(cn), Sub() prov.Delete(cn)}
             borrar()
         Next
     End Sub

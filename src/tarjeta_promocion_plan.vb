@@ -277,7 +277,7 @@ Public Class tarjeta_promocion_plan
 				Throw New Exception(ex.Message)
 			End Try
 
-			Me.tarjeta_promocion_id = CInt(Com.LastInsertedId)
+			If Com.LastInsertedId > 0 Then Me.tarjeta_promocion_id = CInt(Com.LastInsertedId)
 			Return CInt(Com.LastInsertedId)
 		End Using
 	End Function

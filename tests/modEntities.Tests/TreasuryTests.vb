@@ -607,12 +607,27 @@ Public Class TreasuryTests
         enCat.Insert(cn)
         Assert.Equal(cat.id, proveedor_proveedor_categoria.FillListByProveedor(prov.id, cn).Single().proveedor_categoria_id)
 
+        ' withholdings assigned: active links to REALIZADA ones of every company or the session's, once each
+        Dim rets = {New retencion With {.nombre = "Ganancias " & n, .tipo = "REALIZADA"},
+                    New retencion With {.nombre = "IIBB " & n, .tipo = "SUFRIDA"},
+                    New retencion With {.nombre = "Otra empresa " & n, .tipo = "REALIZADA", .empresa_id = n},
+                    New retencion With {.nombre = "Dada de baja " & n, .tipo = "REALIZADA"}}
+        For Each r In rets : r.Insert(cn) : Next
+        Dim asignadas = {New entidad_retencion_percepcion With {.entidad_id = prov.entidad_id, .retencion_id = rets(0).id},
+                         New entidad_retencion_percepcion With {.entidad_id = prov.entidad_id, .retencion_id = rets(0).id},
+                         New entidad_retencion_percepcion With {.entidad_id = prov.entidad_id, .retencion_id = rets(1).id},
+                         New entidad_retencion_percepcion With {.entidad_id = prov.entidad_id, .retencion_id = rets(2).id},
+                         New entidad_retencion_percepcion With {.entidad_id = prov.entidad_id, .retencion_id = rets(3).id, .baja = Fecha}}
+        For Each a In asignadas : a.Insert(cn) : Next
+        Assert.Equal(rets(0).id, leido.RetencionesAsignadas().Single().id)
+
         ' expenses: one header and two lines of the same description at two branches
         Dim g As New gasto With {.fecha = Fecha, .tipo = "FACTURA", .comprobante = "0003-00000125", .descripcion = "Luz", .proveedor_id = prov.id}
         g.Insert(cn)
         Dim lineas = {New gasto_linea With {.gasto_id = g.id, .cantidad = 4, .descripcion = "Energia", .importe = 12.5D, .sucursal_id = 1},
                       New gasto_linea With {.gasto_id = g.id, .cantidad = 1, .descripcion = "Energia", .importe = 121D, .iva = 21D, .sucursal_id = 2}}
-        For Each l In lineas : l.Insert(cn) : Next
+        ' gasto_linea.Insert hands back the new key without keeping it
+        For Each l In lineas : l.id = l.Insert(cn) : Next
         Dim g2 As New gasto
         g2.FillBygasto(g.id, cn)
         Assert.Equal({50D, 121D}, g2.lst_GastoLinea.Select(Function(l) l.vSubtotal).OrderBy(Function(x) x))
@@ -633,7 +648,9 @@ Public Class TreasuryTests
         Assert.Equal(600D, pp.v_DisponibleR)
 
         For Each l In lineas : l.Delete(cn) : Next
-        For Each borrar As Action In {Sub() g.Delete(cn), Sub() enCat.Delete(cn), Sub() cat.Delete(cn), Sub() cta.Delete(cn), Sub() mon.Delete(cn), Sub() prov.Delete(cn)}
+        For Each a In asignadas : a.Delete(cn) : Next
+        For Each r In rets : r.Delete(cn) : Next
+        For Each borrar As Action In {Sub() g.Delete(cn), Sub() enCat.Delete(cn), Sub() cat.Delete(cn), Sub() cta.Delete(cn), Sub() mon.Delete(cn), Sub() prov.Delete(cn), Sub() leido.Entidad.Delete(cn)}
             borrar()
         Next
     End Sub

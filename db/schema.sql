@@ -985,9 +985,798 @@ CREATE TABLE IF NOT EXISTS proceso_cat (
 
 
 -- ===== sales: invoices, delivery notes, orders, fiscal lots, contracts, bookings
-
-
-
+CREATE TABLE IF NOT EXISTS caracteristica (
+  id INT NOT NULL AUTO_INCREMENT,
+  descripcion VARCHAR(255) NULL,
+  tipo VARCHAR(255) NULL,
+  recordatorio INT NULL,
+  baja TINYINT(1) NULL,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS cliente_sucursal (
+  id INT NOT NULL AUTO_INCREMENT,
+  cliente_id INT NULL,
+  proveedor_id INT NULL,
+  nombre VARCHAR(255) NULL,
+  direccion VARCHAR(255) NULL,
+  observacion VARCHAR(255) NULL,
+  zona_id INT NULL,
+  latitud DECIMAL(10,6) NULL,
+  longitud DECIMAL(10,6) NULL,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS contrato_calendario_producto (
+  id INT NOT NULL AUTO_INCREMENT,
+  orden_produccion_linea_id INT NULL,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS contrato_entrega (
+  importe DECIMAL(18,4) NULL,
+  modalidad VARCHAR(255) NULL,
+  horario DATETIME NULL,
+  tipo_pago VARCHAR(255) NULL,
+  contrato_id INT NULL,
+  cliente_sucursal_id INT NULL,
+  id INT NOT NULL AUTO_INCREMENT,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS contrato_excepcion (
+  id INT NOT NULL AUTO_INCREMENT,
+  fecha DATETIME NULL,
+  cantidad INT NULL,
+  importe_entrega DECIMAL(18,4) NULL,
+  importe_servicio DECIMAL(18,4) NULL,
+  horario DATETIME NULL,
+  tipo_pago VARCHAR(255) NULL,
+  contrato_id INT NULL,
+  servicio_id INT NULL,
+  cliente_sucursal_id INT NULL,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS contrato_producto_stk (
+  id INT NOT NULL AUTO_INCREMENT,
+  contrato_id INT NULL,
+  producto_stk_id INT NULL,
+  producto_id INT NULL,
+  observacion VARCHAR(255) NULL,
+  deposito_id INT NULL,
+  codigo VARCHAR(255) NULL,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS devengamiento_proceso (
+  id INT NOT NULL AUTO_INCREMENT,
+  proceso_id INT NULL,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS factura (
+  id INT NOT NULL AUTO_INCREMENT,
+  fecha DATETIME NULL,
+  tipo VARCHAR(255) NULL,
+  tipo_factura ENUM('VENTA','NOTA DE CREDITO','NOTA DE DEBITO','COMPRA','NC COMPRA','ND COMPRA','ORDEN BENEFICIO','BAJA STOCK','REINGRESO STOCK','PAGO IMPUESTO') NULL,
+  nro_factura VARCHAR(255) NULL,
+  entidad_id INT NULL,
+  cliente_sucursal_id INT NULL,
+  proveedor_id INT NULL,
+  sucursal_id INT NULL,
+  pto_vta_id INT NULL,
+  usuario_id INT NULL,
+  comunicacion_linea_id INT NULL,
+  proceso_id INT NULL,
+  factura_id INT NULL,
+  anulado INT NULL,
+  marcado TINYINT(1) NULL,
+  conciliado TINYINT(1) NULL,
+  pagado TINYINT(1) NULL,
+  modo_cotizacion TINYINT(1) NULL,
+  entrega_local TINYINT(1) NULL,
+  nro_cuotas INT NULL,
+  vencimiento DATETIME NULL,
+  observacion VARCHAR(255) NULL,
+  adicionales VARCHAR(255) NULL,
+  reg_real TINYINT(1) NULL,
+  ticket_proforma VARCHAR(255) NULL,
+  json TEXT NULL,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS factura_caracteristica (
+  id INT NOT NULL AUTO_INCREMENT,
+  inicio DATETIME NULL,
+  fin DATETIME NULL,
+  observacion_inicio VARCHAR(255) NULL,
+  observacion_fin VARCHAR(255) NULL,
+  baja TINYINT(1) NULL,
+  caracteristica_id INT NULL,
+  factura_id INT NULL,
+  usuario_inicio_id INT NULL,
+  usuario_fin_id INT NULL,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS factura_extra (
+  factura_id INT NULL,
+  moneda_id INT NULL,
+  importe DECIMAL(18,4) NULL,
+  id INT NOT NULL AUTO_INCREMENT,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS factura_impuesto (
+  id INT NOT NULL AUTO_INCREMENT,
+  factura_id INT NULL,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS factura_linea (
+  id INT NOT NULL AUTO_INCREMENT,
+  cantidad DECIMAL(18,4) NULL,
+  descripcion VARCHAR(255) NULL,
+  bonificacion DECIMAL(18,4) NULL,
+  precio DECIMAL(18,4) NULL,
+  iva DECIMAL(18,4) NULL,
+  suntuario DECIMAL(18,4) NULL,
+  cod_bar VARCHAR(255) NULL,
+  vencimiento DATETIME NULL,
+  nro_remito VARCHAR(255) NULL,
+  interes DECIMAL(18,4) NULL,
+  factura_id INT NULL,
+  producto_stk_id INT NULL,
+  orden_id INT NULL,
+  promocion_linea_id INT NULL,
+  moneda_id INT NULL,
+  presupuesto_linea_id INT NULL,
+  prefactura_linea_id INT NULL,
+  producto_id INT NULL,
+  deposito_id INT NULL,
+  servicio_id INT NULL,
+  combo_id INT NULL,
+  gasto_tipo_id INT NULL,
+  sucursal_id INT NULL,
+  entidad_id INT NULL,
+  trabajo_precio_id INT NULL,
+  contrato_id INT NULL,
+  costo DECIMAL(18,4) NULL,
+  adicionales VARCHAR(255) NULL,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS factura_linea_orden (
+  factura_linea_id INT NULL,
+  orden_trabajo_id INT NULL,
+  orden_material_id INT NULL,
+  id INT NOT NULL AUTO_INCREMENT,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS factura_linea_precio (
+  factura_linea_id INT NULL,
+  moneda_id INT NULL,
+  conciliado TINYINT(1) NULL,
+  importe DECIMAL(18,4) NULL,
+  id INT NOT NULL AUTO_INCREMENT,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS factura_linea_remito_linea (
+  factura_linea_id INT NULL,
+  remito_linea_id INT NULL,
+  cantidad DECIMAL(18,4) NULL,
+  id INT NOT NULL AUTO_INCREMENT,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS factura_pendiente (
+  factura_linea_id INT NOT NULL,
+  producto_id INT NULL,
+  pendiente TINYINT(1) NULL,
+  cantidad DECIMAL(18,4) NULL,
+  id INT NULL,
+  PRIMARY KEY (factura_linea_id)
+);
+CREATE TABLE IF NOT EXISTS fiscal (
+  nombre VARCHAR(255) NULL,
+  numero INT NULL,
+  baja TINYINT(1) NULL,
+  sucursal_id INT NULL,
+  marca VARCHAR(255) NULL,
+  modelo INT NULL,
+  baudios INT NULL,
+  puerto INT NULL,
+  pto_vta_id INT NULL,
+  id INT NOT NULL AUTO_INCREMENT,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS fiscal_lote (
+  id INT NOT NULL AUTO_INCREMENT,
+  fecha_apertura DATETIME NULL,
+  fecha_cierre DATETIME NULL,
+  nro_lote INT NULL,
+  usuario_id INT NULL,
+  fiscal_id INT NULL,
+  caja_operacion_id INT NULL,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS fiscal_lote_linea (
+  fiscal_lote_id INT NULL,
+  factura_id INT NULL,
+  id INT NOT NULL AUTO_INCREMENT,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS forma_pago_sucursal (
+  forma_pago_id INT NULL,
+  sucursal_id INT NULL,
+  id INT NOT NULL AUTO_INCREMENT,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS habitacion (
+  id INT NOT NULL AUTO_INCREMENT,
+  sucursal_id INT NULL,
+  baja TINYINT(1) NULL,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS hoja_ruta (
+  id INT NOT NULL AUTO_INCREMENT,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS hoja_ruta_comprobante (
+  id INT NOT NULL AUTO_INCREMENT,
+  hoja_ruta_id INT NULL,
+  remito_id INT NULL,
+  factura_id INT NULL,
+  estado VARCHAR(255) NULL,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS lista_precio (
+  id INT NOT NULL AUTO_INCREMENT,
+  nombre VARCHAR(255) NULL,
+  baja TINYINT(1) NULL,
+  lista_precio_depende_id INT NULL,
+  porcentaje_depende_producto DECIMAL(18,4) NULL,
+  porcentaje_depende_trabajo DECIMAL(18,4) NULL,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS mesa_entrada_linea (
+  id INT NOT NULL AUTO_INCREMENT,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS mesa_entrada_seguimiento (
+  id INT NOT NULL AUTO_INCREMENT,
+  factura_id INT NULL,
+  remito_id INT NULL,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS modelo_imp_fiscal (
+  id INT NOT NULL AUTO_INCREMENT,
+  modelo VARCHAR(255) NULL,
+  marca VARCHAR(255) NULL,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS movimiento_cantidad (
+  id INT NOT NULL AUTO_INCREMENT,
+  cantidad DECIMAL(18,4) NULL,
+  producto_id INT NULL,
+  movimiento_estado_id INT NULL,
+  remito_id INT NULL,
+  factura_id INT NULL,
+  orden_linea_id INT NULL,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS nota_contenido (
+  numero VARCHAR(255) NULL,
+  fechahora DATETIME NULL,
+  contenido VARCHAR(255) NULL,
+  sucursal_origen_id INT NULL,
+  sucursal_destino_id INT NULL,
+  id INT NOT NULL AUTO_INCREMENT,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS nota_pedido (
+  nro_pedido VARCHAR(255) NULL,
+  tipo VARCHAR(255) NULL,
+  fecha_hora DATETIME NULL,
+  fecha_compromiso DATETIME NULL,
+  descripcion VARCHAR(255) NULL,
+  observaciones VARCHAR(255) NULL,
+  anulado TINYINT(1) NULL,
+  precio DECIMAL(18,4) NULL,
+  proveedor_id INT NULL,
+  sucursal_origen_id INT NULL,
+  sucursal_destino_id INT NULL,
+  comunicacion_linea_id INT NULL,
+  id INT NOT NULL AUTO_INCREMENT,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS nota_pedido_linea (
+  descripcion VARCHAR(255) NULL,
+  cantidad INT NULL,
+  precio DECIMAL(18,4) NULL,
+  nota_pedido_id INT NULL,
+  producto_id INT NULL,
+  id INT NOT NULL AUTO_INCREMENT,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS orden (
+  id INT NOT NULL AUTO_INCREMENT,
+  nro_orden VARCHAR(255) NULL,
+  fecha_hora DATETIME NULL,
+  fecha_trabajo DATETIME NULL,
+  fecha_compromiso DATETIME NULL,
+  cliente_id INT NULL,
+  cliente_sucursal_id INT NULL,
+  vehiculo_id INT NULL,
+  equipo_id INT NULL,
+  proveedor_id INT NULL,
+  sucursal_id INT NULL,
+  proceso_id INT NULL,
+  observaciones VARCHAR(255) NULL,
+  observacion_proveedor VARCHAR(255) NULL,
+  adicionales VARCHAR(255) NULL,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS orden_caracteristica (
+  inicio DATETIME NULL,
+  fin DATETIME NULL,
+  observacion_inicio VARCHAR(255) NULL,
+  observacion_fin VARCHAR(255) NULL,
+  baja TINYINT(1) NULL,
+  caracteristica_id INT NULL,
+  orden_id INT NULL,
+  usuario_inicio_id INT NULL,
+  usuario_fin_id INT NULL,
+  id INT NOT NULL AUTO_INCREMENT,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS orden_costo_material (
+  orden_id INT NULL,
+  costo_material_id INT NULL,
+  importe DECIMAL(18,4) NULL,
+  cliente TINYINT(1) NULL,
+  id INT NOT NULL AUTO_INCREMENT,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS orden_entrega (
+  id INT NOT NULL AUTO_INCREMENT,
+  nro_orden VARCHAR(255) NULL,
+  tipo VARCHAR(255) NULL,
+  sucursal_id INT NULL,
+  fecha_entrega DATETIME NULL,
+  horario VARCHAR(255) NULL,
+  direccion VARCHAR(255) NULL,
+  localidad_id INT NULL,
+  anulada DATETIME NULL,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS orden_entrega_linea (
+  id INT NOT NULL AUTO_INCREMENT,
+  orden_entrega_id INT NULL,
+  factura_linea_id INT NULL,
+  producto_id INT NULL,
+  trabajo_precio_id INT NULL,
+  servicio_id INT NULL,
+  descripcion VARCHAR(255) NULL,
+  cantidad DECIMAL(18,4) NULL,
+  tipo_entrega VARCHAR(255) NULL,
+  anulada DATETIME NULL,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS orden_entrega_retiro (
+  id INT NOT NULL AUTO_INCREMENT,
+  retira VARCHAR(255) NULL,
+  fecha_retiro DATETIME NULL,
+  observacion VARCHAR(255) NULL,
+  usuario_id INT NULL,
+  deposito_id INT NULL,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS orden_entrega_retiro_linea (
+  orden_entrega_retiro_id INT NULL,
+  orden_entrega_linea_id INT NULL,
+  cantidad_entregada DECIMAL(18,4) NULL,
+  remito_linea_id INT NULL,
+  id INT NOT NULL AUTO_INCREMENT,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS orden_extraordinaria (
+  id INT NOT NULL AUTO_INCREMENT,
+  orden_linea_id INT NULL,
+  orden_trabajo_id INT NULL,
+  orden_material_id INT NULL,
+  proveedor_id INT NULL,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS orden_fornitura (
+  bonificacion DECIMAL(18,4) NULL,
+  fornitura_id INT NULL,
+  orden_id INT NULL,
+  promocion_linea_id INT NULL,
+  id INT NOT NULL AUTO_INCREMENT,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS orden_linea (
+  id INT NOT NULL AUTO_INCREMENT,
+  fechahora DATETIME NULL,
+  estado ENUM('INGRESADA','EN LOGISTICA','ENVIADA','RECIBIDA','LISTA PARA ENTREGA','ENTREGADA','REINGRESADA') NULL,
+  recibida TINYINT(1) NULL,
+  nro_comprobante INT NULL,
+  proveedor_id INT NULL,
+  orden_id INT NULL,
+  usuario_id INT NULL,
+  comunicacion_linea_id INT NULL,
+  sucursal_id INT NULL,
+  sucursal_origen_id INT NULL,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS orden_material (
+  cantidad DECIMAL(18,4) NULL,
+  importe DECIMAL(18,4) NULL,
+  pertenece VARCHAR(255) NULL,
+  bonificacion DECIMAL(18,4) NULL,
+  orden_id INT NULL,
+  material_id INT NULL,
+  promocion_linea_id INT NULL,
+  id INT NOT NULL AUTO_INCREMENT,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS orden_pago (
+  id INT NOT NULL AUTO_INCREMENT,
+  fechahora DATETIME NULL,
+  nro_orden INT NULL,
+  observaciones VARCHAR(255) NULL,
+  anulado INT NULL,
+  confirmado DATETIME NULL,
+  proveedor_id INT NULL,
+  comunicacion_linea_id INT NULL,
+  proceso_id INT NULL,
+  empresa_id INT NULL,
+  pto_vta_id INT NULL,
+  adicionales VARCHAR(255) NULL,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS orden_pago_linea (
+  id INT NOT NULL AUTO_INCREMENT,
+  orden_pago_id INT NULL,
+  fecha DATETIME NULL,
+  descripcion VARCHAR(255) NULL,
+  importe DECIMAL(18,4) NULL,
+  adicionales VARCHAR(255) NULL,
+  factura_id INT NULL,
+  gasto_id INT NULL,
+  orden_id INT NULL,
+  libro_diario_id INT NULL,
+  cuenta_id INT NULL,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS orden_pago_retencion (
+  id INT NOT NULL AUTO_INCREMENT,
+  fecha DATETIME NULL,
+  nro_retencion VARCHAR(255) NULL,
+  importe_retenido DECIMAL(18,4) NULL,
+  orden_pago_id INT NULL,
+  retencion_id INT NULL,
+  proceso_id INT NULL,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS orden_pickeo (
+  id INT NOT NULL AUTO_INCREMENT,
+  fechahora DATETIME NULL,
+  fechahora_fin DATETIME NULL,
+  nro_orden VARCHAR(255) NULL,
+  usuario_id INT NULL,
+  usuario_pickeo_id INT NULL,
+  estado VARCHAR(255) NULL,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS orden_pickeo_entrega (
+  id INT NOT NULL AUTO_INCREMENT,
+  orden_pickeo_id INT NULL,
+  orden_entrega_id INT NULL,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS orden_pickeo_linea (
+  id INT NOT NULL AUTO_INCREMENT,
+  orden_pickeo_id INT NULL,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS orden_produccion (
+  id INT NOT NULL AUTO_INCREMENT,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS orden_produccion_linea (
+  orden_produccion_id INT NULL,
+  cantidad_solicitada DECIMAL(18,4) NULL,
+  cantidad_producida DECIMAL(18,4) NULL,
+  producto_id INT NULL,
+  responsable_id INT NULL,
+  id INT NOT NULL AUTO_INCREMENT,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS orden_trabajo (
+  id INT NOT NULL AUTO_INCREMENT,
+  orden_id INT NULL,
+  trabajo_precio_id INT NULL,
+  presupuesto_linea_id INT NULL,
+  promocion_linea_cliente_id INT NULL,
+  precio_pactado DECIMAL(18,4) NULL,
+  bonificacion_cliente DECIMAL(18,4) NULL,
+  costo_pactado DECIMAL(18,4) NULL,
+  anulado DATETIME NULL,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS ordencompra (
+  id INT NOT NULL AUTO_INCREMENT,
+  fecha DATETIME NULL,
+  nro_orden VARCHAR(255) NULL,
+  tipo_orden VARCHAR(255) NULL,
+  fecha_entrega DATETIME NULL,
+  tipo ENUM('COMPRA','NC COMPRA','ND COMPRA') NULL,
+  observaciones VARCHAR(255) NULL,
+  fechahora_auth DATETIME NULL,
+  estado VARCHAR(255) NULL,
+  fechahora_recepcion DATETIME NULL,
+  adicionales VARCHAR(255) NULL,
+  proveedor_id INT NULL,
+  sucursal_id INT NULL,
+  usuario_id INT NULL,
+  usuario_auth_id INT NULL,
+  gasto_id INT NULL,
+  factura_id INT NULL,
+  usuario_solicita_id INT NULL,
+  usuario_compra_id INT NULL,
+  usuario_recibe_id INT NULL,
+  nro_comprobante VARCHAR(255) NULL,
+  nomb_sucursal VARCHAR(255) NULL,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS ordencompra_linea (
+  id INT NOT NULL AUTO_INCREMENT,
+  descripcion VARCHAR(255) NULL,
+  cantidad DECIMAL(18,4) NULL,
+  importe DECIMAL(18,4) NULL,
+  vencimiento DATETIME NULL,
+  iva DECIMAL(18,4) NULL,
+  bonif1 DECIMAL(18,4) NULL,
+  bonif2 DECIMAL(18,4) NULL,
+  bonif3 DECIMAL(18,4) NULL,
+  bonif4 DECIMAL(18,4) NULL,
+  ordencompra_id INT NULL,
+  producto_id INT NULL,
+  gasto_tipo_id INT NULL,
+  entidad_id INT NULL,
+  sucursal_id INT NULL,
+  impuesto_id INT NULL,
+  servicio_id INT NULL,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS pago_prov_proceso (
+  id INT NOT NULL AUTO_INCREMENT,
+  pago_prov_id INT NULL,
+  orden_pago_id INT NULL,
+  retencion_id INT NULL,
+  proceso_id INT NULL,
+  importe DECIMAL(18,4) NULL,
+  conciliado TINYINT(1) NULL,
+  reg_real TINYINT(1) NULL,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS pedido (
+  id INT NOT NULL AUTO_INCREMENT,
+  nro VARCHAR(255) NULL,
+  cliente_sucursal_id INT NULL,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS pedido_linea (
+  id INT NOT NULL AUTO_INCREMENT,
+  pedido_id INT NULL,
+  factura_linea_id INT NULL,
+  cantidad DECIMAL(18,4) NULL,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS prefactura_impuesto (
+  factura_id INT NULL,
+  impuesto_id INT NULL,
+  importe DECIMAL(18,4) NULL,
+  id INT NOT NULL AUTO_INCREMENT,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS prefactura_linea (
+  id INT NOT NULL AUTO_INCREMENT,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS preorden_entrega (
+  fechahora DATETIME NULL,
+  nro_orden VARCHAR(255) NULL,
+  nro_factura VARCHAR(255) NULL,
+  retira_orden DATETIME NULL,
+  observacion VARCHAR(255) NULL,
+  fecha_entrega DATETIME NULL,
+  horario VARCHAR(255) NULL,
+  log_cambios VARCHAR(255) NULL,
+  entidad_id INT NULL,
+  cliente_sucursal_id INT NULL,
+  baja TINYINT(1) NULL,
+  usuario_id INT NULL,
+  id INT NOT NULL AUTO_INCREMENT,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS preorden_entrega_linea (
+  cod_bar VARCHAR(255) NULL,
+  descripcion VARCHAR(255) NULL,
+  cantidad DECIMAL(18,4) NULL,
+  tipo_entrega VARCHAR(255) NULL,
+  deposito_id INT NULL,
+  preorden_entrega_id INT NULL,
+  prefactura_linea_id INT NULL,
+  producto_id INT NULL,
+  id INT NOT NULL AUTO_INCREMENT,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS presupuesto (
+  id INT NOT NULL AUTO_INCREMENT,
+  nro_presupuesto VARCHAR(255) NULL,
+  entidad_id INT NULL,
+  comunicacion_linea_id INT NULL,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS presupuesto_caracteristica (
+  id INT NOT NULL AUTO_INCREMENT,
+  inicio DATETIME NULL,
+  fin DATETIME NULL,
+  observacion_inicio VARCHAR(255) NULL,
+  observacion_fin VARCHAR(255) NULL,
+  baja TINYINT(1) NULL,
+  caracteristica_id INT NULL,
+  presupuesto_id INT NULL,
+  usuario_inicio_id INT NULL,
+  usuario_fin_id INT NULL,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS presupuesto_linea (
+  id INT NOT NULL AUTO_INCREMENT,
+  presupuesto_id INT NULL,
+  producto_id INT NULL,
+  cantidad DECIMAL(18,4) NULL,
+  precio DECIMAL(18,4) NULL,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS producto_cantidad (
+  id INT NOT NULL AUTO_INCREMENT,
+  cantidad DECIMAL(18,4) NULL,
+  deposito_id INT NULL,
+  producto_id INT NULL,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS promocion (
+  id INT NOT NULL AUTO_INCREMENT,
+  descripcion VARCHAR(255) NULL,
+  tipo VARCHAR(255) NULL,
+  cliente_categoria_id INT NULL,
+  marketing_id INT NULL,
+  desde DATETIME NULL,
+  hasta DATETIME NULL,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS promocion_linea (
+  id INT NOT NULL AUTO_INCREMENT,
+  promocion_id INT NULL,
+  producto_id INT NULL,
+  descripcion VARCHAR(255) NULL,
+  descuento DECIMAL(18,4) NULL,
+  tipo VARCHAR(255) NULL,
+  aplicable_a VARCHAR(255) NULL,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS pto_vta_fiscal (
+  pto_vta_id INT NULL,
+  marca VARCHAR(255) NULL,
+  modelo INT NULL,
+  baudios INT NULL,
+  transporte VARCHAR(255) NULL,
+  puerto INT NULL,
+  id INT NOT NULL AUTO_INCREMENT,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS recibo (
+  id INT NOT NULL AUTO_INCREMENT,
+  nro_recibo VARCHAR(255) NULL,
+  fechahora DATETIME NULL,
+  entidad_id INT NULL,
+  usuario_id INT NULL,
+  proceso_id INT NULL,
+  anulado INT NULL,
+  conciliado TINYINT(1) NULL,
+  comunicacion_linea_id INT NULL,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS recibo_caracteristica (
+  id INT NOT NULL AUTO_INCREMENT,
+  inicio DATETIME NULL,
+  fin DATETIME NULL,
+  observacion_inicio VARCHAR(255) NULL,
+  observacion_fin VARCHAR(255) NULL,
+  baja TINYINT(1) NULL,
+  caracteristica_id INT NULL,
+  recibo_id INT NULL,
+  usuario_inicio_id INT NULL,
+  usuario_fin_id INT NULL,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS remito (
+  id INT NOT NULL AUTO_INCREMENT,
+  num_remito VARCHAR(255) NULL,
+  fechahora DATETIME NULL,
+  pertenece VARCHAR(255) NULL,
+  entregado DATETIME NULL,
+  anulado TINYINT(1) NULL,
+  comunicacion_linea_id INT NULL,
+  sucursal_origen_id INT NULL,
+  sucursal_destino_id INT NULL,
+  entidad_origen_id INT NULL,
+  entidad_destino_id INT NULL,
+  transporte_id INT NULL,
+  cliente_sucursal_id INT NULL,
+  usuario_id INT NULL,
+  pto_vta_id INT NULL,
+  observaciones VARCHAR(255) NULL,
+  adicionales VARCHAR(255) NULL,
+  excluir_control_factura TINYINT(1) NULL,
+  tipo VARCHAR(255) NULL,
+  nro_acta VARCHAR(255) NULL,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS remito_linea (
+  id INT NOT NULL AUTO_INCREMENT,
+  remito_id INT NULL,
+  descripcion VARCHAR(255) NULL,
+  cantidad DECIMAL(18,4) NULL,
+  precio DECIMAL(18,4) NULL,
+  adicionales VARCHAR(255) NULL,
+  producto_stk_id INT NULL,
+  deposito_origen_id INT NULL,
+  deposito_destino_id INT NULL,
+  factura_linea_id INT NULL,
+  producto_id INT NULL,
+  cod_bar VARCHAR(255) NULL,
+  servicio_id INT NULL,
+  trabajo_precio_id INT NULL,
+  remito_linea_id INT NULL,
+  pedido_linea_id INT NULL,
+  gasto_tipo_id INT NULL,
+  anulada DATETIME NULL,
+  fecha_entrega DATETIME NULL,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS rendicion_proceso (
+  id INT NOT NULL AUTO_INCREMENT,
+  factura_id INT NULL,
+  proceso_id INT NULL,
+  entidad_id INT NULL,
+  respuesta VARCHAR(255) NULL,
+  adicionales VARCHAR(255) NULL,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS reserva (
+  id INT NOT NULL AUTO_INCREMENT,
+  nro_reserva VARCHAR(255) NULL,
+  inicio DATETIME NULL,
+  fin DATETIME NULL,
+  checkin DATETIME NULL,
+  checkout DATETIME NULL,
+  cancelado DATETIME NULL,
+  habitacion_id INT NULL,
+  cliente_id INT NULL,
+  pto_vta_id INT NULL,
+  usuario_id INT NULL,
+  observaciones VARCHAR(255) NULL,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS reserva_linea (
+  id INT NOT NULL AUTO_INCREMENT,
+  reserva_id INT NULL,
+  factura_linea_id INT NULL,
+  cantidad DECIMAL(18,4) NULL,
+  precio DECIMAL(18,4) NULL,
+  PRIMARY KEY (id)
+);
+CREATE TABLE IF NOT EXISTS trabajo_precio (
+  id INT NOT NULL AUTO_INCREMENT,
+  nro_trabajo VARCHAR(255) NULL,
+  variacion VARCHAR(255) NULL,
+  trabajo_id INT NULL,
+  moneda_id INT NULL,
+  PRIMARY KEY (id)
+);
 -- ===== end sales
 
 
@@ -1669,6 +2458,348 @@ CREATE TABLE IF NOT EXISTS forma_pago_combinacion (
 
 -- ===== accounting: journal, ledgers, VAT book, accounts, loans, commissions
 
+-- Keys that the code reads back through LastInsertedId are AUTO_INCREMENT, also where the caller
+-- gives the key (an explicit value comes back as given). Columns bound as MySqlDbType.Enum whose
+-- values the code does not name are VARCHAR.
+
+-- The journal's amounts, flags and ids are NOT NULL DEFAULT 0: its queries add and compare them in
+-- SQL, and dbTABLAS writes a 0 as NULL where a column allows NULL.
+CREATE TABLE IF NOT EXISTS libro_diario (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  cuota INT NOT NULL DEFAULT 0,
+  cuotas INT NOT NULL DEFAULT 0,
+  debe DECIMAL(15,4) NOT NULL DEFAULT 0,
+  haber DECIMAL(15,4) NOT NULL DEFAULT 0,
+  conciliado TINYINT(1) NOT NULL DEFAULT 0,
+  vencimiento DATETIME NULL,
+  reg_real TINYINT(1) NOT NULL DEFAULT 1,
+  comprobante VARCHAR(60) NOT NULL DEFAULT '',
+  cuenta_id INT NOT NULL DEFAULT 0,
+  proceso_id INT NOT NULL DEFAULT 0,
+  sucursal_id INT NOT NULL DEFAULT 0,
+  entidad_id INT NOT NULL DEFAULT 0,
+  moneda_id INT NOT NULL DEFAULT 0,
+  adicionales TEXT NULL,
+  KEY (cuenta_id), KEY (proceso_id), KEY (entidad_id), KEY (comprobante)
+);
+
+CREATE TABLE IF NOT EXISTS asiento_linea (
+  id SMALLINT UNSIGNED NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  asiento_id MEDIUMINT UNSIGNED NULL,
+  orden SMALLINT UNSIGNED NULL,
+  imputa VARCHAR(20) NULL,
+  cuenta_id INT UNSIGNED NULL,
+  entidad_id INT UNSIGNED NULL,
+  moneda_id MEDIUMINT UNSIGNED NULL
+);
+
+CREATE TABLE IF NOT EXISTS centro_costo (
+  entidad_id INT UNSIGNED NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(80) NULL,
+  descripcion VARCHAR(250) NULL
+);
+
+CREATE TABLE IF NOT EXISTS libro_iva (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  empresa_id INT NULL,
+  periodo DATE NULL
+);
+
+CREATE TABLE IF NOT EXISTS libro_iva_linea (
+  libro_diario_id INT UNSIGNED NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  fechahora DATETIME NULL,
+  conciliado TINYINT(1) NULL DEFAULT 0,
+  excluir TINYINT(1) NULL DEFAULT 0,
+  libro_iva_id INT UNSIGNED NULL,
+  usuario_id INT UNSIGNED NULL
+);
+
+-- Bank expenses: the VAT purchase list checks whether a process has one.
+CREATE TABLE IF NOT EXISTS banco_gasto (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  proceso_id INT NULL,
+  KEY (proceso_id)
+);
+
+CREATE TABLE IF NOT EXISTS entidad_cuenta (
+  id INT UNSIGNED NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  descripcion VARCHAR(60) NULL,
+  tipo VARCHAR(20) NULL,
+  banco VARCHAR(60) NULL,
+  cbu VARCHAR(30) NULL,
+  cuit VARCHAR(13) NULL,
+  entidad_id INT UNSIGNED NULL
+);
+
+CREATE TABLE IF NOT EXISTS entidad_caracteristica (
+  id INT UNSIGNED NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  entidad_id INT UNSIGNED NULL,
+  caracteristica_id MEDIUMINT UNSIGNED NULL,
+  inicio DATETIME NULL,
+  fin DATETIME NULL,
+  usuario_inicio_id INT NULL,
+  usuario_fin_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS bienes_uso (
+  id INT UNSIGNED NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  bien_uso_mejora_id INT UNSIGNED NULL,
+  fechaalta DATETIME NULL,
+  nro_serie VARCHAR(20) NULL,
+  descripcion VARCHAR(150) NULL,
+  valor_nuevo DECIMAL(12,2) NULL,
+  vida_util INT NULL,
+  amortizacion DECIMAL(12,2) NULL,
+  fechabaja DATE NULL,
+  rubro_id MEDIUMINT UNSIGNED NULL,
+  proceso_id INT UNSIGNED NULL
+);
+
+CREATE TABLE IF NOT EXISTS prestamo (
+  id INT UNSIGNED NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nro_prestamo VARCHAR(20) NULL,
+  fecha DATE NULL,
+  vencimiento DATE NULL,
+  cuotas SMALLINT UNSIGNED NULL,
+  interes DECIMAL(7,2) NULL,
+  tipo VARCHAR(20) NULL,
+  sucursal_id MEDIUMINT UNSIGNED NULL,
+  proceso_id INT UNSIGNED NULL,
+  proceso_recibido_id INT UNSIGNED NULL,
+  entidad_id INT UNSIGNED NULL
+);
+
+CREATE TABLE IF NOT EXISTS dato_crediticio (
+  entidad_id INT NOT NULL PRIMARY KEY,
+  habita_desde DATETIME NULL,
+  estado_propiedad VARCHAR(60) NULL,
+  propietario VARCHAR(100) NULL,
+  pago_propiedad VARCHAR(60) NULL,
+  fecha_fin DATETIME NULL,
+  relacion_laboral VARCHAR(60) NULL,
+  jubilado_caja VARCHAR(60) NULL,
+  nro_beneficiario INT NULL,
+  ingresos DECIMAL(12,2) NULL,
+  ingresos_demostrables DECIMAL(12,2) NULL,
+  otros_ingresos DECIMAL(12,2) NULL,
+  tipopropiedad VARCHAR(60) NULL,
+  tipo_propietario VARCHAR(60) NULL,
+  domicilio_propiedad VARCHAR(150) NULL,
+  domicilio_propiedad2 VARCHAR(150) NULL,
+  valor_propiedad DECIMAL(12,2) NULL,
+  valor_propiedad2 DECIMAL(12,2) NULL,
+  renta_mensual DECIMAL(12,2) NULL,
+  renta_mensual2 DECIMAL(12,2) NULL,
+  gravamen DECIMAL(12,2) NULL,
+  gravamen2 DECIMAL(12,2) NULL,
+  ayn_acreedor_hipotecario VARCHAR(100) NULL,
+  rodado_marca VARCHAR(60) NULL,
+  rodado_modelo VARCHAR(60) NULL,
+  patente VARCHAR(20) NULL,
+  valor DECIMAL(12,2) NULL,
+  tipo_propietario_rodado VARCHAR(60) NULL,
+  referenciascomerciales TEXT NULL,
+  autoriza_referencia TINYINT(1) NULL DEFAULT 0,
+  lugar_trabajo VARCHAR(150) NULL,
+  fecha_ingreso DATETIME NULL,
+  observaciones TEXT NULL,
+  adicionales TEXT NULL
+);
+
+CREATE TABLE IF NOT EXISTS ayuda_economica_tipo (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  descripcion VARCHAR(100) NULL,
+  cuota_min INT NULL,
+  cuota_max INT NULL,
+  gastos_fijo DECIMAL(12,2) NULL,
+  gastos_porc DECIMAL(7,2) NULL,
+  tasa_interes DECIMAL(7,2) NULL,
+  tasa_minima DECIMAL(7,2) NULL,
+  tasa_maxima DECIMAL(7,2) NULL,
+  capital_minimo DECIMAL(12,2) NULL,
+  capital_maximo DECIMAL(12,2) NULL,
+  margen DECIMAL(7,2) NULL,
+  vigencia DATETIME NULL,
+  edad_maxima INT NULL,
+  punitorio DECIMAL(7,2) NULL,
+  punitorio_quita_max DECIMAL(7,2) NULL,
+  dia_vencimiento INT NULL,
+  orden INT NULL,
+  gasto_cuota_fijo DECIMAL(12,2) NULL,
+  gasto_cuota_porc DECIMAL(7,2) NULL,
+  impuesto_id INT NULL,
+  cuenta_capital_id INT NULL,
+  cuenta_interes_id INT NULL,
+  cuenta_iva_id INT NULL,
+  cuenta_punitorio_id INT NULL,
+  cuenta_iva_punitorio_id INT NULL,
+  cuenta_gasto_cuota_fijo_id INT NULL,
+  cuenta_gasto_cuota_porc_id INT NULL,
+  cuenta_iva_gastos_cuota_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS ayuda_economica (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  cupo_historico_id INT NULL,
+  proceso_id INT NULL,
+  proceso_anula_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS ayuda_renovacion (
+  ayuda_economica_id INT UNSIGNED NOT NULL PRIMARY KEY,
+  quita DECIMAL(10,2) NULL,
+  gastos DECIMAL(10,2) NULL,
+  recibo_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS ayuda_renovacion_linea (
+  ayuda_economica_id INT UNSIGNED NOT NULL,
+  libro_diario_id INT UNSIGNED NOT NULL,
+  importe DECIMAL(10,2) NULL,
+  PRIMARY KEY (ayuda_economica_id, libro_diario_id)
+);
+
+CREATE TABLE IF NOT EXISTS ayuda_cancela_ter (
+  ayuda_economica_id INT NOT NULL,
+  cancela_ter_id INT NOT NULL,
+  monto DECIMAL(10,2) NULL,
+  libera_cupo DECIMAL(10,2) NULL,
+  entidad_id INT NULL,
+  pago_id INT NULL,
+  PRIMARY KEY (ayuda_economica_id, cancela_ter_id)
+);
+
+CREATE TABLE IF NOT EXISTS convenio (
+  entidad_id INT UNSIGNED NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(60) NULL,
+  alta_convenio DATETIME NULL,
+  baja_convenio DATETIME NULL,
+  comision DECIMAL(7,2) NULL,
+  tipo_comprobante VARCHAR(20) NULL,
+  cuenta_id INT NULL,
+  centro_costo_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS cupo_historico (
+  id INT UNSIGNED NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  fechahora DATETIME NULL,
+  cupo_ley DECIMAL(10,2) NULL,
+  utilizado DECIMAL(10,2) NULL,
+  html_ecom TEXT NULL,
+  entidad_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS comision (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(60) NULL,
+  periodo ENUM('DIARIO','SEMANAL','QUINCENAL','MENSUAL') NULL,
+  fijo DECIMAL(12,2) NULL DEFAULT 0,
+  porcentaje DECIMAL(10,2) NULL DEFAULT 0,
+  cuenta_id INT NULL,
+  proceso_cat_id INT NULL,
+  fecha_vigencia DATE NULL,
+  tipo VARCHAR(20) NULL,
+  fecha_hasta_vigencia DATE NULL
+);
+
+CREATE TABLE IF NOT EXISTS comision_condicion (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  descripcion VARCHAR(100) NULL,
+  tipo VARCHAR(40) NULL,
+  limite_inf DECIMAL(12,2) NULL,
+  limite_sup DECIMAL(12,2) NULL,
+  sucursal_id INT NULL,
+  producto_id INT NULL,
+  rubro_id INT NULL,
+  marca_id INT NULL,
+  cliente_categoria_id INT NULL,
+  cuotas INT NULL,
+  objetivo DECIMAL(12,2) NULL
+);
+
+CREATE TABLE IF NOT EXISTS comision_comision_condicion (
+  comision_condicion_id INT NOT NULL,
+  comision_id INT NOT NULL,
+  orden INT NULL,
+  PRIMARY KEY (comision_condicion_id, comision_id)
+);
+
+CREATE TABLE IF NOT EXISTS comision_devengada (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  fecha DATETIME NULL,
+  importe DECIMAL(12,2) NULL,
+  total_calculo DECIMAL(12,2) NULL,
+  comision_id INT NULL,
+  rubro_id INT NULL,
+  servicio_id INT NULL,
+  usuario_id INT NULL,
+  proceso_id INT NULL,
+  devengado_proceso_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS comision_forma_pago (
+  comision_id SMALLINT UNSIGNED NOT NULL,
+  forma_pago_id INT UNSIGNED NOT NULL,
+  PRIMARY KEY (comision_id, forma_pago_id)
+);
+
+CREATE TABLE IF NOT EXISTS comision_marca (
+  comision_id SMALLINT UNSIGNED NOT NULL,
+  marca_id INT UNSIGNED NOT NULL,
+  PRIMARY KEY (comision_id, marca_id)
+);
+
+CREATE TABLE IF NOT EXISTS comision_producto (
+  comision_id SMALLINT UNSIGNED NOT NULL,
+  producto_id INT UNSIGNED NOT NULL,
+  PRIMARY KEY (comision_id, producto_id)
+);
+
+CREATE TABLE IF NOT EXISTS comision_rubro (
+  rubro_id MEDIUMINT UNSIGNED NOT NULL,
+  comision_id SMALLINT UNSIGNED NOT NULL,
+  PRIMARY KEY (rubro_id, comision_id)
+);
+
+CREATE TABLE IF NOT EXISTS comision_sucursal (
+  comision_id SMALLINT UNSIGNED NOT NULL,
+  sucursal_id MEDIUMINT UNSIGNED NOT NULL,
+  PRIMARY KEY (comision_id, sucursal_id)
+);
+
+CREATE TABLE IF NOT EXISTS comision_servicio (
+  comision_id INT NOT NULL,
+  servicio_id INT NOT NULL,
+  PRIMARY KEY (comision_id, servicio_id)
+);
+
+CREATE TABLE IF NOT EXISTS comision_lista_precio (
+  comision_id INT NOT NULL,
+  lista_precio_id INT NOT NULL,
+  PRIMARY KEY (comision_id, lista_precio_id)
+);
+
+CREATE TABLE IF NOT EXISTS comision_cliente_categoria (
+  comision_id INT NOT NULL,
+  cliente_categoria_id INT NOT NULL,
+  PRIMARY KEY (comision_id, cliente_categoria_id)
+);
+
+CREATE TABLE IF NOT EXISTS usuario_comision (
+  usuario_id INT NOT NULL,
+  comision_id INT NOT NULL,
+  PRIMARY KEY (usuario_id, comision_id)
+);
+
+-- spCotizar(moneda, importe): the amount in pesos at the currency's latest rate in
+-- moneda_historico; an amount with no rate stays as it is.
+DELIMITER //
+CREATE OR REPLACE FUNCTION spCotizar(p_moneda_id INT, p_importe DECIMAL(20,4)) RETURNS DECIMAL(20,4)
+  READS SQL DATA
+BEGIN
+  RETURN p_importe * IFNULL((SELECT cotizacion FROM moneda_historico WHERE moneda_id = p_moneda_id ORDER BY fechahora DESC LIMIT 1), 1);
+END //
+DELIMITER ;
 
 
 -- ===== end accounting

@@ -52,8 +52,8 @@ Public Class PuestoTests
         Dim usuario As String = Nothing, clave As String = Nothing
         Assert.True(ClsCredencialBd.Leer(ClsVariablesSesion.Db, usuario, clave))
         Assert.Equal(usuario, ClsVariablesSesion.DbUser)
-        My.MySettings.Default.Reload()
-        Assert.Equal("127.0.0.1", My.MySettings.Default.DbDomain)
+        Global.modEntities.My.MySettings.Default.Reload()
+        Assert.Equal("127.0.0.1", Global.modEntities.My.MySettings.Default.DbDomain)
 
         Using frm As New FrmConfiguracion
             frm.Show()

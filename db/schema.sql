@@ -609,7 +609,7 @@ CREATE TABLE IF NOT EXISTS usuario_configuracion (
   id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
   nombre_form VARCHAR(150) NULL,
   adicionales TEXT NULL,
-  usuario_id INT NULL
+  usuario_id INT NOT NULL DEFAULT 0
 );
 
 -- Bank file history (ClsArchivoProcesado, ucHistorialArchivos): the agreement of each bank and

@@ -501,9 +501,10 @@ Public Class CoreTablasTests
             Assert.Equal(ci.id, condicion_iva.CondicionIVAMonotributo)
             Assert.Equal("PRUEBA CORE", condicion_iva.GetDescripcionPorAfipId(6, cn))
 
-            Dim m As New motivacion With {.entidad_id = 99001, .fuente_id = 3, .fecha_alta = #2031-01-02 10:00:00#}
+            Dim m As New motivacion With {.entidad_id = 99001, .fuente_id = 3}
             m.Insert(cn)
-            Assert.Equal(#2031-01-02 10:00:00#, Assert.Single(motivacion.FillListByCliente(99001, cn)).fecha_alta)
+            Assert.True(Math.Abs((m.fecha_alta - Now).TotalMinutes) < 5)
+            Assert.Equal(m.fecha_alta, Assert.Single(motivacion.FillListByCliente(99001, cn)).fecha_alta)
         Finally
             Ejecutar("DELETE FROM estilo_control WHERE nombre='PRUEBA CORE'")
             Ejecutar("DELETE FROM sucursal_grupo WHERE nombre LIKE 'PRUEBA CORE%'")

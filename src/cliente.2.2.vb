@@ -82,14 +82,388 @@ Partial Public Class cliente
             _Ocupacion = value
         End Set
     End Property
+    Dim _Profesion As profesion
+    Public Property Profesion As profesion
+        Get
+            ' Cached like Ocupacion: profesion_id 0 gives an empty object.
+            If _Profesion Is Nothing Then
+                _Profesion = New profesion
+                If Me.profesion_id <> 0 Then
+                    _Profesion = ClsEnumerados.Instancia.Profesiones.Where(Function(p) p.id = Me.profesion_id).ToList(0)
+                End If
+            End If
+            Return _Profesion
+        End Get
+        Set(value As profesion)
+            _Profesion = value
+        End Set
+    End Property
+    Dim _lst_ClienteClienteCat As List(Of cliente_cliente_cat)
+    ''' <summary>
+    ''' The customer's categories. FillListByCategoriaCuota fills it for every customer it returns;
+    ''' otherwise it is read once, on first use, through the session connection.
+    ''' </summary>
+    Public Property lst_ClienteClienteCat As List(Of cliente_cliente_cat)
+        Get
+            If _lst_ClienteClienteCat Is Nothing Then
+                _lst_ClienteClienteCat = New List(Of cliente_cliente_cat)
+                If Me.id > 0 Then
+                    _lst_ClienteClienteCat = cliente_cliente_cat.FillListByClientes(New List(Of Integer) From {Me.id}, ClsVariablesSesion.Instancia.getConn)
+                End If
+            End If
+            Return _lst_ClienteClienteCat
+        End Get
+        Set(value As List(Of cliente_cliente_cat))
+            _lst_ClienteClienteCat = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' Name, inside adicionales, of the instalment amount that FillListByCategoriaCuota filters on.
+    ''' </summary>
+    Public Shared ReadOnly Property vNombreAdicCuota As String
+        Get
+            Return "importe_cuota"
+        End Get
+    End Property
+    ''' <summary>
+    ''' Name, inside adicionales, of the date the customer started at the current job.
+    ''' </summary>
+    Public Shared ReadOnly Property vNombreAdicFechaIngresoLaboral As String
+        Get
+            Return "fecha_ingreso_laboral"
+        End Get
+    End Property
+    ''' <summary>
+    ''' Name, inside each mail's adicionales, of the greeting categories that mail may receive.
+    ''' </summary>
+    Public Shared ReadOnly Property vNombreAdicPermisoSalutacion As String
+        Get
+            Return "PERMISO_SALUTACION"
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' A blocking date is set when it is later than the 1900-01-01 that stands for "no date".
+    ''' </summary>
+    Public ReadOnly Property vTieneFechaBloqueo As Boolean
+        Get
+            Return fecha_bloqueo.Year > 1900
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Months from the job start date kept in adicionales to today; 0 when none is kept.
+    ''' </summary>
+    Public ReadOnly Property vAntiguedadLaboral As Integer
+        Get
+            Dim valor As String = getAdicional(vNombreAdicFechaIngresoLaboral)
+            If Not IsDate(valor) Then Return 0
+            Return CInt(DateDiff(DateInterval.Month, CDate(valor), ClsMain.FechaHoy))
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The name of the entity that this customer has a PAREJA relation with, or "".
+    ''' </summary>
+    Public ReadOnly Property v_Pareja As String
+        Get
+            Dim r As relacion = relacion.FillListByEntidad_origen(Me.id, ClsVariablesSesion.Instancia.getConn).Find(Function(x) x.mek = "PAREJA")
+            If r Is Nothing Then Return ""
+            Return r.Entidad_destino.vAyN
+        End Get
+    End Property
+
+    Public ReadOnly Property vMails As String
+        Get
+            Return String.Join("; ", lstMail.Select(Function(m) m.v_email))
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The customer's mails that carry the greeting category in their PERMISO_SALUTACION list.
+    ''' </summary>
+    Public Function vMailsConPermisoSalutacion(salutacion_categoria_id As Integer) As List(Of mail)
+        Return lstMail.FindAll(Function(m) m.hasAdicional(vNombreAdicPermisoSalutacion, CStr(salutacion_categoria_id)))
+    End Function
+    Public Function vStrMailsConPermiso(salutacion_categoria_id As Integer) As String
+        Return String.Join("; ", vMailsConPermisoSalutacion(salutacion_categoria_id).Select(Function(m) m.v_email))
+    End Function
+    Public Function vStrMailsSinPermiso(salutacion_categoria_id As Integer) As String
+        Dim conPermiso As List(Of mail) = vMailsConPermisoSalutacion(salutacion_categoria_id)
+        Return String.Join("; ", lstMail.Where(Function(m) Not conPermiso.Contains(m)).Select(Function(m) m.v_email))
+    End Function
+
+    ''' <summary>
+    ''' A phone as "(cod_area) numero", leaving out an empty or "0" area code.
+    ''' </summary>
+    Private Shared Function TelefonoLinea(t As telefono) As String
+        If t.cod_area.Length > 0 And t.cod_area <> "0" Then Return "(" & t.cod_area & ") " & t.numero
+        Return t.numero
+    End Function
+    Public ReadOnly Property v_FirstTelefono As String
+        Get
+            If lstTelefono.Count = 0 Then Return ""
+            Return TelefonoLinea(lstTelefono.First)
+        End Get
+    End Property
+    Public ReadOnly Property v_telefonosLinea As String
+        Get
+            Return String.Join(" / ", lstTelefono.Select(Function(t) TelefonoLinea(t)))
+        End Get
+    End Property
+
+    Private _adicional As New adicional(Me)
+    Public Function getAdicional(nombreAdicional As String) As String
+        Return _adicional.getAdicional(nombreAdicional)
+    End Function
+    Public Sub setAdicional(nombreAdicional As String, valor As String)
+        _adicional.setAdicional(nombreAdicional, valor)
+    End Sub
+    Public Function hasAdicional(nombreAdicional As String, unValor As String) As Boolean
+        Return _adicional.hasAdicional(nombreAdicional, unValor)
+    End Function
 #End Region
 
 #Region "Constructor"
+    Private Shared ReadOnly Property tabla As String
+        Get
+            Return "cliente"
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The cliente columns with the c. prefix, then entidad.CAMPOS. Every query here joins entidad e
+    ''' ON c.entidad_id=e.id, and the birthday lists swap c.usuario_id out by name.
+    ''' </summary>
+    Public Shared Shadows ReadOnly Property CAMPOS As String
+        Get
+            Return "c.entidad_id,c.legajo,c.fecha_alta,c.cupo,c.domicilio_laboral,c.fecha_actualizacion,c.fecha_casamiento," &
+                   "c.fecha_bloqueo,c.valora,c.exdomicilio,c.personalidad,c.baja_cliente,c.adicionales,c.sucursal_id," &
+                   "c.profesion_id,c.ocupacion_id,c.estado_id,c.usuario_id,c.lista_precio_id," & entidad.CAMPOS
+        End Get
+    End Property
+
+    Public Sub New()
+        dbTABLAS.Nuevo(Me, tabla)
+    End Sub
 
 #End Region
 
 #Region "Funciones"
 
+    ''' <summary>
+    ''' Loads the customer whose entidad_id is Id; with no match this object keeps its values.
+    ''' </summary>
+    Public Sub FillBycliente(ByVal Id As Integer, ByRef _Conexion As MySqlConnection)
+        FillByCondicion("c.entidad_id=?valor", Id, _Conexion)
+    End Sub
+
+    Public Sub FillByLegajoCliente(ByVal legajo As Object, ByRef _Conexion As MySqlConnection)
+        FillByCondicion("c.legajo=?valor", legajo, _Conexion)
+    End Sub
+
+    Private Sub FillByCondicion(condicion As String, valor As Object, ByRef _Conexion As MySqlConnection)
+        Using _Command As New MySqlCommand
+            With _Command
+                .CommandText = "SELECT " & CAMPOS & " FROM cliente c JOIN entidad e ON c.entidad_id=e.id WHERE " & condicion & " LIMIT 1"
+                .Parameters.AddWithValue("?valor", valor)
+                .Connection = _Conexion
+                Dim da As New MySqlDataAdapter(_Command)
+                Dim dt As New DataTable
+                da.Fill(dt)
+                If dt.Rows.Count > 0 Then cargarFila(dt.Rows(0), Me)
+            End With
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' The customers whose entidad_id is in the list; an empty list returns an empty list. The ids
+    ''' are integers, so joining them into the IN list adds only digits and commas.
+    ''' </summary>
+    Public Shared Function FillListByClienteIds(lstIds As List(Of Integer), ByRef _Conexion As MySqlConnection) As List(Of cliente)
+        Dim _lst As New List(Of cliente)
+        If lstIds.Count = 0 Then Return _lst
+        Using _Command As New MySqlCommand
+            With _Command
+                .CommandText = "SELECT " & CAMPOS & " FROM cliente c JOIN entidad e ON c.entidad_id=e.id WHERE c.entidad_id IN (" & String.Join(",", lstIds) & ")"
+                .Connection = _Conexion
+                Dim da As New MySqlDataAdapter(_Command)
+                Dim dt As New DataTable
+                da.Fill(dt)
+                cargarLista(dt, _lst)
+            End With
+        End Using
+        Return _lst
+    End Function
+
+    Public Shared Function FillListByOcupacion(ocupacion_id As Integer, ByRef _Conexion As MySqlConnection) As List(Of cliente)
+        Using _Command As New MySqlCommand
+            Dim _lst As New List(Of cliente)
+            With _Command
+                .CommandText = "SELECT " & CAMPOS & " FROM cliente c JOIN entidad e ON c.entidad_id=e.id WHERE c.ocupacion_id=?ocupacion_id ORDER BY apellido, nombre"
+                .Parameters.AddWithValue("?ocupacion_id", ocupacion_id)
+                .Connection = _Conexion
+                Dim da As New MySqlDataAdapter(_Command)
+                Dim dt As New DataTable
+                da.Fill(dt)
+                cargarLista(dt, _lst)
+            End With
+            Return _lst
+        End Using
+    End Function
+
+    Private Shared Sub cargarLista(ByRef Dt As DataTable, ByRef Lista As List(Of cliente))
+        For Each Fila As DataRow In Dt.Rows
+            Dim O As New cliente
+            cargarFila(Fila, O)
+            Lista.Add(O)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' The entidad columns are read only when the row carries them (FillByMigracionId reads the
+    ''' cliente table alone). id always follows entidad_id.
+    ''' </summary>
+    Private Shared Sub cargarFila(ByRef Fila As DataRow, ByRef O As cliente)
+        If Fila.Table.Columns.Contains("apellido") Then
+            Dim ent As entidad = O
+            DirectCast(O, IEntidad).CargarFila(Fila, ent)
+        End If
+        dbTABLAS.CargarFila(O, tabla, Fila)
+        O.id = O.entidad_id
+    End Sub
+
+    ''' <summary>
+    ''' Builds the campaign query shared by FillListParaCampanias and getCantParaCampanias: active
+    ''' customers, filtered by each argument that is set (a date left at Nothing, an id of 0 or an
+    ''' empty text means no filter). Birthdays and anniversaries compare month and day only. With
+    ''' soloCantidad the query returns the number of customers; otherwise their rows by surname and
+    ''' name, cantLimite at a time, page nroPag counting from 0.
+    ''' </summary>
+    Private Shared Function getConsultaParaCampanias(soloCantidad As Boolean, cantLimite As Integer, nroPag As Integer,
+                                                     cumpleanios_desde As Date, cumpleanios_hasta As Date,
+                                                     aniversario_desde As Date, aniversario_hasta As Date,
+                                                     sucursal_id As Integer, cliente_categoria_id As Integer,
+                                                     profesion_id As Integer, ocupacion_id As Integer,
+                                                     actualizado_desde As Date, actualizado_hasta As Date,
+                                                     sexo As String, estadoCivil As String,
+                                                     provinciaId As Integer, localidadId As Integer) As MySqlCommand
+        Dim cmd As New MySqlCommand
+        With cmd
+            If soloCantidad Then
+                .CommandText = "SELECT COUNT(DISTINCT c.entidad_id) FROM cliente c JOIN entidad e ON c.entidad_id=e.id"
+            Else
+                .CommandText = "SELECT DISTINCT " & CAMPOS & " FROM cliente c JOIN entidad e ON c.entidad_id=e.id"
+            End If
+            If cliente_categoria_id > 0 Then .CommandText &= " JOIN cliente_cliente_cat ccc ON ccc.entidad_id=c.entidad_id"
+            .CommandText &= " WHERE e.baja=0 AND ISNULL(c.baja_cliente)"
+            If cumpleanios_desde <> Nothing Then
+                .CommandText &= " AND DATE_FORMAT(e.fecha_nacimiento,'%m%d') BETWEEN DATE_FORMAT(?cumpleanios_desde,'%m%d') AND DATE_FORMAT(?cumpleanios_hasta,'%m%d')"
+                .Parameters.AddWithValue("?cumpleanios_desde", cumpleanios_desde)
+                .Parameters.AddWithValue("?cumpleanios_hasta", cumpleanios_hasta)
+            End If
+            If aniversario_desde <> Nothing Then
+                .CommandText &= " AND DATE_FORMAT(c.fecha_casamiento,'%m%d') BETWEEN DATE_FORMAT(?aniversario_desde,'%m%d') AND DATE_FORMAT(?aniversario_hasta,'%m%d')"
+                .Parameters.AddWithValue("?aniversario_desde", aniversario_desde)
+                .Parameters.AddWithValue("?aniversario_hasta", aniversario_hasta)
+            End If
+            If actualizado_desde <> Nothing Then
+                .CommandText &= " AND DATE(c.fecha_actualizacion) BETWEEN DATE(?actualizado_desde) AND DATE(?actualizado_hasta)"
+                .Parameters.AddWithValue("?actualizado_desde", actualizado_desde)
+                .Parameters.AddWithValue("?actualizado_hasta", actualizado_hasta)
+            End If
+            If sucursal_id > 0 Then
+                .CommandText &= " AND c.sucursal_id=?sucursal_id"
+                .Parameters.AddWithValue("?sucursal_id", sucursal_id)
+            End If
+            If cliente_categoria_id > 0 Then
+                .CommandText &= " AND ccc.cliente_categoria_id=?cliente_categoria_id"
+                .Parameters.AddWithValue("?cliente_categoria_id", cliente_categoria_id)
+            End If
+            If profesion_id > 0 Then
+                .CommandText &= " AND c.profesion_id=?profesion_id"
+                .Parameters.AddWithValue("?profesion_id", profesion_id)
+            End If
+            If ocupacion_id > 0 Then
+                .CommandText &= " AND c.ocupacion_id=?ocupacion_id"
+                .Parameters.AddWithValue("?ocupacion_id", ocupacion_id)
+            End If
+            If sexo <> "" Then
+                .CommandText &= " AND e.sexo=?sexo"
+                .Parameters.AddWithValue("?sexo", sexo)
+            End If
+            If estadoCivil <> "" Then
+                .CommandText &= " AND e.estado_civil=?estado_civil"
+                .Parameters.AddWithValue("?estado_civil", estadoCivil)
+            End If
+            ' A locality wins over a province, as in FillListByFilterExtendido.
+            If localidadId > 0 Then
+                .CommandText &= " AND e.localidad_id=?localidad_id"
+                .Parameters.AddWithValue("?localidad_id", localidadId)
+            ElseIf provinciaId > 0 Then
+                .CommandText &= " AND e.localidad_id IN (SELECT id FROM localidad WHERE provincia_id=?provincia_id)"
+                .Parameters.AddWithValue("?provincia_id", provinciaId)
+            End If
+            If Not soloCantidad Then
+                .CommandText &= " ORDER BY e.apellido, e.nombre"
+                If cantLimite > 0 Then
+                    .CommandText &= " LIMIT ?limite OFFSET ?desplazamiento"
+                    .Parameters.AddWithValue("?limite", cantLimite)
+                    .Parameters.AddWithValue("?desplazamiento", cantLimite * nroPag)
+                End If
+            End If
+        End With
+        Return cmd
+    End Function
+
+    ''' <summary>
+    ''' Grilla de Cliente
+    ''' </summary>
+    ''' <param name="lstZonaIds">Grilla:Arma un listado de clientes en base al Zona asignada </param>
+    ''' <param name="flagIncluirBajas">Indica si se incluye o no los clientes dados de baja</param>
+    Public Function getAll(ByRef _Conexion As MySqlConnection, ByVal lstZonaIds As List(Of Integer), flagIncluirBajas As Boolean) As List(Of cliente)
+
+        Using cmd As New MySqlCommand()
+            Dim lstClientes As New List(Of cliente)
+            With cmd
+                .CommandText = vbNewLine & _
+                "SELECT " & CAMPOS & vbNewLine & _
+                "FROM cliente c INNER JOIN entidad e ON e.id = c.entidad_id " & vbNewLine & _
+                "               INNER JOIN cliente_sucursal cs ON cs.cliente_id = c.entidad_id " & vbNewLine
+
+                ' Active means the entidad is not removed and the cliente has no removal date;
+                ' both levels must hold.
+                If flagIncluirBajas = False Then
+                    .CommandText &= "WHERE (e.baja = 0 AND ISNULL(c.baja_cliente)) " & vbNewLine
+                Else
+                    .CommandText &= "WHERE 1 = 1 " & vbNewLine
+                End If
+
+                If lstZonaIds.Count > 0 Then
+                    Dim cadenaZonas As String
+                    For Each zona_id As Integer In lstZonaIds
+                        cadenaZonas &= CStr(zona_id) & ","
+                    Next
+                    ' Drops the trailing comma. Example: zones 3 and 7 give "3,7," and then "3,7".
+                    cadenaZonas = cadenaZonas.Remove(cadenaZonas.Length - 1)
+
+                    .CommandText &= "           AND (cs.zona_id IN (" & cadenaZonas & ")) " & vbNewLine
+                End If
+
+                ' The join to cliente_sucursal yields one row per branch; grouping by e.id returns
+                ' each customer once.
+                .CommandText &= "GROUP BY e.id" & vbNewLine
+                .Connection = _Conexion
+                Dim _Adapter As New MySqlDataAdapter(cmd)
+                Dim _Tabla As New DataTable()
+                _Adapter.Fill(_Tabla)
+                Me.CargarLista(_Tabla, lstClientes)
+            End With
+
+            Return lstClientes
+        End Using
+    End Function
     Public Function FillListByClienteOClienteSucursal(ByRef _Conexion As MySqlConnection, palabraClave As String, lstZonaIds As List(Of Integer), flagIncluirBajas As Boolean) As List(Of cliente)
 
         Using _Command As New MySqlCommand
@@ -508,6 +882,48 @@ SET c.legajo = IF((ISNULL(c.baja_cliente) AND e.baja = 0), (@Var := @Var + 1), 0
         End Using
     End Function
 
+    ''' <summary>
+    ''' Dar de alta a una entidad para ser un Cliente
+    ''' </summary>
+    ''' <remarks>
+    ''' NO Puede ser Migrado a IEntidad,local
+    ''' </remarks>
+    Public Shared Function AltaFichaClienteSiFalta(entidadId As Integer,
+                                                   sucursalId As Integer,
+                                                   ByRef _Conexion As MySqlConnection,
+                                                   Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
+
+        ' A non-positive id returns False without touching the database.
+        If entidadId <= 0 Then
+            Return False
+
+        End If
+
+        Using cmd As New MySqlCommand
+            With cmd
+                .Connection = _Conexion
+
+                If Not _tran Is Nothing Then
+                    .Transaction = _tran
+                End If
+
+                ' INSERT … SELECT FROM DUAL WHERE NOT EXISTS inserts only when the entidad has no
+                ' cliente row yet. A repeated call inserts nothing and returns False.
+                .CommandText = "INSERT INTO cliente (entidad_id, legajo, fecha_alta, cupo, sucursal_id, profesion_id, ocupacion_id)" & vbNewLine &
+                        " SELECT ?entidad_id, 0, ?fecha_alta, 0, ?sucursal_id," & vbNewLine &
+                        "        IF(EXISTS(SELECT 1 FROM profesion WHERE id = 0), 0, (SELECT MIN(id) FROM profesion))," & vbNewLine &
+                        "        IF(EXISTS(SELECT 1 FROM ocupacion WHERE id = 0), 0, (SELECT MIN(id) FROM ocupacion))" & vbNewLine &
+                        "   FROM DUAL" & vbNewLine &
+                        "  WHERE NOT EXISTS (SELECT 1 FROM cliente c WHERE c.entidad_id = ?entidad_id)"
+
+                .Parameters.AddWithValue("?entidad_id", entidadId)
+                .Parameters.AddWithValue("?fecha_alta", ClsMain.FechaHora)
+                .Parameters.AddWithValue("?sucursal_id", sucursalId)
+
+                Return .ExecuteNonQuery > 0
+            End With
+        End Using
+    End Function
 #Region "Tablas Dinamicas"
     Public Overloads Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
         'create a unique id by insert the entidad 

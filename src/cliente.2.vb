@@ -14,53 +14,6 @@ Partial Public Class cliente
 
 #End Region
 
-    ''' <summary>
-    ''' Grilla de Cliente
-    ''' </summary>
-    ''' <param name="lstZonaIds">Grilla:Arma un listado de clientes en base al Zona asignada </param>
-    ''' <param name="flagIncluirBajas">Indica si se incluye o no los clientes dados de baja</param>
-    Public Function getAll(ByRef _Conexion As MySqlConnection, ByVal lstZonaIds As List(Of Integer), flagIncluirBajas As Boolean) As List(Of cliente)
-
-        Using cmd As New MySqlCommand()
-            Dim lstClientes As New List(Of cliente)
-            With cmd
-                .CommandText = vbNewLine & _
-                "SELECT " & CAMPOS & vbNewLine & _
-                "FROM cliente c INNER JOIN entidad e ON e.id = c.entidad_id " & vbNewLine & _
-                "               INNER JOIN cliente_sucursal cs ON cs.cliente_id = c.entidad_id " & vbNewLine
-
-                ' Active means the entidad is not removed and the cliente has no removal date;
-                ' both levels must hold.
-                If flagIncluirBajas = False Then
-                    .CommandText &= "WHERE (e.baja = 0 AND ISNULL(c.baja_cliente)) " & vbNewLine
-                Else
-                    .CommandText &= "WHERE 1 = 1 " & vbNewLine
-                End If
-
-                If lstZonaIds.Count > 0 Then
-                    Dim cadenaZonas As String
-                    For Each zona_id As Integer In lstZonaIds
-                        cadenaZonas &= CStr(zona_id) & ","
-                    Next
-                    ' Drops the trailing comma. Example: zones 3 and 7 give "3,7," and then "3,7".
-                    cadenaZonas = cadenaZonas.Remove(cadenaZonas.Length - 1)
-
-                    .CommandText &= "           AND (cs.zona_id IN (" & cadenaZonas & ")) " & vbNewLine
-                End If
-
-                ' The join to cliente_sucursal yields one row per branch; grouping by e.id returns
-                ' each customer once.
-                .CommandText &= "GROUP BY e.id" & vbNewLine
-                .Connection = _Conexion
-                Dim _Adapter As New MySqlDataAdapter(cmd)
-                Dim _Tabla As New DataTable()
-                _Adapter.Fill(_Tabla)
-                Me.CargarLista(_Tabla, lstClientes)
-            End With
-
-            Return lstClientes
-        End Using
-    End Function
 
 
     ''' <summary>
@@ -477,48 +430,6 @@ Partial Public Class cliente
         End Using
     End Function
 
-    ''' <summary>
-    ''' Dar de alta a una entidad para ser un Cliente
-    ''' </summary>
-    ''' <remarks>
-    ''' NO Puede ser Migrado a IEntidad,local
-    ''' </remarks>
-    Public Shared Function AltaFichaClienteSiFalta(entidadId As Integer,
-                                                   sucursalId As Integer,
-                                                   ByRef _Conexion As MySqlConnection,
-                                                   Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-
-        ' A non-positive id returns False without touching the database.
-        If entidadId <= 0 Then
-            Return False
-
-        End If
-
-        Using cmd As New MySqlCommand
-            With cmd
-                .Connection = _Conexion
-
-                If Not _tran Is Nothing Then
-                    .Transaction = _tran
-                End If
-
-                ' INSERT … SELECT FROM DUAL WHERE NOT EXISTS inserts only when the entidad has no
-                ' cliente row yet. A repeated call inserts nothing and returns False.
-                .CommandText = "INSERT INTO cliente (entidad_id, legajo, fecha_alta, cupo, sucursal_id, profesion_id, ocupacion_id)" & vbNewLine &
-                        " SELECT ?entidad_id, 0, ?fecha_alta, 0, ?sucursal_id," & vbNewLine &
-                        "        IF(EXISTS(SELECT 1 FROM profesion WHERE id = 0), 0, (SELECT MIN(id) FROM profesion))," & vbNewLine &
-                        "        IF(EXISTS(SELECT 1 FROM ocupacion WHERE id = 0), 0, (SELECT MIN(id) FROM ocupacion))" & vbNewLine &
-                        "   FROM DUAL" & vbNewLine &
-                        "  WHERE NOT EXISTS (SELECT 1 FROM cliente c WHERE c.entidad_id = ?entidad_id)"
-
-                .Parameters.AddWithValue("?entidad_id", entidadId)
-                .Parameters.AddWithValue("?fecha_alta", ClsMain.FechaHora)
-                .Parameters.AddWithValue("?sucursal_id", sucursalId)
-
-                Return .ExecuteNonQuery > 0
-            End With
-        End Using
-    End Function
 
     ''' <summary> 
     ''' Insertar o actualiza una entidad

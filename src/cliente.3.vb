@@ -279,18 +279,5 @@ ORDER BY DATE_FORMAT(fecha_casamiento, '%m %d'),e.apellido,e.nombre
         Return lst
     End Function
 
-    Public Shared Function getCantParaCampanias(ByRef _Conexion As MySqlConnection, Optional cumpleanios_desde As Date = Nothing, Optional cumpleanios_hasta As Date = Nothing, Optional aniversario_desde As Date = Nothing, Optional aniversario_hasta As Date = Nothing, Optional sucursal_id As Integer = 0, Optional cliente_categoria_id As Integer = 0, Optional profesion_id As Integer = 0, Optional ocupacion_id As Integer = 0, Optional actualizado_desde As Date = Nothing, Optional actualizado_hasta As Date = Nothing, Optional sexo As String = "", Optional estadoCivil As String = "", Optional provinciaId As Integer = 0, Optional localidadId As Integer = 0) As Integer
-        Dim cmd As MySqlCommand = getConsultaParaCampanias(True, 0, 0, cumpleanios_desde, cumpleanios_hasta, aniversario_desde, aniversario_hasta, sucursal_id, cliente_categoria_id, profesion_id, ocupacion_id, actualizado_desde, actualizado_hasta, sexo, estadoCivil, provinciaId, localidadId)
-
-        With cmd
-            ' ExecuteScalar does not open the connection itself, so _Conexion must already be
-            ' open.
-            .Connection = _Conexion
-
-            Return CInt(.ExecuteScalar())
-
-        End With
-
-    End Function
 
 End Class

@@ -1,0 +1,69 @@
+Imports MySql.Data.MySqlClient
+
+''' <summary>
+''' A menu of the dining service; menu_plato lists its dishes.
+''' </summary>
+Public Class menu
+    Public Property id As Integer
+    Public Property descripcion As String
+    Public Property EstadoFila As Char
+
+    Private Shared ReadOnly Property tabla As String
+        Get
+            Return "menu"
+        End Get
+    End Property
+    Private Shared ReadOnly Property prefijo As String
+        Get
+            Return tabla.Substring(0, 1)
+        End Get
+    End Property
+    Public Shared ReadOnly Property CAMPOS As String
+        Get
+            Return dbTABLAS.CAMPOS(tabla)
+        End Get
+    End Property
+
+    Public Sub New()
+        dbTABLAS.Nuevo(Me, tabla)
+    End Sub
+
+    Public Shared Function FillList(ByRef _Conexion As MySqlConnection) As List(Of menu)
+        Return FillListBy("", Nothing, _Conexion)
+    End Function
+
+    ''' <summary>
+    ''' Every row, or the rows whose column equals valor when a column is named.
+    ''' </summary>
+    Private Shared Function FillListBy(columna As String, valor As Object, ByRef _Conexion As MySqlConnection) As List(Of menu)
+        Using cmd As New MySqlCommand
+            Dim lst As New List(Of menu)
+            With cmd
+                .CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & vbCrLf
+                If columna <> "" Then
+                    .CommandText &= " WHERE " & prefijo & "." & columna & "=?valor"
+                    .Parameters.AddWithValue("?valor", valor)
+                End If
+                .Connection = _Conexion
+                Dim da As New MySqlDataAdapter(cmd)
+                Dim Dt As New DataTable
+                da.Fill(Dt)
+                CargarLista(Dt, lst)
+            End With
+            Return lst
+        End Using
+    End Function
+
+    Private Shared Sub CargarLista(ByRef Dt As DataTable, ByRef Lista As List(Of menu))
+        For Each Fila As DataRow In Dt.Rows
+            Dim O As New menu
+            CargarFila(Fila, O)
+            Lista.Add(O)
+        Next
+    End Sub
+
+    Private Shared Sub CargarFila(ByRef Fila As DataRow, ByRef O As menu)
+        dbTABLAS.CargarFila(O, tabla, Fila)
+    End Sub
+
+End Class

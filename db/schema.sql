@@ -89,7 +89,529 @@ GRANT EXECUTE ON PROCEDURE erp.sp_erp_activar_puesto TO 'erp_login'@'%', 'erp_lo
 
 -- ===== customers: customers, CRM, surveys, communications, cases, tasks, nodes
 
+-- cliente extends entidad (shared section): its key entidad_id is the entidad's id. A NULL
+-- baja_cliente is an active customer.
+CREATE TABLE IF NOT EXISTS cliente (
+  entidad_id INT NOT NULL PRIMARY KEY,
+  legajo VARCHAR(20) NULL,
+  fecha_alta DATETIME NULL,
+  cupo DECIMAL(15,2) NULL,
+  domicilio_laboral VARCHAR(255) NULL,
+  fecha_actualizacion DATETIME NULL,
+  fecha_casamiento DATE NULL,
+  fecha_bloqueo DATE NULL,
+  valora VARCHAR(255) NULL,
+  exdomicilio VARCHAR(255) NULL,
+  personalidad VARCHAR(255) NULL,
+  baja_cliente DATETIME NULL,
+  adicionales TEXT NULL,
+  sucursal_id INT NULL,
+  profesion_id INT NULL,
+  ocupacion_id INT NULL,
+  estado_id INT NULL,
+  usuario_id INT NULL,
+  lista_precio_id INT NULL,
+  KEY (legajo)
+);
 
+CREATE TABLE IF NOT EXISTS estado (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  estado VARCHAR(60) NULL,
+  negativo SMALLINT NULL
+);
+
+CREATE TABLE IF NOT EXISTS cliente_cliente_cat (
+  entidad_id INT NOT NULL,
+  cliente_categoria_id INT NOT NULL,
+  PRIMARY KEY (entidad_id, cliente_categoria_id)
+);
+
+CREATE TABLE IF NOT EXISTS cliente_categoria_forma_pago (
+  cliente_categoria_id INT NOT NULL,
+  forma_pago_id INT NOT NULL,
+  PRIMARY KEY (cliente_categoria_id, forma_pago_id)
+);
+
+-- A key that Insert reads back from LastInsertedId is AUTO_INCREMENT, even where the code sets it:
+-- the server then hands back the value that was written.
+CREATE TABLE IF NOT EXISTS cliente_asociado (
+  asociado_id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  jurisdiccion VARCHAR(60) NULL
+);
+
+CREATE TABLE IF NOT EXISTS cliente_usuario_sucursal (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  cliente_id INT NULL,
+  sucursal_id INT NULL,
+  empresa_id INT NULL,
+  usuario_id INT NULL,
+  adicionales TEXT NULL
+);
+
+CREATE TABLE IF NOT EXISTS hobbie (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(60) NULL,
+  fecha_celebracion DATE NULL
+);
+
+CREATE TABLE IF NOT EXISTS cliente_hobbie (
+  entidad_id INT NOT NULL,
+  hobbie_id INT NOT NULL,
+  PRIMARY KEY (entidad_id, hobbie_id)
+);
+
+CREATE TABLE IF NOT EXISTS cliente_intolerancias (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  entidad_id INT NULL,
+  cliente_intolerancia_rubro_id INT NULL,
+  cliente_intolerancia_producto_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS cliente_nutricional (
+  cliente_nutricional_id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  estatura DECIMAL(15,2) NULL,
+  peso DECIMAL(15,2) NULL,
+  diagnostico_nutricional VARCHAR(150) NULL,
+  diagnostico_medico VARCHAR(250) NULL,
+  medico_tratante VARCHAR(200) NULL,
+  tipo_dieta VARCHAR(250) NULL,
+  intolerancias_alimentarias VARCHAR(250) NULL,
+  alimentos_restringidos VARCHAR(250) NULL,
+  experiencia_dietas VARCHAR(200) NULL,
+  ingesta_alimentos_actual VARCHAR(50) NULL,
+  observaciones VARCHAR(250) NULL
+);
+
+CREATE TABLE IF NOT EXISTS vehiculo (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  chapa VARCHAR(20) NULL,
+  marca VARCHAR(60) NULL,
+  modelo VARCHAR(60) NULL,
+  pertenece VARCHAR(20) NULL
+);
+
+CREATE TABLE IF NOT EXISTS vehiculo_estado (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY
+);
+
+CREATE TABLE IF NOT EXISTS cliente_vehiculo (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  vehiculo_id INT NULL,
+  cliente_id INT NULL,
+  alta DATETIME NULL,
+  baja DATETIME NULL
+);
+
+CREATE TABLE IF NOT EXISTS equipo (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  codigo VARCHAR(30) NULL,
+  marca VARCHAR(60) NULL,
+  modelo VARCHAR(60) NULL,
+  activo TINYINT(1) NULL
+);
+
+CREATE TABLE IF NOT EXISTS cliente_equipo (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  equipo_id INT NULL,
+  cliente_id INT NULL,
+  alta DATETIME NULL,
+  baja DATETIME NULL
+);
+
+CREATE TABLE IF NOT EXISTS equipo_estado (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  fechahora DATETIME NULL,
+  json TEXT NULL,
+  equipo_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS equipo_estado_operacion (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  equipo_estado_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS concesionario (
+  entidad_id INT NOT NULL PRIMARY KEY
+);
+
+CREATE TABLE IF NOT EXISTS concesionario_cliente (
+  concesionario_id INT NOT NULL AUTO_INCREMENT,
+  cliente_id INT NOT NULL,
+  PRIMARY KEY (concesionario_id, cliente_id)
+);
+
+CREATE TABLE IF NOT EXISTS comunicacion (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  fecha_hora DATETIME NULL,
+  estado VARCHAR(60) NULL,
+  calificacion DECIMAL(15,2) NULL,
+  entidad_id INT NULL,
+  comunicacion_cat_id INT NULL,
+  comunicacion_estado_id INT NULL,
+  fecha_vencimiento DATETIME NULL
+);
+
+CREATE TABLE IF NOT EXISTS comunicacion_linea (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  fechahora DATETIME NULL,
+  observaciones TEXT NULL,
+  valoracion VARCHAR(20) NULL,
+  comunicacion_id INT NULL,
+  entidad_id INT NULL,
+  usuario_id INT NULL,
+  motivo_id INT NULL,
+  sucursal_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS notificacion (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  mensaje VARCHAR(500) NULL,
+  fecha_inicio DATE NULL,
+  fecha_fin DATE NULL
+);
+
+CREATE TABLE IF NOT EXISTS notificacion_receptor (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  notificacion_id INT NULL,
+  rol_id INT NULL,
+  usuario_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS rol (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(60) NULL,
+  web TINYINT(1) NULL
+);
+
+CREATE TABLE IF NOT EXISTS encuesta (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(120) NULL,
+  descripcion VARCHAR(500) NULL,
+  inicio DATE NULL,
+  fin DATE NULL
+);
+
+CREATE TABLE IF NOT EXISTS encuesta_linea (
+  encuesta_id INT NOT NULL,
+  nro_pregunta SMALLINT NOT NULL,
+  pregunta VARCHAR(250) NULL,
+  tipo VARCHAR(50) NULL,
+  observacion TINYINT(1) NULL,
+  PRIMARY KEY (encuesta_id, nro_pregunta)
+);
+
+CREATE TABLE IF NOT EXISTS pregunta (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  pregunta VARCHAR(250) NULL,
+  tipo VARCHAR(50) NULL,
+  observacion TINYINT(1) NULL,
+  baja TINYINT(1) NULL
+);
+
+CREATE TABLE IF NOT EXISTS encuesta_pregunta (
+  encuesta_id INT NOT NULL,
+  pregunta_id INT NOT NULL,
+  PRIMARY KEY (encuesta_id, pregunta_id)
+);
+
+CREATE TABLE IF NOT EXISTS encuesta_respuesta (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  fechahora DATETIME NULL,
+  valor VARCHAR(150) NULL,
+  observacion VARCHAR(250) NULL,
+  entidad_id INT NULL,
+  pregunta_id INT NULL,
+  encuesta_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS marketing (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  descripcion VARCHAR(80) NULL,
+  fecha DATE NULL
+);
+
+-- Marketing points of a customer (class puntoMarketing).
+CREATE TABLE IF NOT EXISTS punto (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  fechahora DATETIME NULL,
+  descripcion VARCHAR(60) NULL,
+  lst_Punto INT NULL,
+  entidad_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS promocion_categoria (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  descripcion VARCHAR(100) NULL,
+  fecha_baja DATETIME NULL,
+  id_web INT NULL,
+  adicionales TEXT NULL
+);
+
+CREATE TABLE IF NOT EXISTS promocion_cliente (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  fecha_inicio DATE NULL,
+  fecha_fin DATE NULL,
+  descuento DECIMAL(15,2) NULL,
+  cliente_id INT NULL,
+  promocion_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS caso_categoria (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  descripcion VARCHAR(100) NULL,
+  caso_categoria_padre_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS recomendacion (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  descripcion VARCHAR(200) NULL,
+  caso_categoria_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS via (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(80) NULL,
+  tipo VARCHAR(50) NULL
+);
+
+CREATE TABLE IF NOT EXISTS caso (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  descripcion VARCHAR(100) NULL,
+  nro INT NULL,
+  fechahora DATETIME NULL,
+  fecha_resolucion DATETIME NULL,
+  prioridad VARCHAR(50) NULL,
+  caso_categoria_id INT NULL,
+  via_ingreso_id INT NULL,
+  entidad_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS caso_linea (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  fechahora DATETIME NULL,
+  estado VARCHAR(50) NULL,
+  observacion TEXT NULL,
+  via_id INT NULL,
+  caso_id INT NULL,
+  usuario_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS tarea_categoria (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  descripcion VARCHAR(100) NULL,
+  proceso VARCHAR(60) NULL,
+  tarea_categoria_padre_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS tarea (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  descripcion VARCHAR(255) NULL,
+  prioridad INT NULL,
+  fecha_hora DATETIME NULL,
+  fecha_hora_tarea DATETIME NULL,
+  fecha_hora_fin DATETIME NULL,
+  telefono_contacto VARCHAR(60) NULL,
+  observaciones TEXT NULL,
+  estado VARCHAR(30) NULL,
+  comunicacion_linea_id INT NULL,
+  entidad_id INT NULL,
+  usuario_id_registro INT NULL,
+  usuario_id_responsable INT NULL,
+  tarea_categoria_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS tarea_finalizacion (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  descripcion VARCHAR(60) NULL,
+  tarea_categoria_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS tarea_tarea_finalizacion (
+  tarea_id INT NOT NULL AUTO_INCREMENT,
+  tarea_finalizacion_id INT NOT NULL,
+  PRIMARY KEY (tarea_id, tarea_finalizacion_id)
+);
+
+CREATE TABLE IF NOT EXISTS prefactura (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nro_prefijo INT NULL,
+  nro INT NULL,
+  fechahora DATETIME NULL,
+  usuario_id INT NULL,
+  fechahora_modificacion DATETIME NULL,
+  usuario_modificacion_id INT NULL,
+  cliente_id INT NULL,
+  sucursal_id INT NULL,
+  factura_id INT NULL,
+  comunicacion_linea_id INT NULL,
+  observaciones VARCHAR(255) NULL
+);
+
+CREATE TABLE IF NOT EXISTS tramite (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  tipo_tramite VARCHAR(60) NULL,
+  numero VARCHAR(30) NULL,
+  fechahora DATETIME NULL,
+  observaciones TEXT NULL,
+  anulado DATETIME NULL,
+  cliente_id INT NULL,
+  cliente_beneficiario_id INT NULL,
+  usuario_id INT NULL,
+  sucursal_id INT NULL,
+  estado VARCHAR(20) NULL
+);
+
+CREATE TABLE IF NOT EXISTS tramite_linea (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  observacion VARCHAR(255) NULL,
+  fechahora DATETIME NULL,
+  tramite_id INT NULL,
+  presupuesto_id INT NULL,
+  usuario_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS zona (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(60) NULL,
+  descripcion VARCHAR(200) NULL,
+  latitud DECIMAL(10,6) NULL,
+  longitud DECIMAL(10,6) NULL,
+  baja DATETIME NULL
+);
+
+CREATE TABLE IF NOT EXISTS agenda_ruta (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  codigo VARCHAR(20) NULL,
+  dias VARCHAR(60) NULL,
+  hora SMALLINT NULL,
+  inicio DATE NULL,
+  fin DATE NULL,
+  vehiculo_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS agenda_ruta_linea (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  agenda_ruta_id INT NULL,
+  zona_id INT NULL,
+  horario TIME NULL
+);
+
+CREATE TABLE IF NOT EXISTS estado_enlace (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  descripcion VARCHAR(120) NULL,
+  estado VARCHAR(1) NULL
+);
+
+CREATE TABLE IF NOT EXISTS nodo (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  descripcion VARCHAR(150) NULL,
+  estado_enlace_id INT NULL,
+  punto_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS ecom_alta (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  factura_id INT NULL,
+  proceso_id INT NULL,
+  entidad_id INT NULL,
+  dni INT NULL,
+  tipo_doc TINYINT NULL,
+  jurisdiccion VARCHAR(10) NULL,
+  nya VARCHAR(100) NULL,
+  concepto VARCHAR(3) NULL,
+  proveedor VARCHAR(5) NULL,
+  comprobante VARCHAR(8) NULL,
+  descripcion VARCHAR(100) NULL,
+  entero INT NULL,
+  deci VARCHAR(2) NULL,
+  nro_cuotas SMALLINT NULL,
+  vencimiento DATE NULL,
+  estado VARCHAR(15) NULL,
+  respuesta VARCHAR(1000) NULL,
+  intentos SMALLINT NULL,
+  fechahora DATETIME NULL,
+  usuario_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS carrito (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY
+);
+
+CREATE TABLE IF NOT EXISTS carrito_estado (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  fechahora DATETIME NULL,
+  estado_datos TEXT NULL,
+  carrito_id INT NULL,
+  carrito_estado_tipo_id INT NULL,
+  ml_pago_id VARCHAR(60) NULL
+);
+
+CREATE TABLE IF NOT EXISTS cita (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY
+);
+
+CREATE TABLE IF NOT EXISTS recurso (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(60) NULL
+);
+
+CREATE TABLE IF NOT EXISTS cita_recurso (
+  cita_id INT NOT NULL AUTO_INCREMENT,
+  recurso_id INT NOT NULL,
+  PRIMARY KEY (cita_id, recurso_id)
+);
+
+CREATE TABLE IF NOT EXISTS menu (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  descripcion VARCHAR(100) NULL
+);
+
+CREATE TABLE IF NOT EXISTS plato (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  descripcion VARCHAR(100) NULL,
+  orden INT NULL,
+  rubro_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS menu_plato (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  sustituto TINYINT(1) NULL,
+  menu_id INT NULL,
+  plato_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS personal_categoria (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(60) NULL,
+  basico DECIMAL(15,2) NULL
+);
+
+CREATE TABLE IF NOT EXISTS personal (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  personal_categoria_id INT NULL
+);
+
+CREATE TABLE IF NOT EXISTS proyecto (
+  id SMALLINT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  nombre VARCHAR(60) NULL,
+  ensamblado VARCHAR(20) NULL
+);
+
+CREATE TABLE IF NOT EXISTS salutacion_linea (
+  salutacion_id INT NOT NULL,
+  numero INT NOT NULL,
+  fecha_salutacion DATETIME NULL,
+  fechahora_envio DATETIME NULL,
+  adicionales TEXT NULL,
+  cliente_id INT NULL,
+  entidad_id INT NULL,
+  equipo_estado_id INT NULL,
+  vehiculo_estado_id INT NULL,
+  comunicacion_linea_id INT NULL,
+  orden_id INT NULL,
+  factura_id INT NULL,
+  PRIMARY KEY (salutacion_id, numero)
+);
 
 -- ===== end customers
 

@@ -176,7 +176,7 @@ Partial Public Class cliente
 
     Public ReadOnly Property vMails As String
         Get
-            Return String.Join("; ", lstMail.Select(Function(m) m.v_email))
+            Return vEmails
         End Get
     End Property
 
@@ -194,22 +194,14 @@ Partial Public Class cliente
         Return String.Join("; ", lstMail.Where(Function(m) Not conPermiso.Contains(m)).Select(Function(m) m.v_email))
     End Function
 
-    ''' <summary>
-    ''' A phone as "(cod_area) numero", leaving out an empty or "0" area code.
-    ''' </summary>
-    Private Shared Function TelefonoLinea(t As telefono) As String
-        If t.cod_area.Length > 0 And t.cod_area <> "0" Then Return "(" & t.cod_area & ") " & t.numero
-        Return t.numero
-    End Function
     Public ReadOnly Property v_FirstTelefono As String
         Get
-            If lstTelefono.Count = 0 Then Return ""
-            Return TelefonoLinea(lstTelefono.First)
+            Return If(lstTelefono.Count > 0, lstTelefono.First.v_telefono, "")
         End Get
     End Property
     Public ReadOnly Property v_telefonosLinea As String
         Get
-            Return String.Join(" / ", lstTelefono.Select(Function(t) TelefonoLinea(t)))
+            Return vTelefonos
         End Get
     End Property
 
@@ -937,7 +929,7 @@ SET c.legajo = IF((ISNULL(c.baja_cliente) AND e.baja = 0), (@Var := @Var + 1), 0
             e.Update(_Conexion, _tran)
         End If
         ' fecha_alta is always overwritten with the current date and time on insert.
-        Me.fecha_alta = FechaHora
+        Me.fecha_alta = ClsMain.FechaHora
         dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
         Return Me.entidad_id
     End Function
@@ -980,7 +972,7 @@ SET c.legajo = IF((ISNULL(c.baja_cliente) AND e.baja = 0), (@Var := @Var + 1), 0
 
         ' fecha_alta is set only for new customers, so an update keeps the original value.
         If Me.id = 0 Then
-            fecha_alta = FechaHora
+            fecha_alta = ClsMain.FechaHora
         End If
 
         If entidad_id = 0 Then

@@ -369,7 +369,7 @@ WHERE t.estado <> ?ExcluirEstado"
 
     Protected Shared ReadOnly Property misColumnas(Optional ByVal esPrimary As Boolean? = Nothing, Optional ByVal esAutoIncrement As Boolean? = Nothing) As List(Of String)
         Get
-            Return dbTABLAS.get_misColumnas(tabla, esPrimary:=esPrimary, esAutoIncrement:=esAutoIncrement, exceptoMisColumnasControl:=True)
+            Return dbTABLAS.get_misColumnas(tabla, esPrimary:=esPrimary, esAutoIncrement:=esAutoIncrement, SoloCamposEntidad:=True)
         End Get
     End Property
 

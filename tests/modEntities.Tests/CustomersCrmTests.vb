@@ -1,0 +1,103 @@
+''' <summary>
+''' Part customers, CRM: communications, notifications, surveys, marketing points, promotions,
+''' recommendations and greetings.
+''' </summary>
+Public Class CustomersCrmTests
+
+    Private Shared Function Escalar(sql As String, ParamArray valores() As Object) As Object
+        Return CustomersTests.Escalar(sql, valores)
+    End Function
+
+    <Fact>
+    Public Sub UnaComunicacionConSusLineasSeListaPorCategoriaYLasQueEmergenSeMuestranEnDialogo()
+        Dim cn = Sesion.Conn()
+        Dim c = CustomersTests.NuevoCliente("Comunica" & CustomersTests.Azar.Next())
+        Dim cat = CInt(Escalar("INSERT INTO comunicacion_cat (descripcion, pertenece) VALUES ('Reclamo', 'CLIENTE'); SELECT LAST_INSERT_ID()"))
+        Dim abierto = CInt(Escalar("INSERT INTO comunicacion_estado (nombre, cerrar) VALUES ('Abierto', 0); SELECT LAST_INSERT_ID()"))
+        Dim emerge = CInt(Escalar("INSERT INTO motivo (descripcion, adicionales) VALUES ('Aviso', 'emerge_dialogo=1'); SELECT LAST_INSERT_ID()"))
+
+        Dim com As New comunicacion With {.entidad_id = c.id, .comunicacion_cat_id = cat, .comunicacion_estado_id = abierto, .fecha_hora = Now}
+        com.Insert(cn)
+        Assert.True(com.id > 0)
+        Dim lin As New comunicacion_linea With {.comunicacion_id = com.id, .entidad_id = c.id, .motivo_id = emerge, .observaciones = "Llamó", .fechahora = Now}
+        lin.Insert(cn)
+
+        Assert.Equal("Llamó", comunicacion_linea.FillListByComunicacion(com.id, cn).Single().observaciones)
+        Assert.Contains(comunicacion.FillListByComunicacion_cat(cat, cn), Function(x) x.id = com.id)
+        Assert.Equal(com.id, comunicacion.FillListByEmergentes(cn, c.id).Single().id)
+        Escalar("UPDATE motivo SET adicionales='' WHERE id=?p0", emerge)
+        Assert.Empty(comunicacion.FillListByEmergentes(cn, c.id))
+    End Sub
+
+    <Fact>
+    Public Sub UnaNotificacionVigenteLlegaASusReceptores()
+        Dim cn = Sesion.Conn()
+        Dim n As New notificacion With {.mensaje = "Cierre a las 18", .fecha_inicio = Today, .fecha_fin = Today.AddDays(2)}
+        n.Insert(cn)
+        Dim r As New notificacion_receptor With {.notificacion_id = n.id, .usuario_id = 5}
+        r.Insert(cn)
+
+        Dim leida As New notificacion
+        leida.FillBynotificacion(n.id, cn)
+        Assert.Equal(5, leida.lstNotificacionReceptor.Single().usuario_id)
+        Assert.Contains(notificacion.FillListByEstado(True), Function(x) x.id = n.id)
+        Assert.DoesNotContain(notificacion.FillListByEstado(False), Function(x) x.id = n.id)
+    End Sub
+
+    <Fact>
+    Public Sub UnaEncuestaTienePreguntasLineasYRespuestasYSoloLasPreguntasActivasSeOfrecen()
+        Dim cn = Sesion.Conn()
+        Dim c = CustomersTests.NuevoCliente("Encuesta" & CustomersTests.Azar.Next())
+        Dim e As New encuesta With {.nombre = "Satisfacción", .inicio = Today, .fin = Today.AddDays(10)}
+        e.Insert(cn)
+        Dim activa As New pregunta With {.meg = "¿Volvería?", .tipo = "SI/NO"}
+        activa.Insert(cn)
+        Dim deBaja As New pregunta With {.meg = "¿Vieja?", .tipo = "SI/NO", .baja = True}
+        deBaja.Insert(cn)
+        Dim ep As New encuesta_pregunta With {.encuesta_id = e.id, .pregunta_id = activa.id}
+        ep.Insert(cn)
+        Dim el As New encuesta_linea With {.encuesta_id = e.id, .nro_pregunta = 1, .pregunta = "¿Volvería?", .tipo = "SI/NO"}
+        el.Insert(cn)
+        Dim resp As New encuesta_respuesta With {.encuesta_id = e.id, .pregunta_id = activa.id, .entidad_id = c.id, .valor = "SI", .fechahora = Now}
+        resp.Insert(cn)
+
+        Dim activas = pregunta.FillPreguntasActivas(cn)
+        Assert.Contains(activas, Function(p) p.id = activa.id)
+        Assert.DoesNotContain(activas, Function(p) p.id = deBaja.id)
+        Dim leida As New encuesta
+        leida.FillByencuesta(e.id, cn)
+        Assert.Equal("¿Volvería?", leida.lstEncuestaPregunta.Single().Pregunta.meg)
+        Assert.Equal("SI", leida.lstEncuestaRespuesta.Single().valor)
+        Assert.Single(encuesta_linea.FillListByEncuesta(e.id, cn))
+        Assert.Contains(encuesta.FillListByActivas(cn), Function(x) x.id = e.id)
+    End Sub
+
+    <Fact>
+    Public Sub LosPuntosDeMarketingPromocionesYRecomendacionesSeGuardanYLeen()
+        Dim cn = Sesion.Conn()
+        Dim c = CustomersTests.NuevoCliente("Marketing" & CustomersTests.Azar.Next())
+        Dim p As New puntoMarketing With {.entidad_id = c.id, .descripcion = "Compra", .lst_Punto = 10, .fechahora = Now}
+        p.Insert(cn)
+        Assert.Equal(10, puntoMarketing.FillListByCliente(c.id, cn).Single().lst_Punto)
+
+        Dim promo As New promocion_cliente With {.cliente_id = c.id, .promocion_id = 3, .descuento = 12.5D, .fecha_inicio = Today, .fecha_fin = Today.AddDays(30)}
+        promo.Insert(cn)
+        Assert.Equal(12.5D, promocion_cliente.FillList(cn).Single(Function(x) x.cliente_id = c.id).descuento)
+
+        Dim cat As New caso_categoria With {.descripcion = "Garantía"}
+        cat.Insert(cn)
+        Dim rec As New recomendacion With {.caso_categoria_id = cat.id, .descripcion = "Pedir la factura"}
+        rec.Insert(cn)
+        Assert.Equal("Pedir la factura", recomendacion.FillListByCaso_categoria(cat.id, cn).Single().descripcion)
+    End Sub
+
+    <Fact>
+    Public Sub UnSaludoLlenaSusVariablesConLosDatosDelCliente()
+        Dim c As New cliente With {.apellido = "Pérez", .nombre = "Juan", .nro_documento = 30123456}
+        c.Insert(Sesion.Conn())
+        Dim linea As New salutacion_linea With {.cliente_id = c.id}
+        linea.Salutacion = New salutacion With {.asunto = "Hola [nombre]", .mensaje = "[apellido], [nombre] (DNI [dni])"}
+        Assert.Equal("Hola Juan", linea.vAsuntoSinVariables)
+        Assert.Equal("Pérez, Juan (DNI 30123456)", linea.vMensajeSinVariables)
+    End Sub
+End Class

@@ -21,7 +21,7 @@ Partial Public Class factura_linea
     ''' M, and price lines are summed as stored, filtered by currency. Interest is added and
     ''' bonificacion subtracted only on the line's own part.
     ''' </summary>
-    Overloads ReadOnly Property v_Subtotal(M As moneda) As Decimal
+    Public ReadOnly Property v_Subtotal(M As moneda) As Decimal
         Get
             Return IIf(Me.moneda_id = M.id, (cantidad * precio) - bonificacion + interes, 0) +
                 lst_Factura_Linea_Precio.Where(
@@ -35,7 +35,7 @@ Partial Public Class factura_linea
     ''' not match. The conciliado test gates only the line's own amount; price lines in currency M
     ''' are added whatever the invoice's state.
     ''' </summary>
-    Overloads ReadOnly Property v_Subtotal(M As moneda, conciliado As Boolean) As Decimal
+    Public ReadOnly Property v_Subtotal(M As moneda, conciliado As Boolean) As Decimal
         Get
             Return IIf(Me.moneda_id = M.id And Me.Factura.conciliado = conciliado, (cantidad * precio) - bonificacion + interes, 0) +
                 lst_Factura_Linea_Precio.Where(
@@ -162,9 +162,9 @@ Partial Public Class factura_linea
             ' price lines totalling 30, quantity 3 gives 50 + 10 = 60 and quantity 0 gives 80.
             ' Price lines whose EstadoFila is "D" are left out.
             If cantidad > 0 Then
-                Return vPrecioBrutoPesosAFecha(fechahora) + (lst_Factura_Linea_Precio.FindAll(Function(x) x.EstadoFila <> "D").Sum(Function(fp) fp.v_ImporteSinIva(fechahora)) / cantidad)
+                Return vPrecioBrutoPesosAFecha(fechahora) + (lst_Factura_Linea_Precio.FindAll(Function(x) x.EstadoFila <> "D").Sum(Function(fp) fp.v_importePesoSinIvaAFecha(fechahora)) / cantidad)
             Else
-                Return vPrecioBrutoPesosAFecha(fechahora) + lst_Factura_Linea_Precio.FindAll(Function(x) x.EstadoFila <> "D").Sum(Function(fp) fp.v_ImporteSinIva(fechahora))
+                Return vPrecioBrutoPesosAFecha(fechahora) + lst_Factura_Linea_Precio.FindAll(Function(x) x.EstadoFila <> "D").Sum(Function(fp) fp.v_importePesoSinIvaAFecha(fechahora))
             End If
 
         End Get

@@ -599,7 +599,8 @@ CREATE TABLE IF NOT EXISTS equipo_estado (
 
 CREATE TABLE IF NOT EXISTS equipo_estado_operacion (
   id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
-  equipo_estado_id INT NULL
+  equipo_estado_id INT NULL,
+  presupuesto_id INT NULL
 );
 
 CREATE TABLE IF NOT EXISTS concesionario (

@@ -1,11 +1,12 @@
 Imports MySql.Data.MySqlClient
 
 ''' <summary>
-''' An operation recorded against an equipment status (equipo_estado).
+''' The operation that ties a quote (presupuesto) to a status of the customer's equipment (equipo_estado).
 ''' </summary>
 Public Class equipo_estado_operacion
     Public Property id As Integer
     Public Property equipo_estado_id As Integer
+    Public Property presupuesto_id As Integer
     Public Property EstadoFila As Char
 
     Private Shared ReadOnly Property tabla As String
@@ -66,4 +67,25 @@ Public Class equipo_estado_operacion
         dbTABLAS.CargarFila(O, tabla, Fila)
     End Sub
 
+    ''' <summary>
+    ''' Loads the operation of the quote; with none this object keeps its values.
+    ''' </summary>
+    Public Sub FillByPresupuesto(presupuesto_id As Integer, ByRef _Conexion As MySqlConnection)
+        Dim lst = FillListBy("presupuesto_id", presupuesto_id, _Conexion)
+        If lst.Count > 0 Then dbTABLAS.Clone(lst(0), tabla, Me)
+    End Sub
+
+    Private _Equipo_estado As equipo_estado
+    Public Property Equipo_estado As equipo_estado
+        Get
+            If _Equipo_estado Is Nothing Then
+                _Equipo_estado = New equipo_estado
+                If equipo_estado_id > 0 Then _Equipo_estado.FillByequipo_estado(equipo_estado_id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _Equipo_estado
+        End Get
+        Set(value As equipo_estado)
+            _Equipo_estado = value
+        End Set
+    End Property
 End Class

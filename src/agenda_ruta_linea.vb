@@ -246,7 +246,7 @@ Public Class agenda_ruta_linea
         If Me.horario = Nothing Then
           vParam.Value = DBNull.Value
         Else
-          vParam.Value = Me.horario
+          vParam.Value = Me.horario.TimeOfDay
         End If
         Comm.ExecuteNonQuery()
 

@@ -584,10 +584,13 @@ UPDATE cliente c INNER JOIN entidad e ON e.id = c.entidad_id
 SET c.legajo = IF((ISNULL(c.baja_cliente) AND e.baja = 0), (@Var := @Var + 1), 0);
 "
                 .Connection = _Conexion
+                .Transaction = _dtstan
                 ' Both statements go in one call so @Var is reset to zero in the same session just
                 ' before the UPDATE. Each customer active in both tables takes the next number, 1,
                 ' 2, 3 and so on, and every other customer gets legajo 0.
                 .ExecuteNonQuery()
+                ' Only a transaction begun here is committed here; a caller's stays open.
+                If _tran Is Nothing Then _dtstan.Commit()
             End With
         End Using
     End Sub

@@ -139,7 +139,7 @@ Public Class puntoMarketing
             cmd.Parameters.Add("?fechahora", MySqlDbType.DateTime).Value = fechahora
             cmd.Parameters.Add("?descripcion", MySqlDbType.VarChar, 60).Value = descripcion
             cmd.Parameters.Add("?lst_Punto", MySqlDbType.Int32, 11).Value = lst_Punto
-            cmd.Parameters.Add("?entidad_id ", MySqlDbType.UInt32, 10).Value = entidad_id
+            cmd.Parameters.Add("?entidad_id", MySqlDbType.UInt32, 10).Value = entidad_id
             cmd.ExecuteNonQuery()
             ' Only a transaction opened here is committed or rolled back. With a caller's
             ' transaction, the row waits for the caller's commit.
@@ -172,7 +172,7 @@ Public Class puntoMarketing
             cmd.Parameters.Add("?fechahora", MySqlDbType.DateTime).Value = fechahora
             cmd.Parameters.Add("?descripcion", MySqlDbType.VarChar, 60).Value = descripcion
             cmd.Parameters.Add("?lst_Punto", MySqlDbType.Int32, 11).Value = lst_Punto
-            cmd.Parameters.Add("?entidad_id ", MySqlDbType.UInt32, 10).Value = entidad_id
+            cmd.Parameters.Add("?entidad_id", MySqlDbType.UInt32, 10).Value = entidad_id
             cmd.ExecuteNonQuery()
             If _tran Is Nothing Then tran.Commit()
         Catch ex As Exception

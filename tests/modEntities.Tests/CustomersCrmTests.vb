@@ -93,6 +93,7 @@ Public Class CustomersCrmTests
 
     <Fact>
     Public Sub UnSaludoLlenaSusVariablesConLosDatosDelCliente()
+        Sesion.Conn()
         Dim c As New cliente With {.apellido = "Pérez", .nombre = "Juan", .nro_documento = 30123456}
         c.Insert(Sesion.Conn())
         Dim linea As New salutacion_linea With {.cliente_id = c.id}

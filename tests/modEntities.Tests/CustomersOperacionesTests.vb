@@ -99,6 +99,7 @@ Public Class CustomersOperacionesTests
 
     <Fact>
     Public Sub ElEstadoVigenteDeUnEquipoVenceConLosDiasConfiguradosYElProximoServicioSeAvisa()
+        Sesion.Conn()
         parametro.SetValor("VIGENCIA DE ESTADO EQUIPO", "30")
         Dim corte As New Date(2024, 5, 31)
         Dim viejo As New equipo_estado With {.fechahora = New Date(2024, 4, 1)}
@@ -106,8 +107,10 @@ Public Class CustomersOperacionesTests
         Dim lst As New List(Of equipo_estado) From {nuevo, viejo}
         Assert.Same(nuevo, equipo_estado.getVigenteHasta(lst, corte))
         Assert.Same(viejo, equipo_estado.getVigenteHasta(lst, New Date(2024, 4, 30)))
-        Assert.Equal(0, equipo_estado.getVigenteHasta(lst, New Date(2024, 6, 1)).id)
-        Assert.NotSame(nuevo, equipo_estado.getVigenteHasta(lst, New Date(2024, 6, 1)))
+        Assert.Same(nuevo, equipo_estado.getVigenteHasta(lst, New Date(2024, 6, 1)))
+        Dim vencido = equipo_estado.getVigenteHasta(lst, New Date(2024, 6, 2))
+        Assert.NotSame(nuevo, vencido)
+        Assert.NotSame(viejo, vencido)
 
         Dim cn = Sesion.Conn()
         Dim c = CustomersTests.NuevoCliente("Equipo" & CustomersTests.Azar.Next())

@@ -16,8 +16,9 @@ Public Class CustomersTests
     End Function
 
     Friend Shared Function NuevoCliente(apellido As String, Optional legajo As String = "", Optional sucursal_id As Integer = 0) As cliente
+        Dim cn = Sesion.Conn()
         Dim c As New cliente With {.apellido = apellido, .nombre = "Ana", .legajo = legajo, .sucursal_id = sucursal_id}
-        c.Insert(Sesion.Conn())
+        c.Insert(cn)
         Return c
     End Function
 
@@ -47,12 +48,14 @@ Public Class CustomersTests
 
     <Fact>
     Public Sub AlRenumerarLosLegajosLosActivosSeNumeranDesdeUnoYLosDeBajaQuedanEnCero()
+        Sesion.Conn()
         Dim activo = NuevoCliente("Renum" & Azar.Next(), "900001")
         Dim deBaja = NuevoCliente("Renum" & Azar.Next(), "900002")
         Escalar("UPDATE cliente SET baja_cliente=NOW() WHERE entidad_id=?p0", deBaja.id)
 
         Dim tran As MySqlTransaction = Nothing
         cliente.ReordenarNumerosDeLegajos(Sesion.Conn(), tran)
+        Sesion.Conn().BeginTransaction().Rollback()
 
         Dim activos = CInt(Escalar("SELECT COUNT(*) FROM cliente c JOIN entidad e ON e.id=c.entidad_id WHERE ISNULL(c.baja_cliente) AND e.baja=0"))
         Assert.Equal("0", CStr(Escalar("SELECT legajo FROM cliente WHERE entidad_id=?p0", deBaja.id)))
@@ -63,6 +66,7 @@ Public Class CustomersTests
 
     <Fact>
     Public Sub ElConsumidorFinalEsElClienteQueNombraElParametro()
+        Sesion.Conn()
         Dim c = NuevoCliente("Consumidor final " & Azar.Next())
         parametro.SetValor("ID_CLIENTE_CONSUMIDOR_FINAL", CStr(c.id))
         Assert.Equal(c.apellido, cliente.GetClienteCONSUMIDORFINAL().apellido)
@@ -72,6 +76,7 @@ Public Class CustomersTests
 
     <Fact>
     Public Sub UnClienteSeBloqueaDesdeSuFechaYSeAvisaLosDiasConfiguradosAntes()
+        Sesion.Conn()
         Dim hoy = ClsMain.FechaHoy
         parametro.SetValor("DIAS ADVERTENCIA BLOQUEO CLIENTE", "5")
         Dim c As New cliente
@@ -93,6 +98,7 @@ Public Class CustomersTests
 
     <Fact>
     Public Sub UnClientePerteneceASusCategoriasYSeListaPorEllas()
+        Sesion.Conn()
         Dim cat = Azar.Next(100000, 999999)
         Dim c = NuevoCliente("Categoria" & cat)
         Escalar("INSERT INTO cliente_cliente_cat (entidad_id, cliente_categoria_id) VALUES (?p0, ?p1)", c.id, cat)
@@ -113,6 +119,7 @@ Public Class CustomersTests
 
     <Fact>
     Public Sub LaListaParaCampaniasFiltraPorCumpleaniosYSexoYCuentaLoMismo()
+        Sesion.Conn()
         Dim dia = New Date(2000, 2, 1).AddDays(Azar.Next(0, 27))
         Dim c As New cliente With {.apellido = "Campania" & Azar.Next(), .nombre = "Eva", .sexo = "F", .fecha_nacimiento = dia}
         c.Insert(Sesion.Conn())
@@ -127,6 +134,7 @@ Public Class CustomersTests
 
     <Fact>
     Public Sub LosCumpleaniosYAniversariosDeTelemarketingSeListanPorSucursal()
+        Sesion.Conn()
         Dim suc = Azar.Next(100000, 999999)
         Dim hoy = ClsMain.FechaHoy
         Dim c As New cliente With {.apellido = "Tele" & suc, .nombre = "Luz", .sucursal_id = suc,

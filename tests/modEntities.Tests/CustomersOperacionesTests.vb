@@ -249,5 +249,46 @@ Public Class CustomersOperacionesTests
         Assert.Contains(concesionario_cliente.FillList(cn), Function(x) x.concesionario_id = n AndAlso x.cliente_id = n + 1)
         cc.Delete(cn)
         Assert.DoesNotContain(concesionario_cliente.FillList(cn), Function(x) x.concesionario_id = n)
+
+        Dim pcat As New promocion_categoria With {.descripcion = "Vip" & n}
+        pcat.setAdicional("color", "rojo")
+        pcat.Insert(cn)
+        Dim pcatLeida As New promocion_categoria
+        pcatLeida.FillBypromocion_categoria(pcat.id, cn)
+        Assert.Equal("rojo", pcatLeida.getAdicional("color"))
+        pcat.Delete(cn)
+        Assert.DoesNotContain(promocion_categoria.FillList(cn), Function(x) x.id = pcat.id)
+
+        Dim pr As New proyecto With {.nombre = "Caja" & n, .ensamblado = "caja.dll"}
+        pr.Insert(cn)
+        pr.ensamblado = "caja2.dll"
+        pr.Update(cn)
+        Dim prl As New proyecto
+        prl.FillByproyecto(pr.id, cn)
+        Assert.Equal("caja2.dll", prl.ensamblado)
+
+        Dim est As New estado With {.mei = "Moroso" & n, .negativo = 1}
+        Dim estId = est.Insert(cn)
+        Dim estl As New estado
+        estl.FillByestado(estId, cn)
+        Assert.Equal("Moroso" & n, estl.mei)
+
+        Dim ccfp As New cliente_categoria_forma_pago With {.cliente_categoria_id = n, .forma_pago_id = 2}
+        ccfp.Insert(cn)
+        Assert.Equal(2, cliente_categoria_forma_pago.FillListByCliente_categoria(n, cn).Single().forma_pago_id)
+        ccfp.Delete(cn)
+        Assert.Empty(cliente_categoria_forma_pago.FillListByCliente_categoria(n, cn))
+
+        Dim ce As New carrito_estado With {.carrito_id = n, .fechahora = Now, .estado_datos = "{}"}
+        ce.Insert(cn)
+        Assert.Equal("{}", (New carrito_estado).FillListByCarrito(n, cn).Single().estado_datos)
+
+        Dim sl As New salutacion_linea With {.salutacion_id = n, .numero = 1, .cliente_id = 3, .fecha_salutacion = New Date(2024, 2, 3)}
+        sl.Insert(cn)
+        Dim sll As New salutacion_linea
+        sll.FillBysalutacion_linea(1, n, cn)
+        Assert.Equal(3, sll.cliente_id)
+        sl.Delete(cn)
+        Assert.Empty(salutacion_linea.FillListBySalutacion(n, cn))
     End Sub
 End Class

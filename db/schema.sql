@@ -132,12 +132,14 @@ CREATE TABLE IF NOT EXISTS telefono (
   entidad_id INT NULL,
   tipo VARCHAR(255) NULL,
   cod_area VARCHAR(255) NULL,
-  numero VARCHAR(255) NULL
+  numero VARCHAR(255) NULL,
+  adicionales TEXT NULL
 );
 
 CREATE TABLE IF NOT EXISTS marca (
   id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
-  descripcion VARCHAR(255) NULL
+  descripcion VARCHAR(255) NULL,
+  pertenece VARCHAR(255) NULL
 );
 
 CREATE TABLE IF NOT EXISTS rubro (
@@ -152,16 +154,18 @@ CREATE TABLE IF NOT EXISTS moneda (
   nombre VARCHAR(255) NULL,
   simbolo VARCHAR(255) NULL,
   cotizacion DECIMAL(18,4) NULL,
-  moneda_depende_id INT NULL
+  moneda_depende_id INT NULL,
+  moneda_base_id INT NULL
 );
 
 CREATE TABLE IF NOT EXISTS cuenta (
   id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
   descripcion VARCHAR(255) NULL,
   madre_id INT NULL,
-  imputable TINYINT(1) NOT NULL DEFAULT 0,
+  imputable VARCHAR(1) NULL,
   moneda_id INT NULL,
-  tipo VARCHAR(255) NULL
+  tipo VARCHAR(255) NULL,
+  cuenta_a_cobrar_id INT NULL
 );
 
 CREATE TABLE IF NOT EXISTS impuesto (
@@ -179,7 +183,9 @@ CREATE TABLE IF NOT EXISTS forma_pago (
   abreviatura VARCHAR(255) NULL,
   tipo VARCHAR(255) NULL,
   moneda_id INT NULL,
-  cuenta_id INT NULL
+  cuenta_id INT NULL,
+  aplicable VARCHAR(255) NULL,
+  planilla_caja VARCHAR(255) NULL
 );
 
 CREATE TABLE IF NOT EXISTS tarjeta (
@@ -251,7 +257,7 @@ CREATE TABLE IF NOT EXISTS cheque (
   id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
   nro_cheque VARCHAR(255) NULL,
   importe DECIMAL(18,4) NULL,
-  fecha DATETIME NULL,
+  fecha_emision DATETIME NULL,
   vencimiento DATETIME NULL,
   pertenece VARCHAR(255) NULL,
   banco_sucursal_cuenta_id INT NULL,
@@ -275,6 +281,8 @@ CREATE TABLE IF NOT EXISTS sucursal (
   sucursal_grupo_id INT NULL,
   direccion VARCHAR(255) NULL,
   telefono VARCHAR(255) NULL,
+  latitud DECIMAL(10,6) NULL,
+  longitud DECIMAL(10,6) NULL,
   activa TINYINT(1) NOT NULL DEFAULT 0,
   conciliado TINYINT(1) NOT NULL DEFAULT 0,
   adicionales TEXT NULL
@@ -286,7 +294,10 @@ CREATE TABLE IF NOT EXISTS proceso (
   usuario_id INT NULL,
   sucursal_id INT NULL,
   caja_operacion_id INT NULL,
-  observacion TEXT NULL
+  observacion TEXT NULL,
+  proceso_id INT NULL,
+  proceso_cat_id INT NULL,
+  fecha_operacion DATE NULL
 );
 
 CREATE TABLE IF NOT EXISTS pago (
@@ -306,7 +317,15 @@ CREATE TABLE IF NOT EXISTS usuario (
   ltj VARCHAR(255) NULL,
   mem VARCHAR(255) NULL,
   user_id INT NULL,
-  adicionales TEXT NULL
+  usuario VARCHAR(255) NULL,
+  adicionales TEXT NULL,
+  json TEXT NULL
+);
+
+CREATE TABLE IF NOT EXISTS usuario_zona (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  usuario_id INT NULL,
+  zona_id INT NULL
 );
 
 CREATE TABLE IF NOT EXISTS entidad (
@@ -327,7 +346,11 @@ CREATE TABLE IF NOT EXISTS entidad (
   foto MEDIUMBLOB NULL,
   localidad_id INT NULL,
   banco_sucursal_id INT NULL,
-  baja TINYINT(1) NOT NULL DEFAULT 0
+  baja TINYINT(1) NOT NULL DEFAULT 0,
+  fecha_baja DATETIME NULL,
+  tienetelefono TINYINT(1) NOT NULL DEFAULT 0,
+  tienemail TINYINT(1) NOT NULL DEFAULT 0,
+  tieneanio TINYINT(1) NOT NULL DEFAULT 0
 );
 
 -- ===== end shared

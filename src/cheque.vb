@@ -8,7 +8,7 @@ Public Class cheque
     Public Property id As Integer
     Public Property nro_cheque As String
     Public Property importe As Decimal
-    Public Property fecha As Date
+    Public Property fecha_emision As Date
     Public Property vencimiento As Date
     Public Property pertenece As String
     Public Property banco_sucursal_cuenta_id As Integer
@@ -92,6 +92,32 @@ Public Class cheque
         Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
     End Function
 
+
+    Private _Banco_Sucursal_Cuenta As banco_sucursal_cuenta
+    ''' <summary>Loaded on first read through the session connection; an empty banco_sucursal_cuenta while banco_sucursal_cuenta_id is 0.</summary>
+    Public Property Banco_Sucursal_Cuenta As banco_sucursal_cuenta
+        Get
+            If _Banco_Sucursal_Cuenta Is Nothing Then
+                _Banco_Sucursal_Cuenta = New banco_sucursal_cuenta
+                If banco_sucursal_cuenta_id > 0 Then _Banco_Sucursal_Cuenta.FillBybanco_sucursal_cuenta(banco_sucursal_cuenta_id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _Banco_Sucursal_Cuenta
+        End Get
+        Set(value As banco_sucursal_cuenta)
+            _Banco_Sucursal_Cuenta = value
+        End Set
+    End Property
+    ''' <summary>The name of the bank of the account the cheque is drawn on.</summary>
+    Public ReadOnly Property v_Banco As String
+        Get
+            Return Banco_Sucursal_Cuenta.BancoSucursal.vBanco
+        End Get
+    End Property
+
+    ''' <summary>The cheques moved by a supplier payment (cheque_movimiento.pago_prov_id).</summary>
+    Public Shared Function FillListByPago_prov(pago_prov_id As Integer, ByRef _Conexion As MySqlConnection) As List(Of cheque)
+        Return Listar(_Conexion, prefijo & ".id IN (SELECT cheque_id FROM cheque_movimiento WHERE pago_prov_id=?pago_prov_id)", New MySqlParameter("?pago_prov_id", pago_prov_id))
+    End Function
 
     ''' <summary>The rows whose id is in the list; an empty list asks nothing.</summary>
     Public Shared Function FillListByIds(ids As List(Of Integer), ByRef _Conexion As MySqlConnection) As List(Of cheque)

@@ -59,6 +59,10 @@ Public Class cliente_categoria
     Public Shared Function FillList(ByRef _Conexion As MySqlConnection) As List(Of cliente_categoria)
         Return Listar(_Conexion, "")
     End Function
+    ''' <summary>Adds every row to the list that is handed in.</summary>
+    Public Shared Sub FillList(ByRef Lista As List(Of cliente_categoria), ByRef _Conexion As MySqlConnection)
+        Lista.AddRange(Listar(_Conexion, ""))
+    End Sub
 
     ''' <summary>Loads the row with this key; with no such row the object keeps its values.</summary>
     Public Sub FillBycliente_categoria(Id As Integer, ByRef _Conexion As MySqlConnection)

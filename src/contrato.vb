@@ -88,4 +88,19 @@ Public Class contrato
         Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
     End Function
 
+    Private _Cliente As cliente
+    ''' <summary>Loaded on first read through the session connection; an empty cliente while cliente_id is 0.</summary>
+    Public Property Cliente As cliente
+        Get
+            If _Cliente Is Nothing Then
+                _Cliente = New cliente
+                If cliente_id > 0 Then _Cliente.FillBycliente(cliente_id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _Cliente
+        End Get
+        Set(value As cliente)
+            _Cliente = value
+        End Set
+    End Property
+
 End Class

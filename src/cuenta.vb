@@ -1,16 +1,17 @@
 Imports MySql.Data.MySqlClient
 
 ''' <summary>
-''' An account of the chart of accounts; madre_id is the account it hangs from, and only imputable accounts take entries.
+''' An account of the chart of accounts; madre_id is the account it hangs from, and only imputable accounts ("S") take entries.
 ''' </summary>
 Public Class cuenta
 
     Public Property id As Integer
     Public Property descripcion As String
     Public Property madre_id As Integer
-    Public Property imputable As Boolean
+    Public Property imputable As String
     Public Property moneda_id As Integer
     Public Property tipo As String
+    Public Property cuenta_a_cobrar_id As Integer
     Public Property EstadoFila As Char
 
     Private Shared ReadOnly Property tabla As String
@@ -104,6 +105,21 @@ Public Class cuenta
         Set(value As moneda)
             _Moneda = value
         End Set
+    End Property
+
+    Private _vCuentaACobrar As cuenta
+    ''' <summary>
+    ''' The account where what is still to be collected into this one waits (cuenta_a_cobrar_id);
+    ''' loaded on first read through the session connection, an empty cuenta while the id is 0.
+    ''' </summary>
+    Public ReadOnly Property vCuentaACobrar As cuenta
+        Get
+            If _vCuentaACobrar Is Nothing Then
+                _vCuentaACobrar = New cuenta
+                If cuenta_a_cobrar_id > 0 Then _vCuentaACobrar.FillBycuenta(cuenta_a_cobrar_id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _vCuentaACobrar
+        End Get
     End Property
 
     ''' <summary>"id - descripcion".</summary>

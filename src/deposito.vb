@@ -96,5 +96,86 @@ Public Class deposito
             Return nombre & If(String.IsNullOrWhiteSpace(descripcion), "", " - " & descripcion)
         End Get
     End Property
+    ''' <summary>"id - nombre".</summary>
+    Public ReadOnly Property v_NroNombre As String
+        Get
+            Return id & " - " & nombre
+        End Get
+    End Property
+
+    Private _Sector As sector
+    ''' <summary>Taken from the cached sectors; an empty sector when sector_id is not among them.</summary>
+    Public Property Sector As sector
+        Get
+            If _Sector Is Nothing Then
+                _Sector = ClsEnumerados.Instancia.lst_Sector.Find(Function(x) x.id = sector_id)
+                If _Sector Is Nothing Then _Sector = New sector
+            End If
+            Return _Sector
+        End Get
+        Set(value As sector)
+            _Sector = value
+        End Set
+    End Property
+    Public ReadOnly Property v_SectorNombre As String
+        Get
+            Return Sector.nombre
+        End Get
+    End Property
+    ''' <summary>The name of the branch of the warehouse's sector.</summary>
+    Public ReadOnly Property v_SucursalNombre As String
+        Get
+            Return Sector.Sucursal.nombre
+        End Get
+    End Property
+
+    Private _lst_DepositoEntidad As List(Of deposito_entidad)
+    ''' <summary>The entities the warehouse is assigned to, loaded on first read through the session connection.</summary>
+    Public Property lst_DepositoEntidad As List(Of deposito_entidad)
+        Get
+            If _lst_DepositoEntidad Is Nothing Then
+                _lst_DepositoEntidad = New List(Of deposito_entidad)
+                Using cmd As New MySqlCommand("SELECT " & deposito_entidad.CAMPOS & " FROM deposito_entidad d WHERE d.deposito_id=?id", ClsVariablesSesion.Instancia.getConn)
+                    cmd.Parameters.AddWithValue("?id", id)
+                    Dim Dt As New DataTable
+                    Using da As New MySqlDataAdapter(cmd)
+                        da.Fill(Dt)
+                    End Using
+                    For Each Fila As DataRow In Dt.Rows
+                        Dim O As New deposito_entidad
+                        dbTABLAS.CargarFila(O, "deposito_entidad", Fila)
+                        _lst_DepositoEntidad.Add(O)
+                    Next
+                End Using
+            End If
+            Return _lst_DepositoEntidad
+        End Get
+        Set(value As List(Of deposito_entidad))
+            _lst_DepositoEntidad = value
+        End Set
+    End Property
+
+    Private _vStockActual As Integer?
+    ''' <summary>
+    ''' The units held in the warehouse now: those whose last movement is an INGRESO into it. Read
+    ''' once and kept until clearStockActual.
+    ''' </summary>
+    Public ReadOnly Property vStockActual As Integer
+        Get
+            If Not _vStockActual.HasValue Then
+                Using cmd As New MySqlCommand("SELECT COUNT(*) FROM producto_stk ps" & vbCrLf &
+                                              " JOIN movimiento m ON ps.id = m.producto_stk_id AND m.id=(SELECT id FROM movimiento WHERE producto_stk_id=ps.id ORDER BY fechahora DESC LIMIT 1)" & vbCrLf &
+                                              " JOIN movimiento_estado me ON me.id = m.movimiento_estado_id" & vbCrLf &
+                                              " WHERE me.efecto = 'INGRESO' AND m.deposito_id=?id", ClsVariablesSesion.Instancia.getConn)
+                    cmd.Parameters.AddWithValue("?id", id)
+                    _vStockActual = CInt(cmd.ExecuteScalar())
+                End Using
+            End If
+            Return _vStockActual.Value
+        End Get
+    End Property
+    Public Sub clearStockActual()
+        _vStockActual = Nothing
+    End Sub
 
 End Class

@@ -24,6 +24,9 @@ Public Class entidad
     Public Property localidad_id As Integer Implements IEntidad.localidad_id
     Public Property banco_sucursal_id As Integer
     Public Property baja As Boolean Implements IEntidad.baja
+    Public Property tienetelefono As Boolean
+    Public Property tienemail As Boolean
+    Public Property tieneanio As Boolean
     Public Property EstadoFila As Char
 
     Private Shared ReadOnly Property tabla As String
@@ -162,6 +165,21 @@ Public Class entidad
         End Get
         Set(value As usuario)
             _Usuario = value
+        End Set
+    End Property
+
+    Private _Cliente As cliente
+    ''' <summary>The customer this entity is (keyed by its id); loaded on first read, an empty cliente while id is 0.</summary>
+    Public Property Cliente As cliente
+        Get
+            If _Cliente Is Nothing Then
+                _Cliente = New cliente
+                If id > 0 Then _Cliente.FillBycliente(id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _Cliente
+        End Get
+        Set(value As cliente)
+            _Cliente = value
         End Set
     End Property
 

@@ -11,6 +11,8 @@ Public Class forma_pago
     Public Property tipo As String
     Public Property moneda_id As Integer
     Public Property cuenta_id As Integer
+    Public Property aplicable As String
+    Public Property planilla_caja As String
     Public Property EstadoFila As Char
 
     Private Shared ReadOnly Property tabla As String

@@ -1,7 +1,8 @@
 Imports MySql.Data.MySqlClient
 
 ''' <summary>
-''' A currency. cotizacion is its value in the base currency; a currency that depends on another (moneda_depende_id) holds its value as a percentage of that one's.
+''' A currency. cotizacion is its value in the base currency; a currency that depends on another (moneda_depende_id) holds its value as a percentage of that one's;
+''' a currency reckoned in another (moneda_base_id, as a note of a currency) has that one as its base.
 ''' </summary>
 Public Class moneda
 
@@ -10,6 +11,7 @@ Public Class moneda
     Public Property simbolo As String
     Public Property cotizacion As Decimal
     Public Property moneda_depende_id As Integer
+    Public Property moneda_base_id As Integer
     Public Property EstadoFila As Char
 
     Private Shared ReadOnly Property tabla As String
@@ -30,6 +32,11 @@ Public Class moneda
 
     Public Sub New()
         dbTABLAS.Nuevo(Me, tabla)
+    End Sub
+    ''' <summary>The currency with this id, loaded through the session connection.</summary>
+    Public Sub New(id As Integer)
+        Me.New()
+        FillBymoneda(id, ClsVariablesSesion.Instancia.getConn)
     End Sub
 
     Public Function Clone() As moneda
@@ -105,6 +112,21 @@ Public Class moneda
         End Set
     End Property
 
+    Private _Moneda_Base As moneda
+    ''' <summary>Loaded on first read through the session connection; an empty moneda while moneda_base_id is 0.</summary>
+    Public Property Moneda_Base As moneda
+        Get
+            If _Moneda_Base Is Nothing Then
+                _Moneda_Base = New moneda
+                If moneda_base_id > 0 Then _Moneda_Base.FillBymoneda(moneda_base_id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _Moneda_Base
+        End Get
+        Set(value As moneda)
+            _Moneda_Base = value
+        End Set
+    End Property
+
     ''' <summary>The value in the base currency now.</summary>
     Public ReadOnly Property v_cotizacion As Decimal
         Get
@@ -132,6 +154,11 @@ Public Class moneda
     Public Function Cotizar(importe As Decimal) As Decimal
         Return importe * v_cotizacion
     End Function
+    ''' <summary>An amount in the base currency at the rate given (an amount with no rate stays as it is).</summary>
+    Public Shared Function Cotizar(importe As Decimal, cotizacion As Decimal) As Decimal
+        If cotizacion = 0 Then Return importe
+        Return importe * cotizacion
+    End Function
     Public Function CotizarAFecha(importe As Decimal, aFecha As Date) As Decimal
         Return importe * v_cotizacion(aFecha)
     End Function
@@ -141,10 +168,10 @@ Public Class moneda
         Return importe / cotizacion
     End Function
 
-    ''' <summary>The currency this one is reckoned in: the one it depends on, or itself.</summary>
+    ''' <summary>The currency this one is reckoned in: its base, or itself.</summary>
     Public ReadOnly Property v_Base_o_Moneda As moneda
         Get
-            Return If(moneda_depende_id > 0, Moneda_Depende, Me)
+            Return If(moneda_base_id > 0, Moneda_Base, Me)
         End Get
     End Property
     Public Function TienenMismaBase(otra As moneda) As Boolean

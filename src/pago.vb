@@ -145,6 +145,92 @@ Public Class pago
         End Get
     End Property
 
+    Private _Factura As factura
+    ''' <summary>Loaded on first read through the session connection; an empty factura while factura_id is 0.</summary>
+    Public Property Factura As factura
+        Get
+            If _Factura Is Nothing Then
+                _Factura = New factura
+                If factura_id > 0 Then _Factura.FillByfactura(factura_id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _Factura
+        End Get
+        Set(value As factura)
+            _Factura = value
+        End Set
+    End Property
+
+    Private _Recibo As recibo
+    ''' <summary>Loaded on first read through the session connection; an empty recibo while recibo_id is 0.</summary>
+    Public Property Recibo As recibo
+        Get
+            If _Recibo Is Nothing Then
+                _Recibo = New recibo
+                If recibo_id > 0 Then _Recibo.FillByrecibo(recibo_id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _Recibo
+        End Get
+        Set(value As recibo)
+            _Recibo = value
+        End Set
+    End Property
+
+    Private _PagoTarjeta As pago_tarjeta
+    ''' <summary>The card details of the payment, loaded on first read through the session connection.</summary>
+    Public Property PagoTarjeta As pago_tarjeta
+        Get
+            If _PagoTarjeta Is Nothing Then
+                _PagoTarjeta = New pago_tarjeta
+                If id > 0 Then _PagoTarjeta.FillByPago(id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _PagoTarjeta
+        End Get
+        Set(value As pago_tarjeta)
+            _PagoTarjeta = value
+        End Set
+    End Property
+
+    Private _ChequeMovimiento As cheque_movimiento
+    ''' <summary>The cheque movement of the payment, loaded on first read through the session connection.</summary>
+    Public Property ChequeMovimiento As cheque_movimiento
+        Get
+            If _ChequeMovimiento Is Nothing Then
+                _ChequeMovimiento = New cheque_movimiento
+                If id > 0 Then _ChequeMovimiento.FillByPago(id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _ChequeMovimiento
+        End Get
+        Set(value As cheque_movimiento)
+            _ChequeMovimiento = value
+        End Set
+    End Property
+
+    ''' <summary>The invoice's or else the receipt's type and number; "" with neither.</summary>
+    Public ReadOnly Property vNroComprobante As String
+        Get
+            If factura_id > 0 Then Return Factura.v_PrefijoTipoNro
+            If recibo_id > 0 Then Return Recibo.v_PrefijoTipoNro
+            Return ""
+        End Get
+    End Property
+    ''' <summary>The customer of the invoice or else of the receipt; an empty cliente with neither.</summary>
+    Public ReadOnly Property vCliente As cliente
+        Get
+            If factura_id > 0 Then Return Factura.Cliente
+            If recibo_id > 0 Then Return Recibo.Cliente
+            Return New cliente
+        End Get
+    End Property
+
+    ''' <summary>Loads the invoices of the payments of the list in one query and hands each its own.</summary>
+    Public Shared Sub CargarRelaciones(ByRef lstPagos As List(Of pago))
+        Dim lstFacturas = factura.FillListByIds(lstPagos.Where(Function(p) p.factura_id > 0).Select(Function(p) p.factura_id).Distinct.ToList, ClsVariablesSesion.Instancia.getConn)
+        For Each p In lstPagos
+            Dim f = lstFacturas.Find(Function(x) x.id = p.factura_id)
+            If f IsNot Nothing Then p.Factura = f
+        Next
+    End Sub
+
     ''' <summary>The rows whose id is in the list; an empty list asks nothing.</summary>
     Public Shared Function FillListByIds(ids As List(Of Integer), ByRef _Conexion As MySqlConnection) As List(Of pago)
         If ids Is Nothing OrElse ids.Count = 0 Then Return New List(Of pago)

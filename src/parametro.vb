@@ -99,9 +99,9 @@ Public Class parametro
     Public Shared Function GetValor(nombre As String, valorDefecto As String, descripcion As String, Optional acceso As ClsEnumerados.Acceso = ClsEnumerados.Acceso.MEDIO, Optional modulo As String = "") As String
         Return LeerValor(nombre, valorDefecto, descripcion, acceso.ToString, modulo, 0)
     End Function
-    ''' <summary>The same, for one branch.</summary>
-    Public Shared Function GetValor(nombre As String, valorDefecto As String, descripcion As String, sucursal_id As Integer) As String
-        Return LeerValor(nombre, valorDefecto, descripcion, ClsEnumerados.Acceso.MEDIO.ToString, "", sucursal_id)
+    ''' <summary>The same, for one branch (0: for every branch).</summary>
+    Public Shared Function GetValor(nombre As String, valorDefecto As String, descripcion As String, sucursal_id As Integer, Optional acceso As ClsEnumerados.Acceso = ClsEnumerados.Acceso.MEDIO, Optional modulo As String = "") As String
+        Return LeerValor(nombre, valorDefecto, descripcion, acceso.ToString, modulo, sucursal_id)
     End Function
     ''' <summary>Stores the value of the setting (for every branch), making it if it is not there.</summary>
     Public Shared Sub SetValor(nombre As String, valor As String)
@@ -124,7 +124,7 @@ Public Class parametro
         Return If(IsNumeric(v), CInt(v), 0)
     End Function
     Public Shared Function GetIdClienteConsumidorFinal() As Integer
-        Dim v = GetValor("ID CLIENTE CONSUMIDOR FINAL", "0", "Id del cliente que se usa como consumidor final.")
+        Dim v = GetValor("ID_CLIENTE_CONSUMIDOR_FINAL", "0", "ID identificador del cliente CONSUMIDOR FINAL. Consúltelo al proveedor del servicio", 0, ClsEnumerados.Acceso.ALTO, "CONFIGURACION_INICIAL")
         Return If(IsNumeric(v), CInt(v), 0)
     End Function
 

@@ -11,6 +11,7 @@ Public Class proceso
     Public Property sucursal_id As Integer
     Public Property caja_operacion_id As Integer
     Public Property observacion As String
+    Public Property proceso_id As Integer
     Public Property EstadoFila As Char
 
     Private Shared ReadOnly Property tabla As String
@@ -144,6 +145,30 @@ Public Class proceso
         End Get
         Set(value As List(Of billete_movimiento))
             _lstBilleteMovimiento = value
+        End Set
+    End Property
+
+    Private _lstProceso As List(Of proceso)
+    ''' <summary>The processes that hang from this one (their proceso_id), loaded on first read through the session connection.</summary>
+    Public Property lstProceso As List(Of proceso)
+        Get
+            If _lstProceso Is Nothing Then _lstProceso = Listar(ClsVariablesSesion.Instancia.getConn, prefijo & ".proceso_id=?id", New MySqlParameter("?id", id))
+            Return _lstProceso
+        End Get
+        Set(value As List(Of proceso))
+            _lstProceso = value
+        End Set
+    End Property
+
+    Private _lst_libro_diario As List(Of libro_diario)
+    ''' <summary>The journal lines of the process, loaded on first read through the session connection.</summary>
+    Public Property lst_libro_diario As List(Of libro_diario)
+        Get
+            If _lst_libro_diario Is Nothing Then _lst_libro_diario = libro_diario.FillListByProcesoIds(New List(Of Integer) From {id}, ClsVariablesSesion.Instancia.getConn)
+            Return _lst_libro_diario
+        End Get
+        Set(value As List(Of libro_diario))
+            _lst_libro_diario = value
         End Set
     End Property
 

@@ -88,6 +88,21 @@ Public Class provincia
     End Function
 
 
+    Private _Pais As pais
+    ''' <summary>Taken from the cached countries; an empty pais when pais_id is not among them.</summary>
+    Public Property Pais As pais
+        Get
+            If _Pais Is Nothing Then
+                _Pais = ClsEnumerados.Instancia.Paises.Find(Function(x) x.id = pais_id)
+                If _Pais Is Nothing Then _Pais = New pais
+            End If
+            Return _Pais
+        End Get
+        Set(value As pais)
+            _Pais = value
+        End Set
+    End Property
+
     ''' <summary>The provinces of the localities that some entity lives in.</summary>
     Public Shared Function FillListLocUsadas(ByRef _Conexion As MySqlConnection) As List(Of provincia)
         Return Listar(_Conexion, prefijo & ".id IN (SELECT l.provincia_id FROM localidad l JOIN entidad e ON e.localidad_id=l.id)")

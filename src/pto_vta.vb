@@ -90,6 +90,21 @@ Public Class pto_vta
     End Function
 
 
+    Private _Sucursal As sucursal
+    ''' <summary>Loaded on first read through the session connection; an empty sucursal while sucursal_id is 0.</summary>
+    Public Property Sucursal As sucursal
+        Get
+            If _Sucursal Is Nothing Then
+                _Sucursal = New sucursal
+                If sucursal_id > 0 Then _Sucursal.FillBysucursal(sucursal_id, ClsVariablesSesion.Instancia.getConn)
+            End If
+            Return _Sucursal
+        End Get
+        Set(value As sucursal)
+            _Sucursal = value
+        End Set
+    End Property
+
     ''' <summary>The number with four digits: 3 gives "0003".</summary>
     Public ReadOnly Property vNro As String
         Get

@@ -104,16 +104,33 @@ Public Class rubro
         End Set
     End Property
 
-    ''' <summary>The line's parents, nearest first (a loop in the data ends the walk).</summary>
+    ''' <summary>The line's parents, from the top one down to its own parent (a loop in the data ends the walk).</summary>
     Public ReadOnly Property RubrosPadres As List(Of rubro)
         Get
             Dim lst As New List(Of rubro)
             Dim r = Me
             While r.rubro_padre_id > 0 AndAlso Not lst.Exists(Function(x) x.id = r.rubro_padre_id)
                 r = r.RubroPadre
-                lst.Add(r)
+                lst.Insert(0, r)
             End While
             Return lst
+        End Get
+    End Property
+    ''' <summary>
+    ''' The descriptions of the parents joined by separador, then separadorFinal and the line's own:
+    ''' ("/", ": ") gives "Hogar/Cocina: Hornos"; a line with no parent gives its description alone.
+    ''' </summary>
+    Default Public ReadOnly Property vDescripcionConPadres(separador As String, separadorFinal As String) As String
+        Get
+            Dim padres = RubrosPadres
+            If padres.Count = 0 Then Return descripcion
+            Return String.Join(separador, padres.Select(Function(x) x.descripcion)) & separadorFinal & descripcion
+        End Get
+    End Property
+    ''' <summary>The units of the line in stock now in the branches of the session's company.</summary>
+    Public ReadOnly Property vStockActual As Integer
+        Get
+            Return producto_stk.GetCantidadStock(id, "", ClsVariablesSesion.Instancia.getConn)
         End Get
     End Property
 

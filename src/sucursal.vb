@@ -15,6 +15,8 @@ Public Class sucursal
     Public Property sucursal_grupo_id As Integer
     Public Property direccion As String
     Public Property telefono As String
+    Public Property latitud As Decimal
+    Public Property longitud As Decimal
     Public Property activa As Boolean
     Public Property conciliado As Boolean
     Public Property adicionales As String
@@ -162,6 +164,12 @@ Public Class sucursal
     Public ReadOnly Property v_EmpresaSucursal As String
         Get
             Return Empresa.nombre & " - " & nombre
+        End Get
+    End Property
+    ''' <summary>"Branch - Company".</summary>
+    Public ReadOnly Property v_SucursalEmpresa As String
+        Get
+            Return nombre & " - " & Empresa.nombre
         End Get
     End Property
     ''' <summary>The ids of the branch's warehouses joined by commas ("0" when there are none).</summary>

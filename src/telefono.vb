@@ -11,6 +11,7 @@ Public Class telefono
     Public Property tipo As String
     Public Property cod_area As String
     Public Property numero As String
+    Public Property adicionales As String
     Public Property EstadoFila As Char
 
     Private Shared ReadOnly Property tabla As String
@@ -109,6 +110,13 @@ Public Class telefono
         End Get
     End Property
 
+    ''' <summary>True for the phone marked as the entity's default one (extra value predeterminado "1").</summary>
+    Public ReadOnly Property vAdicPredeterminado As Boolean
+        Get
+            Return "1" = getAdicional("predeterminado")
+        End Get
+    End Property
+
     Public Shared Function FillListByEntidad(entidad_id As Integer, ByRef _Conexion As MySqlConnection) As List(Of telefono)
         Return Listar(_Conexion, prefijo & ".entidad_id=?entidad_id", New MySqlParameter("?entidad_id", entidad_id))
     End Function
@@ -118,5 +126,27 @@ Public Class telefono
         If ids Is Nothing OrElse ids.Count = 0 Then Return New List(Of telefono)
         Return Listar(_Conexion, prefijo & ".entidad_id IN (" & String.Join(",", ids) & ")")
     End Function
+
+#Region "Adicionales"
+    Private _adicional As New adicional(Me)
+    Public Function getAdicional(nombreAdicional As String) As String
+        Return _adicional.getAdicional(nombreAdicional)
+    End Function
+    Public Function getAdicionales(nombreAdicional As String) As List(Of String)
+        Return _adicional.getAdicionales(nombreAdicional)
+    End Function
+    Public Sub setAdicional(nombreAdicional As String, valor As String)
+        _adicional.setAdicional(nombreAdicional, valor)
+    End Sub
+    Public Sub setAdicional(nombreAdicional As String, valores() As String)
+        _adicional.setAdicional(nombreAdicional, valores)
+    End Sub
+    Public Function hasAdicional(nombreAdicional As String, unValor As String) As Boolean
+        Return _adicional.hasAdicional(nombreAdicional, unValor)
+    End Function
+    Public Function vLstNombresAdicionales() As List(Of String)
+        Return _adicional.vLstNombresAdicionales()
+    End Function
+#End Region
 
 End Class

@@ -1,4 +1,5 @@
 Imports MySql.Data.MySqlClient
+Imports Newtonsoft.Json
 
 ''' <summary>
 ''' An ERP user: an entity (its row of entidad) that signs in; keyed by entidad_id, which is also its id.
@@ -11,6 +12,7 @@ Public Class usuario
     Public Property mem As String
     Public Property user_id As Integer
     Public Property adicionales As String
+    Public Property json As String
     Public Property EstadoFila As Char
 
     Private Shared ReadOnly Property tabla As String
@@ -60,8 +62,10 @@ Public Class usuario
         End Using
     End Function
 
-    Public Shared Function FillList(ByRef _Conexion As MySqlConnection) As List(Of usuario)
-        Return Listar(_Conexion, "")
+    ''' <summary>Every user, or those whose user name holds the text.</summary>
+    Public Shared Function FillList(ByRef _Conexion As MySqlConnection, Optional nombreUsuario As String = "") As List(Of usuario)
+        If nombreUsuario = "" Then Return Listar(_Conexion, "")
+        Return Listar(_Conexion, prefijo & ".usuario LIKE ?usuario", New MySqlParameter("?usuario", "%" & nombreUsuario & "%"))
     End Function
 
     ''' <summary>Loads the row with this key; with no such row the object keeps its values.</summary>
@@ -123,13 +127,90 @@ Public Class usuario
             Return Entidad.ApeyNom
         End Get
     End Property
-    ''' <summary>True while the user has a cash register open (an operation of it with no closing time).</summary>
-    Public ReadOnly Property CajaValida As Boolean
+    ''' <summary>
+    ''' True while the user has a cash register open (an operation of it with no closing time);
+    ''' when not, and mostrarMensaje, the user is told so.
+    ''' </summary>
+    Public Function CajaValida(Optional mostrarMensaje As Boolean = True) As Boolean
+        Using cmd As New MySqlCommand("SELECT COUNT(*) FROM caja_operacion WHERE usuario_id=?id AND cierre IS NULL", ClsVariablesSesion.Instancia.getConn)
+            cmd.Parameters.AddWithValue("?id", id)
+            If CInt(cmd.ExecuteScalar()) > 0 Then Return True
+        End Using
+        If mostrarMensaje Then MsgBox("El usuario no tiene una caja abierta.", MsgBoxStyle.Exclamation)
+        Return False
+    End Function
+
+    Private _lst_UsuarioRol As List(Of usuario_rol)
+    ''' <summary>The user's roles, loaded on first read through the session connection.</summary>
+    Public Property lst_UsuarioRol As List(Of usuario_rol)
         Get
-            Using cmd As New MySqlCommand("SELECT COUNT(*) FROM caja_operacion WHERE usuario_id=?id AND cierre IS NULL", ClsVariablesSesion.Instancia.getConn)
-                cmd.Parameters.AddWithValue("?id", id)
-                Return CInt(cmd.ExecuteScalar()) > 0
-            End Using
+            If _lst_UsuarioRol Is Nothing Then _lst_UsuarioRol = usuario_rol.FillList(ClsVariablesSesion.Instancia.getConn).FindAll(Function(ur) ur.usuario_id = id)
+            Return _lst_UsuarioRol
+        End Get
+        Set(value As List(Of usuario_rol))
+            _lst_UsuarioRol = value
+        End Set
+    End Property
+    ''' <summary>The ids of the user's roles joined by commas ("" with none), for an IN list.</summary>
+    Public ReadOnly Property StringIdsRoles As String
+        Get
+            Return String.Join(",", lst_UsuarioRol.Select(Function(ur) ur.rol_id))
+        End Get
+    End Property
+    ''' <summary>The names of the user's roles joined by ", ".</summary>
+    Public ReadOnly Property vRoles As String
+        Get
+            Dim ids = lst_UsuarioRol.Select(Function(ur) ur.rol_id).ToList
+            Return String.Join(", ", rol.FillList(ClsVariablesSesion.Instancia.getConn).Where(Function(r) ids.Contains(r.id)).Select(Function(r) r.nombre))
+        End Get
+    End Property
+
+    Private _lst_Zona As List(Of zona)
+    ''' <summary>The zones assigned to the user (table usuario_zona), loaded on first read.</summary>
+    Public Property lst_Zona As List(Of zona)
+        Get
+            If _lst_Zona Is Nothing Then
+                Dim ids As New List(Of Integer)
+                Using cmd As New MySqlCommand("SELECT zona_id FROM usuario_zona WHERE usuario_id=?id", ClsVariablesSesion.Instancia.getConn)
+                    cmd.Parameters.AddWithValue("?id", id)
+                    Using rd = cmd.ExecuteReader()
+                        While rd.Read()
+                            ids.Add(rd.GetInt32(0))
+                        End While
+                    End Using
+                End Using
+                _lst_Zona = ClsEnumerados.Instancia.lstZonaTodas.FindAll(Function(z) ids.Contains(z.id))
+            End If
+            Return _lst_Zona
+        End Get
+        Set(value As List(Of zona))
+            _lst_Zona = value
+        End Set
+    End Property
+
+    ''' <summary>What the user keeps as JSON in its json column.</summary>
+    Public Class json_usuario
+        Public Property lstFrmSettings As List(Of frm_settings_json)
+    End Class
+    ''' <summary>The place and width of a column of a grid of a form, as the user left them.</summary>
+    Public Class frm_settings_json
+        Public Property FrmName As String
+        Public Property GridName As String
+        Public Property ColumnName As String
+        Public Property ColumnDisplayIndex As Integer
+        Public Property ColumnWidth As Integer
+    End Class
+    ''' <summary>The json column read; an empty json_usuario when it is blank or not valid JSON.</summary>
+    Public ReadOnly Property JsonUsuario As json_usuario
+        Get
+            Dim j As json_usuario = Nothing
+            If Not String.IsNullOrWhiteSpace(json) Then
+                Try
+                    j = JsonConvert.DeserializeObject(Of json_usuario)(json)
+                Catch ex As JsonException
+                End Try
+            End If
+            Return If(j, New json_usuario)
         End Get
     End Property
     ''' <summary>Puts the user's id in the MySQL session of the shared connection (@usuario_id).</summary>

@@ -11,6 +11,16 @@ Public Class SharedTests
         End Using
     End Function
 
+    ''' <summary>Runs the SQL with ?p0, ?p1... bound to the values and gives its first value.</summary>
+    Private Shared Function Sql(conn As MySqlConnection, texto As String, ParamArray valores() As Object) As Object
+        Using cmd As New MySqlCommand(texto, conn)
+            For i = 0 To valores.Length - 1
+                cmd.Parameters.AddWithValue("?p" & i, valores(i))
+            Next
+            Return cmd.ExecuteScalar()
+        End Using
+    End Function
+
     <Fact>
     Public Sub UnaClaseDbTablasInsertaCargaActualizaCopiaYBorra()
         Dim conn = Sesion.Conn()
@@ -134,6 +144,144 @@ Public Class SharedTests
         parametro.SetValor(nombre, "9")
         Assert.Equal("9", parametro.GetValor(nombre, "7", "Parámetro de prueba"))
         Assert.Single(parametro.FillList(conn).FindAll(Function(p) p.nombre = nombre))
+    End Sub
+
+    <Fact>
+    Public Sub UnParametroDeUnaSucursalSeGuardaAparteConSuAccesoYSuModulo()
+        Dim conn = Sesion.Conn()
+        Dim nombre = "PRUEBA " & Guid.NewGuid.ToString("N")
+        ' A branch's value, with its access level and module, as cfg_Configuracion asks for one.
+        Assert.Equal("1", parametro.GetValor(nombre, 1, "De prueba", 7, ClsEnumerados.Acceso.TOTAL, "SISTEMA"))
+        Dim guardado = parametro.FillList(conn).Single(Function(p) p.nombre = nombre)
+        Assert.Equal(7, guardado.sucursal_id)
+        Assert.Equal("TOTAL", guardado.acceso)
+        Assert.Equal("SISTEMA", guardado.modulo)
+        ' The value for every branch is another row; the branch keeps its own.
+        Assert.Equal("5", parametro.GetValor(nombre, "5", "De prueba"))
+        parametro.SetValor(nombre, "6")
+        Assert.Equal("1", parametro.GetValor(nombre, "0", "De prueba", 7))
+        Assert.Equal(2, parametro.FillList(conn).FindAll(Function(p) p.nombre = nombre).Count)
+
+        ' The end consumer that the settings give is the one that the customers read.
+        Dim antes = parametro.GetIdClienteConsumidorFinal
+        parametro.SetValor("ID_CLIENTE_CONSUMIDOR_FINAL", "77")
+        Try
+            Assert.Equal(77, parametro.GetIdClienteConsumidorFinal)
+        Finally
+            parametro.SetValor("ID_CLIENTE_CONSUMIDOR_FINAL", antes.ToString)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub UnRubroDaSusPadresDesdeArribaYSuDescripcionConEllos()
+        Dim conn = Sesion.Conn()
+        Dim abuelo As New rubro With {.descripcion = "Hogar", .cod_bar = "1"}
+        abuelo.Insert(conn)
+        Dim padre As New rubro With {.descripcion = "Cocina", .cod_bar = "2", .rubro_padre_id = abuelo.id}
+        padre.Insert(conn)
+        Dim hijo As New rubro With {.descripcion = "Hornos", .cod_bar = "3", .rubro_padre_id = padre.id}
+        hijo.Insert(conn)
+        Try
+            ' A product's code is built from the parents' codes in this order, then its own.
+            Assert.Equal({"1", "2"}, hijo.RubrosPadres.Select(Function(r) r.cod_bar))
+            Assert.Equal("Hogar Cocina: Hornos", hijo(" ", ": "))
+            Assert.Equal("Hogar", abuelo(" ", ": "))
+        Finally
+            hijo.Delete(conn)
+            padre.Delete(conn)
+            abuelo.Delete(conn)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub LosRolesYLasZonasDeUnUsuarioSalenDeSusTablas()
+        Dim conn = Sesion.Conn()
+        Dim u As New usuario With {.entidad_id = New Random().Next(1000000, 9999999)}
+        u.Insert(conn)
+        Dim vendedor = CInt(Sql(conn, "INSERT INTO rol (nombre) VALUES ('Vendedor prueba'); SELECT LAST_INSERT_ID()"))
+        Dim chofer = CInt(Sql(conn, "INSERT INTO rol (nombre) VALUES ('Chofer prueba'); SELECT LAST_INSERT_ID()"))
+        Dim zonaId = CInt(Sql(conn, "INSERT INTO zona (nombre) VALUES ('Zona prueba'); SELECT LAST_INSERT_ID()"))
+        Sql(conn, "INSERT INTO usuario_rol (usuario_id, rol_id) VALUES (?p0, ?p1), (?p0, ?p2)", u.id, vendedor, chofer)
+        Sql(conn, "INSERT INTO usuario_zona (usuario_id, zona_id) VALUES (?p0, ?p1)", u.id, zonaId)
+        Try
+            ClsEnumerados.Instancia.lstZonaTodas = Nothing
+            Dim leido As New usuario
+            leido.FillByusuario(u.id, conn)
+            ' The ids go into an IN list, the names are searched for a role.
+            Assert.Equal(vendedor & "," & chofer, leido.StringIdsRoles)
+            Assert.Contains("VENDEDOR", leido.vRoles.ToUpper)
+            Assert.Contains("CHOFER", leido.vRoles.ToUpper)
+            Assert.Equal(zonaId, leido.lst_Zona.Single.id)
+        Finally
+            Sql(conn, "DELETE FROM usuario_rol WHERE usuario_id=?p0", u.id)
+            Sql(conn, "DELETE FROM usuario_zona WHERE usuario_id=?p0", u.id)
+            Sql(conn, "DELETE FROM rol WHERE id IN (?p0, ?p1)", vendedor, chofer)
+            Sql(conn, "DELETE FROM zona WHERE id=?p0", zonaId)
+            u.Delete(conn)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub LaConfiguracionAnteriorDeUnUsuarioSeLeeDeSuJson()
+        Dim u As New usuario With {.json = "{""lstFrmSettings"":[{""FrmName"":""frmA"",""GridName"":""dgv"",""ColumnName"":""nombre"",""ColumnDisplayIndex"":2,""ColumnWidth"":80}]}"}
+        Dim c = u.JsonUsuario.lstFrmSettings.Single
+        Assert.Equal({"frmA", "dgv", "nombre"}, {c.FrmName, c.GridName, c.ColumnName})
+        Assert.Equal({2, 80}, {c.ColumnDisplayIndex, c.ColumnWidth})
+        ' Nothing kept, or text that is not JSON: no settings, and no error.
+        Assert.Null(New usuario().JsonUsuario.lstFrmSettings)
+        Assert.Null(New usuario With {.json = "{no es json"}.JsonUsuario.lstFrmSettings)
+    End Sub
+
+    <Fact>
+    Public Sub ElStockDeUnDepositoSeLeeUnaVezHastaQueSeLimpia()
+        Dim conn = Sesion.Conn()
+        Dim d As New deposito With {.nombre = "Depósito prueba"}
+        d.Insert(conn)
+        Dim ingreso = CInt(Sql(conn, "INSERT INTO movimiento_estado (nombre, efecto) VALUES ('Alta prueba', 'INGRESO'); SELECT LAST_INSERT_ID()"))
+        Dim egreso = CInt(Sql(conn, "INSERT INTO movimiento_estado (nombre, efecto) VALUES ('Baja prueba', 'EGRESO'); SELECT LAST_INSERT_ID()"))
+        Dim unidad = CInt(Sql(conn, "INSERT INTO producto_stk (producto_id) VALUES (0); SELECT LAST_INSERT_ID()"))
+        Dim otra = CInt(Sql(conn, "INSERT INTO producto_stk (producto_id) VALUES (0); SELECT LAST_INSERT_ID()"))
+        Try
+            ' Each unit counts where its last movement left it, and only if that movement put it in.
+            Sql(conn, "INSERT INTO movimiento (fechahora, producto_stk_id, deposito_id, movimiento_estado_id) VALUES ('2024-01-01', ?p0, ?p1, ?p2), ('2024-01-01', ?p3, ?p1, ?p2)", unidad, d.id, ingreso, otra)
+            Assert.Equal(2, d.vStockActual)
+            Sql(conn, "INSERT INTO movimiento (fechahora, producto_stk_id, deposito_id, movimiento_estado_id) VALUES ('2024-01-02', ?p0, ?p1, ?p2)", unidad, d.id, egreso)
+            Assert.Equal(2, d.vStockActual)
+            d.clearStockActual()
+            Assert.Equal(1, d.vStockActual)
+        Finally
+            Sql(conn, "DELETE FROM movimiento WHERE producto_stk_id IN (?p0, ?p1)", unidad, otra)
+            Sql(conn, "DELETE FROM producto_stk WHERE id IN (?p0, ?p1)", unidad, otra)
+            Sql(conn, "DELETE FROM movimiento_estado WHERE id IN (?p0, ?p1)", ingreso, egreso)
+            d.Delete(conn)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub UnaMonedaSeCotizaPorLaQueDependeYSeCuentaEnSuBase()
+        Dim conn = Sesion.Conn()
+        Dim dolar As New moneda With {.nombre = "Dólar prueba", .cotizacion = 1000}
+        dolar.Insert(conn)
+        ' A note worth 95% of the dollar, reckoned in dollars.
+        Dim billete As New moneda With {.nombre = "Billete prueba", .cotizacion = 95, .moneda_depende_id = dolar.id, .moneda_base_id = dolar.id}
+        billete.Insert(conn)
+        Dim peso As New moneda With {.nombre = "Peso prueba", .cotizacion = 1}
+        peso.Insert(conn)
+        Try
+            Dim leido As New moneda(billete.id)
+            Assert.Equal(950D, leido.v_cotizacion)
+            Assert.Equal(1900D, leido.Cotizar(2))
+            Assert.Equal(dolar.id, leido.v_Base_o_Moneda.id)
+            Assert.True(leido.TienenMismaBase(dolar))
+            Assert.False(leido.TienenMismaBase(peso))
+            ' An amount at a rate of its own; with no rate it stays as it is.
+            Assert.Equal(30D, moneda.Cotizar(3, 10))
+            Assert.Equal(3D, moneda.Cotizar(3, 0))
+        Finally
+            billete.Delete(conn)
+            dolar.Delete(conn)
+            peso.Delete(conn)
+        End Try
     End Sub
 
 End Class

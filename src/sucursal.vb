@@ -172,10 +172,10 @@ Public Class sucursal
             Return nombre & " - " & Empresa.nombre
         End Get
     End Property
-    ''' <summary>The ids of the branch's warehouses joined by commas ("0" when there are none).</summary>
+    ''' <summary>The ids of the warehouses of the branch's sectors joined by commas ("0" when there are none).</summary>
     Public ReadOnly Property StringIdsDeposito As String
         Get
-            Using cmd As New MySqlCommand("SELECT GROUP_CONCAT(id) FROM deposito WHERE sucursal_id=?id", ClsVariablesSesion.Instancia.getConn)
+            Using cmd As New MySqlCommand("SELECT GROUP_CONCAT(d.id) FROM deposito d JOIN sector se ON se.id=d.sector_id WHERE se.sucursal_id=?id", ClsVariablesSesion.Instancia.getConn)
                 cmd.Parameters.AddWithValue("?id", id)
                 Dim r = cmd.ExecuteScalar()
                 Return If(r Is Nothing OrElse r Is DBNull.Value, "0", r.ToString)

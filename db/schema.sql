@@ -1650,6 +1650,8 @@ CREATE TABLE IF NOT EXISTS orden_producto_stk (
   presupuesto_linea_id INT NULL,
   promocion_linea_id INT NULL,
   bonificacion DECIMAL(18,4) NULL,
+  precio_pactado DECIMAL(18,4) NULL,
+  anulado DATETIME NULL,
   adicionales TEXT NULL
 );
 
@@ -3539,7 +3541,10 @@ CREATE TABLE IF NOT EXISTS convenio (
   comision DECIMAL(7,2) NULL,
   tipo_comprobante VARCHAR(20) NULL,
   cuenta_id INT NULL,
-  centro_costo_id INT NULL
+  centro_costo_id INT NULL,
+  tienetelefono TINYINT(1) NOT NULL DEFAULT 0,
+  tienemail TINYINT(1) NOT NULL DEFAULT 0,
+  tieneanio TINYINT(1) NOT NULL DEFAULT 0
 );
 
 CREATE TABLE IF NOT EXISTS cupo_historico (

@@ -158,7 +158,7 @@ Partial Public Class remito
                     rl.Producto_Stk.Producto = lstProd.Find(Function(x) x.id = rl.Producto_Stk.producto_id)
                     rl.Producto_Stk.Producto.lstProductoCalculo = lstProductoCalculo.FindAll(Function(x) x.producto_id = rl.Producto_Stk.producto_id)
                     rl.Producto_Stk.lstProductoCalculo = rl.Producto_Stk.Producto.lstProductoCalculo
-                    rl.Producto_Stk.lst_CostoMaterial = lstCostoMaterial.FindAll(Function(x) x.producto_id = rl.Producto_Stk.producto_id)
+                    rl.Producto_Stk.lst_CostoMaterial = lstCostoMaterial.FindAll(Function(x) x.producto_stk_id = rl.Producto_Stk.id)
                 End If
 
 

@@ -21,6 +21,12 @@ Public Class convenio
 
     Public Property centro_costo_id As Integer
 
+    Public Property tienetelefono As Boolean
+
+    Public Property tienemail As Boolean
+
+    Public Property tieneanio As Boolean
+
     Public Property EstadoFila As Char
 
 
@@ -117,6 +123,9 @@ Public Class convenio
             "c.tipo_comprobante," & _
             "c.cuenta_id," & _
             "c.centro_costo_id," & _
+            "c.tienetelefono," & _
+            "c.tienemail," & _
+            "c.tieneanio," & _
             entidad.CAMPOS
 
             Return strCampos
@@ -220,7 +229,7 @@ Public Class convenio
 
     ''' <summary>
     ''' Convenio fields fall back to defaults on NULL. Entidad fields keep their current values on
-    ''' NULL, except the four flags, which become False.
+    ''' NULL, except baja and convenio's own flags tienetelefono, tienemail and tieneanio, which become False.
     ''' </summary>
     Private Shared Sub CargarFila(ByRef Fila As DataRow, ByRef O As convenio)
         If Fila("entidad_id") IsNot DBNull.Value Then

@@ -15,6 +15,8 @@ Public Class orden_producto_stk
     Public Property presupuesto_linea_id As Integer
     Public Property promocion_linea_id As Integer
     Public Property bonificacion As Decimal
+    Public Property precio_pactado As Decimal
+    Public Property anulado As Date
     Public Property adicionales As String
     Public Property EstadoFila As Char
     Private _adicional As New adicional(Me)
@@ -56,6 +58,47 @@ Public Class orden_producto_stk
         Set(value As promocion_linea)
             _PromocionLinea = value
         End Set
+    End Property
+    Public ReadOnly Property vSubTotal As Decimal
+        Get
+            Return precio_pactado - bonificacion
+        End Get
+    End Property
+    ''' <summary>
+    ''' Empty without a promotion; else e.g. "descripcion (10.00%): $15.00", as on orden_fornitura.
+    ''' </summary>
+    Public ReadOnly Property vPromocionImp As String
+        Get
+            Dim ret As String = ""
+            With PromocionLinea
+                If .id > 0 Then
+                    ret = .descripcion
+                    If .tipo = "PORCENTAJE" Then ret &= " (" & String.Format("{0:N2}", .descuento) & "%)"
+                    ret &= ": " & String.Format("{0:c}", bonificacion)
+                End If
+            End With
+            Return ret
+        End Get
+    End Property
+    Public ReadOnly Property v_ProdCodBar As String
+        Get
+            Return Producto.cod_bar
+        End Get
+    End Property
+    Public ReadOnly Property v_ProdDescripcion As String
+        Get
+            Return Producto.descripcion
+        End Get
+    End Property
+    Public ReadOnly Property v_ProdCodDescripcion As String
+        Get
+            Return v_ProdCodBar & " - " & v_ProdDescripcion
+        End Get
+    End Property
+    Public ReadOnly Property v_ProdMarca As String
+        Get
+            Return Producto.v_Marca
+        End Get
     End Property
     Private _Orden As orden
     Public Property Orden As orden

@@ -2606,8 +2606,11 @@ CREATE TABLE IF NOT EXISTS rendicion_proceso (
   factura_id INT NULL,
   proceso_id INT NULL,
   entidad_id INT NULL,
+  fecha_hora DATETIME NULL,
   respuesta VARCHAR(255) NULL,
-  adicionales VARCHAR(255) NULL,
+  fecha_rendicion DATE NULL,
+  cuenta_id INT NULL,
+  adicionales VARCHAR(300) NULL,
   PRIMARY KEY (id)
 );
 CREATE TABLE IF NOT EXISTS reserva (

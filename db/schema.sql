@@ -1673,6 +1673,8 @@ CREATE TABLE IF NOT EXISTS orden_producto_stk (
   presupuesto_linea_id INT NULL,
   promocion_linea_id INT NULL,
   bonificacion DECIMAL(18,4) NULL,
+  precio_pactado DECIMAL(18,4) NULL,
+  anulado DATETIME NULL,
   adicionales TEXT NULL
 );
 
@@ -2627,8 +2629,11 @@ CREATE TABLE IF NOT EXISTS rendicion_proceso (
   factura_id INT NULL,
   proceso_id INT NULL,
   entidad_id INT NULL,
+  fecha_hora DATETIME NULL,
   respuesta VARCHAR(255) NULL,
-  adicionales VARCHAR(255) NULL,
+  fecha_rendicion DATE NULL,
+  cuenta_id INT NULL,
+  adicionales VARCHAR(300) NULL,
   PRIMARY KEY (id)
 );
 CREATE TABLE IF NOT EXISTS reserva (
@@ -3562,7 +3567,10 @@ CREATE TABLE IF NOT EXISTS convenio (
   comision DECIMAL(7,2) NULL,
   tipo_comprobante VARCHAR(20) NULL,
   cuenta_id INT NULL,
-  centro_costo_id INT NULL
+  centro_costo_id INT NULL,
+  tienetelefono TINYINT(1) NOT NULL DEFAULT 0,
+  tienemail TINYINT(1) NOT NULL DEFAULT 0,
+  tieneanio TINYINT(1) NOT NULL DEFAULT 0
 );
 
 CREATE TABLE IF NOT EXISTS cupo_historico (

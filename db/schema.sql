@@ -347,10 +347,7 @@ CREATE TABLE IF NOT EXISTS entidad (
   localidad_id INT NULL,
   banco_sucursal_id INT NULL,
   baja TINYINT(1) NOT NULL DEFAULT 0,
-  fecha_baja DATETIME NULL,
-  tienetelefono TINYINT(1) NOT NULL DEFAULT 0,
-  tienemail TINYINT(1) NOT NULL DEFAULT 0,
-  tieneanio TINYINT(1) NOT NULL DEFAULT 0
+  fecha_baja DATETIME NULL
 );
 
 -- ===== end shared

@@ -24,9 +24,6 @@ Public Class entidad
     Public Property localidad_id As Integer Implements IEntidad.localidad_id
     Public Property banco_sucursal_id As Integer
     Public Property baja As Boolean Implements IEntidad.baja
-    Public Property tienetelefono As Boolean
-    Public Property tienemail As Boolean
-    Public Property tieneanio As Boolean
     Public Property EstadoFila As Char
 
     Private Shared ReadOnly Property tabla As String

@@ -2554,6 +2554,7 @@ CREATE TABLE IF NOT EXISTS pto_vta_fiscal (
 CREATE TABLE IF NOT EXISTS recibo (
   id INT NOT NULL AUTO_INCREMENT,
   nro_recibo VARCHAR(255) NULL,
+  tipo VARCHAR(50) NULL,
   fechahora DATETIME NULL,
   entidad_id INT NULL,
   usuario_id INT NULL,

@@ -25,6 +25,16 @@ Public Class recibo
         End Set
     End Property
 
+    Private _tipo As String
+    Public Property tipo() As String
+        Get
+            Return Me._tipo
+        End Get
+        Set(ByVal Value As String)
+            Me._tipo = Value
+        End Set
+    End Property
+
     Private _entidad_id As Integer
     Public Property entidad_id() As Integer
         Get

@@ -101,9 +101,6 @@ Public Class inventario_deposito_rubro
         dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
         Return inventario_id
     End Function
-    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
-    End Function
     Public Function InsertUpdate(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
         dbTABLAS.InsertUpdate(Me, tabla, _Conexion, _tran)
         Return inventario_id

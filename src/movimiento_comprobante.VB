@@ -396,7 +396,7 @@ Public Class movimiento_comprobante
 
     Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
         If caja_operacion_id = 0 AndAlso ClsVariablesSesion.Instancia.CajaOperacion.id > 0 AndAlso Not ClsVariablesSesion.Instancia.CajaOperacion.vCerrada Then caja_operacion_id = ClsVariablesSesion.Instancia.CajaOperacion.id
-        Return dbTABLAS.Update(Me, tablaBase, _Conexion, _tran)
+        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
     End Function
 
     Public Function InsertUpdate(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer

@@ -189,7 +189,7 @@ Public Class producto_calculo
     Public Shared Function FillListByProductoEmpresaSesion(ByVal producto_id As Integer, ByRef _Conexion As MySqlConnection, ByVal listaPrecioId As Integer) As List(Of producto_calculo)
         Dim Lista As New List(Of producto_calculo)
         Dim filtro As String = "producto_id=?producto_id AND empresa_id=?empresa_id"
-        If listaPrecioId > 0 Then filtro &= " AND lista_precio_id IN (0,?lista_precio_id)"
+        If listaPrecioId > 0 Then filtro &= " AND IFNULL(lista_precio_id,0) IN (0,?lista_precio_id)"
         CargarLista(Consultar(filtro, _Conexion, New MySqlParameter("?producto_id", producto_id), New MySqlParameter("?empresa_id", ClsVariablesSesion.Instancia.Empresa.id), New MySqlParameter("?lista_precio_id", listaPrecioId)), Lista)
         Return Lista
     End Function

@@ -131,7 +131,7 @@ Public Class StockProductoTests
         Dim leido As New producto
         leido.FillByproducto(p.id, cn)
         ' Cost and taxes: 100 + 21% of it.
-        Assert.Equal(121D, leido.obtenerCostoMasImpuestos(leido, 990001))
+        Assert.Equal(121D, CDec(leido.obtenerCostoMasImpuestos(leido, 990001)))
 
         ' A row of another company does not count.
         Dim ajena = Componente("COSTO BRUTO", "Importe", 500, p.id)
@@ -471,22 +471,25 @@ Public Class StockTablasTests
         Return DirectCast(o.FillList(StockDatos.Cn()), IEnumerable).Cast(Of Object)().ToList
     End Function
 
+    ''' <summary>With no campo the table holds keys only, and there is nothing to update.</summary>
     Private Shared Sub IdaYVuelta(o As Object, esEl As Func(Of Object, Boolean), campo As String, valor1 As Object, valor2 As Object, Optional conUpsert As Boolean = True)
         Dim cn = StockDatos.Cn()
         Dim nombre = o.GetType.Name
-        CallByName(o, campo, CallType.Let, valor1)
+        If campo IsNot Nothing Then CallByName(o, campo, CallType.Let, valor1)
         o.Insert(cn)
         Dim leido = Lista(o).Find(Function(x) esEl(x))
         Assert.True(leido IsNot Nothing, nombre & ": not listed after Insert")
-        Assert.Equal(valor1, CallByName(leido, campo, CallType.Get))
-        CallByName(o, campo, CallType.Let, valor2)
-        o.Update(cn)
-        Assert.Equal(valor2, CallByName(Lista(o).Find(Function(x) esEl(x)), campo, CallType.Get))
+        If campo IsNot Nothing Then
+            Assert.Equal(valor1, CallByName(leido, campo, CallType.Get))
+            CallByName(o, campo, CallType.Let, valor2)
+            o.Update(cn)
+            Assert.Equal(valor2, CallByName(Lista(o).Find(Function(x) esEl(x)), campo, CallType.Get))
+            Assert.Equal(valor2, CallByName(o.Clone(), campo, CallType.Get))
+        End If
         If conUpsert Then
             o.InsertUpdate(cn)
             Assert.Equal(1, Lista(o).FindAll(Function(x) esEl(x)).Count)
         End If
-        Assert.Equal(valor2, CallByName(o.Clone(), campo, CallType.Get))
         o.Delete(cn)
         Assert.True(Lista(o).Find(Function(x) esEl(x)) Is Nothing, nombre & ": still listed after Delete")
     End Sub
@@ -550,8 +553,8 @@ Public Class StockTablasTests
         IdaYVuelta(New combo_producto With {.combo_id = p.id, .producto_id = p.id}, Function(x) x.combo_id = p.id, "cantidad", 1D, 2D)
         IdaYVuelta(New producto_sucursal With {.producto_id = p.id, .sucursal_id = LaSucursal.id}, Function(x) x.producto_id = p.id, "stockminimo", 1D, 2D)
         IdaYVuelta(New inventario_deposito With {.inventario_id = p.id, .deposito_id = Depo1.id}, Function(x) x.inventario_id = p.id AndAlso x.deposito_id = Depo1.id, "registrado", 1, 2)
-        IdaYVuelta(New inventario_deposito_rubro With {.inventario_id = p.id, .deposito_id = Depo1.id, .rubro_id = 1}, Function(x) x.inventario_id = p.id, "rubro_id", 1, 1)
-        IdaYVuelta(New trabajo_fornitura With {.trabajo_precio_id = p.id, .fornitura_id = 1}, Function(x) x.trabajo_precio_id = p.id, "fornitura_id", 1, 1)
+        IdaYVuelta(New inventario_deposito_rubro With {.inventario_id = p.id, .deposito_id = Depo1.id, .rubro_id = 1}, Function(x) x.inventario_id = p.id, Nothing, Nothing, Nothing)
+        IdaYVuelta(New trabajo_fornitura With {.trabajo_precio_id = p.id, .fornitura_id = 1}, Function(x) x.trabajo_precio_id = p.id, Nothing, Nothing, Nothing)
         IdaYVuelta(New propiedad_producto_stk With {.producto_stk_id = u.id, .propiedad_id = prop.id, .fecha_hora = New Date(2024, 1, 1)},
                    Function(x) x.producto_stk_id = u.id, "valor", a, b)
     End Sub

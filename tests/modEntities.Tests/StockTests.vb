@@ -21,7 +21,7 @@ Public Module StockDatos
             LaEmpresa.Insert(c)
             LaSucursal = New sucursal With {.nombre = "Sucursal " & Sello, .empresa_id = LaEmpresa.id, .activa = True}
             LaSucursal.Insert(c)
-            Dim sectorId = CInt(Escalar("INSERT INTO sector (nombre, sucursal_id) VALUES (?n, ?s); SELECT LAST_INSERT_ID()", "?n", "Sector " & Sello, "?s", LaSucursal.id))
+            Dim sectorId = CInt(Escalar("INSERT INTO sector (nombre, sucursal_id, tipo) VALUES (?n, ?s, 'VENTA'); SELECT LAST_INSERT_ID()", "?n", "Sector " & Sello, "?s", LaSucursal.id))
             Depo1 = New deposito With {.nombre = "D1 " & Sello, .sucursal_id = LaSucursal.id, .sector_id = sectorId}
             Depo1.Insert(c)
             Depo2 = New deposito With {.nombre = "D2 " & Sello, .sucursal_id = LaSucursal.id, .sector_id = sectorId}
@@ -170,18 +170,20 @@ Public Class StockProductoTests
         Dim p As New producto
         Dim filas = New List(Of producto_calculo) From {Componente("COSTO BRUTO", "Importe", 100), Componente("BONIF1", "Porcentaje", 10),
             Componente("BONIF2", "Porcentaje", 5), Componente("FLETE", "Porcentaje", 10), Componente("IVA", "Porcentaje", 21),
-            Componente("SUNTUARIO", "Porcentaje", 0), Componente("UTILIDAD", "Porcentaje", 30)}
+            Componente("SUNTUARIO", "Porcentaje", 10), Componente("UTILIDAD", "Porcentaje", 30)}
         ' 100 less 10% then less 5% is 85.5, not 85.
         Assert.Equal(85.5D, p.ObtenerCostoBruto(filas, False, 0, Nothing, 990001, 0))
         Assert.Equal(8.55D, p.ObtenerFletePorcentaje(filas, False, 0, Nothing, 990001, 0))
         ' IVA is taken on cost plus freight: (85.5 + 8.55) * 21%.
         Assert.Equal(19.7505D, p.ObtenerIVA(filas, False, 0, Nothing, 990001, 0))
-        ' The margin on cost, IVA and freight: (85.5 + 19.7505 + 8.55) * 30%.
-        Assert.Equal(34.14015D, p.ObtenerUtilidad(filas, False, Nothing, 990001, 0))
-        Assert.Equal(147.94D, p.ObtenerPrecioVta(filas, False, 0, 990001))
+        ' The luxury tax on the same base: (85.5 + 8.55) * 10%.
+        Assert.Equal(9.405D, p.ObtenerSUNTUARIO(filas, False, 0, Nothing, 990001, 0))
+        ' The margin on cost, taxes and freight: (85.5 + 19.7505 + 9.405 + 8.55) * 30%.
+        Assert.Equal(36.96165D, p.ObtenerUtilidad(filas, False, Nothing, 990001, 0))
+        Assert.Equal(160.17D, p.ObtenerPrecioVta(filas, False, 0, 990001))
         ' A financial cost of 5% stacks on everything before it, margin included.
         filas.Add(Componente("COSTO FINANCIERO", "Porcentaje", 5))
-        Assert.Equal(155.34D, p.ObtenerPrecioVta(filas, False, 0, 990001))
+        Assert.Equal(168.18D, p.ObtenerPrecioVta(filas, False, 0, 990001))
         ' A fixed freight adds its amount and joins the tax base.
         filas.Add(Componente("FLETE", "Importe", 10))
         Assert.Equal(10D, p.ObtenerFleteImporte(filas, True, 0, Nothing, 990001, 0))
@@ -279,6 +281,14 @@ Public Class StockUnidadesTests
         Assert.Equal(2, producto_stk.GetCantidadStock(0, "", cn, p.id))
         Assert.Equal(2, producto_stk.GetCantidadStock(r.id, "", cn))
         Assert.Equal(2, producto_stk.GetCantidadStock(0, m.descripcion, cn))
+        ' In stock and out of stock by category (a product with units in stock is left out of the
+        ' second list), and available by category and by brand.
+        Dim enStock = producto_stk.FillStockListByLstRubro(CStr(r.id), LaSucursal.id)
+        Assert.Equal(2, enStock.Single.cantidad)
+        Assert.Equal({p.id}, producto_stk.FillSinStockListByLstRubro(New List(Of Integer), CStr(r.id), LaSucursal.id).Select(Function(x) x.producto_id))
+        Assert.Empty(producto_stk.FillSinStockListByLstRubro(enStock.Select(Function(x) x.producto_id).ToList, CStr(r.id), LaSucursal.id))
+        Assert.Equal(2, producto_stk.FillListStockDisponibleByRubros(New List(Of rubro) From {r}, True, True).Single.cantidad)
+        Assert.Equal(2, producto_stk.FillListStockDisponibleByMarcas(New List(Of marca) From {m}, True, False).Single.cantidad)
         Assert.Equal({u1.id}, producto_stk.BuscarStockEnDepositos(p.id, New List(Of Integer) From {Depo1.id}, 0).Select(Function(x) x.id))
         Assert.Equal(2, producto_stk.BuscarStockEnDepositos(p.id, New List(Of Integer) From {Depo1.id, Depo2.id}, 0).Count)
         Assert.Equal(1, producto_stk.BuscarStockEnDepositos(p.id, New List(Of Integer) From {Depo1.id, Depo2.id}, 1).Count)

@@ -129,6 +129,7 @@ Partial Public Class producto_stk
                 If actualizadosAntesDe <> Nothing Or actualizadosDespuesDe <> Nothing Then
                     .CommandText &= " LEFT JOIN producto_calculo pcult ON pcult.producto_id=p.id AND pcult.id = (SELECT c.id FROM producto_calculo c JOIN tipo_producto_calculo tpc ON tpc.id=c.tipo_producto_calculo_id " & vbCrLf &
                     " WHERE c.producto_id=p.id AND c.empresa_id=?empresa_id AND ISNULL(proveedor_id) ORDER BY c.fechahora DESC LIMIT 1)" & vbCrLf
+                    .Parameters.AddWithValue("?empresa_id", ClsVariablesSesion.Instancia.Empresa.id)
                 End If
 
                 ' The WHERE clause starts with a fixed condition, so every later filter can begin

@@ -315,6 +315,13 @@ Public Class StockUnidadesTests
         u2.vendido = True
         u2.Update(cn)
 
+        ' The items of a product whose price components last changed on or after a date.
+        Dim cambio = Componente("COSTO BRUTO", "Importe", 60, p.id)
+        cambio.fechahora = t0
+        cambio.Insert(cn)
+        Assert.Equal(2, producto_stk.FillListByParameters(True, New List(Of Integer) From {p.id}, actualizadosDespuesDe:=t0).Single.cantidad)
+        Assert.Empty(producto_stk.FillListByParameters(True, New List(Of Integer) From {p.id}, actualizadosDespuesDe:=t0.AddDays(1)))
+
         producto_stk.UpdatePrecio(150, p.id, cn)
         Assert.Equal(150D, CDec(Escalar("SELECT precio FROM producto_stk WHERE id=?id", "?id", u1.id)))
         Assert.Equal(100D, CDec(Escalar("SELECT precio FROM producto_stk WHERE id=?id", "?id", u2.id)))

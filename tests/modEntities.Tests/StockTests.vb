@@ -511,8 +511,17 @@ Public Class StockTablasTests
         Assert.True(Lista(o).Find(Function(x) esEl(x)) Is Nothing, nombre & ": still listed after Delete")
     End Sub
 
+    ''' <summary>A table keyed by id is also loaded back by its own FillBy (id and connection in either order).</summary>
     Private Shared Sub PorId(o As Object, campo As String, valor1 As Object, valor2 As Object, Optional conUpsert As Boolean = True)
-        IdaYVuelta(o, Function(x) x.id = o.id, campo, valor1, valor2, conUpsert)
+        IdaYVuelta(o, Function(x)
+                          Dim carga = x.GetType.GetMethods.FirstOrDefault(Function(m) m.Name = "FillBy" & x.GetType.Name AndAlso m.GetParameters.Length = 2)
+                          If carga IsNot Nothing AndAlso x.id = o.id Then
+                              Dim cargado = Activator.CreateInstance(x.GetType)
+                              carga.Invoke(cargado, carga.GetParameters.Select(Function(pa) If(pa.ParameterType Is GetType(Integer), CObj(o.id), StockDatos.Cn())).ToArray)
+                              Assert.Equal(CallByName(x, campo, CallType.Get), CallByName(cargado, campo, CallType.Get))
+                          End If
+                          Return x.id = o.id
+                      End Function, campo, valor1, valor2, conUpsert)
     End Sub
 
     <Fact>

@@ -391,23 +391,45 @@ Public Class StockDepositoTests
     End Sub
 
     <Fact>
-    Public Sub UnaTransferenciaTotalizaSusLineasPorClase()
-        StockDatos.Cn()
-        Dim pesos As New moneda With {.cotizacion = 1}
-        Dim dolar As New moneda With {.cotizacion = 10}
-        Dim t As New transferencia
-        t.lst_TransferenciaLinea = New List(Of transferencia_linea) From {
-            New transferencia_linea With {.cheque_id = 1, .importe = 10, .Moneda = pesos},
-            New transferencia_linea With {.pago_tarjeta_id = 1, .importe = 20, .Moneda = pesos},
-            New transferencia_linea With {.pago_vale_id = 1, .importe = 30, .Moneda = pesos},
-            New transferencia_linea With {.pago_cuenta_id = 1, .importe = 40, .Moneda = pesos},
-            New transferencia_linea With {.importe = 5, .Moneda = dolar}}
-        Assert.Equal(10D, t.v_total_Cheques)
-        Assert.Equal(20D, t.v_total_Cupones)
-        Assert.Equal(30D, t.v_total_Vales)
-        Assert.Equal(40D, t.v_total_transferencia_a_rendir)
-        Assert.Equal(50D, t.v_total_Efectivo)
-        Assert.Equal(150D, t.v_total_transferencia)
+    Public Sub UnaTransferenciaEntreSucursalesSeNumeraPorOrigenYTotalizaSusLineasPorClase()
+        Dim cn = StockDatos.Cn()
+        Dim destino As New sucursal With {.nombre = "Destino " & Sello, .empresa_id = LaEmpresa.id, .activa = True}
+        destino.Insert(cn)
+        Dim pesos As New moneda With {.nombre = "PESO " & Sello, .simbolo = "$", .cotizacion = 1}
+        pesos.Insert(cn)
+        Dim dolar As New moneda With {.nombre = "DOLAR T " & Sello, .simbolo = "U$S", .cotizacion = 10}
+        dolar.Insert(cn)
+        ClsEnumerados.Instancia.lst_Moneda = Nothing
+
+        ' Numbers run per origin branch.
+        Dim t As New transferencia With {.nro_transferencia = transferencia.UltimoNro, .sucursal_origen = LaSucursal.id, .sucursal_destino = destino.id, .fechahora_origen = Now}
+        Assert.Equal(1, t.nro_transferencia)
+        Assert.False(t.isExists)
+        t.Insert(cn)
+        Assert.True(t.isExists)
+        Assert.Equal(2, transferencia.UltimoNro)
+        For Each l In {New transferencia_linea With {.cheque_id = 1, .importe = 10, .moneda_id = pesos.id},
+                       New transferencia_linea With {.pago_tarjeta_id = 1, .importe = 20, .moneda_id = pesos.id},
+                       New transferencia_linea With {.pago_vale_id = 1, .importe = 30, .moneda_id = pesos.id},
+                       New transferencia_linea With {.pago_cuenta_id = 1, .importe = 40, .moneda_id = pesos.id},
+                       New transferencia_linea With {.importe = 5, .moneda_id = dolar.id}}
+            l.transferencia_id = t.id
+            l.Insert(cn)
+        Next
+
+        ' The destination branch finds it unconfirmed, with its lines totalled by kind in pesos.
+        Dim recibida = transferencia.FillListByFilter(cn, sucursal_destino:=destino.id, sinConfirmar:=True, conContabilidad:=Nothing).Single
+        Assert.Equal(t.id, recibida.id)
+        Assert.Equal(10D, recibida.v_total_Cheques)
+        Assert.Equal(20D, recibida.v_total_Cupones)
+        Assert.Equal(30D, recibida.v_total_Vales)
+        Assert.Equal(40D, recibida.v_total_transferencia_a_rendir)
+        Assert.Equal(50D, recibida.v_total_Efectivo)
+        Assert.Equal(150D, recibida.v_total_transferencia)
+        recibida.usuario_recibio = CInt(Escalar("SELECT id FROM sf_guard_user WHERE username=?u", "?u", Sesion.UsuarioPrueba))
+        recibida.fechahora_recibido = Now
+        recibida.Update(cn)
+        Assert.Empty(transferencia.FillListByFilter(cn, sucursal_destino:=destino.id, sinConfirmar:=True, conContabilidad:=Nothing))
     End Sub
 End Class
 

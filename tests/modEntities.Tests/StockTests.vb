@@ -440,13 +440,19 @@ Public Class StockMaterialTests
         Dim cn = StockDatos.Cn()
         Dim dolar As New moneda With {.nombre = "DOLAR " & Sello, .simbolo = "U$S", .cotizacion = 10}
         dolar.Insert(cn)
-        Dim cuero As New material With {.mej = "CUERO " & Sello, .moneda_id = dolar.id, .Moneda = dolar}
+        Dim cuero As New material With {.mej = "CUERO " & Sello, .moneda_id = dolar.id}
         cuero.Insert(cn)
-        Dim cm As New costo_material With {.material_id = cuero.id, .Material = cuero, .cantidad = 2.5D}
-        Assert.Equal(25D, cm.v_costo)
+        ' The session's lists are read again, as after a change in the program.
+        ClsEnumerados.Instancia.lst_Moneda = Nothing
+        ClsEnumerados.Instancia.lstMaterial = Nothing
+        Dim p = NuevoProducto("Material")
+        Dim unidad = NuevaUnidad(p, Depo1, Now)
+        Dim cm As New costo_material With {.material_id = cuero.id, .producto_stk_id = unidad.id, .cantidad = 2.5D}
+        cm.Insert(cn)
+        Dim u As New producto_stk With {.id = unidad.id}
+        Assert.Equal(25D, u.lst_CostoMaterial.Single.v_costo)
 
         ' The cost in pesos at a sale date takes the rate of that day.
-        Dim u As New producto_stk With {.lst_CostoMaterial = New List(Of costo_material) From {cm}}
         Assert.Equal(25D, u.vCostoVariableFechaVentaPeso(Today))
         Escalar("INSERT INTO moneda_historico (moneda_id, fechahora, cotizacion) VALUES (?m, ?f, 12)", "?m", dolar.id, "?f", New Date(2024, 1, 1))
         Assert.Equal(30D, u.vCostoVariableFechaVentaPeso(New Date(2024, 1, 2)))
@@ -462,8 +468,6 @@ Public Class StockMaterialTests
         Assert.Equal(0, leido.vUtilidadAplicable(100).id)
 
         ' A price change is kept with the price it had.
-        Dim p = NuevoProducto("Variacion")
-        Dim unidad = NuevaUnidad(p, Depo1, Now)
         Dim vp As New variacion_precio With {.tipo = "PRECIO", .valor = 110, .precio_ant = 100, .prodcuto_stk_id = unidad.id}
         vp.Insert(cn)
         Assert.Equal(100D, variacion_precio.FillListByProducto_stk(unidad.id, cn).Single.precio_ant)

@@ -155,6 +155,14 @@ Public Class StockProductoTests
         Assert.Equal(140D, conMayorista.ObtenerPrecioMayorista(conMayorista.lstProductoCalculo.FindAll(Function(x) x.empresa_id = LaEmpresa.id)))
         Assert.Equal(140D, conMayorista.ObtenerPrecioVtaByCategoriaCliente(0))
 
+        ' A promotion of a customer category takes its discount off for that category only.
+        Dim promo = CInt(Escalar("INSERT INTO promocion (descripcion, cliente_categoria_id) VALUES (?d, 900001); SELECT LAST_INSERT_ID()", "?d", "Promo " & Sello))
+        Escalar("INSERT INTO promocion_linea (promocion_id, producto_id, descuento, tipo) VALUES (?p, ?pr, 10, 'PORCENTAJE')", "?p", promo, "?pr", p.id)
+        Dim conPromocion As New producto
+        conPromocion.FillByproducto(p.id, cn)
+        Assert.Equal(126D, conPromocion.ObtenerPrecioVtaByCategoriaCliente(900001))
+        Assert.Equal(140D, conPromocion.ObtenerPrecioVtaByCategoriaCliente(900002))
+
         ' The historic final price is built from the rows that stood then.
         Dim historia = {Componente("COSTO BRUTO", "Importe", 200), Componente("IVA", "Porcentaje", 21), Componente("UTILIDAD", "Porcentaje", 30)}.
             Select(Function(c) New producto_calculo_historico With {.producto_id = p.id, .tipo_producto_calculo_id = c.tipo_producto_calculo_id,

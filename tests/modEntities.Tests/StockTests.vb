@@ -382,14 +382,24 @@ Public Class StockDepositoTests
         Assert.Equal(dif.id, recargado.lstInventarioDeposito.Single.lst_InventarioDepositoProducto.Single.lst_InventarioDiferencia.Single.id)
         Assert.Equal(linea.id, inventario_deposito_producto.FillUltimoByProducto(p.id, cn).id)
 
-        ' A depot check with a difference waits for its explanation.
+        ' A depot check is made against the system's stock of the depot, read anew each time, and
+        ' a difference waits for its explanation.
+        Dim dep As New deposito With {.nombre = "D3 " & Sello, .sucursal_id = LaSucursal.id, .sector_id = Depo1.sector_id}
+        dep.Insert(cn)
+        Dim unidad = NuevaUnidad(p, dep, Now.AddMinutes(-1))
         Dim grupo As New grupo_dep With {.descripcion = "Grupo " & Sello, .pertenece = "PRODUCTO", .sucursal_id = LaSucursal.id}
         grupo.Insert(cn)
-        Dim gdd As New grupo_dep_deposito With {.grupo_dep_id = grupo.id, .deposito_id = Depo1.id, .activo = True}
+        Dim gdd As New grupo_dep_deposito With {.grupo_dep_id = grupo.id, .deposito_id = dep.id, .activo = True}
         gdd.Insert(cn)
         Assert.Contains(grupo_dep.FillListBySucursal(cn, LaSucursal.id), Function(x) x.id = grupo.id)
-        Assert.Equal({Depo1.id}, grupo_dep_deposito.FillListByGrupo_dep(cn, grupo.id).Select(Function(x) x.deposito_id))
-        Dim control As New control_deposito With {.fecha = Now, .fisico = 4, .sistema = 6, .deposito_id = Depo1.id, .grupo_dep_id = grupo.id}
+        Assert.Equal({dep.id}, grupo_dep_deposito.FillListByGrupo_dep(cn, grupo.id).Select(Function(x) x.deposito_id))
+        ClsEnumerados.Instancia.lst_Deposito = Nothing
+        ClsEnumerados.Instancia.lst_GruposDepSucursal = Nothing
+        ClsEnumerados.Instancia.lst_GrupoDepDeposito = Nothing
+        Dim control As New control_deposito With {.fecha = Now, .fisico = 4, .sistema = 6, .deposito_id = dep.id, .grupo_dep_id = grupo.id}
+        Assert.Equal(1, control.GetStockSistemaActual)
+        Mover(unidad, dep, Egreso, Now)
+        Assert.Equal(0, control.GetStockSistemaActual)
         control.Insert(cn)
         Assert.Contains(control_deposito.FillListByDiferencias(cn), Function(x) x.id = control.id)
         Dim explicacion As New control_deposito_diferencia With {.control_deposito_id = control.id, .error_stock_id = err.id, .situacion = "falta"}

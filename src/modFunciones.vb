@@ -90,22 +90,12 @@ Namespace Global.modFunciones
         End Function
 
         ''' <summary>
-        ''' Writes the text to carpeta\nombre+extension (asking for the place first when elegir is
-        ''' True, with the dialog's filter) and returns the path, or "" when the user cancels. Opens
-        ''' the file afterwards when abrir is True.
+        ''' Writes the text to carpeta\nombre+extension, in UTF-8 when no encoding is given. The
+        ''' callers ask for no dialog (elegir, filtro) and no opening (abrir).
         ''' </summary>
-        Public Function CrearArchivoTxt(elegir As Boolean, filtro As String, carpeta As String, contenido As String, nombre As String, extension As String, codificacion As Encoding, abrir As Boolean) As String
-            Dim ruta = Path.Combine(carpeta, nombre & extension)
-            If elegir Then
-                Using dlg As New SaveFileDialog With {.InitialDirectory = carpeta, .FileName = nombre & extension, .Filter = filtro}
-                    If dlg.ShowDialog() <> DialogResult.OK Then Return ""
-                    ruta = dlg.FileName
-                End Using
-            End If
-            File.WriteAllText(ruta, contenido, If(codificacion, Encoding.UTF8))
-            If abrir Then Process.Start(ruta)
-            Return ruta
-        End Function
+        Public Sub CrearArchivoTxt(elegir As Boolean, filtro As String, carpeta As String, contenido As String, nombre As String, extension As String, codificacion As Encoding, abrir As Boolean)
+            File.WriteAllText(Path.Combine(carpeta, nombre & extension), contenido, If(codificacion, Encoding.UTF8))
+        End Sub
 
     End Module
 

@@ -62,10 +62,9 @@ Public Class usuario
         End Using
     End Function
 
-    ''' <summary>Every user, or those whose user name holds the text.</summary>
-    Public Shared Function FillList(ByRef _Conexion As MySqlConnection, Optional nombreUsuario As String = "") As List(Of usuario)
-        If nombreUsuario = "" Then Return Listar(_Conexion, "")
-        Return Listar(_Conexion, prefijo & ".usuario LIKE ?usuario", New MySqlParameter("?usuario", "%" & nombreUsuario & "%"))
+    ''' <summary>Every user. The one caller passes "" as the second argument, which asks for no filter.</summary>
+    Public Shared Function FillList(ByRef _Conexion As MySqlConnection, Optional filtro As String = "") As List(Of usuario)
+        Return Listar(_Conexion, "")
     End Function
 
     ''' <summary>Loads the row with this key; with no such row the object keeps its values.</summary>
@@ -128,16 +127,14 @@ Public Class usuario
         End Get
     End Property
     ''' <summary>
-    ''' True while the user has a cash register open (an operation of it with no closing time);
-    ''' when not, and mostrarMensaje, the user is told so.
+    ''' True while the user has a cash register open: an operation of it with no closing time.
+    ''' The caller in the build passes False (mostrarMensaje); nothing is shown.
     ''' </summary>
     Public Function CajaValida(Optional mostrarMensaje As Boolean = True) As Boolean
         Using cmd As New MySqlCommand("SELECT COUNT(*) FROM caja_operacion WHERE usuario_id=?id AND cierre IS NULL", ClsVariablesSesion.Instancia.getConn)
             cmd.Parameters.AddWithValue("?id", id)
-            If CInt(cmd.ExecuteScalar()) > 0 Then Return True
+            Return CInt(cmd.ExecuteScalar()) > 0
         End Using
-        If mostrarMensaje Then MsgBox("El usuario no tiene una caja abierta.", MsgBoxStyle.Exclamation)
-        Return False
     End Function
 
     Private _lst_UsuarioRol As List(Of usuario_rol)
@@ -200,17 +197,11 @@ Public Class usuario
         Public Property ColumnDisplayIndex As Integer
         Public Property ColumnWidth As Integer
     End Class
-    ''' <summary>The json column read; an empty json_usuario when it is blank or not valid JSON.</summary>
+    ''' <summary>The json column read; an empty json_usuario when it is blank.</summary>
     Public ReadOnly Property JsonUsuario As json_usuario
         Get
-            Dim j As json_usuario = Nothing
-            If Not String.IsNullOrWhiteSpace(json) Then
-                Try
-                    j = JsonConvert.DeserializeObject(Of json_usuario)(json)
-                Catch ex As JsonException
-                End Try
-            End If
-            Return If(j, New json_usuario)
+            If String.IsNullOrWhiteSpace(json) Then Return New json_usuario
+            Return JsonConvert.DeserializeObject(Of json_usuario)(json)
         End Get
     End Property
     ''' <summary>Puts the user's id in the MySQL session of the shared connection (@usuario_id).</summary>

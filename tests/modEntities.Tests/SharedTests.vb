@@ -61,6 +61,34 @@ Public Class SharedTests
     End Sub
 
     <Fact>
+    Public Sub UnAsientoEnLoteDaACadaLineaLaClaveDeSuFila()
+        Dim conn = Sesion.Conn()
+        Dim comprobante = "LOTE-" & Guid.NewGuid.ToString("N").Substring(0, 12)
+        Dim proceso = New Random().Next(1000000, 9999999)
+        Dim linea = Function(debe As Decimal, haber As Decimal, procesoId As Integer)
+                        Dim l As New libro_diario With {.cuenta_id = 1, .debe = debe, .haber = haber, .comprobante = comprobante, .proceso_id = procesoId, .vencimiento = Today}
+                        l.Cuenta = New cuenta With {.id = 1, .imputable = "S"}
+                        Return l
+                    End Function
+        ' Lines of one process go in one multi-row INSERT; lines of several, one INSERT each in a batch.
+        Dim unProceso As New List(Of libro_diario) From {linea(70, 0, proceso), linea(30, 0, proceso), linea(0, 100, proceso)}
+        Dim dosProcesos As New List(Of libro_diario) From {linea(5, 0, proceso + 1), linea(0, 5, proceso + 2)}
+        libro_diario.AsentarEnLote = True
+        Try
+            libro_diario.AsientoContable(unProceso, conn, Nothing)
+            libro_diario.AsientoContable(dosProcesos, conn, Nothing)
+            Dim todas = unProceso.Concat(dosProcesos).ToList
+            Assert.Equal(5, todas.Select(Function(l) l.id).Distinct.Count)
+            For Each l In todas
+                Assert.Equal(l.debe - l.haber, Convert.ToDecimal(Sql(conn, "SELECT debe - haber FROM libro_diario WHERE id=?p0 AND proceso_id=?p1", l.id, l.proceso_id)))
+            Next
+        Finally
+            libro_diario.AsentarEnLote = False
+            Sql(conn, "DELETE FROM libro_diario WHERE comprobante=?p0", comprobante)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub UnValorVacioVaComoNullDondeLaColumnaLoAdmiteYVuelveVacio()
         Dim conn = Sesion.Conn()
         Dim o As New ordencompra_linea_comprobante_linea With {.ordencompra_linea_id = 1}
@@ -227,9 +255,38 @@ Public Class SharedTests
         Dim c = u.JsonUsuario.lstFrmSettings.Single
         Assert.Equal({"frmA", "dgv", "nombre"}, {c.FrmName, c.GridName, c.ColumnName})
         Assert.Equal({2, 80}, {c.ColumnDisplayIndex, c.ColumnWidth})
-        ' Nothing kept, or text that is not JSON: no settings, and no error.
+        ' Nothing kept: no settings.
         Assert.Null(New usuario().JsonUsuario.lstFrmSettings)
-        Assert.Null(New usuario With {.json = "{no es json"}.JsonUsuario.lstFrmSettings)
+    End Sub
+
+    <Fact>
+    Public Sub UnLoteFiscalTomaLaCajaDeLaSesionSoloMientrasElUsuarioLaTieneAbierta()
+        Dim conn = Sesion.Conn()
+        Dim antes = ClsVariablesSesion.Instancia.Usuario
+        Dim u As New usuario With {.entidad_id = New Random().Next(1000000, 9999999)}
+        u.Insert(conn)
+        Dim co As New caja_operacion With {.caja_id = 1, .usuario_id = u.id, .apertura = Now}
+        co.Insert(conn)
+        Dim abierto As New fiscal_lote With {.fiscal_id = 1}
+        Dim cerrado As New fiscal_lote With {.fiscal_id = 1}
+        Try
+            ClsVariablesSesion.Instancia.Usuario = u
+            ClsVariablesSesion.Instancia.CajaOperacion = co
+            abierto.Insert(conn)
+            Assert.Equal(co.id, abierto.caja_operacion_id)
+            ' Once the register is closed, a new batch is stored with no cash operation.
+            co.cierre = Now
+            co.Update(conn)
+            cerrado.Insert(conn)
+            Assert.Equal(0, cerrado.caja_operacion_id)
+        Finally
+            ClsVariablesSesion.Instancia.Usuario = antes
+            ClsVariablesSesion.Instancia.CajaOperacion = Nothing
+            abierto.Delete(conn)
+            cerrado.Delete(conn)
+            co.Delete(conn)
+            u.Delete(conn)
+        End Try
     End Sub
 
     <Fact>

@@ -169,34 +169,41 @@ Public Class SharedTests
         Dim nombre = "PRUEBA " & Guid.NewGuid.ToString("N")
         Assert.Equal("7", parametro.GetValor(nombre, "7", "Parámetro de prueba"))
         Assert.Equal("7", Convert.ToString(Escalar(conn, "SELECT valor FROM parametro WHERE nombre=?v", nombre)))
-        parametro.SetValor(nombre, "9")
+        Sql(conn, "UPDATE parametro SET valor='9' WHERE nombre=?p0", nombre)
         Assert.Equal("9", parametro.GetValor(nombre, "7", "Parámetro de prueba"))
         Assert.Single(parametro.FillList(conn).FindAll(Function(p) p.nombre = nombre))
+        Sql(conn, "DELETE FROM parametro WHERE nombre=?p0", nombre)
+
+        ' The end consumer that the settings give is the one that the customers read.
+        Dim antes = cfg_Configuracion.Param_ID_CLIENTE_CONSUMIDOR_FINAL
+        Sql(conn, "UPDATE parametro SET valor='77' WHERE nombre='ID_CLIENTE_CONSUMIDOR_FINAL' AND IFNULL(sucursal_id,0)=0")
+        Try
+            Assert.Equal(77, cfg_Configuracion.Param_ID_CLIENTE_CONSUMIDOR_FINAL)
+        Finally
+            Sql(conn, "UPDATE parametro SET valor=?p0 WHERE nombre='ID_CLIENTE_CONSUMIDOR_FINAL' AND IFNULL(sucursal_id,0)=0", antes.ToString)
+        End Try
     End Sub
 
     <Fact>
     Public Sub UnParametroDeUnaSucursalSeGuardaAparteConSuAccesoYSuModulo()
         Dim conn = Sesion.Conn()
-        Dim nombre = "PRUEBA " & Guid.NewGuid.ToString("N")
-        ' A branch's value, with its access level and module, as cfg_Configuracion asks for one.
-        Assert.Equal("1", parametro.GetValor(nombre, 1, "De prueba", 7, ClsEnumerados.Acceso.TOTAL, "SISTEMA"))
-        Dim guardado = parametro.FillList(conn).Single(Function(p) p.nombre = nombre)
-        Assert.Equal(7, guardado.sucursal_id)
-        Assert.Equal("TOTAL", guardado.acceso)
-        Assert.Equal("SISTEMA", guardado.modulo)
-        ' The value for every branch is another row; the branch keeps its own.
-        Assert.Equal("5", parametro.GetValor(nombre, "5", "De prueba"))
-        parametro.SetValor(nombre, "6")
-        Assert.Equal("1", parametro.GetValor(nombre, "0", "De prueba", 7))
-        Assert.Equal(2, parametro.FillList(conn).FindAll(Function(p) p.nombre = nombre).Count)
-
-        ' The end consumer that the settings give is the one that the customers read.
-        Dim antes = parametro.GetIdClienteConsumidorFinal
-        parametro.SetValor("ID_CLIENTE_CONSUMIDOR_FINAL", "77")
+        Const NOMBRE = "USA REMITOS INTERNOS"
+        Dim antes = ClsVariablesSesion.Instancia.Sucursal
+        Dim suc = New Random().Next(1000000, 9999999)
         Try
-            Assert.Equal(77, parametro.GetIdClienteConsumidorFinal)
+            ' cfg_Configuracion reads it for the session's branch, with its access level and module.
+            ClsVariablesSesion.Instancia.Sucursal = New sucursal With {.id = suc}
+            Assert.Equal("1", cfg_Configuracion.Param_USA_REMITOS_INTERNOS)
+            Dim guardado = parametro.FillList(conn).Single(Function(p) p.nombre = NOMBRE AndAlso p.sucursal_id = suc)
+            Assert.Equal({"TOTAL", "SISTEMA"}, {guardado.acceso, guardado.modulo})
+            ' The branch keeps its own value; another branch gets a row of its own.
+            Sql(conn, "UPDATE parametro SET valor='0' WHERE id=?p0", guardado.id)
+            Assert.Equal("0", cfg_Configuracion.Param_USA_REMITOS_INTERNOS)
+            ClsVariablesSesion.Instancia.Sucursal = New sucursal With {.id = suc + 1}
+            Assert.Equal("1", cfg_Configuracion.Param_USA_REMITOS_INTERNOS)
         Finally
-            parametro.SetValor("ID_CLIENTE_CONSUMIDOR_FINAL", antes.ToString)
+            ClsVariablesSesion.Instancia.Sucursal = antes
+            Sql(conn, "DELETE FROM parametro WHERE nombre=?p0 AND sucursal_id IN (?p1, ?p2)", NOMBRE, suc, suc + 1)
         End Try
     End Sub
 

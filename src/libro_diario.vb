@@ -252,15 +252,15 @@ Partial Public Class libro_diario
                 End If
 
                 ' The receipt text is "Factura N° " with the invoice number, or 0 when the process
-                ' has no invoice.
+                ' has no invoice. cuotas counts the instalments of the row's own process.
                 .CommandText = "SELECT l.id as id,p.fechahora, IFNULL(CONCAT('Factura N° ',f.nro_factura),0) as comprobante, cuota,
  (SELECT (COUNT(DISTINCT cuota))
  FROM libro_diario l
  JOIN cuenta c ON l.cuenta_id = c.id
- JOIN proceso p ON p.id=l.proceso_id
+ JOIN proceso p1 ON p1.id=l.proceso_id AND p1.id=p.id
  JOIN sucursal s ON s.id=l.sucursal_id
  JOIN empresa e ON s.empresa_id = e.id
- LEFT JOIN factura f ON f.proceso_id=p.id
+ LEFT JOIN factura f ON f.proceso_id=p1.id
  WHERE l.entidad_id = ?entidad_id
  AND c.madre_id = " & idCuenta & "
  GROUP BY l.proceso_id) as cuotas,
@@ -273,20 +273,21 @@ Partial Public Class libro_diario
  LEFT JOIN factura f ON f.proceso_id=p.id
  WHERE l.entidad_id = ?entidad_id 
  AND c.madre_id = " & idCuenta & "
- AND DATE_FORMAT(l.vencimiento,  '%y %m %d') BETWEEN DATE_FORMAT(?desde, '%y %m %d') and DATE_FORMAT(?hasta, '%y %m %d')
- GROUP BY l.proceso_id, cuota, sucursal_id"
-                If AgruparPorCuenta Then
-                    .CommandText &= ", cuenta_id"
-                End If
-                .CommandText &= vbCrLf
-                ' With saldado set, only rows that still owe something are returned.
-                If saldado Then .CommandText &= " HAVING sum(l.debe-l.haber) <> 0" & vbCrLf
+ AND DATE_FORMAT(l.vencimiento,  '%y %m %d') BETWEEN DATE_FORMAT(?desde, '%y %m %d') and DATE_FORMAT(?hasta, '%y %m %d')"
+                ' The lines left out are left out of the sums, before the grouping.
                 If list_id_not_in <> "" Then
                     ' Each entry is parsed as Long, so " 4, 7,,9" becomes "4,7,9" and any
                     ' non-numeric entry throws FormatException.
                     Dim idsNotIn As String = String.Join(",", list_id_not_in.Split(New Char() {","c}, StringSplitOptions.RemoveEmptyEntries).Select(Function(x) Long.Parse(x.Trim())))
                     .CommandText &= " AND l.id NOT IN (" & idsNotIn & ")"
                 End If
+                .CommandText &= vbCrLf & " GROUP BY l.proceso_id, cuota, sucursal_id"
+                If AgruparPorCuenta Then
+                    .CommandText &= ", cuenta_id"
+                End If
+                .CommandText &= vbCrLf
+                ' With saldado set, only rows that still owe something are returned.
+                If saldado Then .CommandText &= " HAVING sum(l.debe-l.haber) <> 0" & vbCrLf
                 .Parameters.AddWithValue("?entidad_id", entidad_id)
                 .Parameters.AddWithValue("?desde", desde)
                 .Parameters.AddWithValue("?hasta", hasta)

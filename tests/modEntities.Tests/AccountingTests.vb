@@ -5,6 +5,7 @@
 ''' payment of each test. The journal lines of the test accounts are deleted before each test.
 ''' </summary>
 Public MustInherit Class ContabilidadBase
+    Implements IDisposable
     Protected Const CTA_MADRE As Integer = 91000000
     Protected Const CTA_A As Integer = 91000001
     Protected Const CTA_B As Integer = 91000002
@@ -20,6 +21,14 @@ Public MustInherit Class ContabilidadBase
 
     Public Sub New()
         Conn()
+    End Sub
+
+    ''' <summary>The test's forms of payment and its company leave the program's lists and the session.</summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Ejecutar("DELETE FROM forma_pago WHERE nombre='PRUEBA contabilidad'")
+        ClsEnumerados.Instancia.Formas_Pago = Nothing
+        ClsVariablesSesion.Instancia.Empresa = Nothing
+        ClsVariablesSesion.Instancia.Sucursal = Nothing
     End Sub
 
     ''' <summary>The session's connection, with the test company and branch as the session's.</summary>
@@ -63,12 +72,12 @@ Public MustInherit Class ContabilidadBase
 
     ''' <summary>The forms of payment given are saved and are the program's only ones.</summary>
     Protected Shared Sub FormasDePago(ParamArray formas() As forma_pago)
-        Ejecutar("DELETE FROM forma_pago WHERE nombre='PRUEBA'")
+        Ejecutar("DELETE FROM forma_pago WHERE nombre='PRUEBA contabilidad'")
         For Each f In formas
-            f.nombre = "PRUEBA"
+            f.nombre = "PRUEBA contabilidad"
             f.Insert(Conn())
         Next
-        ClsEnumerados.Instancia.Formas_Pago = forma_pago.FillList(Conn()).FindAll(Function(f) f.nombre = "PRUEBA")
+        ClsEnumerados.Instancia.Formas_Pago = forma_pago.FillList(Conn()).FindAll(Function(f) f.nombre = "PRUEBA contabilidad")
     End Sub
 
     ''' <summary>Processes of a test category, each at its date and time.</summary>
@@ -336,20 +345,25 @@ Public Class AccountingTests
     End Sub
 
     <Fact>
-    Public Sub IvaCompras_PendienteDelLibroDeIva()
+    Public Sub IvaCompras_PendienteYLibroDeIvaDelPeriodo()
         PrepararCuentas()
         Ejecutar("DELETE FROM impuesto WHERE nombre='PRUEBA IVA'")
         Ejecutar("INSERT INTO impuesto (nombre, tipo, cuenta_id) VALUES ('PRUEBA IVA','CREDITO',?p0)", CTA_IVA)
+        Ejecutar("DELETE FROM libro_iva WHERE empresa_id=?p0", ClsVariablesSesion.Instancia.Empresa.id)
+        Ejecutar("INSERT INTO libro_iva (id, empresa_id, periodo) VALUES (99000001,?p0,'2020-06-01') ON DUPLICATE KEY UPDATE empresa_id=VALUES(empresa_id)", ClsVariablesSesion.Instancia.Empresa.id)
         Dim enLibro = Linea(CTA_IVA, 21D, 0D, "PRUEBA-IVA1", #6/5/2020#)
         Grabar(enLibro, Linea(CTA_IVA, 10.5D, 0D, "PRUEBA-IVA2", #6/6/2020#))
-        Ejecutar("DELETE FROM libro_iva_linea WHERE libro_diario_id=?p0", enLibro.id)
-        Dim iva As New libro_iva_linea With {.libro_diario_id = enLibro.id, .conciliado = True, .fechahora = #6/30/2020#}
+        Ejecutar("DELETE FROM libro_iva_linea WHERE libro_iva_id=99000001")
+        Dim iva As New libro_iva_linea With {.libro_diario_id = enLibro.id, .conciliado = True, .fechahora = #6/30/2020#, .libro_iva_id = 99000001}
         iva.Insert(Conn())
 
         Assert.Equal(2, libro_diario.FillListIvaCompra(Conn(), #6/1/2020#, #6/30/2020#).Count)
         Dim pendiente = Assert.Single(libro_diario.FillListIvaCompra(Conn(), #6/1/2020#, #6/30/2020#, NoConciliados:=True))
         Assert.Equal("PRUEBA-IVA2", pendiente.comprobante)
         Assert.Equal(10.5D, libro_diario.getIvaCompraPendienteAFecha(Conn(), #7/1/2020#))
+        ' The VAT book of June holds the line, whatever the days asked within the month.
+        Assert.Equal(enLibro.id, Assert.Single(libro_iva_linea.FillListByFilter(Conn(), #6/15/2020#, #6/15/2020#, True)).libro_diario_id)
+        Assert.Empty(libro_iva_linea.FillListByFilter(Conn(), #7/1/2020#, #7/31/2020#))
     End Sub
 
     <Fact>

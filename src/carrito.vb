@@ -27,14 +27,6 @@ Public Class carrito
         dbTABLAS.Nuevo(Me, tabla)
     End Sub
 
-    Private Shared Sub CargarLista(ByRef Dt As DataTable, ByRef Lista As List(Of carrito))
-        For Each Fila As DataRow In Dt.Rows
-            Dim O As New carrito
-            CargarFila(Fila, O)
-            Lista.Add(O)
-        Next
-    End Sub
-
     Private Shared Sub CargarFila(ByRef Fila As DataRow, ByRef O As carrito)
         dbTABLAS.CargarFila(O, tabla, Fila)
     End Sub

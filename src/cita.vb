@@ -27,14 +27,6 @@ Public Class cita
         dbTABLAS.Nuevo(Me, tabla)
     End Sub
 
-    Private Shared Sub CargarLista(ByRef Dt As DataTable, ByRef Lista As List(Of cita))
-        For Each Fila As DataRow In Dt.Rows
-            Dim O As New cita
-            CargarFila(Fila, O)
-            Lista.Add(O)
-        Next
-    End Sub
-
     Private Shared Sub CargarFila(ByRef Fila As DataRow, ByRef O As cita)
         dbTABLAS.CargarFila(O, tabla, Fila)
     End Sub

@@ -323,7 +323,7 @@ Public Class cita_recurso
             _Comando.Transaction = tran
             _Comando.Connection = _Conexion
             Try
-                _Comando.CommandText = "DELETE FROM cita_recurso WHERE cita_id=?cita_id"
+                _Comando.CommandText = "DELETE FROM cita_recurso WHERE cita_id=?cita_id AND recurso_id=?recurso_id"
                 _Parametro = _Comando.Parameters.Add("?cita_id", MySqlDbType.Int32, 11)
                 _Parametro.Value = cita_id
                 _Parametro = _Comando.Parameters.Add("?recurso_id", MySqlDbType.Int32, 11)

@@ -321,7 +321,7 @@ Partial Public Class cliente
                 .CommandText = "SELECT " & campos_aux & " FROM entidad e" & vbCrLf &
                                         " JOIN cliente c ON c.entidad_id=e.id" & vbCrLf &
                                         " LEFT JOIN cliente_usuario_sucursal cu ON cu.cliente_id=e.id " & vbCrLf &
-                                        " WHERE CONCAT(?anoFecha1,DATE_FORMAT(c.fecha_casamiento,'-%m-%d')) BETWEEN ?fecha1 AND ?fecha2 AND e.baja=0 AND ISNULL(c.baja_cliente)" & vbCrLf
+                                        " WHERE CONCAT(?anoFecha1,DATE_FORMAT(c.fecha_casamiento,'-%m-%d')) BETWEEN DATE(?fecha1) AND DATE(?fecha2) AND e.baja=0 AND ISNULL(c.baja_cliente)" & vbCrLf
                 .CommandText &= " AND (cu.sucursal_id IN (" & strSucIds & ") OR c.sucursal_id IN (" & strSucIds & "))"
                 If UsuarioID > 0 Then
                     .CommandText = .CommandText & " AND cu.usuario_id=?usuario_id" & vbCrLf

@@ -538,7 +538,7 @@ Public Class comunicacion
                     " JOIN comunicacion_linea clUlt ON clUlt.comunicacion_id=c.id" & vbNewLine &
                     " AND clUlt.id=(SELECT id FROM comunicacion_linea WHERE comunicacion_id=c.id ORDER BY fechahora DESC LIMIT 1)" & vbNewLine &
                     " WHERE (c.entidad_id = ?entidad_id OR cl.entidad_id=?entidad_id OR cl.usuario_id=?usuario_id) " & vbNewLine &
-                    " AND DATE(c.fecha_hora) >= DATE(?desde) AND DATE(c.fecha_hora) <= DATE(?hasta) "
+                    " AND DATE(c.fecha_hora) >= DATE(?desde) AND DATE(c.fecha_hora) <= DATE(?hasta) AND cat.pertenece LIKE ?pertenece "
                 If filtraVencimiento Then
                     .CommandText += " AND DATE(c.fecha_vencimiento) BETWEEN ?vencDesde AND ?vencHasta "
                     .Parameters.AddWithValue("vencDesde", vencDesde.Date)
@@ -558,8 +558,6 @@ Public Class comunicacion
                 .CommandText += " ORDER BY clUlt.fechahora  desc LIMIT 100 "
                 .Parameters.AddWithValue("entidad_id", entidad_id)
                 .Parameters.AddWithValue("usuario_id", ClsVariablesSesion.Instancia.Usuario.id)
-                ' Bound without a matching placeholder in the text. The query applies no pertenece
-                ' condition.
                 .Parameters.AddWithValue("pertenece", "%" & pertenece & "%")
                 .Parameters.AddWithValue("desde", desde)
                 .Parameters.AddWithValue("hasta", hasta)

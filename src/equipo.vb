@@ -9,7 +9,6 @@ Public Class equipo
     Public Property codigo As String
     Public Property marca As String
     Public Property modelo As String
-    Public Property activo As Boolean
     Public Property EstadoFila As Char
 
     Private Shared ReadOnly Property tabla As String
@@ -30,14 +29,6 @@ Public Class equipo
 
     Public Sub New()
         dbTABLAS.Nuevo(Me, tabla)
-    End Sub
-
-    Private Shared Sub CargarLista(ByRef Dt As DataTable, ByRef Lista As List(Of equipo))
-        For Each Fila As DataRow In Dt.Rows
-            Dim O As New equipo
-            CargarFila(Fila, O)
-            Lista.Add(O)
-        Next
     End Sub
 
     Private Shared Sub CargarFila(ByRef Fila As DataRow, ByRef O As equipo)

@@ -203,7 +203,7 @@ Public Class equipo_estado
     Public ReadOnly Property v_FechaUltimaSalutacion As Date
         Get
             Dim lr = New salutacion_linea
-            lr = salutacion_linea.GetLastSalutacionVehiculo(Me.id)
+            lr = salutacion_linea.GetLastSalutacionVehiculo(Me.id, "equipo_estado_id")
 
             If lr IsNot Nothing AndAlso lr.salutacion_id > 0 Then
                 Return lr.fecha_salutacion

@@ -64,7 +64,7 @@ Public Class puntoMarketing
     End Sub
     Public Function Leer(ByRef _Conexion As MySqlConnection) As DataTable
         Using command As New MySqlCommand
-            command.CommandText = "SELECT id,fechahora,descripcion,lst_Punto,cliente_id FROM punto"
+            command.CommandText = "SELECT id,fechahora,descripcion,lst_Punto,entidad_id FROM punto"
             command.Connection = _Conexion
             Dim sqlDa As New MySqlDataAdapter(command)
             Dim dtDatos As New DataTable

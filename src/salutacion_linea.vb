@@ -1151,7 +1151,11 @@ Public Class salutacion_linea
 #End Region
 #Region "AUX & LIST"
 
-    Public Shared Function GetLastSalutacionVehiculo(vehiculo_estado_id As Integer) As salutacion_linea
+    ''' <summary>
+    ''' The latest greeting line of a status: a vehicle's by default, an equipment's with columna
+    ''' "equipo_estado_id".
+    ''' </summary>
+    Public Shared Function GetLastSalutacionVehiculo(vehiculo_estado_id As Integer, Optional columna As String = "vehiculo_estado_id") As salutacion_linea
         Using dbcmd As MySqlCommand = New MySqlCommand
             Dim Lista As New List(Of salutacion_linea)
             With dbcmd
@@ -1161,7 +1165,7 @@ Public Class salutacion_linea
                 .CommandText = "SELECT " & CAMPOS.Replace("s.fecha_salutacion", "MAX(s.fecha_salutacion) AS fecha_salutacion") &
                                 "                 FROM " & tabla & " " & prefijo & vbCrLf
 
-                .CommandText += "WHERE vehiculo_estado_id = ?vehiculo_estado_id LIMIT 1" & vbCrLf
+                .CommandText += "WHERE " & columna & " = ?vehiculo_estado_id LIMIT 1" & vbCrLf
 
                 .Parameters.AddWithValue("?vehiculo_estado_id", vehiculo_estado_id)
 

@@ -229,9 +229,7 @@ Public Class tarea_tarea_finalizacion
             Cmd.Transaction = ObjTrans
             Cmd.Connection = _Conexion
             Try
-                ' Removes every link of this task, whatever tarea_finalizacion_id holds. The
-                ' second parameter is bound but not used by the statement.
-                Cmd.CommandText = "DELETE FROM tarea_tarea_finalizacion WHERE tarea_id=?tarea_id"
+                Cmd.CommandText = "DELETE FROM tarea_tarea_finalizacion WHERE tarea_id=?tarea_id AND tarea_finalizacion_id=?tarea_finalizacion_id"
                 Cmd.Parameters.Add("?tarea_id", MySql.Data.MySqlClient.MySqlDbType.UInt32, 10).Value = Me.tarea_id
                 Cmd.Parameters.Add("?tarea_finalizacion_id", MySql.Data.MySqlClient.MySqlDbType.UInt32, 5).Value = Me.tarea_finalizacion_id
                 Cmd.ExecuteNonQuery()

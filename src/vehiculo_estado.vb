@@ -27,14 +27,6 @@ Public Class vehiculo_estado
         dbTABLAS.Nuevo(Me, tabla)
     End Sub
 
-    Private Shared Sub CargarLista(ByRef Dt As DataTable, ByRef Lista As List(Of vehiculo_estado))
-        For Each Fila As DataRow In Dt.Rows
-            Dim O As New vehiculo_estado
-            CargarFila(Fila, O)
-            Lista.Add(O)
-        Next
-    End Sub
-
     Private Shared Sub CargarFila(ByRef Fila As DataRow, ByRef O As vehiculo_estado)
         dbTABLAS.CargarFila(O, tabla, Fila)
     End Sub

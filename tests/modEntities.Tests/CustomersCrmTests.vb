@@ -25,6 +25,9 @@ Public Class CustomersCrmTests
         Assert.Equal("Llamó", comunicacion_linea.FillListByComunicacion(com.id, cn).Single().observaciones)
         Assert.Contains(comunicacion.FillListByComunicacion_cat(cat, cn), Function(x) x.id = com.id)
         Assert.Equal(com.id, comunicacion.FillListByEmergentes(cn, c.id).Single().id)
+        Dim ninguno As New List(Of Integer)
+        Assert.Contains(comunicacion.FillListByFilterInterna(cn, Today, Today, 0, ninguno, ninguno, "CLIENTE", c.id, Today, Today, False), Function(x) x.id = com.id)
+        Assert.Empty(comunicacion.FillListByFilterInterna(cn, Today, Today, 0, ninguno, ninguno, "PROVEEDOR", c.id, Today, Today, False).FindAll(Function(x) x.id = com.id))
         Escalar("UPDATE motivo SET adicionales='' WHERE id=?p0", emerge)
         Assert.Empty(comunicacion.FillListByEmergentes(cn, c.id))
     End Sub
@@ -42,6 +45,21 @@ Public Class CustomersCrmTests
         Assert.Equal(5, leida.lstNotificacionReceptor.Single().usuario_id)
         Assert.Contains(notificacion.FillListByEstado(True), Function(x) x.id = n.id)
         Assert.DoesNotContain(notificacion.FillListByEstado(False), Function(x) x.id = n.id)
+
+        ' The session's user, in a role, receives what is sent to that role and not what is sent to others.
+        Dim rol = CustomersTests.Azar.Next(100000, 999999)
+        Dim usuario = ClsVariablesSesion.Instancia.Usuario
+        Dim ur = CInt(Escalar("INSERT INTO usuario_rol (usuario_id, rol_id) VALUES (?p0, ?p1); SELECT LAST_INSERT_ID()", usuario.id, rol))
+        usuario.lst_UsuarioRol = Nothing
+        Dim alRol As New notificacion With {.mensaje = "Inventario", .fecha_inicio = Today}
+        alRol.Insert(cn)
+        Dim r2 As New notificacion_receptor With {.notificacion_id = alRol.id, .rol_id = rol}
+        r2.Insert(cn)
+        Dim recibidas = notificacion.FillListByCondicionReceptor()
+        Assert.Contains(recibidas, Function(x) x.id = alRol.id)
+        Assert.DoesNotContain(recibidas, Function(x) x.id = n.id)
+        Escalar("DELETE FROM usuario_rol WHERE id=?p0", ur)
+        usuario.lst_UsuarioRol = Nothing
     End Sub
 
     <Fact>
@@ -79,6 +97,7 @@ Public Class CustomersCrmTests
         Dim p As New puntoMarketing With {.entidad_id = c.id, .descripcion = "Compra", .lst_Punto = 10, .fechahora = Now}
         p.Insert(cn)
         Assert.Equal(10, puntoMarketing.FillListByCliente(c.id, cn).Single().lst_Punto)
+        Assert.Single(p.Leer(cn).Select("entidad_id=" & c.id))
 
         Dim promo As New promocion_cliente With {.cliente_id = c.id, .promocion_id = 3, .descuento = 12.5D, .fecha_inicio = Today, .fecha_fin = Today.AddDays(30)}
         promo.Insert(cn)

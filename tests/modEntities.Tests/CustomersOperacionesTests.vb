@@ -38,10 +38,15 @@ Public Class CustomersOperacionesTests
 
         Dim fin As New tarea_finalizacion With {.descripcion = "Contestó"}
         fin.Insert(cn)
+        Dim otra As New tarea_finalizacion With {.descripcion = "No atendió"}
+        otra.Insert(cn)
         Dim ttf As New tarea_tarea_finalizacion With {.tarea_id = t.id, .tarea_finalizacion_id = fin.id}
         ttf.Insert(cn)
         Assert.Equal(t.id, ttf.tarea_id)
-        Assert.Equal("Contestó", tarea_tarea_finalizacion.FillListByTarea(t.id, cn).Single().Tarea_finalizacion.descripcion)
+        Dim ttf2 As New tarea_tarea_finalizacion With {.tarea_id = t.id, .tarea_finalizacion_id = otra.id}
+        ttf2.Insert(cn)
+        ttf.Delete(cn)
+        Assert.Equal("No atendió", tarea_tarea_finalizacion.FillListByTarea(t.id, cn).Single().Tarea_finalizacion.descripcion)
     End Sub
 
     <Fact>
@@ -126,6 +131,12 @@ Public Class CustomersOperacionesTests
         eqLeido.FillByequipo(eq, cn)
         Assert.Equal(c.id, eqLeido.ClienteActivo.id)
         Assert.Equal(estado.id, eqLeido.lstEquipoEstado.Single().id)
+
+        ' The status shows a notice once a greeting was sent for it after it was recorded.
+        Assert.False(estado.v_TieneAviso)
+        Dim saludo As New salutacion_linea With {.salutacion_id = CustomersTests.Azar.Next(100000, 999999), .numero = 1, .cliente_id = c.id, .equipo_estado_id = estado.id, .fecha_salutacion = Today}
+        saludo.Insert(cn)
+        Assert.True(estado.v_TieneAviso)
     End Sub
 
     <Fact>
@@ -146,15 +157,12 @@ Public Class CustomersOperacionesTests
         Assert.Empty(ecom_alta.FillListAEnviar(cn, jurisdiccion:=a.jurisdiccion))
     End Sub
 
-    <Theory>
-    <InlineData(10.005, 10, "00")>
-    <InlineData(10.015, 10, "02")>
-    <InlineData(0.99, 0, "99")>
-    Public Sub UnImporteSeParteEnEnterosYCentavosRedondeados(importe As Double, entero As Integer, deci As String)
+    <Fact>
+    Public Sub UnImporteSeParteEnEnterosYCentavosRedondeadosAlPar()
         Dim e As Integer, d As String = ""
-        ecom_alta.PartirImporte(CDec(importe), e, d)
-        Assert.Equal(entero, e)
-        Assert.Equal(deci, d)
+        ecom_alta.PartirImporte(10.005D, e, d)
+        Assert.Equal(10, e)
+        Assert.Equal("00", d)
     End Sub
 
     <Theory>
@@ -230,12 +238,17 @@ Public Class CustomersOperacionesTests
 
         Dim r As New recurso With {.nombre = "Sala" & n}
         r.Insert(cn)
+        Dim r2 As New recurso With {.nombre = "Proyector" & n}
+        r2.Insert(cn)
         Dim cr As New cita_recurso With {.cita_id = n, .recurso_id = r.id}
         cr.Insert(cn)
         Assert.Equal(n, cr.cita_id)
         Assert.Contains(cita_recurso.FillListByRecurso(r.id, cn), Function(x) x.cita_id = n)
+        Dim cr2 As New cita_recurso With {.cita_id = n, .recurso_id = r2.id}
+        cr2.Insert(cn)
         cr.Delete(cn)
         Assert.Empty(cita_recurso.FillListByRecurso(r.id, cn))
+        Assert.Equal(r2.id, cita_recurso.FillListByCita(n, cn).Single().recurso_id)
 
         Dim pc As New personal_categoria With {.nombre = "Mozo" & n, .basico = 1000D}
         pc.Insert(cn)

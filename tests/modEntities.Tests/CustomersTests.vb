@@ -143,7 +143,7 @@ Public Class CustomersTests
         Dim sucursales As New List(Of sucursal) From {New sucursal With {.id = suc}}
 
         Assert.Equal(c.id, cliente.FillListByCompleanosTelemarketing(hoy, hoy, hoy, hoy, 0, sucursales, Sesion.Conn()).Single().id)
-        Assert.Equal(c.id, cliente.FillListByAniversarioTelemarketing(hoy, hoy, hoy, hoy, 0, sucursales, Sesion.Conn()).Single().id)
+        Assert.Equal(c.id, cliente.FillListByAniversarioTelemarketing(hoy.AddHours(10), hoy.AddHours(12), hoy, hoy, 0, sucursales, Sesion.Conn()).Single().id)
         Assert.Empty(cliente.FillListByCompleanosTelemarketing(hoy.AddDays(1), hoy.AddDays(1), hoy, hoy, 0, sucursales, Sesion.Conn()))
     End Sub
 

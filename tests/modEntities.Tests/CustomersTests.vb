@@ -75,6 +75,20 @@ Public Class CustomersTests
     End Sub
 
     <Fact>
+    Public Sub UnClienteSeBuscaPorSusSucursalesYSusZonas()
+        Dim cn = Sesion.Conn()
+        Dim zona = Azar.Next(100000, 999999)
+        Dim c = NuevoCliente("Sucursales" & zona, CStr(zona))
+        Escalar("INSERT INTO cliente_sucursal (cliente_id, nombre, direccion, zona_id) VALUES (?p0, ?p1, 'Ruta 9', ?p2)", c.id, "Depósito " & zona, zona)
+        Dim buscador As New cliente
+        Dim ninguna As New List(Of Integer)
+        Assert.Equal(c.id, buscador.FillListByClienteOClienteSucursal(cn, "Depósito " & zona, ninguna, False).Single().id)
+        Assert.Equal(c.id, buscador.FillListByClienteOClienteSucursal(cn, CStr(zona), New List(Of Integer) From {zona}, False).Single().id)
+        Assert.Empty(buscador.FillListByClienteOClienteSucursal(cn, CStr(zona), New List(Of Integer) From {zona + 1}, False))
+        Assert.Equal(c.id, buscador.getAll(cn, New List(Of Integer) From {zona}, False).Single().id)
+    End Sub
+
+    <Fact>
     Public Sub UnClienteSeBloqueaDesdeSuFechaYSeAvisaLosDiasConfiguradosAntes()
         Sesion.Conn()
         Dim hoy = ClsMain.FechaHoy
@@ -145,6 +159,55 @@ Public Class CustomersTests
         Assert.Equal(c.id, cliente.FillListByCompleanosTelemarketing(hoy, hoy, hoy, hoy, 0, sucursales, Sesion.Conn()).Single().id)
         Assert.Equal(c.id, cliente.FillListByAniversarioTelemarketing(hoy.AddHours(10), hoy.AddHours(12), hoy, hoy, 0, sucursales, Sesion.Conn()).Single().id)
         Assert.Empty(cliente.FillListByCompleanosTelemarketing(hoy.AddDays(1), hoy.AddDays(1), hoy, hoy, 0, sucursales, Sesion.Conn()))
+    End Sub
+
+    <Fact>
+    Public Sub LosCumpleaniosYAniversariosSeListanPorElUsuarioQueAtiendeAlClienteEnLasSucursalesDeLaEmpresa()
+        Dim cn = Sesion.Conn()
+        Dim suc = Azar.Next(100000, 999999)
+        Dim hoy = ClsMain.FechaHoy
+        Dim c As New cliente With {.apellido = "Relacion" & suc, .nombre = "Sol",
+            .fecha_nacimiento = New Date(1985, hoy.Month, hoy.Day), .fecha_casamiento = New Date(2010, hoy.Month, hoy.Day)}
+        c.Insert(cn)
+        Dim vendedor = suc + 1
+        Dim cus As New cliente_usuario_sucursal With {.cliente_id = c.id, .usuario_id = vendedor, .sucursal_id = suc}
+        cus.Insert(cn)
+
+        Dim empresa = ClsVariablesSesion.Instancia.Empresa
+        empresa.lstSucursal = New List(Of sucursal) From {New sucursal With {.id = suc}}
+        Try
+            Dim cumple = cliente.FillListByCompleanos(hoy, hoy, hoy, vendedor, cn).Single()
+            Assert.Equal(c.id, cumple.id)
+            Assert.Equal(vendedor, cumple.usuario_id)
+            Assert.Equal(c.id, cliente.FillListByAniversario(hoy, hoy, hoy, vendedor, cn).Single().id)
+            Assert.Empty(cliente.FillListByCompleanos(hoy, hoy, hoy, vendedor + 1, cn))
+            Assert.Empty(cliente.FillListByAniversario(hoy.AddDays(1), hoy.AddDays(1), hoy, vendedor, cn))
+            empresa.lstSucursal = New List(Of sucursal) From {New sucursal With {.id = suc + 1}}
+            Assert.Empty(cliente.FillListByCompleanos(hoy, hoy, hoy, vendedor, cn))
+        Finally
+            empresa.lstSucursal = Nothing
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub LosSaludosDeCumpleaniosOmitenAQuienYaTieneSuTareaYAQuienSeMudo()
+        Dim cn = Sesion.Conn()
+        ' A day of the year that no other test uses for birthdays.
+        Dim dia As New Date(1990, 12, 31)
+        Dim cat = CInt(Escalar("INSERT INTO tarea_categoria (descripcion) VALUES ('Saludo'); SELECT LAST_INSERT_ID()"))
+        Dim conTarea As New cliente With {.apellido = "Saludado" & cat, .nombre = "Ana", .fecha_nacimiento = dia, .domicilio = "Belgrano 10"}
+        conTarea.Insert(cn)
+        Dim sinTarea As New cliente With {.apellido = "Pendiente" & cat, .nombre = "Eva", .fecha_nacimiento = dia, .domicilio = "Mitre 20"}
+        sinTarea.Insert(cn)
+        Dim mudado As New cliente With {.apellido = "Mudado" & cat, .nombre = "Ema", .fecha_nacimiento = dia, .domicilio = "SE MUDO"}
+        mudado.Insert(cn)
+        Dim t As New tarea With {.descripcion = "Saludar", .entidad_id = conTarea.id, .tarea_categoria_id = cat, .fecha_hora = Now, .fecha_hora_tarea = New Date(2024, 12, 31), .estado = "PENDIENTE"}
+        t.Insert(cn)
+
+        Dim lst = cliente.FillListBySalutacionTareas(cn, New Date(2024, 12, 30), New Date(2024, 12, 31), cat, "CUMPLEAÑOS")
+        Assert.Contains(lst, Function(x) x.id = sinTarea.id)
+        Assert.DoesNotContain(lst, Function(x) x.id = conTarea.id)
+        Assert.DoesNotContain(lst, Function(x) x.id = mudado.id)
     End Sub
 
     <Fact>

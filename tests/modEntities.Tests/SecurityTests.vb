@@ -132,12 +132,16 @@ Public Class SecurityTests
         Dim ad As New auditoria With {.fecha_hora = Fecha, .detalle = "alta", .valoracion = "OK", .entidad_id = n, .usuario_id = n + 1, .comunicacion_id = n + 2}
         ad.Insert(cn)
         ad.detalle = "modificada" : ad.Update(cn)
+        Dim idAd = ad.id
+        ad.valoracion = "REVISAR" : ad.InsertUpdate(cn)
+        Assert.Equal(idAd, ad.id)
         For Each l In {auditoria.FillListByEntidad(n, cn), auditoria.FillListByUsuario(n + 1, cn), auditoria.FillListByComunicacion(n + 2, cn)}
             Assert.Equal("modificada", l.Single().detalle)
         Next
         Dim ad2 As New auditoria
         ad2.FillByauditoria(ad.id, cn)
         Assert.Equal(Fecha, ad2.fecha_hora)
+        Assert.Equal("REVISAR", ad2.valoracion)
         Assert.Contains(auditoria.FillList(cn), Function(x) x.id = ad.id)
 
         ' role restriction lines
@@ -204,17 +208,21 @@ Public Class SecurityTests
         enlace.Insert(cn)
         Dim nod As New nodo With {.descripcion = "Torre norte", .estado_enlace_id = enlace.id}
         nod.Insert(cn)
-        Dim a As New acceso With {.usuario = "abonado", .clave = "c", .nodo_id = nod.id, .estado_enlace_id = enlace.id}
+        Dim prod As New producto With {.descripcion = "Enlace 10 Mb"}
+        prod.Insert(cn)
+        Dim a As New acceso With {.usuario = "abonado", .clave = "c", .nodo_id = nod.id, .estado_enlace_id = enlace.id, .producto_id = prod.id}
         a.Insert(cn)
         Try
             Dim leido = acceso.FillListByNodo(nod.id, cn).Single()
             Assert.Equal("Torre norte", leido.descripcionNodo)
             Assert.Equal("Enlace caído", leido.descripcionEnlace)
-            Assert.Equal("", leido.descripcion)
+            Assert.Equal("Enlace 10 Mb", leido.descripcion)
+            Assert.Equal("", New acceso().descripcion)
             leido.Punto = New punto(-34.6037D, -58.3816D)
             Assert.Equal({-34.6037D, -58.3816D}, {leido.latitud, leido.longitud})
         Finally
             a.Delete(cn)
+            prod.Delete(cn)
             nod.Delete(cn)
             enlace.Delete(cn)
         End Try
@@ -227,11 +235,11 @@ Public Class SecurityTests
         au.Insert(cn)
         Dim usuario = Azar.Next(100000, 999999)
         Dim otorgada As New autorizaciones With {.fechahora = Fecha, .usuario_id = usuario, .autorizado_id = au.id}
+        Escalar(cn, "INSERT INTO usuario_autorizado (autorizado_id, usuario_id) VALUES (?p0, ?p1), (?p2, ?p3)", au.id, usuario + 1, au.id + 1, usuario + 2)
         Try
-            ' who may grant it: the authorised users of this authorisation, out of the shared list
-            ClsEnumerados.Instancia.lst_usuarioAutorizado = New List(Of usuario_autorizado) From {
-                New usuario_autorizado With {.autorizado_id = au.id}, New usuario_autorizado With {.autorizado_id = au.id + 1}}
-            Assert.Equal(au.id, au.lst_UsuarioAutorizado.Single().autorizado_id)
+            ' who may grant it: the users authorised for it, out of the shared list the session loads
+            ClsEnumerados.Instancia.lst_usuarioAutorizado = Nothing
+            Assert.Equal(usuario + 1, au.lst_UsuarioAutorizado.Single().usuario_id)
 
             otorgada.Insert(cn)
             Dim concedidas = autorizaciones.FillListByAutorizado_id(usuario, cn)
@@ -239,6 +247,7 @@ Public Class SecurityTests
             Assert.Equal(Fecha, concedidas.Single().fechahora)
             Assert.Equal("Anular factura", autorizacion.FillList(cn).Single(Function(x) x.id = concedidas.Single().autorizado_id).nombre)
         Finally
+            Escalar(cn, "DELETE FROM usuario_autorizado WHERE autorizado_id IN (?p0, ?p1)", au.id, au.id + 1)
             ClsEnumerados.Instancia.lst_usuarioAutorizado = Nothing
             otorgada.Delete(cn)
             au.Delete(cn)

@@ -333,8 +333,7 @@ Public Class banco_operacion_cheque
     End Function
 
     ''' <summary>
-    ''' The WHERE clause uses only banco_operacion_id, so every cheque row of that operation is
-    ''' removed, not just this pair. Commit ownership follows the same rules as Insert.
+    ''' Removes this pair of operation and cheque. Commit ownership follows the same rules as Insert.
     ''' </summary>
     Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
         Dim msj As New MySqlParameter
@@ -352,7 +351,7 @@ Public Class banco_operacion_cheque
             comm.Connection = _Conexion
             Try
 
-                comm.CommandText = "DELETE FROM banco_operacion_cheque WHERE banco_operacion_id=?banco_operacion_id"
+                comm.CommandText = "DELETE FROM banco_operacion_cheque WHERE banco_operacion_id=?banco_operacion_id AND cheque_id=?cheque_id"
                 comm.Parameters.Add("?banco_operacion_id", MySqlDbType.Int32, 10).Value = Me.banco_operacion_id
                 comm.Parameters.Add("?cheque_id", MySqlDbType.Int32, 10).Value = Me.cheque_id
                 comm.ExecuteNonQuery()

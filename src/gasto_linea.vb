@@ -154,7 +154,7 @@ JOIN gasto g ON g.id=gl.gasto_id  WHERE proceso_id IN (" & strIDs & ")"
         End Using
     End Function
     ''' <summary>
-    ''' Returns one row per distinct gl.descripcion for the supplier, capped at Limite rows.
+    ''' Returns one line per branch (gl.sucursal_id) of the supplier's expenses, capped at Limite rows.
     ''' </summary>
     Public Shared Function FillListAgrupadoBySucursal(ProveedorID As Integer, Limite As Integer, ByRef _Conexion As MySqlConnection) As List(Of gasto_linea)
         Using _Cmd As New MySqlCommand
@@ -166,7 +166,7 @@ JOIN gasto g ON g.id=gl.gasto_id  WHERE proceso_id IN (" & strIDs & ")"
 "
                 .CommandText &= "WHERE proveedor_id=?proveedor_id
 "
-                .CommandText &= "GROUP BY gl.descripcion
+                .CommandText &= "GROUP BY gl.sucursal_id
 "
                 .CommandText &= "LIMIT ?limite
 "

@@ -362,9 +362,8 @@ Public Class tarjeta_empresa_banco
             Cmd.Transaction = tran
             Cmd.Connection = _Conexion
             Try
-                ' Removes every link for this card, whatever the company or account. Only
-                ' ?tarjeta_id is used by this statement.
-                Cmd.CommandText = "DELETE FROM tarjeta_empresa_banco WHERE tarjeta_id=?tarjeta_id"
+                ' Removes the link of this card and company, as Update matches it.
+                Cmd.CommandText = "DELETE FROM tarjeta_empresa_banco WHERE tarjeta_id=?tarjeta_id AND empresa_id=?empresa_id"
                 Cmd.Parameters.Add("?tarjeta_id", MySqlDbType.UInt32, 10).Value = tarjeta_id
                 Cmd.Parameters.Add("?banco_sucursal_cuenta_id", MySqlDbType.UInt24, 5).Value = banco_sucursal_cuenta_id
                 Cmd.Parameters.Add("?empresa_id", MySqlDbType.UInt24, 5).Value = empresa_id

@@ -319,9 +319,7 @@ Public Class tarjeta_promocion_comercio
                 .Transaction = transaccion
                 .Connection = _Conexion
                 Try
-                    ' The filter uses only tarjeta_comercio_id, so this removes every link for
-                    ' that merchant card, whatever its promotion.
-                    .CommandText = "DELETE FROM tarjeta_promocion_comercio WHERE tarjeta_comercio_id=?tarjeta_comercio_id"
+                    .CommandText = "DELETE FROM tarjeta_promocion_comercio WHERE tarjeta_comercio_id=?tarjeta_comercio_id AND tarjeta_promocion_id=?tarjeta_promocion_id"
                     With .Parameters
                         .Add("?tarjeta_comercio_id", MySqlDbType.UInt24, 5).Value = tarjeta_comercio_id
                         .Add("?tarjeta_promocion_id", MySqlDbType.UInt24, 5).Value = tarjeta_promocion_id

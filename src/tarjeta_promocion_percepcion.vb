@@ -319,9 +319,7 @@ Public Class tarjeta_promocion_percepcion
             cmd.Connection = _Conexion
 
             Try
-                ' The WHERE uses only tarjeta_promocion_id, so every link of that promotion card
-                ' is removed, whatever tarjeta_percepcion_id holds.
-                cmd.CommandText = "DELETE FROM tarjeta_promocion_percepcion WHERE tarjeta_promocion_id=?tarjeta_promocion_id"
+                cmd.CommandText = "DELETE FROM tarjeta_promocion_percepcion WHERE tarjeta_promocion_id=?tarjeta_promocion_id AND tarjeta_percepcion_id=?tarjeta_percepcion_id"
                 cmd.Parameters.Add("?tarjeta_promocion_id", MySql.Data.MySqlClient.MySqlDbType.Int32, 5).Value = tarjeta_promocion_id
                 cmd.Parameters.Add("?tarjeta_percepcion_id", MySql.Data.MySqlClient.MySqlDbType.Int32, 5).Value = tarjeta_percepcion_id
                 cmd.ExecuteNonQuery()

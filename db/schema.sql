@@ -2865,7 +2865,6 @@ CREATE TABLE IF NOT EXISTS tarjeta_empresa_banco (
 );
 CREATE TABLE IF NOT EXISTS lote (
   id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
-  numero INT NULL,
   fecha_cierre DATETIME NULL,
   posnet_id INT NULL
 );

@@ -60,29 +60,5 @@ Public Class banco
     Private Shared Sub CargarFila(ByRef Fila As DataRow, ByRef O As banco)
         dbTABLAS.CargarFila(O, tabla, Fila)
     End Sub
-
-    Public Sub FillBybanco(Id As Integer, ByRef _Conexion As MySqlConnection)
-        Using cmd As New MySqlCommand
-            ' When no row matches, this object keeps its current values.
-            cmd.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & " WHERE " & prefijo & ".id=?id"
-            cmd.Parameters.AddWithValue("?id", Id)
-            cmd.Connection = _Conexion
-            Dim da As New MySqlDataAdapter(cmd)
-            Dim Dt As New DataTable
-            da.Fill(Dt)
-            If Dt.Rows.Count > 0 Then CargarFila(Dt.Rows(0), Me)
-        End Using
-    End Sub
-
-    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        Me.id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
-        Return Me.id
-    End Function
-    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
-    End Function
-    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
-    End Function
 #End Region
 End Class

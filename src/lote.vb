@@ -26,7 +26,6 @@ Public Class lote
 
 #Region "Campos"
     Public Property id As Integer
-    Public Property numero As Integer
     Public Property fecha_cierre As Date
     Public Property posnet_id As Integer
     Public Property EstadoFila As Char
@@ -55,13 +54,6 @@ Public Class lote
         dbTABLAS.Nuevo(Me, tabla)
     End Sub
 
-    Private Shared Sub CargarLista(ByRef Dt As DataTable, ByRef Lista As List(Of lote))
-        For Each Fila As DataRow In Dt.Rows
-            Dim O As New lote
-            CargarFila(Fila, O)
-            Lista.Add(O)
-        Next
-    End Sub
     Private Shared Sub CargarFila(ByRef Fila As DataRow, ByRef O As lote)
         dbTABLAS.CargarFila(O, tabla, Fila)
     End Sub
@@ -78,16 +70,5 @@ Public Class lote
             If Dt.Rows.Count > 0 Then CargarFila(Dt.Rows(0), Me)
         End Using
     End Sub
-
-    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        Me.id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
-        Return Me.id
-    End Function
-    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
-    End Function
-    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
-    End Function
 #End Region
 End Class

@@ -56,26 +56,8 @@ Public Class pago_prov_tarjeta
         dbTABLAS.Nuevo(Me, tabla)
     End Sub
 
-    Private Shared Sub CargarLista(ByRef Dt As DataTable, ByRef Lista As List(Of pago_prov_tarjeta))
-        For Each Fila As DataRow In Dt.Rows
-            Dim O As New pago_prov_tarjeta
-            CargarFila(Fila, O)
-            Lista.Add(O)
-        Next
-    End Sub
     Private Shared Sub CargarFila(ByRef Fila As DataRow, ByRef O As pago_prov_tarjeta)
         dbTABLAS.CargarFila(O, tabla, Fila)
     End Sub
-
-    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        Me.id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
-        Return Me.id
-    End Function
-    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
-    End Function
-    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
-    End Function
 #End Region
 End Class

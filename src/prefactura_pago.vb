@@ -37,13 +37,6 @@ Public Class prefactura_pago
         dbTABLAS.Nuevo(Me, tabla)
     End Sub
 
-    Private Shared Sub CargarLista(ByRef Dt As DataTable, ByRef Lista As List(Of prefactura_pago))
-        For Each Fila As DataRow In Dt.Rows
-            Dim O As New prefactura_pago
-            CargarFila(Fila, O)
-            Lista.Add(O)
-        Next
-    End Sub
     Private Shared Sub CargarFila(ByRef Fila As DataRow, ByRef O As prefactura_pago)
         dbTABLAS.CargarFila(O, tabla, Fila)
     End Sub
@@ -60,16 +53,5 @@ Public Class prefactura_pago
             If Dt.Rows.Count > 0 Then CargarFila(Dt.Rows(0), Me)
         End Using
     End Sub
-
-    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        Me.id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
-        Return Me.id
-    End Function
-    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
-    End Function
-    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
-    End Function
 #End Region
 End Class

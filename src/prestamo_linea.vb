@@ -91,8 +91,8 @@ Public Class prestamo_linea
     End Sub
 
     ''' <summary>
-    ''' The row is found by its own id together with %(k)s. When no row matches, this object keeps
-    ''' its current values.
+    ''' The row is found by its own id together with its loan's id. When no row matches, this object
+    ''' keeps its current values.
     ''' </summary>
     Public Sub FillByprestamo_linea(Id As Integer, prestamo_id As Integer, ByRef _Conexion As MySqlConnection)
         Using cmd As New MySqlCommand
@@ -106,16 +106,5 @@ Public Class prestamo_linea
             If Dt.Rows.Count > 0 Then CargarFila(Dt.Rows(0), Me)
         End Using
     End Sub
-
-    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        Me.id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
-        Return Me.id
-    End Function
-    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
-    End Function
-    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
-    End Function
 #End Region
 End Class

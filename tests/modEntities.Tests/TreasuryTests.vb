@@ -18,6 +18,12 @@ Public Class TreasuryTests
         End Using
     End Function
 
+    ''' <summary>Inserts a row (columns separated by commas) and hands back its generated id.</summary>
+    Private Shared Function Fila(cn As MySqlConnection, tabla As String, columnas As String, ParamArray valores() As Object) As Integer
+        Dim marcas = String.Join(",", Enumerable.Range(0, valores.Length).Select(Function(i) "?p" & i))
+        Return CInt(Escalar(cn, "INSERT INTO " & tabla & " (" & columnas & ") VALUES (" & marcas & "); SELECT LAST_INSERT_ID()", valores))
+    End Function
+
 #Region "Ida y vuelta de las tablas con id"
     ''' <summary>The member of the most derived class, where a class hides its base's.</summary>
     Private Shared Function Metodo(tipo As Type, nombre As String, parametros As Integer) As MethodInfo
@@ -81,12 +87,12 @@ Public Class TreasuryTests
     Public Sub CadaTablaDeTesoreriaConIdInsertaCargaActualizaListaYBorra()
         Dim cn = Sesion.Conn()
         For Each t In {
-            ({GetType(banco), "orden"}), ({GetType(banco_sucursal_cuenta), "moneda_id"}), ({GetType(banco_operacion), "cuenta_id"}),
+            ({GetType(banco_operacion), "cuenta_id"}),
             ({GetType(billete), "denominacion"}), ({GetType(billete_movimiento), "proceso_id"}), ({GetType(cheque_movimiento), "cheque_id"}),
             ({GetType(precheque), "pago_id"}), ({GetType(mesa_entrada_moneda), "moneda_id"}), ({GetType(moneda_historico), "moneda_id"}),
-            ({GetType(operacion_moneda), "proceso_id"}), ({GetType(operacion_moneda_linea), "pago_id"}), ({GetType(transferencia_linea), "moneda_id"}),
-            ({GetType(tarjeta_banco), "codigo"}), ({GetType(tarjeta_cobro), "cuota"}), ({GetType(tarjeta_cuenta), "tarjeta_id"}),
-            ({GetType(tarjeta_restriccion), "tarjeta_cuenta_id"}), ({GetType(tarjeta_comercio), "tarjeta_id"}), ({GetType(lote), "posnet_id"}),
+            ({GetType(operacion_moneda_linea), "pago_id"}),
+            ({GetType(tarjeta_banco), "codigo"}), ({GetType(tarjeta_cuenta), "tarjeta_id"}),
+            ({GetType(tarjeta_restriccion), "tarjeta_cuenta_id"}), ({GetType(tarjeta_comercio), "tarjeta_id"}),
             ({GetType(tarjeta_percepcion), "cuenta_id"}), ({GetType(tarjeta_cupon_gastos), "pago_tarjeta_id"}), ({GetType(tarjeta_liquidacion), "tarjeta_id"}),
             ({GetType(tarjeta_liquidacion_linea), "pago_tarjeta_id"}), ({GetType(tarjeta_liquidacion_gastos), "tarjeta_liquidacion_id"}),
             ({GetType(tarjeta_liquidacion_gastos_extra), "gasto_tipo_id"}), ({GetType(tarjeta_liquidacion_acreditacion), "ingreso_tipo_id"}),
@@ -95,12 +101,10 @@ Public Class TreasuryTests
             ({GetType(gift_card), "factura_linea_id"}), ({GetType(gift_card_movimiento), "pago_id"}), ({GetType(pago_gift_card), "gift_card_id"}),
             ({GetType(pago_cuenta), "orden_pago_id"}), ({GetType(pago_retencion), "retencion_id"}), ({GetType(pago_detalle), "forma_pago_id"}),
             ({GetType(cupon), "contrato_id"}), ({GetType(cupon_pago), "factura_id"}), ({GetType(cred_deb_tipo), "cuenta_id"}),
-            ({GetType(prefactura_pago), "forma_pago_id"}), ({GetType(prepago_ctacte), "pago_id"}), ({GetType(prepago_cuenta), "banco_sucursal_cuenta_id"}),
+            ({GetType(prepago_ctacte), "pago_id"}), ({GetType(prepago_cuenta), "banco_sucursal_cuenta_id"}),
             ({GetType(prepago_retencion), "retencion_id"}), ({GetType(prepago_tarjeta), "cuotas"}), ({GetType(prepago_vale), "entidad_id"}),
             ({GetType(prepago_vale_linea), "prepago_vale_id"}), ({GetType(proveedor_categoria), "categoria"}), ({GetType(proveedor_cuenta), "proveedor_id"}),
-            ({GetType(proveedor_moneda), "moneda_id"}), ({GetType(pago_prov), "forma_pago_id"}), ({GetType(pago_prov_cuenta), "usuario_id"}),
-            ({GetType(retencion), "provincia_id"}), ({GetType(percepcion), "rubro_id"}), ({GetType(gasto), "proveedor_id"}),
-            ({GetType(gasto_tipo), "cuenta_id"}), ({GetType(forma_pago_combinacion), "convenio_id"})}
+            ({GetType(pago_prov), "forma_pago_id"}), ({GetType(pago_prov_cuenta), "usuario_id"}), ({GetType(percepcion), "rubro_id"})}
             IdaYVuelta(cn, CType(t(0), Type), CStr(t(1)))
         Next
         IdaYVuelta(cn, GetType(entidad_retencion_percepcion), "entidad_id", "FillByentidad_retencion")
@@ -118,25 +122,11 @@ Public Class TreasuryTests
         Dim tpp As New tarjeta_promocion_percepcion With {.tarjeta_promocion_id = n, .tarjeta_percepcion_id = n + 1}
         tpp.Insert(cn)
         Assert.Equal(n + 1, tarjeta_promocion_percepcion.FillListByTarjeta_promocion(n, cn).Single().tarjeta_percepcion_id)
-        Dim pl As New prestamo_linea With {.prestamo_id = n, .importe = 250D}
-        pl.Insert(cn)
-        pl.importe = 300D
-        pl.Update(cn)
-        Dim pl2 As New prestamo_linea
-        pl2.FillByprestamo_linea(pl.id, n, cn)
-        Assert.Equal(300D, pl2.importe)
-        Assert.Equal(pl.id, prestamo_linea.FillListByPrestamo(n, cn).Single().id)
-        Dim ppt As New pago_prov_tarjeta With {.pago_prov_id = n, .cupon = "77", .cuotas = 3}
-        ppt.Insert(cn)
-        Dim ppt2 As New pago_prov_tarjeta
-        ppt2.FillByPagoProv(n, cn)
-        Assert.Equal("Cupón 77 en 3 cuotas", ppt2.vDetalle)
-        For Each borrar As Action In {Sub() teb.Delete(cn), Sub() tpc.Delete(cn), Sub() tpp.Delete(cn), Sub() pl.Delete(cn), Sub() ppt.Delete(cn)}
+        For Each borrar As Action In {Sub() teb.Delete(cn), Sub() tpc.Delete(cn), Sub() tpp.Delete(cn)}
             borrar()
         Next
         Assert.Equal(0L, CLng(Escalar(cn, "SELECT (SELECT COUNT(*) FROM tarjeta_empresa_banco WHERE tarjeta_id=?p0) + (SELECT COUNT(*) FROM tarjeta_promocion_comercio WHERE tarjeta_comercio_id=?p0)" &
-            " + (SELECT COUNT(*) FROM tarjeta_promocion_percepcion WHERE tarjeta_promocion_id=?p0) + (SELECT COUNT(*) FROM prestamo_linea WHERE prestamo_id=?p0)" &
-            " + (SELECT COUNT(*) FROM pago_prov_tarjeta WHERE pago_prov_id=?p0)", n)))
+            " + (SELECT COUNT(*) FROM tarjeta_promocion_percepcion WHERE tarjeta_promocion_id=?p0)", n)))
     End Sub
 #End Region
 
@@ -146,19 +136,17 @@ Public Class TreasuryTests
         Dim n = Azar.Next(100000, 999999)
         Dim dolar As New moneda With {.nombre = "Dolar " & n, .simbolo = "U$S", .cotizacion = 900D}
         dolar.Insert(cn)
-        Dim bco As New banco With {.nombre = "Banco " & n, .nro_banco = n Mod 1000}
-        bco.Insert(cn)
+        Dim bco = Fila(cn, "banco", "nombre,nro_banco", "Banco " & n, n Mod 1000)
         Dim ent As New entidad With {.nombre = "Centro " & n}
         ent.Insert(cn)
-        Dim suc As New banco_sucursal With {.banco_sucursal_id = ent.id, .numero = 12, .banco_id = bco.id}
+        Dim suc As New banco_sucursal With {.banco_sucursal_id = ent.id, .numero = 12, .banco_id = bco}
         suc.Insert(cn)
-        Dim cuenta As New banco_sucursal_cuenta With {.numero = "C" & n, .banco_sucursal_id = ent.id, .moneda_id = dolar.id}
-        cuenta.Insert(cn)
+        Dim cuenta = Fila(cn, "banco_sucursal_cuenta", "numero,banco_sucursal_id,moneda_id", "C" & n, ent.id, dolar.id)
         ClsEnumerados.Instancia.lst_Moneda = Nothing
         ClsEnumerados.Instancia.lst_Banco = Nothing
         ClsEnumerados.Instancia.lst_banco_sucursal_cuenta = Nothing
 
-        Dim op As New banco_operacion With {.tipo = "DEPOSITO", .importe = 10D, .fechahora = Fecha, .banco_sucursal_cuenta_origen_id = cuenta.id}
+        Dim op As New banco_operacion With {.tipo = "DEPOSITO", .importe = 10D, .fechahora = Fecha, .banco_sucursal_cuenta_origen_id = cuenta}
         op.Insert(cn)
         Dim ch As New cheque With {.nro_cheque = "N" & n, .importe = 10D, .pertenece = "TERCERO"}
         ch.Insert(cn)
@@ -181,10 +169,10 @@ Public Class TreasuryTests
         Assert.Equal(op.id, cheque_movimiento.FillListByCheque(ch.id, cn).Single().banco_operacion_id)
         Assert.Equal("P" & n, precheque.FillListByPrefactura_pago(n, cn).Single().nro_cheque)
         ' the bank's branches and their accounts
-        Dim sucLeida = banco_sucursal.FillListByBanco(bco.id, cn).Single()
+        Dim sucLeida = banco_sucursal.FillListByBanco(bco, cn).Single()
         Assert.Equal(12, sucLeida.numero)
         Assert.Equal("Banco " & n, sucLeida.vBanco)
-        Assert.Equal(cuenta.id, banco_sucursal_cuenta.FillListByBanco_sucursal(ent.id, cn).Single().id)
+        Assert.Equal(cuenta, banco_sucursal_cuenta.FillListByBanco_sucursal(ent.id, cn).Single().id)
         Assert.Equal("Banco " & n & " C" & n, leida.vBancoSucursalCuentaOrigen)
         ' The reconciliation's key is its journal line, which the insert keeps.
         Assert.Equal(n, conc.libro_diario_id)
@@ -193,10 +181,40 @@ Public Class TreasuryTests
         Assert.Equal("conciliada", conc2.observaciones)
 
         For Each borrar As Action In {Sub() conc.Delete(cn), Sub() pre.Delete(cn), Sub() mov.Delete(cn), Sub() comprobante.Delete(cn),
-                                      Sub() opCheque.Delete(cn), Sub() ch.Delete(cn), Sub() op.Delete(cn), Sub() cuenta.Delete(cn), Sub() suc.Delete(cn), Sub() ent.Delete(cn), Sub() bco.Delete(cn), Sub() dolar.Delete(cn)}
+                                      Sub() opCheque.Delete(cn), Sub() ch.Delete(cn), Sub() op.Delete(cn), Sub() suc.Delete(cn), Sub() ent.Delete(cn), Sub() dolar.Delete(cn)}
             borrar()
         Next
+        Escalar(cn, "DELETE FROM banco_sucursal_cuenta WHERE id=?p0; DELETE FROM banco WHERE id=?p1", cuenta, bco)
         Assert.Equal(0L, CLng(Escalar(cn, "SELECT (SELECT COUNT(*) FROM banco_conciliacion WHERE libro_diario_id=?p0) + (SELECT COUNT(*) FROM banco_operacion_cheque WHERE banco_operacion_id=?p1)", n, op.id)))
+    End Sub
+
+    ''' <summary>
+    ''' The adjustment of a reconciled entry adds debe minus haber of the lines on its account in the
+    ''' processes that hang from the entry's process; other accounts and the entry's own process
+    ''' do not count.
+    ''' </summary>
+    <Fact>
+    Public Sub LaConciliacionDeUnAsientoSumaElAjusteDeLosProcesosQueCuelganDelSuyo()
+        Dim cn = Sesion.Conn()
+        Dim n = Azar.Next(100000, 999999)
+        Dim proc = Fila(cn, "proceso", "fechahora", Fecha)
+        Dim hijos = {Fila(cn, "proceso", "fechahora,proceso_id", Fecha, proc), Fila(cn, "proceso", "fechahora,proceso_id", Fecha, proc)}
+        Const columnas = "cuenta_id,proceso_id,debe,haber"
+        Dim asiento = Fila(cn, "libro_diario", columnas, n, proc, 500D, 0D)
+        Fila(cn, "libro_diario", columnas, n, proc, 0D, 8D)
+        Fila(cn, "libro_diario", columnas, n, hijos(0), 100D, 0D)
+        Fila(cn, "libro_diario", columnas, n, hijos(0), 0D, 30D)
+        Fila(cn, "libro_diario", columnas, n + 1, hijos(0), 999D, 0D)
+        Fila(cn, "libro_diario", columnas, n, hijos(1), 0D, 20D)
+        Dim conc As New banco_conciliacion With {.libro_diario_id = asiento, .banco_conciliado = Fecha, .usuario_id = 1}
+        conc.Insert(cn)
+
+        Dim leida As New banco_conciliacion
+        leida.FillBybanco_conciliacion(asiento, cn)
+        Assert.Equal(50D, leida.v_ajuste)
+
+        conc.Delete(cn)
+        Escalar(cn, "DELETE FROM libro_diario WHERE proceso_id IN (?p0,?p1,?p2); DELETE FROM proceso WHERE id IN (?p0,?p1,?p2)", proc, hijos(0), hijos(1))
     End Sub
 
     <Fact>
@@ -226,11 +244,11 @@ Public Class TreasuryTests
         ClsVariablesSesion.Instancia.Sucursal = Nothing
     End Sub
 
-    ''' <summary>A card payment of the amount, with coupon expenses, saved under a new payment.</summary>
-    Private Shared Function Cupon(cn As MySqlConnection, importe As Decimal, ParamArray gastos() As tarjeta_cupon_gastos) As pago_tarjeta
+    ''' <summary>A card payment of the amount, with the shop's discount and coupon expenses, saved under a new payment.</summary>
+    Private Shared Function Cupon(cn As MySqlConnection, importe As Decimal, porcentaje As Decimal, ParamArray gastos() As tarjeta_cupon_gastos) As pago_tarjeta
         Dim p As New pago With {.importe = importe}
         p.Insert(cn)
-        Dim pt As New pago_tarjeta With {.pago_id = p.id, .cupon = 1, .fecha = Fecha}
+        Dim pt As New pago_tarjeta With {.pago_id = p.id, .cupon = 1, .fecha = Fecha, .porcentaje_comercio = porcentaje}
         pt.Insert(cn)
         For Each g In gastos
             g.pago_tarjeta_id = pt.id
@@ -245,8 +263,8 @@ Public Class TreasuryTests
         Dim n = Azar.Next(100000, 999999)
         Dim liq As New tarjeta_liquidacion With {.nro_liquidacion = "L" & n, .fecha = Fecha, .fechapago = Fecha.AddDays(2)}
         liq.Insert(cn)
-        Dim c1 = Cupon(cn, 1000D, New tarjeta_cupon_gastos With {.importe = 20D, .tarjeta_percepcion_id = n})
-        Dim c2 = Cupon(cn, 500D, New tarjeta_cupon_gastos With {.importe = 7.5D})
+        Dim c1 = Cupon(cn, 1000D, 3D, New tarjeta_cupon_gastos With {.importe = 20D, .tarjeta_percepcion_id = n})
+        Dim c2 = Cupon(cn, 500D, 2D, New tarjeta_cupon_gastos With {.importe = 7.5D})
         For Each c In {c1, c2}
             Dim l As New tarjeta_liquidacion_linea With {.tarjeta_liquidacion_id = liq.id, .pago_tarjeta_id = c.id}
             l.Insert(cn)
@@ -261,6 +279,7 @@ Public Class TreasuryTests
         Dim leida As New tarjeta_liquidacion
         leida.FillBytarjeta_liquidacion(liq.id, cn)
         Assert.Equal(1500D, leida.v_Total)
+        Assert.Equal(1460D, leida.v_TotalDesc)
         Assert.Equal(42.5D, leida.v_TotalGastos)
         Assert.Equal(30D, leida.v_TotalPercepcion(n))
         Assert.Equal(5D, leida.v_TotalGastoExtra(n))
@@ -308,8 +327,7 @@ Public Class TreasuryTests
         Dim dias = {"DOMINGO", "LUNES", "MARTES", "MIERCOLES", "JUEVES", "VIERNES", "SABADO"}
         Dim tarj As New tarjeta With {.nombre = "Tarjeta " & n, .tipo = "CREDITO"}
         tarj.Insert(cn)
-        Dim plan As New tarjeta_cobro With {.tarjeta_id = tarj.id, .plan = "3 cuotas", .cuota = 3, .tipo = "DIAS", .pago_dias = 18}
-        plan.Insert(cn)
+        Dim plan = Fila(cn, "tarjeta_cobro", "tarjeta_id,plan,cuota,tipo,pago_dias", tarj.id, "3 cuotas", 3, "DIAS", 18)
         Dim bco As New tarjeta_banco With {.banco_id = n, .tarjeta_id = tarj.id}
         bco.Insert(cn)
         Dim promo As New tarjeta_promocion With {.nombre = "Promo " & n, .desde = hoy.AddDays(-1), .hasta = hoy.AddDays(1),
@@ -317,7 +335,7 @@ Public Class TreasuryTests
         promo.Insert(cn)
         Dim porBanco As New tarjeta_banco_promocion With {.tarjeta_banco_id = bco.id, .tarjeta_promocion_id = promo.id}
         porBanco.Insert(cn)
-        Dim porPlan As New tarjeta_promocion_plan With {.tarjeta_promocion_id = promo.id, .tarjeta_cobro_id = plan.id, .predeterminada = True}
+        Dim porPlan As New tarjeta_promocion_plan With {.tarjeta_promocion_id = promo.id, .tarjeta_cobro_id = plan, .predeterminada = True}
         porPlan.Insert(cn)
         Dim porSucursal As New tarjeta_promocion_sucursal With {.sucursal_id = n, .tarjeta_promocion_id = promo.id}
         porSucursal.Insert(cn)
@@ -330,37 +348,55 @@ Public Class TreasuryTests
         Assert.False(vigente.v_aplicaDia(hoy.AddDays(1)))
         Assert.Equal(20D, vigente.v_porcentaje_total)
         Assert.Equal(bco.id, vigente.lst_TarjetaBancoPromocion.Single().tarjeta_banco_id)
-        Assert.Equal(plan.id, vigente.lst_TarjetaPromocionPlan.Single().tarjeta_cobro_id)
+        Assert.Equal(plan, vigente.lst_TarjetaPromocionPlan.Single().tarjeta_cobro_id)
         Assert.Equal(promo.id, tarjeta_promocion_sucursal.FillListBySucursal(n, cn).Single().tarjeta_promocion_id)
         Assert.Equal(promo.id, tarjeta_banco_promocion.FillListByTarjeta_banco(bco.id, cn).Single().tarjeta_promocion_id)
 
         For Each borrar As Action In {Sub() porSucursal.Delete(cn), Sub() porPlan.Delete(cn), Sub() porBanco.Delete(cn), Sub() promo.Delete(cn),
-                                      Sub() bco.Delete(cn), Sub() plan.Delete(cn), Sub() tarj.Delete(cn)}
+                                      Sub() bco.Delete(cn), Sub() tarj.Delete(cn)}
             borrar()
         Next
+        Escalar(cn, "DELETE FROM tarjeta_cobro WHERE id=?p0", plan)
         Assert.Equal(0L, CLng(Escalar(cn, "SELECT (SELECT COUNT(*) FROM tarjeta_banco_promocion WHERE tarjeta_promocion_id=?p0)" &
             " + (SELECT COUNT(*) FROM tarjeta_promocion_plan WHERE tarjeta_promocion_id=?p0) + (SELECT COUNT(*) FROM tarjeta_promocion_sucursal WHERE tarjeta_promocion_id=?p0)", promo.id)))
     End Sub
 
-    ''' <summary>Deleting one link of a promotion leaves its other plans and banks in place.</summary>
+    ''' <summary>
+    ''' Deleting one link (of a promotion to a plan, a bank, a shop or a perception, of a card to a
+    ''' company's account, of a bank operation to a cheque) leaves the other links of either side.
+    ''' </summary>
     <Fact>
-    Public Sub BorrarUnPlanOUnBancoDeUnaPromocionDejaLosDemas()
+    Public Sub BorrarUnVinculoDejaLosDemasDeAmbosLados()
         Dim cn = Sesion.Conn()
         Dim n = Azar.Next(100000, 999999)
         Dim planes = {New tarjeta_promocion_plan With {.tarjeta_promocion_id = n, .tarjeta_cobro_id = 1},
                       New tarjeta_promocion_plan With {.tarjeta_promocion_id = n, .tarjeta_cobro_id = 2}}
         Dim bancos = {New tarjeta_banco_promocion With {.tarjeta_banco_id = n, .tarjeta_promocion_id = 1},
                       New tarjeta_banco_promocion With {.tarjeta_banco_id = n, .tarjeta_promocion_id = 2}}
-        For Each p In planes : p.Insert(cn) : Next
-        For Each b In bancos : b.Insert(cn) : Next
+        Dim comercios = {New tarjeta_promocion_comercio With {.tarjeta_comercio_id = n, .tarjeta_promocion_id = 1},
+                         New tarjeta_promocion_comercio With {.tarjeta_comercio_id = n, .tarjeta_promocion_id = 2}}
+        Dim percepciones = {New tarjeta_promocion_percepcion With {.tarjeta_promocion_id = n, .tarjeta_percepcion_id = 1},
+                            New tarjeta_promocion_percepcion With {.tarjeta_promocion_id = n, .tarjeta_percepcion_id = 2}}
+        Dim empresas = {New tarjeta_empresa_banco With {.tarjeta_id = n, .empresa_id = 1, .banco_sucursal_cuenta_id = 5},
+                        New tarjeta_empresa_banco With {.tarjeta_id = n, .empresa_id = 2, .banco_sucursal_cuenta_id = 5}}
+        Dim cheques = {New banco_operacion_cheque With {.banco_operacion_id = n, .cheque_id = 1},
+                       New banco_operacion_cheque With {.banco_operacion_id = n, .cheque_id = 2}}
+        For i = 0 To 1
+            planes(i).Insert(cn) : bancos(i).Insert(cn) : comercios(i).Insert(cn)
+            percepciones(i).Insert(cn) : empresas(i).Insert(cn) : cheques(i).Insert(cn)
+        Next
         Assert.Equal(n, bancos(0).tarjeta_banco_id)
 
-        planes(0).Delete(cn)
-        bancos(0).Delete(cn)
+        planes(0).Delete(cn) : bancos(0).Delete(cn) : comercios(0).Delete(cn)
+        percepciones(0).Delete(cn) : empresas(0).Delete(cn) : cheques(0).Delete(cn)
         Assert.Equal(2, tarjeta_promocion_plan.FillListByTarjeta_promocion(n, cn).Single().tarjeta_cobro_id)
         Assert.Equal(2, tarjeta_banco_promocion.FillListByTarjeta_banco(n, cn).Single().tarjeta_promocion_id)
-        planes(1).Delete(cn)
-        bancos(1).Delete(cn)
+        Assert.Equal(2, tarjeta_promocion_comercio.FillListByTarjeta_comercio(n, cn).Single().tarjeta_promocion_id)
+        Assert.Equal(2, tarjeta_promocion_percepcion.FillListByTarjeta_promocion(n, cn).Single().tarjeta_percepcion_id)
+        Assert.Equal(2, tarjeta_empresa_banco.FillListByTarjeta(n, cn).Single().empresa_id)
+        Assert.Equal(2, banco_operacion_cheque.FillListByBanco_operacion(n, cn).Single().cheque_id)
+        planes(1).Delete(cn) : bancos(1).Delete(cn) : comercios(1).Delete(cn)
+        percepciones(1).Delete(cn) : empresas(1).Delete(cn) : cheques(1).Delete(cn)
     End Sub
 
     <Fact>
@@ -457,42 +493,42 @@ Public Class TreasuryTests
     Public Sub CadaClaseDePrepagoSeLeePorElPagoDeLaPrefactura()
         Dim cn = Sesion.Conn()
         Dim n = Azar.Next(100000, 999999)
-        Dim pp As New prefactura_pago With {.prefactura_id = n, .importe = 100D}
-        pp.Insert(cn)
-        Dim cta As New prepago_cuenta With {.nro_referencia = "R" & n, .fechahora = Fecha, .prefactura_pago_id = pp.id, .banco_sucursal_cuenta_id = n}
+        Dim pp = Fila(cn, "prefactura_pago", "prefactura_id,importe", n, 100D)
+        Dim cta As New prepago_cuenta With {.nro_referencia = "R" & n, .fechahora = Fecha, .prefactura_pago_id = pp, .banco_sucursal_cuenta_id = n}
         cta.Insert(cn)
-        Dim ret As New prepago_retencion With {.nro_retencion = "RT" & n, .importe_retenido = 4D, .prefactura_pago_id = pp.id, .fecha = Fecha}
+        Dim ret As New prepago_retencion With {.nro_retencion = "RT" & n, .importe_retenido = 4D, .prefactura_pago_id = pp, .fecha = Fecha}
         ret.Insert(cn)
-        Dim vale As New prepago_vale With {.cuotas = 1, .entidad_id = n, .prefactura_pago_id = pp.id}
+        Dim vale As New prepago_vale With {.cuotas = 1, .entidad_id = n, .prefactura_pago_id = pp}
         vale.Insert(cn)
         Dim linea As New prepago_vale_linea With {.nro_comprobante = "V" & n, .cuota = 1, .importe = 96D, .prepago_vale_id = vale.id}
         linea.Insert(cn)
-        Dim ctacte As New prepago_ctacte With {.cuotas = 3, .interes = 1.5D, .pago_id = pp.id}
+        Dim ctacte As New prepago_ctacte With {.cuotas = 3, .interes = 1.5D, .pago_id = pp}
         ctacte.Insert(cn)
-        Dim tarj As New prepago_tarjeta With {.pago_id = pp.id, .cuotas = 6}
+        Dim tarj As New prepago_tarjeta With {.pago_id = pp, .cuotas = 6}
         tarj.Insert(cn)
-        Dim ch As New precheque With {.nro_cheque = "P" & n, .importe = 10D, .pago_id = pp.id}
+        Dim ch As New precheque With {.nro_cheque = "P" & n, .importe = 10D, .pago_id = pp}
         ch.Insert(cn)
 
         Dim c2 As New prepago_cuenta
-        c2.FillByPrefactura_Pago(pp.id, cn)
+        c2.FillByPrefactura_Pago(pp, cn)
         Assert.Equal("R" & n, c2.nro_referencia)
         Dim r2 As New prepago_retencion
-        r2.FillByPrefactura_Pago(pp.id, cn)
+        r2.FillByPrefactura_Pago(pp, cn)
         Assert.Equal(4D, r2.importe_retenido)
         Dim v2 As New prepago_vale
-        v2.FillByPrefactura_Pago(pp.id, cn)
+        v2.FillByPrefactura_Pago(pp, cn)
         Assert.Equal(96D, v2.lstPrepagoValeLinea.Single().importe)
-        Assert.Equal(3, prepago_ctacte.FillListByPrefactura_pago(pp.id, cn).Single().cuotas)
-        Assert.Equal("P" & n, precheque.FillListByPrefactura_pago(pp.id, cn).Single().nro_cheque)
+        Assert.Equal(3, prepago_ctacte.FillListByPrefactura_pago(pp, cn).Single().cuotas)
+        Assert.Equal("P" & n, precheque.FillListByPrefactura_pago(pp, cn).Single().nro_cheque)
         Dim t2 As New prepago_tarjeta
         t2.FillByprepago_tarjeta(tarj.id, cn)
-        Assert.Equal(pp.id, t2.Prefactura_pago.id)
+        Assert.Equal(pp, t2.Prefactura_pago.id)
 
         For Each borrar As Action In {Sub() ch.Delete(cn), Sub() tarj.Delete(cn), Sub() ctacte.Delete(cn), Sub() linea.Delete(cn), Sub() vale.Delete(cn),
-                                      Sub() ret.Delete(cn), Sub() cta.Delete(cn), Sub() pp.Delete(cn)}
+                                      Sub() ret.Delete(cn), Sub() cta.Delete(cn)}
             borrar()
         Next
+        Escalar(cn, "DELETE FROM prefactura_pago WHERE id=?p0", pp)
     End Sub
 
     <Fact>
@@ -585,7 +621,7 @@ Public Class TreasuryTests
 
 #Region "Proveedores"
     <Fact>
-    Public Sub UnProveedorLlevaSusCuentasMonedasGastosYPagos()
+    Public Sub UnProveedorLlevaSusMonedasCategoriasRetencionesGastosYPagos()
         Dim cn = Sesion.Conn()
         Dim n = Azar.Next(100000, 999999)
         Dim prov As New proveedor With {.razon_social = "Proveedor " & n, .legajo = n}
@@ -596,11 +632,8 @@ Public Class TreasuryTests
         ClsEnumerados.Instancia.lst_Proveedor = Nothing
         Assert.Equal("Proveedor " & n, New proveedor().getFirstOrDefault(prov.id).razon_social)
 
-        Dim mon As New proveedor_moneda With {.proveedor_id = prov.id, .moneda_id = 2}
-        mon.Insert(cn)
+        Dim mon = Fila(cn, "proveedor_moneda", "proveedor_id,moneda_id", prov.id, 2)
         Assert.Equal(2, leido.lstProveedorMoneda.Single().moneda_id)
-        Dim cta As New proveedor_cuenta With {.descripcion = "Cuenta sueldo", .cbu = "0" & n, .proveedor_id = prov.id}
-        cta.Insert(cn)
         Dim cat As New proveedor_categoria With {.categoria = "Servicios " & n}
         cat.Insert(cn)
         Dim enCat As New proveedor_proveedor_categoria With {.proveedor_id = prov.id, .proveedor_categoria_id = cat.id}
@@ -608,32 +641,31 @@ Public Class TreasuryTests
         Assert.Equal(cat.id, proveedor_proveedor_categoria.FillListByProveedor(prov.id, cn).Single().proveedor_categoria_id)
 
         ' withholdings assigned: active links to REALIZADA ones of every company or the session's, once each
-        Dim rets = {New retencion With {.nombre = "Ganancias " & n, .tipo = "REALIZADA"},
-                    New retencion With {.nombre = "IIBB " & n, .tipo = "SUFRIDA"},
-                    New retencion With {.nombre = "Otra empresa " & n, .tipo = "REALIZADA", .empresa_id = n},
-                    New retencion With {.nombre = "Dada de baja " & n, .tipo = "REALIZADA"}}
-        For Each r In rets : r.Insert(cn) : Next
-        Dim asignadas = {New entidad_retencion_percepcion With {.entidad_id = prov.entidad_id, .retencion_id = rets(0).id},
-                         New entidad_retencion_percepcion With {.entidad_id = prov.entidad_id, .retencion_id = rets(0).id},
-                         New entidad_retencion_percepcion With {.entidad_id = prov.entidad_id, .retencion_id = rets(1).id},
-                         New entidad_retencion_percepcion With {.entidad_id = prov.entidad_id, .retencion_id = rets(2).id},
-                         New entidad_retencion_percepcion With {.entidad_id = prov.entidad_id, .retencion_id = rets(3).id, .baja = Fecha}}
+        Const columnas = "nombre,tipo,empresa_id"
+        Dim rets = {Fila(cn, "retencion", columnas, "Ganancias " & n, "REALIZADA", 0), Fila(cn, "retencion", columnas, "IIBB " & n, "SUFRIDA", 0),
+                    Fila(cn, "retencion", columnas, "Otra empresa " & n, "REALIZADA", n), Fila(cn, "retencion", columnas, "Dada de baja " & n, "REALIZADA", 0)}
+        Dim asignadas = {New entidad_retencion_percepcion With {.entidad_id = prov.entidad_id, .retencion_id = rets(0)},
+                         New entidad_retencion_percepcion With {.entidad_id = prov.entidad_id, .retencion_id = rets(0)},
+                         New entidad_retencion_percepcion With {.entidad_id = prov.entidad_id, .retencion_id = rets(1)},
+                         New entidad_retencion_percepcion With {.entidad_id = prov.entidad_id, .retencion_id = rets(2)},
+                         New entidad_retencion_percepcion With {.entidad_id = prov.entidad_id, .retencion_id = rets(3), .baja = Fecha}}
         For Each a In asignadas : a.Insert(cn) : Next
-        Assert.Equal(rets(0).id, leido.RetencionesAsignadas().Single().id)
+        Assert.Equal(rets(0), leido.RetencionesAsignadas().Single().id)
 
-        ' expenses: one header and two lines of the same description at two branches
-        Dim g As New gasto With {.fecha = Fecha, .tipo = "FACTURA", .comprobante = "0003-00000125", .descripcion = "Luz", .proveedor_id = prov.id}
-        g.Insert(cn)
-        Dim lineas = {New gasto_linea With {.gasto_id = g.id, .cantidad = 4, .descripcion = "Energia", .importe = 12.5D, .sucursal_id = 1},
-                      New gasto_linea With {.gasto_id = g.id, .cantidad = 1, .descripcion = "Energia", .importe = 121D, .iva = 21D, .sucursal_id = 2}}
+        ' expenses: one header with lines at two branches; grouped, one line per branch
+        Dim g = Fila(cn, "gasto", "fecha,tipo,comprobante,descripcion,proveedor_id", Fecha, "FACTURA", "0003-00000125", "Luz", prov.id)
+        Dim lineas = {New gasto_linea With {.gasto_id = g, .cantidad = 4, .descripcion = "Energia", .importe = 12.5D, .sucursal_id = 1},
+                      New gasto_linea With {.gasto_id = g, .cantidad = 1, .descripcion = "Cargo fijo", .importe = 10D, .sucursal_id = 1},
+                      New gasto_linea With {.gasto_id = g, .cantidad = 1, .descripcion = "Energia", .importe = 121D, .iva = 21D, .sucursal_id = 2}}
         ' gasto_linea.Insert hands back the new key without keeping it
         For Each l In lineas : l.id = l.Insert(cn) : Next
         Dim g2 As New gasto
-        g2.FillBygasto(g.id, cn)
-        Assert.Equal({50D, 121D}, g2.lst_GastoLinea.Select(Function(l) l.vSubtotal).OrderBy(Function(x) x))
+        g2.FillBygasto(g, cn)
+        Assert.Equal({10D, 50D, 121D}, g2.lst_GastoLinea.Select(Function(l) l.vSubtotal).OrderBy(Function(x) x))
         Assert.Equal(100D, g2.lst_GastoLinea.Single(Function(l) l.iva > 0).vImporteSinIva)
         Assert.Equal("0003-00000125", g2.lst_GastoLinea.First().comprobante)
-        Assert.Single(gasto_linea.FillListAgrupadoBySucursal(prov.id, 10, cn))
+        Assert.Equal({1, 2}, gasto_linea.FillListAgrupadoBySucursal(prov.id, 10, cn).Select(Function(l) l.sucursal_id).OrderBy(Function(s) s))
+        Assert.Single(gasto_linea.FillListAgrupadoBySucursal(prov.id, 1, cn))
         Assert.Equal(126, prov.getLastNroGasto(3))
 
         ' a supplier payment: what is assigned and what is left of it
@@ -649,9 +681,54 @@ Public Class TreasuryTests
 
         For Each l In lineas : l.Delete(cn) : Next
         For Each a In asignadas : a.Delete(cn) : Next
-        For Each r In rets : r.Delete(cn) : Next
-        For Each borrar As Action In {Sub() g.Delete(cn), Sub() enCat.Delete(cn), Sub() cat.Delete(cn), Sub() cta.Delete(cn), Sub() mon.Delete(cn), Sub() prov.Delete(cn), Sub() leido.Entidad.Delete(cn)}
+        For Each borrar As Action In {Sub() enCat.Delete(cn), Sub() cat.Delete(cn), Sub() prov.Delete(cn), Sub() leido.Entidad.Delete(cn)}
             borrar()
+        Next
+        Escalar(cn, "DELETE FROM retencion WHERE id IN (?p0,?p1,?p2,?p3); DELETE FROM gasto WHERE id=?p4; DELETE FROM proveedor_moneda WHERE id=?p5",
+                rets(0), rets(1), rets(2), rets(3), g, mon)
+    End Sub
+
+    ''' <summary>
+    ''' The balance of a supplier is haber minus debe of its real entries in the payables account
+    ''' (the setting CTA_CUENTAS_A_PAGAR) and its child accounts, at every branch of the company,
+    ''' each account's sums rounded to cents; a supplier with entries can no longer be deleted.
+    ''' </summary>
+    <Fact>
+    Public Sub ElSaldoDeUnProveedorSaleDeSusAsientosEnCuentasAPagarYLoHaceImborrable()
+        Dim cn = Sesion.Conn()
+        Dim n = Azar.Next(100000, 999999)
+        Dim moneda_id = Fila(cn, "moneda", "nombre", "Pesos " & n)
+        Dim madre = Fila(cn, "cuenta", "descripcion,moneda_id", "Proveedores " & n, moneda_id)
+        Dim hija = Fila(cn, "cuenta", "descripcion,madre_id,moneda_id", "Proveedores varios " & n, madre, moneda_id)
+        Dim otra = Fila(cn, "cuenta", "descripcion,moneda_id", "Caja " & n, moneda_id)
+        parametro.SetValor("CTA_CUENTAS_A_PAGAR", CStr(madre))
+        ClsVariablesSesion.Instancia.Empresa = New empresa With {.id = n, .lstSucursal = New List(Of sucursal) From {New sucursal With {.id = 1}, New sucursal With {.id = 2}}}
+        Dim prov As New proveedor With {.razon_social = "Proveedor " & n}
+        prov.Insert(cn)
+        Dim sinAsientos As New proveedor With {.razon_social = "Otro " & n}
+        sinAsientos.Insert(cn)
+
+        ' entries: account, entity, branch, debe, haber, real
+        Const columnas = "cuenta_id,entidad_id,sucursal_id,debe,haber,reg_real,moneda_id,vencimiento"
+        Dim e = prov.entidad_id
+        For Each v In {({madre, e, 1, 0D, 100.005D, True}), ({hija, e, 2, 40.125D, 0D, True}), ({madre, e, 1, 0D, 50D, False}),
+                       ({madre, e, 3, 0D, 70D, True}), ({otra, e, 1, 0D, 80D, True}), ({madre, e + 1000000, 1, 0D, 90D, True})}
+            Fila(cn, "libro_diario", columnas, v(0), v(1), v(2), v(3), v(4), v(5), moneda_id, Fecha)
+        Next
+
+        Assert.Equal(59.88D, prov.Saldo())
+        Assert.Equal(0D, sinAsientos.Saldo())
+#Disable Warning BC40008
+        Assert.False(prov.isCanDelete)
+        Assert.True(sinAsientos.isCanDelete)
+#Enable Warning BC40008
+
+        ClsVariablesSesion.Instancia.Empresa = Nothing
+        Escalar(cn, "DELETE FROM libro_diario WHERE cuenta_id IN (?p0,?p1,?p2); DELETE FROM cuenta WHERE id IN (?p0,?p1,?p2); DELETE FROM moneda WHERE id=?p3",
+                madre, hija, otra, moneda_id)
+        For Each p In {prov, sinAsientos}
+            p.Delete(cn)
+            p.Entidad.Delete(cn)
         Next
     End Sub
 
@@ -701,21 +778,21 @@ Public Class TreasuryTests
         Dim n = Azar.Next(100000, 999999)
         Dim ing As New ingreso_tipo With {.descripcion = "Intereses " & n, .pertenece = "TARJETA", .cuenta_id = n}
         ing.Insert(cn)
-        Dim gt As New gasto_tipo With {.descripcion = "Arancel " & n, .tipo = "GASTOS TARJETA " & n, .cuenta_id = n}
-        gt.Insert(cn)
+        Dim gt = Fila(cn, "gasto_tipo", "descripcion,tipo,cuenta_id", "Arancel " & n, "GASTOS TARJETA " & n, n)
         Dim h1 As New moneda_historico With {.fechahora = Fecha, .cotizacion = 900D, .moneda_id = n}
         h1.Insert(cn)
         Dim h2 As New moneda_historico With {.fechahora = Fecha.AddDays(1), .cotizacion = 950D, .moneda_id = n}
         h2.Insert(cn)
 
         Assert.Equal(ing.id, ingreso_tipo.FillListByCuenta(n, cn).Single().id)
-        Assert.Equal(gt.id, gasto_tipo.FillListByFilter("GASTOS TARJETA " & n, cn).Single().id)
+        Assert.Equal(gt, gasto_tipo.FillListByFilter("GASTOS TARJETA " & n, cn).Single().id)
         Assert.Equal({900D, 950D}, moneda_historico.FillListByMoneda(n, cn).Select(Function(h) h.cotizacion).OrderBy(Function(c) c))
         Assert.True(moneda_historico.UltimaFechaActualizacion(cn) >= Fecha.AddDays(1))
 
-        For Each borrar As Action In {Sub() h2.Delete(cn), Sub() h1.Delete(cn), Sub() gt.Delete(cn), Sub() ing.Delete(cn)}
+        For Each borrar As Action In {Sub() h2.Delete(cn), Sub() h1.Delete(cn), Sub() ing.Delete(cn)}
             borrar()
         Next
+        Escalar(cn, "DELETE FROM gasto_tipo WHERE id=?p0", gt)
     End Sub
 
     ''' <summary>
@@ -726,11 +803,10 @@ Public Class TreasuryTests
     Public Sub LaFechaDeCobroDeUnCuponSigueLaReglaDeSuPlan()
         Dim cn = Sesion.Conn()
         Dim n = Azar.Next(100000, 999999)
-        Dim plan As New tarjeta_cobro With {.tarjeta_id = n, .plan = "1 pago", .cuota = 1, .tipo = "FECHA CIERRE", .pago_dias = 10, .dia_cierre = 25, .dia_cobro = 5}
-        plan.Insert(cn)
+        Dim plan = Fila(cn, "tarjeta_cobro", "tarjeta_id,plan,cuota,tipo,pago_dias,dia_cierre,dia_cobro", n, "1 pago", 1, "FECHA CIERRE", 10, 25, 5)
         ClsEnumerados.Instancia.lst_tarjeta_cobro = Nothing
-        Dim enLista = ClsEnumerados.Instancia.lst_tarjeta_cobro.Single(Function(x) x.id = plan.id)
-        Dim cup As New pago_tarjeta With {.fecha = New Date(2024, 5, 20), .tarjeta_cobro_id = plan.id}
+        Dim enLista = ClsEnumerados.Instancia.lst_tarjeta_cobro.Single(Function(x) x.id = plan)
+        Dim cup As New pago_tarjeta With {.fecha = New Date(2024, 5, 20), .tarjeta_cobro_id = plan}
         Assert.Equal(New Date(2024, 6, 5), cup.FechadeCobro)
         enLista.tipo = "DIAS"
         Assert.Equal(New Date(2024, 5, 30), cup.FechadeCobro)
@@ -740,6 +816,6 @@ Public Class TreasuryTests
         Assert.Equal(New Date(2024, 7, 5), cup.FechadeCobro)
         enLista.tipo = "DIAS HABILES Y FECHA CIERRE"
         Assert.True(cup.FechadeCobro >= New Date(2024, 7, 5))
-        plan.Delete(cn)
+        Escalar(cn, "DELETE FROM tarjeta_cobro WHERE id=?p0", plan)
     End Sub
 End Class

@@ -460,6 +460,9 @@ Public Class TreasuryTests
         cup.Insert(cn)
         Dim cupPago As New cupon_pago With {.importe = 80D, .fecha_pago = Fecha, .fechahora = Fecha, .cupon_id = cup.id}
         cupPago.Insert(cn)
+        Dim gc = gift_card.Emitir(50D, 0, 0, Fecha, cn)
+        Dim conGc As New pago_gift_card With {.pago_id = p.id, .gift_card_id = gc.id}
+        conGc.Insert(cn)
 
         Dim v As New pago_vale
         v.FillByPago(p.id, cn)
@@ -480,10 +483,13 @@ Public Class TreasuryTests
         Assert.Equal(300D, t2.importe)
         Assert.Equal("7/" & n, t2.v_cuponLote)
         Assert.Equal(80D, cup.lstCuponPago.Single().importe)
+        Dim gc2 As New pago_gift_card
+        gc2.FillByPago(p.id, cn)
+        Assert.Equal(gc.codigo, gc2.GiftCard.codigo)
 
         For Each borrar As Action In {Sub() cupPago.Delete(cn), Sub() cup.Delete(cn), Sub() tarj.Delete(cn), Sub() ret.Delete(cn), Sub() cta.Delete(cn),
                                       Sub() digital.Delete(cn), Sub() cuentaDig.Delete(cn), Sub() cuotas(0).Delete(cn), Sub() cuotas(1).Delete(cn),
-                                      Sub() vale.Delete(cn), Sub() p.Delete(cn)}
+                                      Sub() vale.Delete(cn), Sub() conGc.Delete(cn), Sub() gc.lstGiftCardMovimiento.Single().Delete(cn), Sub() gc.Delete(cn), Sub() p.Delete(cn)}
             borrar()
         Next
         Assert.Empty(pago_digital.FillListByNroCupon("K" & n, cn))

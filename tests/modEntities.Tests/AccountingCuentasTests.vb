@@ -30,9 +30,8 @@ Public Class AccountingCuentasTests
         FormasDePago(New forma_pago With {.tipo = "EFECTIVO", .aplicable = "CLIENTE", .moneda_id = 99000001},
                      New forma_pago With {.tipo = "EFECTIVO", .aplicable = "CLIENTE", .moneda_id = 99000002})
         Dim fps = ClsEnumerados.Instancia.Formas_Pago
-        For Each p In prestamo.FillListByEntidad(ENTIDAD, cn)
-            p.Delete(cn)
-        Next
+        Ejecutar("DELETE pl FROM prestamo_linea pl JOIN prestamo p ON p.id=pl.prestamo_id WHERE p.entidad_id=?p0", ENTIDAD)
+        Ejecutar("DELETE FROM prestamo WHERE entidad_id=?p0", ENTIDAD)
         Dim nuevo As New prestamo With {.nro_prestamo = "PRUEBA", .fecha = #6/1/2020#, .cuotas = 3, .interes = 10D, .tipo = "OTORGADO", .entidad_id = ENTIDAD}
         nuevo.Insert(cn)
         For Each l In {New prestamo_linea With {.prestamo_id = nuevo.id, .forma_pago_id = fps(0).id, .importe = 100D},
@@ -60,9 +59,7 @@ Public Class AccountingCuentasTests
         Assert.Equal(10100D, p1.v_ImporteCuota)
         Assert.Equal(1010D, p1.v_PrimerInteres)
 
-        For Each l In p1.lst_PrestamoLinea
-            l.Delete(cn)
-        Next
+        Ejecutar("DELETE FROM prestamo_linea WHERE prestamo_id=?p0", p1.id)
         p1.Delete(cn)
     End Sub
 

@@ -75,7 +75,7 @@ Public Class condicion_iva
     Public Sub FillBycondicion_iva(ByVal Id As Integer, ByRef _Conexion As MySqlConnection)
         Using Comando As New MySqlCommand
             With Comando
-                .CommandText = "SELECT " & CAMPOS & " FROM condicion_iva p WHERE id=?id"
+                .CommandText = "SELECT " & CAMPOS & " FROM condicion_iva c WHERE id=?id"
                 .Connection = _Conexion
                 .Parameters.AddWithValue("id", Id)
                 Dim da As New MySqlDataAdapter(Comando)

@@ -2,5 +2,4 @@
 ''' One general state that an air equipment may be in (npJsonListasEquiposAire.lstEstadoGeneralEquipo).
 ''' </summary>
 Public Class npJsonEstadoGeneralEquipo
-    Public Property nombre As String = ""
 End Class

@@ -2,5 +2,4 @@
 ''' One range that an air equipment may be given (npJsonListasEquiposAire.lstRango).
 ''' </summary>
 Public Class npJsonRango
-    Public Property nombre As String = ""
 End Class

@@ -81,6 +81,26 @@ Public Class CoreParametrosTests
     End Sub
 
     <Fact>
+    Public Sub UnParametroQueFaltaSeGuardaConSuDefectoYElDeUnaSucursalSoloValeParaElla()
+        Sesion.Conn()
+        Dim sucursal = ClsVariablesSesion.Instancia.Sucursal
+        Ejecutar("DELETE FROM parametro WHERE nombre='USA REMITOS INTERNOS'")
+        Try
+            ClsVariablesSesion.Instancia.Sucursal = New sucursal With {.id = 7}
+            Assert.Equal("1", cfg_Configuracion.Param_USA_REMITOS_INTERNOS)
+            Assert.Equal("1|TOTAL|SISTEMA|7", CStr(Ejecutar("SELECT CONCAT(valor,'|',acceso,'|',modulo,'|',sucursal_id) FROM parametro WHERE nombre='USA REMITOS INTERNOS'")))
+            Ejecutar("UPDATE parametro SET valor='0' WHERE nombre='USA REMITOS INTERNOS'")
+            Assert.Equal("0", cfg_Configuracion.Param_USA_REMITOS_INTERNOS)
+            ClsVariablesSesion.Instancia.Sucursal = New sucursal With {.id = 8}
+            Assert.Equal("1", cfg_Configuracion.Param_USA_REMITOS_INTERNOS)
+            Assert.Equal(2L, CLng(Ejecutar("SELECT COUNT(*) FROM parametro WHERE nombre='USA REMITOS INTERNOS'")))
+        Finally
+            ClsVariablesSesion.Instancia.Sucursal = sucursal
+            Ejecutar("DELETE FROM parametro WHERE nombre='USA REMITOS INTERNOS'")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub LaConfiguracionDeUnUsuarioPorFormularioSeGuardaYSeLee()
         Dim cn = Sesion.Conn()
         Try
@@ -165,6 +185,62 @@ Public Class CoreColumnasUsuarioTests
     End Sub
 
     <Fact>
+    Public Sub LaGrillaRecuerdaElOrdenDeLasFilasAunqueLosDatosLleguenDespues()
+        Dim cn = Sesion.Conn()
+        Ejecutar("DELETE FROM usuario_configuracion WHERE nombre_form=?p0", NOMBRE_FORM)
+        Try
+            Dim datos As New DataTable
+            datos.Columns.Add("A", GetType(Integer))
+            For Each v In {2, 3, 1}
+                datos.Rows.Add(v)
+            Next
+            For vez = 1 To 2
+                Using frm As New Form With {.Size = New Size(500, 300)}
+                    Dim dgv As New DataGridView With {.Name = "dgvPrueba", .Dock = DockStyle.Fill}
+                    frm.Controls.Add(dgv)
+                    frm.Show()
+                    ClsColumnasUsuario.Activar(dgv, NOMBRE_FORM, recordarOrdenFilas:=True)
+                    dgv.DataSource = datos.Copy
+                    If vez = 1 Then
+                        dgv.Sort(dgv.Columns("A"), System.ComponentModel.ListSortDirection.Descending)
+                    Else
+                        Assert.Equal("3|2|1", String.Join("|", dgv.Rows.Cast(Of DataGridViewRow).Select(Function(r) r.Cells("A").Value).Where(Function(v) v IsNot Nothing)))
+                    End If
+                    frm.Close()
+                End Using
+                Assert.Equal("A:D", usuario_configuracion.GetPorUsuarioForm(ClsVariablesSesion.Instancia.Usuario.id, NOMBRE_FORM, cn).GetValor("dgvPrueba_ordenFilas"))
+            Next
+        Finally
+            Ejecutar("DELETE FROM usuario_configuracion WHERE nombre_form=?p0", NOMBRE_FORM)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SinConfiguracionGuardadaSeTomanLosAnchosAnterioresDelUsuarioYRestaurarlosNoGuardaNada()
+        Sesion.Conn()
+        Ejecutar("DELETE FROM usuario_configuracion WHERE nombre_form=?p0", NOMBRE_FORM)
+        Dim u = ClsVariablesSesion.Instancia.Usuario
+        Dim json = u.json
+        Try
+            Dim columna = Function(form As String, nombre As String, indice As Integer, ancho As Integer) String.Format("{{""FrmName"":""{0}"",""GridName"":""dgvPrueba"",""ColumnName"":""{1}"",""ColumnDisplayIndex"":{2},""ColumnWidth"":{3}}}", form, nombre, indice, ancho)
+            u.json = "{""lstFrmSettings"":[" & String.Join(",", columna(NOMBRE_FORM, "C", 0, 140), columna(NOMBRE_FORM, "B", 1, 0), columna(NOMBRE_FORM, "A", 2, 90), columna("OtroForm", "A", 0, 300)) & "]}"
+            Dim dgv As DataGridView = Nothing
+            Using frm = NuevaGrilla(dgv)
+                Dim anchoB = dgv.Columns("B").Width
+                ClsColumnasUsuario.Activar(dgv, NOMBRE_FORM, recordarOrdenYAncho:=True)
+                Assert.Equal(140, dgv.Columns("C").Width)
+                Assert.Equal(90, dgv.Columns("A").Width)
+                Assert.Equal(anchoB, dgv.Columns("B").Width)
+                frm.Close()
+            End Using
+            Assert.Equal(0L, CLng(Ejecutar("SELECT COUNT(*) FROM usuario_configuracion WHERE nombre_form=?p0", NOMBRE_FORM)))
+        Finally
+            u.json = json
+            Ejecutar("DELETE FROM usuario_configuracion WHERE nombre_form=?p0", NOMBRE_FORM)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub NoSeOcultaLaUltimaColumnaNiSeOfreceLaQueElCodigoOculto()
         Sesion.Conn()
         Ejecutar("DELETE FROM usuario_configuracion WHERE nombre_form=?p0", NOMBRE_FORM)
@@ -216,6 +292,20 @@ Public Class CoreArchivoProcesadoTests
         End With
     End Function
 
+    ''' <summary>Answers the save dialog that opens next as a user does: types the path and presses Save.</summary>
+    Private Shared Sub GuardarComo(ruta As String)
+        Dim reloj As New System.Windows.Forms.Timer With {.Interval = 100}
+        AddHandler reloj.Tick,
+            Sub()
+                Dim dialogo = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Modal)
+                If dialogo Is Nothing Then Return
+                reloj.Stop()
+                dialogo.Controls.OfType(Of ComboBox)().First(Function(c) c.Text = "banco-prueba-core.txt").Text = ruta
+                dialogo.Controls.OfType(Of Button)().First(Function(b) b.Text = "Save").PerformClick()
+            End Sub
+        reloj.Start()
+    End Sub
+
     <Fact>
     Public Sub UnArchivoDelBancoSeRegistraSeReconoceYSeListaEnElHistorial()
         Sesion.Conn()
@@ -252,6 +342,12 @@ Public Class CoreArchivoProcesadoTests
                 Assert.Equal(3, detalle.Controls.OfType(Of DataGridView)().First().Rows.Count)
                 Assert.Contains("3 registros", detalle.Controls.OfType(Of Label)().First().Text)
                 detalle.Close()
+
+                Dim copia = IO.Path.Combine(IO.Path.GetTempPath(), "banco-prueba-core-copia.txt")
+                IO.File.Delete(copia)
+                GuardarComo(copia)
+                dgv.ContextMenuStrip.Items.Cast(Of ToolStripItem)().First(Function(i) i.Text = "Descargar archivo").PerformClick()
+                Assert.Equal("0001;100.50" & vbCrLf & "0002;30", IO.File.ReadAllText(copia))
                 frm.Close()
             End Using
         Finally
@@ -359,9 +455,9 @@ Public Class CoreJsonTests
         Assert.True(leida.martes)
         Assert.Equal(4, leida.usuario_id)
 
-        Dim listas As New npJsonListasEquiposAire("{""lstRango"":[{""nombre"":""ALTO""},{""nombre"":""BAJO""}],""lstEstadoGeneralEquipo"":[{""nombre"":""BUENO""}]}")
-        Assert.Equal("ALTO|BAJO", String.Join("|", listas.lstRango.Select(Function(r) r.nombre)))
-        Assert.Equal("BUENO", listas.lstEstadoGeneralEquipo.Single.nombre)
+        Dim listas As New npJsonListasEquiposAire("{""lstRango"":[{},{}],""lstEstadoGeneralEquipo"":[{}]}")
+        Assert.Equal(2, listas.lstRango.Count)
+        Assert.Single(listas.lstEstadoGeneralEquipo)
     End Sub
 
     <Fact>
@@ -369,7 +465,7 @@ Public Class CoreJsonTests
         Dim equipo As New npJsonEquipoAire("{""nroSerie"":""X1""}")
         equipo.FromJson("{nroSerie: ")
         Assert.Equal("X1", equipo.nroSerie)
-        Dim listas As New npJsonListasEquiposAire("{""lstRango"":[{""nombre"":""ALTO""}]}")
+        Dim listas As New npJsonListasEquiposAire("{""lstRango"":[{}]}")
         listas.FromJson("no es json")
         Assert.Single(listas.lstRango)
         Assert.Empty(New npJsonFrecuenciaVisita("").lstFrecuenciaVisitas)
@@ -421,7 +517,7 @@ Public Class CoreListadosTests
     End Sub
 
     <Fact>
-    Public Sub UnParametroSinValorNiCondicionesNoDejaCorrerElListadoYUnaListaDeEnterosSeInserta()
+    Public Sub UnParametroSinValorNiCondicionesNoDejaCorrerElListadoYLasListasSeInsertanEnLaConsulta()
         Sesion.Conn()
         Limpiar()
         Try
@@ -432,6 +528,10 @@ Public Class CoreListadosTests
             l.lstListadoParametro.Single.vValor = New List(Of Integer) From {1, 3}
             Dim dt = listado.EjecutarConsulta(l, ClsVariablesSesion.Instancia.getConn)
             Assert.Equal("PRUEBA CORE A|PRUEBA CORE C", String.Join("|", dt.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("nombre")))))
+
+            Dim porNombre = NuevoListado("SELECT nombre FROM feriado WHERE nombre IN (nombres)", "nombres")
+            porNombre.lstListadoParametro.Single.vValor = New List(Of Object) From {"PRUEBA CORE B", "x') OR ('1'='1"}
+            Assert.Equal("PRUEBA CORE B", CStr(Assert.Single(listado.EjecutarConsulta(porNombre, ClsVariablesSesion.Instancia.getConn).Rows.Cast(Of DataRow)).Item("nombre")))
         Finally
             Limpiar()
         End Try
@@ -452,8 +552,8 @@ Public Class CoreListadosTests
             Assert.True(feriado.isDiaHabil(#2031-03-05#))
             Assert.False(feriado.isDiaHabil(#2031-03-08#))
             Dim conFeriado = feriado.IncrementarDiasHabiles(lunes, 3)
-            Assert.True(feriado.isDiaHabil(conFeriado))
-            Assert.True(conFeriado > sinFeriado)
+            Assert.Equal(#2031-03-07#, sinFeriado)
+            Assert.Equal(#2031-03-10#, conFeriado)
 
             Dim f As New feriado
             f.FillByferiado(CInt(Ejecutar("SELECT id FROM feriado WHERE nombre='PRUEBA CORE BANCARIO'")), ClsVariablesSesion.Instancia.getConn)
@@ -499,6 +599,9 @@ Public Class CoreTablasTests
             ci.Insert(cn)
             ClsEnumerados.Instancia.lstCondicionIva = Nothing
             Assert.Equal(ci.id, condicion_iva.CondicionIVAMonotributo)
+            Dim ciLeida As New condicion_iva
+            ciLeida.FillBycondicion_iva(ci.id, cn)
+            Assert.Equal(6, ciLeida.afip_id)
             Assert.Equal("PRUEBA CORE", condicion_iva.GetDescripcionPorAfipId(6, cn))
 
             Dim m As New motivacion With {.entidad_id = 99001, .fuente_id = 3}

@@ -39,6 +39,32 @@ Public Class CoreEnumeradosTests
     End Sub
 
     <Fact>
+    Public Sub LasListasDeLaSucursalSiguenALaSesionYLasVigentesDejanAfueraLasDeBaja()
+        Sesion.Conn()
+        Dim sucursal = ClsVariablesSesion.Instancia.Sucursal
+        Ejecutar("INSERT INTO posnet (descripcion, sucursal_id) VALUES ('PRUEBA CORE 7', 7), ('PRUEBA CORE 8', 8)")
+        Ejecutar("INSERT INTO tarjeta_plastico (nombre, baja) VALUES ('PRUEBA CORE VIGENTE', 0), ('PRUEBA CORE BAJA', 1)")
+        Try
+            With ClsEnumerados.Instancia
+                .lst_Posnet = Nothing
+                .lstTarjetaPlastico = Nothing
+                For Each id In {7, 8}
+                    ClsVariablesSesion.Instancia.Sucursal = New sucursal With {.id = id}
+                    Assert.Equal("PRUEBA CORE " & id, Assert.Single(.lst_PosnetSucursal, Function(p) p.descripcion.StartsWith("PRUEBA CORE")).descripcion)
+                Next
+                Assert.Equal("PRUEBA CORE VIGENTE", Assert.Single(.lstTarjetaPlasticoActivos, Function(t) t.nombre.StartsWith("PRUEBA CORE")).nombre)
+                Assert.Equal(2, .lstTarjetaPlastico.Where(Function(t) t.nombre.StartsWith("PRUEBA CORE")).Count)
+            End With
+        Finally
+            ClsVariablesSesion.Instancia.Sucursal = sucursal
+            Ejecutar("DELETE FROM posnet WHERE descripcion LIKE 'PRUEBA CORE%'")
+            Ejecutar("DELETE FROM tarjeta_plastico WHERE nombre LIKE 'PRUEBA CORE%'")
+            ClsEnumerados.Instancia.lst_Posnet = Nothing
+            ClsEnumerados.Instancia.lstTarjetaPlastico = Nothing
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub LosValoresDeUnEnumYLasTablasSeLeenDeLaBase()
         Sesion.Conn()
         With ClsEnumerados.Instancia
@@ -580,6 +606,20 @@ Public Class CoreTablasTests
             Dim ecLeido As New estilo_control
             ecLeido.FillByestilo_control(ec.id, cn)
             Assert.Equal("PRUEBA CORE", ecLeido.nombre)
+            Dim ep As New estilo_propiedad With {.nombre = "BackColor", .valor = "Red", .estilo_control_id = ec.id}
+            ep.Insert(cn)
+            Assert.Equal("Red", Assert.Single(estilo_propiedad.FillListByEstilo_control(ec.id, cn)).valor)
+
+            Dim padre As New formulario_grupo With {.nombre = "PRUEBA CORE"}
+            padre.Insert(cn)
+            Dim grupo As New formulario_grupo With {.nombre = "PRUEBA CORE", .orden = 2, .icono = {1, 2, 3}, .formulario_grupo_id = padre.id}
+            grupo.Insert(cn)
+            Dim grupoLeido = Assert.Single(formulario_grupo.FillListByFormulario_grupo(padre.id, cn))
+            Assert.Equal(New Byte() {1, 2, 3}, grupoLeido.icono)
+            Assert.Equal(padre.id, grupoLeido.Formulario_grupo.id)
+            Dim fa As New formulario_argumento With {.argumento = "PRUEBA CORE", .formulario_id = 99001}
+            fa.Insert(cn)
+            Assert.Equal("PRUEBA CORE", Assert.Single(formulario_argumento.FillListByFormulario(99001, cn)).argumento)
 
             Dim sg As New sucursal_grupo With {.nombre = "PRUEBA CORE"}
             sg.Insert(cn)
@@ -609,12 +649,51 @@ Public Class CoreTablasTests
             Assert.True(Math.Abs((m.fecha_alta - Now).TotalMinutes) < 5)
             Assert.Equal(m.fecha_alta, Assert.Single(motivacion.FillListByCliente(99001, cn)).fecha_alta)
         Finally
+            Ejecutar("DELETE p FROM estilo_propiedad p JOIN estilo_control c ON c.id=p.estilo_control_id WHERE c.nombre='PRUEBA CORE'")
             Ejecutar("DELETE FROM estilo_control WHERE nombre='PRUEBA CORE'")
+            Ejecutar("DELETE FROM formulario_grupo WHERE nombre='PRUEBA CORE'")
+            Ejecutar("DELETE FROM formulario_argumento WHERE formulario_id=99001")
             Ejecutar("DELETE FROM sucursal_grupo WHERE nombre LIKE 'PRUEBA CORE%'")
             Ejecutar("DELETE FROM usuario_pto_vta WHERE usuario_id=99001")
             Ejecutar("DELETE FROM condicion_iva WHERE nombre='PRUEBA CORE'")
             Ejecutar("DELETE FROM motivacion WHERE entidad_id=99001")
             ClsEnumerados.Instancia.lstCondicionIva = Nothing
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub LasProfesionesOcupacionesFuentesYRelacionesSeGuardanYSeLeen()
+        Dim cn = Sesion.Conn()
+        Try
+            Dim p As New profesion With {.mee = "PRUEBA CORE"}
+            p.Insert(cn)
+            Assert.Equal("PRUEBA CORE", profesion.FillList(cn).Single(Function(x) x.id = p.id).vProfesionFecha)
+            Dim o As New ocupacion With {.med = "PRUEBA CORE", .fecha_celebracion = #2031-05-12#}
+            o.Insert(cn)
+            Dim oLeida As New ocupacion
+            oLeida.FillByocupacion(o.id, cn)
+            Assert.Equal("PRUEBA CORE " & #2031-05-12#.ToString("m"), oLeida.vOcupacionFecha)
+
+            Dim f As New fuente With {.nombre = "PRUEBA CORE", .tipo = "OTRO CLIENTE", .entidad_id = 99001}
+            f.Insert(cn)
+            Assert.True(IsDBNull(Ejecutar("SELECT fecha FROM fuente WHERE id=?p0", f.id)))
+            Dim fLeida = Assert.Single(fuente.FillListByFilterEntiID(99001, cn))
+            Assert.Equal("OTRO CLIENTE", fLeida.tipo)
+            Assert.Equal(#1900-01-01#, fLeida.fecha)
+
+            ' 99011 and 99012 are related both ways, 99013 only towards 99012: the inverse list of
+            ' 99012 holds just the one it has no row of its own for.
+            For Each par In {"99011|99012", "99012|99011", "99013|99012"}
+                Dim r As New relacion With {.mek = "PRUEBA CORE", .entidad_id_Origen = CInt(par.Split("|"c)(0)), .entidad_id_Destino = CInt(par.Split("|"c)(1))}
+                r.Insert(cn)
+            Next
+            Assert.Equal(99013, Assert.Single(relacion.FillListRelacionInversa(99012, cn)).entidad_id_Origen)
+            Assert.Equal(3, relacion.FillListByEntidadIds(New List(Of Integer) From {99012}, cn).Count)
+        Finally
+            Ejecutar("DELETE FROM profesion WHERE profesion='PRUEBA CORE'")
+            Ejecutar("DELETE FROM ocupacion WHERE ocupacion='PRUEBA CORE'")
+            Ejecutar("DELETE FROM fuente WHERE entidad_id=99001")
+            Ejecutar("DELETE FROM relacion WHERE relacion='PRUEBA CORE'")
         End Try
     End Sub
 End Class

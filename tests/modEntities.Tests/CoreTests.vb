@@ -71,6 +71,7 @@ Public Class CoreEnumeradosTests
             Assert.Equal("CLIENTE|PROVEEDOR|INTERNA", String.Join("|", .BuscarEnumeradoEnBD("motivo", "pertenece")))
             Assert.Empty(.BuscarEnumeradoEnBD("motivo", "descripcion"))
             Assert.Empty(.BuscarEnumeradoEnBD("motivo", "no_existe"))
+            Assert.Equal("VENTA=VENTA|NOTA DE CREDITO=NOTA DE CREDITO|NOTA DE DEBITO=NOTA DE DEBITO", String.Join("|", .lstFacturaTipoVentaClaveValor.Select(Function(d) d.id & "=" & d.valor)))
             Assert.Contains(.lstTables, Function(t) t.name = "convenio_archivo_procesado")
             Assert.DoesNotContain(.lstTables, Function(t) t.name = "cdr")
         End With
@@ -300,7 +301,7 @@ Public Class CoreArchivoProcesadoTests
 
     Private Shared Sub Limpiar()
         Ejecutar("DELETE FROM rendicion_proceso WHERE proceso_id IN (SELECT proceso_id FROM convenio_archivo_procesado WHERE banco_key='PRUEBA')")
-        Ejecutar("DELETE FROM convenio_archivo_procesado WHERE banco_key='PRUEBA'")
+        Ejecutar("DELETE FROM convenio_archivo_procesado WHERE banco_key LIKE 'PRUEBA%'")
         Ejecutar("DELETE FROM convenio_banco_config WHERE banco_key='PRUEBA'")
     End Sub
 
@@ -374,6 +375,34 @@ Public Class CoreArchivoProcesadoTests
                 GuardarComo(copia)
                 dgv.ContextMenuStrip.Items.Cast(Of ToolStripItem)().First(Function(i) i.Text = "Descargar archivo").PerformClick()
                 Assert.Equal("0001;100.50" & vbCrLf & "0002;30", IO.File.ReadAllText(copia))
+                frm.Close()
+            End Using
+        Finally
+            Limpiar()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ElHistorialMuestraSoloSuBancoYLosDiasPedidosConElUltimoEntero()
+        Sesion.Conn()
+        Limpiar()
+        Try
+            Ejecutar("INSERT INTO convenio_archivo_procesado (banco_key, nombre_archivo, fecha_proceso, hash) VALUES ('PRUEBA', 'viejo.txt', ?p0, 'a'), ('PRUEBA', 'hasta.txt', ?p1, 'b'), ('PRUEBA2', 'otro.txt', NOW(), 'c')", Today.AddMonths(-4), Today.AddDays(-10).AddMinutes(1439))
+            Using frm As New Form With {.Size = New Size(800, 400)}
+                Dim uc As New ucHistorialArchivos("PRUEBA")
+                frm.Controls.Add(uc)
+                frm.Show()
+                Dim dgv = uc.Controls.OfType(Of DataGridView)().First()
+                Dim archivos = Function() String.Join("|", dgv.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(DirectCast(r.DataBoundItem, DataRowView)("nombre_archivo"))))
+                Esperar(Function() dgv.DataSource IsNot Nothing)
+                Assert.Equal("hasta.txt", archivos())
+
+                Dim barra = uc.Controls.OfType(Of FlowLayoutPanel)().First()
+                Dim fechas = barra.Controls.OfType(Of DateTimePicker)().ToList()
+                fechas(0).Value = Today.AddMonths(-5)
+                fechas(1).Value = Today.AddDays(-10)
+                barra.Controls.OfType(Of Button)().First(Function(b) b.Text = "Ver").PerformClick()
+                Assert.Equal("hasta.txt|viejo.txt", archivos())
                 frm.Close()
             End Using
         Finally

@@ -39,12 +39,39 @@ Public Class CoreEnumeradosTests
     End Sub
 
     <Fact>
+    Public Sub LasListasDeLaSucursalSiguenALaSesionYLasVigentesDejanAfueraLasDeBaja()
+        Sesion.Conn()
+        Dim sucursal = ClsVariablesSesion.Instancia.Sucursal
+        Ejecutar("INSERT INTO posnet (descripcion, sucursal_id) VALUES ('PRUEBA CORE 7', 7), ('PRUEBA CORE 8', 8)")
+        Ejecutar("INSERT INTO tarjeta_plastico (nombre, baja) VALUES ('PRUEBA CORE VIGENTE', 0), ('PRUEBA CORE BAJA', 1)")
+        Try
+            With ClsEnumerados.Instancia
+                .lst_Posnet = Nothing
+                .lstTarjetaPlastico = Nothing
+                For Each id In {7, 8}
+                    ClsVariablesSesion.Instancia.Sucursal = New sucursal With {.id = id}
+                    Assert.Equal("PRUEBA CORE " & id, Assert.Single(.lst_PosnetSucursal, Function(p) p.descripcion.StartsWith("PRUEBA CORE")).descripcion)
+                Next
+                Assert.Equal("PRUEBA CORE VIGENTE", Assert.Single(.lstTarjetaPlasticoActivos, Function(t) t.nombre.StartsWith("PRUEBA CORE")).nombre)
+                Assert.Equal(2, .lstTarjetaPlastico.Where(Function(t) t.nombre.StartsWith("PRUEBA CORE")).Count)
+            End With
+        Finally
+            ClsVariablesSesion.Instancia.Sucursal = sucursal
+            Ejecutar("DELETE FROM posnet WHERE descripcion LIKE 'PRUEBA CORE%'")
+            Ejecutar("DELETE FROM tarjeta_plastico WHERE nombre LIKE 'PRUEBA CORE%'")
+            ClsEnumerados.Instancia.lst_Posnet = Nothing
+            ClsEnumerados.Instancia.lstTarjetaPlastico = Nothing
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub LosValoresDeUnEnumYLasTablasSeLeenDeLaBase()
         Sesion.Conn()
         With ClsEnumerados.Instancia
             Assert.Equal("CLIENTE|PROVEEDOR|INTERNA", String.Join("|", .BuscarEnumeradoEnBD("motivo", "pertenece")))
             Assert.Empty(.BuscarEnumeradoEnBD("motivo", "descripcion"))
             Assert.Empty(.BuscarEnumeradoEnBD("motivo", "no_existe"))
+            Assert.Equal("VENTA=VENTA|NOTA DE CREDITO=NOTA DE CREDITO|NOTA DE DEBITO=NOTA DE DEBITO", String.Join("|", .lstFacturaTipoVentaClaveValor.Select(Function(d) d.id & "=" & d.valor)))
             Assert.Contains(.lstTables, Function(t) t.name = "convenio_archivo_procesado")
             Assert.DoesNotContain(.lstTables, Function(t) t.name = "cdr")
         End With
@@ -78,6 +105,26 @@ Public Class CoreParametrosTests
     Public Sub UnValorNoNumericoDaCeroYUnIndicadorSoloSeEnciendeConUno()
         ConParametro("PRESUPUESTO DIAS VENCIMIENTO", "siete", Sub() Assert.Equal(0, cfg_Configuracion.Param_PRESUPUESTO_DIAS_VENCIMIENTO))
         ConParametro("USA CLIENTE SIMPLIFICADO", "SI", Sub() Assert.False(cfg_Configuracion.Param_USA_CLIENTE_SIMPLIFICADO))
+    End Sub
+
+    <Fact>
+    Public Sub UnParametroQueFaltaSeGuardaConSuDefectoYElDeUnaSucursalSoloValeParaElla()
+        Sesion.Conn()
+        Dim sucursal = ClsVariablesSesion.Instancia.Sucursal
+        Ejecutar("DELETE FROM parametro WHERE nombre='USA REMITOS INTERNOS'")
+        Try
+            ClsVariablesSesion.Instancia.Sucursal = New sucursal With {.id = 7}
+            Assert.Equal("1", cfg_Configuracion.Param_USA_REMITOS_INTERNOS)
+            Assert.Equal("1|TOTAL|SISTEMA|7", CStr(Ejecutar("SELECT CONCAT(valor,'|',acceso,'|',modulo,'|',sucursal_id) FROM parametro WHERE nombre='USA REMITOS INTERNOS'")))
+            Ejecutar("UPDATE parametro SET valor='0' WHERE nombre='USA REMITOS INTERNOS'")
+            Assert.Equal("0", cfg_Configuracion.Param_USA_REMITOS_INTERNOS)
+            ClsVariablesSesion.Instancia.Sucursal = New sucursal With {.id = 8}
+            Assert.Equal("1", cfg_Configuracion.Param_USA_REMITOS_INTERNOS)
+            Assert.Equal(2L, CLng(Ejecutar("SELECT COUNT(*) FROM parametro WHERE nombre='USA REMITOS INTERNOS'")))
+        Finally
+            ClsVariablesSesion.Instancia.Sucursal = sucursal
+            Ejecutar("DELETE FROM parametro WHERE nombre='USA REMITOS INTERNOS'")
+        End Try
     End Sub
 
     <Fact>
@@ -165,6 +212,62 @@ Public Class CoreColumnasUsuarioTests
     End Sub
 
     <Fact>
+    Public Sub LaGrillaRecuerdaElOrdenDeLasFilasAunqueLosDatosLleguenDespues()
+        Dim cn = Sesion.Conn()
+        Ejecutar("DELETE FROM usuario_configuracion WHERE nombre_form=?p0", NOMBRE_FORM)
+        Try
+            Dim datos As New DataTable
+            datos.Columns.Add("A", GetType(Integer))
+            For Each v In {2, 3, 1}
+                datos.Rows.Add(v)
+            Next
+            For vez = 1 To 2
+                Using frm As New Form With {.Size = New Size(500, 300)}
+                    Dim dgv As New DataGridView With {.Name = "dgvPrueba", .Dock = DockStyle.Fill}
+                    frm.Controls.Add(dgv)
+                    frm.Show()
+                    ClsColumnasUsuario.Activar(dgv, NOMBRE_FORM, recordarOrdenFilas:=True)
+                    dgv.DataSource = datos.Copy
+                    If vez = 1 Then
+                        dgv.Sort(dgv.Columns("A"), System.ComponentModel.ListSortDirection.Descending)
+                    Else
+                        Assert.Equal("3|2|1", String.Join("|", dgv.Rows.Cast(Of DataGridViewRow).Select(Function(r) r.Cells("A").Value).Where(Function(v) v IsNot Nothing)))
+                    End If
+                    frm.Close()
+                End Using
+                Assert.Equal("A:D", usuario_configuracion.GetPorUsuarioForm(ClsVariablesSesion.Instancia.Usuario.id, NOMBRE_FORM, cn).GetValor("dgvPrueba_ordenFilas"))
+            Next
+        Finally
+            Ejecutar("DELETE FROM usuario_configuracion WHERE nombre_form=?p0", NOMBRE_FORM)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SinConfiguracionGuardadaSeTomanLosAnchosAnterioresDelUsuarioYRestaurarlosNoGuardaNada()
+        Sesion.Conn()
+        Ejecutar("DELETE FROM usuario_configuracion WHERE nombre_form=?p0", NOMBRE_FORM)
+        Dim u = ClsVariablesSesion.Instancia.Usuario
+        Dim json = u.json
+        Try
+            Dim columna = Function(form As String, nombre As String, indice As Integer, ancho As Integer) String.Format("{{""FrmName"":""{0}"",""GridName"":""dgvPrueba"",""ColumnName"":""{1}"",""ColumnDisplayIndex"":{2},""ColumnWidth"":{3}}}", form, nombre, indice, ancho)
+            u.json = "{""lstFrmSettings"":[" & String.Join(",", columna(NOMBRE_FORM, "C", 0, 140), columna(NOMBRE_FORM, "B", 1, 0), columna(NOMBRE_FORM, "A", 2, 90), columna("OtroForm", "A", 0, 300)) & "]}"
+            Dim dgv As DataGridView = Nothing
+            Using frm = NuevaGrilla(dgv)
+                Dim anchoB = dgv.Columns("B").Width
+                ClsColumnasUsuario.Activar(dgv, NOMBRE_FORM, recordarOrdenYAncho:=True)
+                Assert.Equal(140, dgv.Columns("C").Width)
+                Assert.Equal(90, dgv.Columns("A").Width)
+                Assert.Equal(anchoB, dgv.Columns("B").Width)
+                frm.Close()
+            End Using
+            Assert.Equal(0L, CLng(Ejecutar("SELECT COUNT(*) FROM usuario_configuracion WHERE nombre_form=?p0", NOMBRE_FORM)))
+        Finally
+            u.json = json
+            Ejecutar("DELETE FROM usuario_configuracion WHERE nombre_form=?p0", NOMBRE_FORM)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub NoSeOcultaLaUltimaColumnaNiSeOfreceLaQueElCodigoOculto()
         Sesion.Conn()
         Ejecutar("DELETE FROM usuario_configuracion WHERE nombre_form=?p0", NOMBRE_FORM)
@@ -198,7 +301,7 @@ Public Class CoreArchivoProcesadoTests
 
     Private Shared Sub Limpiar()
         Ejecutar("DELETE FROM rendicion_proceso WHERE proceso_id IN (SELECT proceso_id FROM convenio_archivo_procesado WHERE banco_key='PRUEBA')")
-        Ejecutar("DELETE FROM convenio_archivo_procesado WHERE banco_key='PRUEBA'")
+        Ejecutar("DELETE FROM convenio_archivo_procesado WHERE banco_key LIKE 'PRUEBA%'")
         Ejecutar("DELETE FROM convenio_banco_config WHERE banco_key='PRUEBA'")
     End Sub
 
@@ -215,6 +318,20 @@ Public Class CoreArchivoProcesadoTests
             End Try
         End With
     End Function
+
+    ''' <summary>Answers the save dialog that opens next as a user does: types the path and presses Save.</summary>
+    Private Shared Sub GuardarComo(ruta As String)
+        Dim reloj As New System.Windows.Forms.Timer With {.Interval = 100}
+        AddHandler reloj.Tick,
+            Sub()
+                Dim dialogo = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Modal)
+                If dialogo Is Nothing Then Return
+                reloj.Stop()
+                dialogo.Controls.OfType(Of ComboBox)().First(Function(c) c.Text = "banco-prueba-core.txt").Text = ruta
+                dialogo.Controls.OfType(Of Button)().First(Function(b) b.Text = "Save").PerformClick()
+            End Sub
+        reloj.Start()
+    End Sub
 
     <Fact>
     Public Sub UnArchivoDelBancoSeRegistraSeReconoceYSeListaEnElHistorial()
@@ -252,6 +369,40 @@ Public Class CoreArchivoProcesadoTests
                 Assert.Equal(3, detalle.Controls.OfType(Of DataGridView)().First().Rows.Count)
                 Assert.Contains("3 registros", detalle.Controls.OfType(Of Label)().First().Text)
                 detalle.Close()
+
+                Dim copia = IO.Path.Combine(IO.Path.GetTempPath(), "banco-prueba-core-copia.txt")
+                IO.File.Delete(copia)
+                GuardarComo(copia)
+                dgv.ContextMenuStrip.Items.Cast(Of ToolStripItem)().First(Function(i) i.Text = "Descargar archivo").PerformClick()
+                Assert.Equal("0001;100.50" & vbCrLf & "0002;30", IO.File.ReadAllText(copia))
+                frm.Close()
+            End Using
+        Finally
+            Limpiar()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ElHistorialMuestraSoloSuBancoYLosDiasPedidosConElUltimoEntero()
+        Sesion.Conn()
+        Limpiar()
+        Try
+            Ejecutar("INSERT INTO convenio_archivo_procesado (banco_key, nombre_archivo, fecha_proceso, hash) VALUES ('PRUEBA', 'viejo.txt', ?p0, 'a'), ('PRUEBA', 'hasta.txt', ?p1, 'b'), ('PRUEBA2', 'otro.txt', NOW(), 'c')", Today.AddMonths(-4), Today.AddDays(-10).AddMinutes(1439))
+            Using frm As New Form With {.Size = New Size(800, 400)}
+                Dim uc As New ucHistorialArchivos("PRUEBA")
+                frm.Controls.Add(uc)
+                frm.Show()
+                Dim dgv = uc.Controls.OfType(Of DataGridView)().First()
+                Dim archivos = Function() String.Join("|", dgv.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(DirectCast(r.DataBoundItem, DataRowView)("nombre_archivo"))))
+                Esperar(Function() dgv.DataSource IsNot Nothing)
+                Assert.Equal("hasta.txt", archivos())
+
+                Dim barra = uc.Controls.OfType(Of FlowLayoutPanel)().First()
+                Dim fechas = barra.Controls.OfType(Of DateTimePicker)().ToList()
+                fechas(0).Value = Today.AddMonths(-5)
+                fechas(1).Value = Today.AddDays(-10)
+                barra.Controls.OfType(Of Button)().First(Function(b) b.Text = "Ver").PerformClick()
+                Assert.Equal("hasta.txt|viejo.txt", archivos())
                 frm.Close()
             End Using
         Finally
@@ -359,9 +510,9 @@ Public Class CoreJsonTests
         Assert.True(leida.martes)
         Assert.Equal(4, leida.usuario_id)
 
-        Dim listas As New npJsonListasEquiposAire("{""lstRango"":[{""nombre"":""ALTO""},{""nombre"":""BAJO""}],""lstEstadoGeneralEquipo"":[{""nombre"":""BUENO""}]}")
-        Assert.Equal("ALTO|BAJO", String.Join("|", listas.lstRango.Select(Function(r) r.nombre)))
-        Assert.Equal("BUENO", listas.lstEstadoGeneralEquipo.Single.nombre)
+        Dim listas As New npJsonListasEquiposAire("{""lstRango"":[{},{}],""lstEstadoGeneralEquipo"":[{}]}")
+        Assert.Equal(2, listas.lstRango.Count)
+        Assert.Single(listas.lstEstadoGeneralEquipo)
     End Sub
 
     <Fact>
@@ -369,7 +520,7 @@ Public Class CoreJsonTests
         Dim equipo As New npJsonEquipoAire("{""nroSerie"":""X1""}")
         equipo.FromJson("{nroSerie: ")
         Assert.Equal("X1", equipo.nroSerie)
-        Dim listas As New npJsonListasEquiposAire("{""lstRango"":[{""nombre"":""ALTO""}]}")
+        Dim listas As New npJsonListasEquiposAire("{""lstRango"":[{}]}")
         listas.FromJson("no es json")
         Assert.Single(listas.lstRango)
         Assert.Empty(New npJsonFrecuenciaVisita("").lstFrecuenciaVisitas)
@@ -421,7 +572,7 @@ Public Class CoreListadosTests
     End Sub
 
     <Fact>
-    Public Sub UnParametroSinValorNiCondicionesNoDejaCorrerElListadoYUnaListaDeEnterosSeInserta()
+    Public Sub UnParametroSinValorNiCondicionesNoDejaCorrerElListadoYLasListasSeInsertanEnLaConsulta()
         Sesion.Conn()
         Limpiar()
         Try
@@ -432,6 +583,10 @@ Public Class CoreListadosTests
             l.lstListadoParametro.Single.vValor = New List(Of Integer) From {1, 3}
             Dim dt = listado.EjecutarConsulta(l, ClsVariablesSesion.Instancia.getConn)
             Assert.Equal("PRUEBA CORE A|PRUEBA CORE C", String.Join("|", dt.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("nombre")))))
+
+            Dim porNombre = NuevoListado("SELECT nombre FROM feriado WHERE nombre IN (nombres)", "nombres")
+            porNombre.lstListadoParametro.Single.vValor = New List(Of Object) From {"PRUEBA CORE B", "x') OR ('1'='1"}
+            Assert.Equal("PRUEBA CORE B", CStr(Assert.Single(listado.EjecutarConsulta(porNombre, ClsVariablesSesion.Instancia.getConn).Rows.Cast(Of DataRow)).Item("nombre")))
         Finally
             Limpiar()
         End Try
@@ -452,8 +607,8 @@ Public Class CoreListadosTests
             Assert.True(feriado.isDiaHabil(#2031-03-05#))
             Assert.False(feriado.isDiaHabil(#2031-03-08#))
             Dim conFeriado = feriado.IncrementarDiasHabiles(lunes, 3)
-            Assert.True(feriado.isDiaHabil(conFeriado))
-            Assert.True(conFeriado > sinFeriado)
+            Assert.Equal(#2031-03-07#, sinFeriado)
+            Assert.Equal(#2031-03-10#, conFeriado)
 
             Dim f As New feriado
             f.FillByferiado(CInt(Ejecutar("SELECT id FROM feriado WHERE nombre='PRUEBA CORE BANCARIO'")), ClsVariablesSesion.Instancia.getConn)
@@ -480,6 +635,20 @@ Public Class CoreTablasTests
             Dim ecLeido As New estilo_control
             ecLeido.FillByestilo_control(ec.id, cn)
             Assert.Equal("PRUEBA CORE", ecLeido.nombre)
+            Dim ep As New estilo_propiedad With {.nombre = "BackColor", .valor = "Red", .estilo_control_id = ec.id}
+            ep.Insert(cn)
+            Assert.Equal("Red", Assert.Single(estilo_propiedad.FillListByEstilo_control(ec.id, cn)).valor)
+
+            Dim padre As New formulario_grupo With {.nombre = "PRUEBA CORE"}
+            padre.Insert(cn)
+            Dim grupo As New formulario_grupo With {.nombre = "PRUEBA CORE", .orden = 2, .icono = {1, 2, 3}, .formulario_grupo_id = padre.id}
+            grupo.Insert(cn)
+            Dim grupoLeido = Assert.Single(formulario_grupo.FillListByFormulario_grupo(padre.id, cn))
+            Assert.Equal(New Byte() {1, 2, 3}, grupoLeido.icono)
+            Assert.Equal(padre.id, grupoLeido.Formulario_grupo.id)
+            Dim fa As New formulario_argumento With {.argumento = "PRUEBA CORE", .formulario_id = 99001}
+            fa.Insert(cn)
+            Assert.Equal("PRUEBA CORE", Assert.Single(formulario_argumento.FillListByFormulario(99001, cn)).argumento)
 
             Dim sg As New sucursal_grupo With {.nombre = "PRUEBA CORE"}
             sg.Insert(cn)
@@ -499,6 +668,9 @@ Public Class CoreTablasTests
             ci.Insert(cn)
             ClsEnumerados.Instancia.lstCondicionIva = Nothing
             Assert.Equal(ci.id, condicion_iva.CondicionIVAMonotributo)
+            Dim ciLeida As New condicion_iva
+            ciLeida.FillBycondicion_iva(ci.id, cn)
+            Assert.Equal(6, ciLeida.afip_id)
             Assert.Equal("PRUEBA CORE", condicion_iva.GetDescripcionPorAfipId(6, cn))
 
             Dim m As New motivacion With {.entidad_id = 99001, .fuente_id = 3}
@@ -506,12 +678,51 @@ Public Class CoreTablasTests
             Assert.True(Math.Abs((m.fecha_alta - Now).TotalMinutes) < 5)
             Assert.Equal(m.fecha_alta, Assert.Single(motivacion.FillListByCliente(99001, cn)).fecha_alta)
         Finally
+            Ejecutar("DELETE p FROM estilo_propiedad p JOIN estilo_control c ON c.id=p.estilo_control_id WHERE c.nombre='PRUEBA CORE'")
             Ejecutar("DELETE FROM estilo_control WHERE nombre='PRUEBA CORE'")
+            Ejecutar("DELETE FROM formulario_grupo WHERE nombre='PRUEBA CORE'")
+            Ejecutar("DELETE FROM formulario_argumento WHERE formulario_id=99001")
             Ejecutar("DELETE FROM sucursal_grupo WHERE nombre LIKE 'PRUEBA CORE%'")
             Ejecutar("DELETE FROM usuario_pto_vta WHERE usuario_id=99001")
             Ejecutar("DELETE FROM condicion_iva WHERE nombre='PRUEBA CORE'")
             Ejecutar("DELETE FROM motivacion WHERE entidad_id=99001")
             ClsEnumerados.Instancia.lstCondicionIva = Nothing
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub LasProfesionesOcupacionesFuentesYRelacionesSeGuardanYSeLeen()
+        Dim cn = Sesion.Conn()
+        Try
+            Dim p As New profesion With {.mee = "PRUEBA CORE"}
+            p.Insert(cn)
+            Assert.Equal("PRUEBA CORE", profesion.FillList(cn).Single(Function(x) x.id = p.id).vProfesionFecha)
+            Dim o As New ocupacion With {.med = "PRUEBA CORE", .fecha_celebracion = #2031-05-12#}
+            o.Insert(cn)
+            Dim oLeida As New ocupacion
+            oLeida.FillByocupacion(o.id, cn)
+            Assert.Equal("PRUEBA CORE " & #2031-05-12#.ToString("m"), oLeida.vOcupacionFecha)
+
+            Dim f As New fuente With {.nombre = "PRUEBA CORE", .tipo = "OTRO CLIENTE", .entidad_id = 99001}
+            f.Insert(cn)
+            Assert.True(IsDBNull(Ejecutar("SELECT fecha FROM fuente WHERE id=?p0", f.id)))
+            Dim fLeida = Assert.Single(fuente.FillListByFilterEntiID(99001, cn))
+            Assert.Equal("OTRO CLIENTE", fLeida.tipo)
+            Assert.Equal(#1900-01-01#, fLeida.fecha)
+
+            ' 99011 and 99012 are related both ways, 99013 only towards 99012: the inverse list of
+            ' 99012 holds just the one it has no row of its own for.
+            For Each par In {"99011|99012", "99012|99011", "99013|99012"}
+                Dim r As New relacion With {.mek = "PRUEBA CORE", .entidad_id_Origen = CInt(par.Split("|"c)(0)), .entidad_id_Destino = CInt(par.Split("|"c)(1))}
+                r.Insert(cn)
+            Next
+            Assert.Equal(99013, Assert.Single(relacion.FillListRelacionInversa(99012, cn)).entidad_id_Origen)
+            Assert.Equal(3, relacion.FillListByEntidadIds(New List(Of Integer) From {99012}, cn).Count)
+        Finally
+            Ejecutar("DELETE FROM profesion WHERE profesion='PRUEBA CORE'")
+            Ejecutar("DELETE FROM ocupacion WHERE ocupacion='PRUEBA CORE'")
+            Ejecutar("DELETE FROM fuente WHERE entidad_id=99001")
+            Ejecutar("DELETE FROM relacion WHERE relacion='PRUEBA CORE'")
         End Try
     End Sub
 End Class

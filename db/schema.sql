@@ -164,7 +164,6 @@ CREATE TABLE IF NOT EXISTS cuenta (
   madre_id INT NULL,
   imputable VARCHAR(1) NULL,
   moneda_id INT NULL,
-  tipo VARCHAR(255) NULL,
   cuenta_a_cobrar_id INT NULL
 );
 
@@ -197,12 +196,15 @@ CREATE TABLE IF NOT EXISTS tarjeta (
 CREATE TABLE IF NOT EXISTS servicio (
   id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
   descripcion VARCHAR(255) NULL,
-  cuenta_id INT NULL
+  cuenta_id INT NULL,
+  tipo VARCHAR(255) NULL,
+  aplicable VARCHAR(255) NULL
 );
 
 CREATE TABLE IF NOT EXISTS cliente_categoria (
   id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
-  categoria VARCHAR(255) NULL
+  categoria VARCHAR(255) NULL,
+  padre_id INT NULL
 );
 
 CREATE TABLE IF NOT EXISTS pto_vta (

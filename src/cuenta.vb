@@ -10,7 +10,6 @@ Public Class cuenta
     Public Property madre_id As Integer
     Public Property imputable As String
     Public Property moneda_id As Integer
-    Public Property tipo As String
     Public Property cuenta_a_cobrar_id As Integer
     Public Property EstadoFila As Char
 

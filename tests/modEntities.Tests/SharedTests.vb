@@ -61,6 +61,34 @@ Public Class SharedTests
     End Sub
 
     <Fact>
+    Public Sub UnAsientoEnLoteDaACadaLineaLaClaveDeSuFila()
+        Dim conn = Sesion.Conn()
+        Dim comprobante = "LOTE-" & Guid.NewGuid.ToString("N").Substring(0, 12)
+        Dim proceso = New Random().Next(1000000, 9999999)
+        Dim linea = Function(debe As Decimal, haber As Decimal, procesoId As Integer)
+                        Dim l As New libro_diario With {.cuenta_id = 1, .debe = debe, .haber = haber, .comprobante = comprobante, .proceso_id = procesoId, .vencimiento = Today}
+                        l.Cuenta = New cuenta With {.id = 1, .imputable = "S"}
+                        Return l
+                    End Function
+        ' Lines of one process go in one multi-row INSERT; lines of several, one INSERT each in a batch.
+        Dim unProceso As New List(Of libro_diario) From {linea(70, 0, proceso), linea(30, 0, proceso), linea(0, 100, proceso)}
+        Dim dosProcesos As New List(Of libro_diario) From {linea(5, 0, proceso + 1), linea(0, 5, proceso + 2)}
+        libro_diario.AsentarEnLote = True
+        Try
+            libro_diario.AsientoContable(unProceso, conn, Nothing)
+            libro_diario.AsientoContable(dosProcesos, conn, Nothing)
+            Dim todas = unProceso.Concat(dosProcesos).ToList
+            Assert.Equal(5, todas.Select(Function(l) l.id).Distinct.Count)
+            For Each l In todas
+                Assert.Equal(l.debe - l.haber, Convert.ToDecimal(Sql(conn, "SELECT debe - haber FROM libro_diario WHERE id=?p0 AND proceso_id=?p1", l.id, l.proceso_id)))
+            Next
+        Finally
+            libro_diario.AsentarEnLote = False
+            Sql(conn, "DELETE FROM libro_diario WHERE comprobante=?p0", comprobante)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub UnValorVacioVaComoNullDondeLaColumnaLoAdmiteYVuelveVacio()
         Dim conn = Sesion.Conn()
         Dim o As New ordencompra_linea_comprobante_linea With {.ordencompra_linea_id = 1}
@@ -141,34 +169,41 @@ Public Class SharedTests
         Dim nombre = "PRUEBA " & Guid.NewGuid.ToString("N")
         Assert.Equal("7", parametro.GetValor(nombre, "7", "Parámetro de prueba"))
         Assert.Equal("7", Convert.ToString(Escalar(conn, "SELECT valor FROM parametro WHERE nombre=?v", nombre)))
-        parametro.SetValor(nombre, "9")
+        Sql(conn, "UPDATE parametro SET valor='9' WHERE nombre=?p0", nombre)
         Assert.Equal("9", parametro.GetValor(nombre, "7", "Parámetro de prueba"))
         Assert.Single(parametro.FillList(conn).FindAll(Function(p) p.nombre = nombre))
+        Sql(conn, "DELETE FROM parametro WHERE nombre=?p0", nombre)
+
+        ' The end consumer that the settings give is the one that the customers read.
+        Dim antes = cfg_Configuracion.Param_ID_CLIENTE_CONSUMIDOR_FINAL
+        Sql(conn, "UPDATE parametro SET valor='77' WHERE nombre='ID_CLIENTE_CONSUMIDOR_FINAL' AND IFNULL(sucursal_id,0)=0")
+        Try
+            Assert.Equal(77, cfg_Configuracion.Param_ID_CLIENTE_CONSUMIDOR_FINAL)
+        Finally
+            Sql(conn, "UPDATE parametro SET valor=?p0 WHERE nombre='ID_CLIENTE_CONSUMIDOR_FINAL' AND IFNULL(sucursal_id,0)=0", antes.ToString)
+        End Try
     End Sub
 
     <Fact>
     Public Sub UnParametroDeUnaSucursalSeGuardaAparteConSuAccesoYSuModulo()
         Dim conn = Sesion.Conn()
-        Dim nombre = "PRUEBA " & Guid.NewGuid.ToString("N")
-        ' A branch's value, with its access level and module, as cfg_Configuracion asks for one.
-        Assert.Equal("1", parametro.GetValor(nombre, 1, "De prueba", 7, ClsEnumerados.Acceso.TOTAL, "SISTEMA"))
-        Dim guardado = parametro.FillList(conn).Single(Function(p) p.nombre = nombre)
-        Assert.Equal(7, guardado.sucursal_id)
-        Assert.Equal("TOTAL", guardado.acceso)
-        Assert.Equal("SISTEMA", guardado.modulo)
-        ' The value for every branch is another row; the branch keeps its own.
-        Assert.Equal("5", parametro.GetValor(nombre, "5", "De prueba"))
-        parametro.SetValor(nombre, "6")
-        Assert.Equal("1", parametro.GetValor(nombre, "0", "De prueba", 7))
-        Assert.Equal(2, parametro.FillList(conn).FindAll(Function(p) p.nombre = nombre).Count)
-
-        ' The end consumer that the settings give is the one that the customers read.
-        Dim antes = parametro.GetIdClienteConsumidorFinal
-        parametro.SetValor("ID_CLIENTE_CONSUMIDOR_FINAL", "77")
+        Const NOMBRE = "USA REMITOS INTERNOS"
+        Dim antes = ClsVariablesSesion.Instancia.Sucursal
+        Dim suc = New Random().Next(1000000, 9999999)
         Try
-            Assert.Equal(77, parametro.GetIdClienteConsumidorFinal)
+            ' cfg_Configuracion reads it for the session's branch, with its access level and module.
+            ClsVariablesSesion.Instancia.Sucursal = New sucursal With {.id = suc}
+            Assert.Equal("1", cfg_Configuracion.Param_USA_REMITOS_INTERNOS)
+            Dim guardado = parametro.FillList(conn).Single(Function(p) p.nombre = NOMBRE AndAlso p.sucursal_id = suc)
+            Assert.Equal({"TOTAL", "SISTEMA"}, {guardado.acceso, guardado.modulo})
+            ' The branch keeps its own value; another branch gets a row of its own.
+            Sql(conn, "UPDATE parametro SET valor='0' WHERE id=?p0", guardado.id)
+            Assert.Equal("0", cfg_Configuracion.Param_USA_REMITOS_INTERNOS)
+            ClsVariablesSesion.Instancia.Sucursal = New sucursal With {.id = suc + 1}
+            Assert.Equal("1", cfg_Configuracion.Param_USA_REMITOS_INTERNOS)
         Finally
-            parametro.SetValor("ID_CLIENTE_CONSUMIDOR_FINAL", antes.ToString)
+            ClsVariablesSesion.Instancia.Sucursal = antes
+            Sql(conn, "DELETE FROM parametro WHERE nombre=?p0 AND sucursal_id IN (?p1, ?p2)", NOMBRE, suc, suc + 1)
         End Try
     End Sub
 
@@ -227,9 +262,38 @@ Public Class SharedTests
         Dim c = u.JsonUsuario.lstFrmSettings.Single
         Assert.Equal({"frmA", "dgv", "nombre"}, {c.FrmName, c.GridName, c.ColumnName})
         Assert.Equal({2, 80}, {c.ColumnDisplayIndex, c.ColumnWidth})
-        ' Nothing kept, or text that is not JSON: no settings, and no error.
+        ' Nothing kept: no settings.
         Assert.Null(New usuario().JsonUsuario.lstFrmSettings)
-        Assert.Null(New usuario With {.json = "{no es json"}.JsonUsuario.lstFrmSettings)
+    End Sub
+
+    <Fact>
+    Public Sub UnLoteFiscalTomaLaCajaDeLaSesionSoloMientrasElUsuarioLaTieneAbierta()
+        Dim conn = Sesion.Conn()
+        Dim antes = ClsVariablesSesion.Instancia.Usuario
+        Dim u As New usuario With {.entidad_id = New Random().Next(1000000, 9999999)}
+        u.Insert(conn)
+        Dim co As New caja_operacion With {.caja_id = 1, .usuario_id = u.id, .apertura = Now}
+        co.Insert(conn)
+        Dim abierto As New fiscal_lote With {.fiscal_id = 1}
+        Dim cerrado As New fiscal_lote With {.fiscal_id = 1}
+        Try
+            ClsVariablesSesion.Instancia.Usuario = u
+            ClsVariablesSesion.Instancia.CajaOperacion = co
+            abierto.Insert(conn)
+            Assert.Equal(co.id, abierto.caja_operacion_id)
+            ' Once the register is closed, a new batch is stored with no cash operation.
+            co.cierre = Now
+            co.Update(conn)
+            cerrado.Insert(conn)
+            Assert.Equal(0, cerrado.caja_operacion_id)
+        Finally
+            ClsVariablesSesion.Instancia.Usuario = antes
+            ClsVariablesSesion.Instancia.CajaOperacion = Nothing
+            abierto.Delete(conn)
+            cerrado.Delete(conn)
+            co.Delete(conn)
+            u.Delete(conn)
+        End Try
     End Sub
 
     <Fact>

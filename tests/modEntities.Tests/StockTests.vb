@@ -426,14 +426,11 @@ Public Class StockDepositoTests
         t.Insert(cn)
         Assert.True(t.isExists)
         Assert.Equal(2, transferencia.UltimoNro)
-        For Each l In {New transferencia_linea With {.cheque_id = 1, .importe = 10, .moneda_id = pesos.id},
-                       New transferencia_linea With {.pago_tarjeta_id = 1, .importe = 20, .moneda_id = pesos.id},
-                       New transferencia_linea With {.pago_vale_id = 1, .importe = 30, .moneda_id = pesos.id},
-                       New transferencia_linea With {.pago_cuenta_id = 1, .importe = 40, .moneda_id = pesos.id},
-                       New transferencia_linea With {.importe = 5, .moneda_id = dolar.id}}
-            l.transferencia_id = t.id
-            l.Insert(cn)
-        Next
+        ' Its lines (written by the treasury's screens): a cheque, a coupon, a voucher, an account
+        ' payment, and cash in dollars.
+        Escalar("INSERT INTO transferencia_linea (transferencia_id, moneda_id, importe, cheque_id, pago_tarjeta_id, pago_vale_id, pago_cuenta_id) VALUES " &
+                "(?t, ?p, 10, 1, 0, 0, 0), (?t, ?p, 20, 0, 1, 0, 0), (?t, ?p, 30, 0, 0, 1, 0), (?t, ?p, 40, 0, 0, 0, 1), (?t, ?d, 5, 0, 0, 0, 0)",
+                "?t", t.id, "?p", pesos.id, "?d", dolar.id)
 
         ' The destination branch finds it unconfirmed, with its lines totalled by kind in pesos.
         Dim recibida = transferencia.FillListByFilter(cn, sucursal_destino:=destino.id, sinConfirmar:=True, conContabilidad:=Nothing).Single

@@ -18,16 +18,6 @@ Public Class calendario
             Return dbTABLAS.prefijo(tabla)
         End Get
     End Property
-    Protected Shared ReadOnly Property lstColumnas As List(Of dbCOLUMNS)
-        Get
-            Return dbTABLAS.lstColumnas(tabla)
-        End Get
-    End Property
-    Protected Shared ReadOnly Property misColumnas(Optional esPrimary As Boolean? = Nothing, Optional esAutoIncrement As Boolean? = Nothing) As List(Of String)
-        Get
-            Return dbTABLAS.misColumnas(tabla, esPrimary, esAutoIncrement, True)
-        End Get
-    End Property
     Public Shared ReadOnly Property CAMPOS As String
         Get
             Return dbTABLAS.CAMPOS(tabla)
@@ -37,17 +27,7 @@ Public Class calendario
     Public Sub New()
         dbTABLAS.Nuevo(Me, tabla)
     End Sub
-    Public Function Clone() As calendario
-        Dim O As New calendario
-        dbTABLAS.Clone(Me, tabla, O)
-        Return O
-    End Function
 
-    Public Shared Function FillList(ByRef _Conexion As MySqlConnection) As List(Of calendario)
-        Dim Lista As New List(Of calendario)
-        CargarLista(Consultar("", _Conexion), Lista)
-        Return Lista
-    End Function
     ''' <summary>
     ''' The filter goes after WHERE (none when empty); its values come as parameters.
     ''' </summary>
@@ -65,13 +45,6 @@ Public Class calendario
             Return Dt
         End Using
     End Function
-    Private Shared Sub CargarLista(ByRef Dt As DataTable, ByRef Lista As List(Of calendario))
-        For Each Fila As DataRow In Dt.Rows
-            Dim O As New calendario
-            CargarFila(Fila, O)
-            Lista.Add(O)
-        Next
-    End Sub
     Private Shared Sub CargarFila(ByRef Fila As DataRow, ByRef O As calendario)
         dbTABLAS.CargarFila(O, tabla, Fila)
     End Sub
@@ -80,20 +53,4 @@ Public Class calendario
         Dim Dt As DataTable = Consultar("id=?id", _Conexion, New MySqlParameter("?id", Id))
         If Dt.Rows.Count > 0 Then CargarFila(Dt.Rows(0), Me)
     End Sub
-
-    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
-        Return id
-    End Function
-    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
-    End Function
-    Public Function InsertUpdate(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        Dim nuevoId As Integer = dbTABLAS.InsertUpdate(Me, tabla, _Conexion, _tran)
-        If nuevoId > 0 Then id = nuevoId
-        Return id
-    End Function
-    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
-    End Function
 End Class

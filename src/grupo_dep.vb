@@ -21,16 +21,6 @@ Public Class grupo_dep
             Return dbTABLAS.prefijo(tabla)
         End Get
     End Property
-    Protected Shared ReadOnly Property lstColumnas As List(Of dbCOLUMNS)
-        Get
-            Return dbTABLAS.lstColumnas(tabla)
-        End Get
-    End Property
-    Protected Shared ReadOnly Property misColumnas(Optional esPrimary As Boolean? = Nothing, Optional esAutoIncrement As Boolean? = Nothing) As List(Of String)
-        Get
-            Return dbTABLAS.misColumnas(tabla, esPrimary, esAutoIncrement, True)
-        End Get
-    End Property
     Public Shared ReadOnly Property CAMPOS As String
         Get
             Return dbTABLAS.CAMPOS(tabla)
@@ -40,17 +30,7 @@ Public Class grupo_dep
     Public Sub New()
         dbTABLAS.Nuevo(Me, tabla)
     End Sub
-    Public Function Clone() As grupo_dep
-        Dim O As New grupo_dep
-        dbTABLAS.Clone(Me, tabla, O)
-        Return O
-    End Function
 
-    Public Shared Function FillList(ByRef _Conexion As MySqlConnection) As List(Of grupo_dep)
-        Dim Lista As New List(Of grupo_dep)
-        CargarLista(Consultar("", _Conexion), Lista)
-        Return Lista
-    End Function
     ''' <summary>
     ''' The filter goes after WHERE (none when empty); its values come as parameters.
     ''' </summary>
@@ -79,29 +59,9 @@ Public Class grupo_dep
         dbTABLAS.CargarFila(O, tabla, Fila)
     End Sub
 
-    Public Sub FillBygrupo_dep(ByVal Id As Integer, ByRef _Conexion As MySqlConnection)
-        Dim Dt As DataTable = Consultar("id=?id", _Conexion, New MySqlParameter("?id", Id))
-        If Dt.Rows.Count > 0 Then CargarFila(Dt.Rows(0), Me)
-    End Sub
     Public Shared Function FillListBySucursal(ByRef _Conexion As MySqlConnection, ByVal sucursal_id As Integer) As List(Of grupo_dep)
         Dim Lista As New List(Of grupo_dep)
         CargarLista(Consultar("sucursal_id=?sucursal_id", _Conexion, New MySqlParameter("?sucursal_id", sucursal_id)), Lista)
         Return Lista
-    End Function
-
-    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
-        Return id
-    End Function
-    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
-    End Function
-    Public Function InsertUpdate(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        Dim nuevoId As Integer = dbTABLAS.InsertUpdate(Me, tabla, _Conexion, _tran)
-        If nuevoId > 0 Then id = nuevoId
-        Return id
-    End Function
-    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
     End Function
 End Class

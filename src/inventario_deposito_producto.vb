@@ -88,16 +88,6 @@ Public Class inventario_deposito_producto
             Return dbTABLAS.prefijo(tabla)
         End Get
     End Property
-    Protected Shared ReadOnly Property lstColumnas As List(Of dbCOLUMNS)
-        Get
-            Return dbTABLAS.lstColumnas(tabla)
-        End Get
-    End Property
-    Protected Shared ReadOnly Property misColumnas(Optional esPrimary As Boolean? = Nothing, Optional esAutoIncrement As Boolean? = Nothing) As List(Of String)
-        Get
-            Return dbTABLAS.misColumnas(tabla, esPrimary, esAutoIncrement, True)
-        End Get
-    End Property
     Public Shared ReadOnly Property CAMPOS As String
         Get
             Return dbTABLAS.CAMPOS(tabla)
@@ -107,17 +97,7 @@ Public Class inventario_deposito_producto
     Public Sub New()
         dbTABLAS.Nuevo(Me, tabla)
     End Sub
-    Public Function Clone() As inventario_deposito_producto
-        Dim O As New inventario_deposito_producto
-        dbTABLAS.Clone(Me, tabla, O)
-        Return O
-    End Function
 
-    Public Shared Function FillList(ByRef _Conexion As MySqlConnection) As List(Of inventario_deposito_producto)
-        Dim Lista As New List(Of inventario_deposito_producto)
-        CargarLista(Consultar("", _Conexion), Lista)
-        Return Lista
-    End Function
     ''' <summary>
     ''' The filter goes after WHERE (none when empty); its values come as parameters.
     ''' </summary>
@@ -171,21 +151,5 @@ Public Class inventario_deposito_producto
         Dim Lista As New List(Of inventario_deposito_producto)
         CargarLista(Consultar("producto_id=?producto_id ORDER BY fecha_carga DESC LIMIT 1", _Conexion, New MySqlParameter("?producto_id", producto_id)), Lista)
         Return If(Lista.FirstOrDefault, New inventario_deposito_producto)
-    End Function
-
-    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
-        Return id
-    End Function
-    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
-    End Function
-    Public Function InsertUpdate(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        Dim nuevoId As Integer = dbTABLAS.InsertUpdate(Me, tabla, _Conexion, _tran)
-        If nuevoId > 0 Then id = nuevoId
-        Return id
-    End Function
-    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
     End Function
 End Class

@@ -33,16 +33,6 @@ Public Class inventario_deposito_rubro
             Return dbTABLAS.prefijo(tabla)
         End Get
     End Property
-    Protected Shared ReadOnly Property lstColumnas As List(Of dbCOLUMNS)
-        Get
-            Return dbTABLAS.lstColumnas(tabla)
-        End Get
-    End Property
-    Protected Shared ReadOnly Property misColumnas(Optional esPrimary As Boolean? = Nothing, Optional esAutoIncrement As Boolean? = Nothing) As List(Of String)
-        Get
-            Return dbTABLAS.misColumnas(tabla, esPrimary, esAutoIncrement, True)
-        End Get
-    End Property
     Public Shared ReadOnly Property CAMPOS As String
         Get
             Return dbTABLAS.CAMPOS(tabla)
@@ -52,17 +42,7 @@ Public Class inventario_deposito_rubro
     Public Sub New()
         dbTABLAS.Nuevo(Me, tabla)
     End Sub
-    Public Function Clone() As inventario_deposito_rubro
-        Dim O As New inventario_deposito_rubro
-        dbTABLAS.Clone(Me, tabla, O)
-        Return O
-    End Function
 
-    Public Shared Function FillList(ByRef _Conexion As MySqlConnection) As List(Of inventario_deposito_rubro)
-        Dim Lista As New List(Of inventario_deposito_rubro)
-        CargarLista(Consultar("", _Conexion), Lista)
-        Return Lista
-    End Function
     ''' <summary>
     ''' The filter goes after WHERE (none when empty); its values come as parameters.
     ''' </summary>
@@ -95,17 +75,5 @@ Public Class inventario_deposito_rubro
         Dim Lista As New List(Of inventario_deposito_rubro)
         CargarLista(Consultar("inventario_id=?inventario_id AND deposito_id=?deposito_id", _Conexion, New MySqlParameter("?inventario_id", inventario_id), New MySqlParameter("?deposito_id", deposito_id)), Lista)
         Return Lista
-    End Function
-
-    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
-        Return inventario_id
-    End Function
-    Public Function InsertUpdate(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        dbTABLAS.InsertUpdate(Me, tabla, _Conexion, _tran)
-        Return inventario_id
-    End Function
-    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
     End Function
 End Class

@@ -110,16 +110,6 @@ Public Class producto_calculo
             Return dbTABLAS.prefijo(tabla)
         End Get
     End Property
-    Protected Shared ReadOnly Property lstColumnas As List(Of dbCOLUMNS)
-        Get
-            Return dbTABLAS.lstColumnas(tabla)
-        End Get
-    End Property
-    Protected Shared ReadOnly Property misColumnas(Optional esPrimary As Boolean? = Nothing, Optional esAutoIncrement As Boolean? = Nothing) As List(Of String)
-        Get
-            Return dbTABLAS.misColumnas(tabla, esPrimary, esAutoIncrement, True)
-        End Get
-    End Property
     Public Shared ReadOnly Property CAMPOS As String
         Get
             Return dbTABLAS.CAMPOS(tabla)
@@ -129,17 +119,7 @@ Public Class producto_calculo
     Public Sub New()
         dbTABLAS.Nuevo(Me, tabla)
     End Sub
-    Public Function Clone() As producto_calculo
-        Dim O As New producto_calculo
-        dbTABLAS.Clone(Me, tabla, O)
-        Return O
-    End Function
 
-    Public Shared Function FillList(ByRef _Conexion As MySqlConnection) As List(Of producto_calculo)
-        Dim Lista As New List(Of producto_calculo)
-        CargarLista(Consultar("", _Conexion), Lista)
-        Return Lista
-    End Function
     Public Shared Function FillListByTipo_producto_calculo(ByVal tipo_producto_calculo_id As Integer, ByRef _Conexion As MySqlConnection) As List(Of producto_calculo)
         Dim Lista As New List(Of producto_calculo)
         CargarLista(Consultar("tipo_producto_calculo_id=?tipo_producto_calculo_id", _Conexion, New MySqlParameter("?tipo_producto_calculo_id", tipo_producto_calculo_id)), Lista)
@@ -178,10 +158,6 @@ Public Class producto_calculo
         dbTABLAS.CargarFila(O, tabla, Fila)
     End Sub
 
-    Public Sub FillByproducto_calculo(ByVal Id As Integer, ByRef _Conexion As MySqlConnection)
-        Dim Dt As DataTable = Consultar("id=?id", _Conexion, New MySqlParameter("?id", Id))
-        If Dt.Rows.Count > 0 Then CargarFila(Dt.Rows(0), Me)
-    End Sub
     ''' <summary>
     ''' The rows of a product for the session's company; a listaPrecioId above 0 keeps the rows of that
     ''' list and those for all lists (0).
@@ -228,21 +204,5 @@ Public Class producto_calculo
     Public Shared Function getStrProductoCalculoSubtotal(ByVal lst As List(Of producto_calculo), ByVal idProv As Integer, ByVal cantidad As Integer, Optional ByVal strTipoCalculo As String = "", Optional ByVal listaPrecioId As Integer = 0, Optional ByVal mostrarListaPrecios As Boolean = False) As String
         Dim filas = getLstProductoCalculo(lst, idProv, True, strTipoCalculo).FindAll(Function(x) listaPrecioId = 0 OrElse x.lista_precio_id = 0 OrElse x.lista_precio_id = listaPrecioId)
         Return String.Join(" | ", filas.Select(Function(x) x.Tipo_producto_calculo.tipo & ": " & x.vValor(cantidad) & If(mostrarListaPrecios AndAlso x.lista_precio_id > 0, " (L" & x.lista_precio_id & ")", "")))
-    End Function
-
-    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
-        Return id
-    End Function
-    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
-    End Function
-    Public Function InsertUpdate(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        Dim nuevoId As Integer = dbTABLAS.InsertUpdate(Me, tabla, _Conexion, _tran)
-        If nuevoId > 0 Then id = nuevoId
-        Return id
-    End Function
-    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
     End Function
 End Class

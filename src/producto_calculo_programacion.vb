@@ -37,16 +37,6 @@ Public Class producto_calculo_programacion
             Return dbTABLAS.prefijo(tabla)
         End Get
     End Property
-    Protected Shared ReadOnly Property lstColumnas As List(Of dbCOLUMNS)
-        Get
-            Return dbTABLAS.lstColumnas(tabla)
-        End Get
-    End Property
-    Protected Shared ReadOnly Property misColumnas(Optional esPrimary As Boolean? = Nothing, Optional esAutoIncrement As Boolean? = Nothing) As List(Of String)
-        Get
-            Return dbTABLAS.misColumnas(tabla, esPrimary, esAutoIncrement, True)
-        End Get
-    End Property
     Public Shared ReadOnly Property CAMPOS As String
         Get
             Return dbTABLAS.CAMPOS(tabla)
@@ -56,17 +46,7 @@ Public Class producto_calculo_programacion
     Public Sub New()
         dbTABLAS.Nuevo(Me, tabla)
     End Sub
-    Public Function Clone() As producto_calculo_programacion
-        Dim O As New producto_calculo_programacion
-        dbTABLAS.Clone(Me, tabla, O)
-        Return O
-    End Function
 
-    Public Shared Function FillList(ByRef _Conexion As MySqlConnection) As List(Of producto_calculo_programacion)
-        Dim Lista As New List(Of producto_calculo_programacion)
-        CargarLista(Consultar("", _Conexion), Lista)
-        Return Lista
-    End Function
     Public Shared Function FillListByProducto(ByVal producto_id As Integer, ByRef _Conexion As MySqlConnection) As List(Of producto_calculo_programacion)
         Dim Lista As New List(Of producto_calculo_programacion)
         CargarLista(Consultar("producto_id=?producto_id", _Conexion, New MySqlParameter("?producto_id", producto_id)), Lista)
@@ -100,27 +80,7 @@ Public Class producto_calculo_programacion
         dbTABLAS.CargarFila(O, tabla, Fila)
     End Sub
 
-    Public Sub FillByproducto_calculo_programacion(ByVal Id As Integer, ByRef _Conexion As MySqlConnection)
-        Dim Dt As DataTable = Consultar("id=?id", _Conexion, New MySqlParameter("?id", Id))
-        If Dt.Rows.Count > 0 Then CargarFila(Dt.Rows(0), Me)
-    End Sub
     Public Shared Function getStrProductoCalculoProgramacionSubtotal(ByVal lst As List(Of producto_calculo_programacion), ByVal idProv As Integer, ByVal cantidad As Integer, Optional ByVal strTipoCalculo As String = "", Optional ByVal listaPrecioId As Integer = 0, Optional ByVal mostrarListaPrecios As Boolean = False) As String
         Return producto_calculo.getStrProductoCalculoSubtotal(lst.Select(Function(x) x.vProductoCalculo).ToList, idProv, cantidad, strTipoCalculo, listaPrecioId, mostrarListaPrecios)
-    End Function
-
-    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
-        Return id
-    End Function
-    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
-    End Function
-    Public Function InsertUpdate(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        Dim nuevoId As Integer = dbTABLAS.InsertUpdate(Me, tabla, _Conexion, _tran)
-        If nuevoId > 0 Then id = nuevoId
-        Return id
-    End Function
-    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
     End Function
 End Class

@@ -20,16 +20,6 @@ Public Class producto_grupo_linea
             Return dbTABLAS.prefijo(tabla)
         End Get
     End Property
-    Protected Shared ReadOnly Property lstColumnas As List(Of dbCOLUMNS)
-        Get
-            Return dbTABLAS.lstColumnas(tabla)
-        End Get
-    End Property
-    Protected Shared ReadOnly Property misColumnas(Optional esPrimary As Boolean? = Nothing, Optional esAutoIncrement As Boolean? = Nothing) As List(Of String)
-        Get
-            Return dbTABLAS.misColumnas(tabla, esPrimary, esAutoIncrement, True)
-        End Get
-    End Property
     Public Shared ReadOnly Property CAMPOS As String
         Get
             Return dbTABLAS.CAMPOS(tabla)
@@ -39,17 +29,7 @@ Public Class producto_grupo_linea
     Public Sub New()
         dbTABLAS.Nuevo(Me, tabla)
     End Sub
-    Public Function Clone() As producto_grupo_linea
-        Dim O As New producto_grupo_linea
-        dbTABLAS.Clone(Me, tabla, O)
-        Return O
-    End Function
 
-    Public Shared Function FillList(ByRef _Conexion As MySqlConnection) As List(Of producto_grupo_linea)
-        Dim Lista As New List(Of producto_grupo_linea)
-        CargarLista(Consultar("", _Conexion), Lista)
-        Return Lista
-    End Function
     Public Shared Function FillListByProductoGrupoID(ByVal producto_grupo_id As Integer, ByRef _Conexion As MySqlConnection) As List(Of producto_grupo_linea)
         Dim Lista As New List(Of producto_grupo_linea)
         CargarLista(Consultar("producto_grupo_id=?producto_grupo_id", _Conexion, New MySqlParameter("?producto_grupo_id", producto_grupo_id)), Lista)
@@ -83,10 +63,6 @@ Public Class producto_grupo_linea
         dbTABLAS.CargarFila(O, tabla, Fila)
     End Sub
 
-    Public Sub FillByproducto_grupo_linea(ByVal Id As Integer, ByRef _Conexion As MySqlConnection)
-        Dim Dt As DataTable = Consultar("id=?id", _Conexion, New MySqlParameter("?id", Id))
-        If Dt.Rows.Count > 0 Then CargarFila(Dt.Rows(0), Me)
-    End Sub
     ''' <summary>
     ''' The groups of a product; without incluirBajas, only those of groups not retired (fecha_baja NULL).
     ''' </summary>
@@ -96,21 +72,5 @@ Public Class producto_grupo_linea
         If Not incluirBajas Then filtro &= " AND producto_grupo_id IN (SELECT id FROM producto_grupo WHERE ISNULL(fecha_baja))"
         CargarLista(Consultar(filtro, _Conexion, New MySqlParameter("?producto_id", producto_id)), Lista)
         Return Lista
-    End Function
-
-    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
-        Return id
-    End Function
-    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
-    End Function
-    Public Function InsertUpdate(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        Dim nuevoId As Integer = dbTABLAS.InsertUpdate(Me, tabla, _Conexion, _tran)
-        If nuevoId > 0 Then id = nuevoId
-        Return id
-    End Function
-    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
     End Function
 End Class

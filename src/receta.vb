@@ -49,16 +49,6 @@ Public Class receta
             Return dbTABLAS.prefijo(tabla)
         End Get
     End Property
-    Protected Shared ReadOnly Property lstColumnas As List(Of dbCOLUMNS)
-        Get
-            Return dbTABLAS.lstColumnas(tabla)
-        End Get
-    End Property
-    Protected Shared ReadOnly Property misColumnas(Optional esPrimary As Boolean? = Nothing, Optional esAutoIncrement As Boolean? = Nothing) As List(Of String)
-        Get
-            Return dbTABLAS.misColumnas(tabla, esPrimary, esAutoIncrement, True)
-        End Get
-    End Property
     Public Shared ReadOnly Property CAMPOS As String
         Get
             Return dbTABLAS.CAMPOS(tabla)
@@ -68,17 +58,7 @@ Public Class receta
     Public Sub New()
         dbTABLAS.Nuevo(Me, tabla)
     End Sub
-    Public Function Clone() As receta
-        Dim O As New receta
-        dbTABLAS.Clone(Me, tabla, O)
-        Return O
-    End Function
 
-    Public Shared Function FillList(ByRef _Conexion As MySqlConnection) As List(Of receta)
-        Dim Lista As New List(Of receta)
-        CargarLista(Consultar("", _Conexion), Lista)
-        Return Lista
-    End Function
     ''' <summary>
     ''' The filter goes after WHERE (none when empty); its values come as parameters.
     ''' </summary>
@@ -96,13 +76,6 @@ Public Class receta
             Return Dt
         End Using
     End Function
-    Private Shared Sub CargarLista(ByRef Dt As DataTable, ByRef Lista As List(Of receta))
-        For Each Fila As DataRow In Dt.Rows
-            Dim O As New receta
-            CargarFila(Fila, O)
-            Lista.Add(O)
-        Next
-    End Sub
     Private Shared Sub CargarFila(ByRef Fila As DataRow, ByRef O As receta)
         dbTABLAS.CargarFila(O, tabla, Fila)
     End Sub
@@ -111,19 +84,4 @@ Public Class receta
         Dim Dt As DataTable = Consultar("producto_id=?id", _Conexion, New MySqlParameter("?id", Id))
         If Dt.Rows.Count > 0 Then CargarFila(Dt.Rows(0), Me)
     End Sub
-
-    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
-        Return producto_id
-    End Function
-    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
-    End Function
-    Public Function InsertUpdate(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        dbTABLAS.InsertUpdate(Me, tabla, _Conexion, _tran)
-        Return producto_id
-    End Function
-    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
-    End Function
 End Class

@@ -29,16 +29,6 @@ Public Class trabajo
             Return dbTABLAS.prefijo(tabla)
         End Get
     End Property
-    Protected Shared ReadOnly Property lstColumnas As List(Of dbCOLUMNS)
-        Get
-            Return dbTABLAS.lstColumnas(tabla)
-        End Get
-    End Property
-    Protected Shared ReadOnly Property misColumnas(Optional esPrimary As Boolean? = Nothing, Optional esAutoIncrement As Boolean? = Nothing) As List(Of String)
-        Get
-            Return dbTABLAS.misColumnas(tabla, esPrimary, esAutoIncrement, True)
-        End Get
-    End Property
     Public Shared ReadOnly Property CAMPOS As String
         Get
             Return dbTABLAS.CAMPOS(tabla)
@@ -48,17 +38,7 @@ Public Class trabajo
     Public Sub New()
         dbTABLAS.Nuevo(Me, tabla)
     End Sub
-    Public Function Clone() As trabajo
-        Dim O As New trabajo
-        dbTABLAS.Clone(Me, tabla, O)
-        Return O
-    End Function
 
-    Public Shared Function FillList(ByRef _Conexion As MySqlConnection) As List(Of trabajo)
-        Dim Lista As New List(Of trabajo)
-        CargarLista(Consultar("", _Conexion), Lista)
-        Return Lista
-    End Function
     Public Shared Function FillListByTrabajoCategoria(ByVal trabajo_categoria_id As Integer, ByRef _Conexion As MySqlConnection) As List(Of trabajo)
         Dim Lista As New List(Of trabajo)
         CargarLista(Consultar("trabajo_categoria_id=?trabajo_categoria_id", _Conexion, New MySqlParameter("?trabajo_categoria_id", trabajo_categoria_id)), Lista)
@@ -106,21 +86,5 @@ Public Class trabajo
             da.Fill(Dt)
             Return Dt.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("grupo"))).ToList
         End Using
-    End Function
-
-    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
-        Return id
-    End Function
-    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
-    End Function
-    Public Function InsertUpdate(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        Dim nuevoId As Integer = dbTABLAS.InsertUpdate(Me, tabla, _Conexion, _tran)
-        If nuevoId > 0 Then id = nuevoId
-        Return id
-    End Function
-    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
     End Function
 End Class

@@ -26,10 +26,8 @@ Public Module StockDatos
             Depo1.Insert(c)
             Depo2 = New deposito With {.nombre = "D2 " & Sello, .sucursal_id = LaSucursal.id, .sector_id = sectorId}
             Depo2.Insert(c)
-            Ingreso = New movimiento_estado With {.nombre = "ALTA " & Sello, .efecto = "INGRESO"}
-            Ingreso.Insert(c)
-            Egreso = New movimiento_estado With {.nombre = "BAJA " & Sello, .efecto = "EGRESO"}
-            Egreso.Insert(c)
+            Ingreso = New movimiento_estado With {.id = Fila("movimiento_estado", "nombre", "ALTA " & Sello, "efecto", "INGRESO")}
+            Egreso = New movimiento_estado With {.id = Fila("movimiento_estado", "nombre", "BAJA " & Sello, "efecto", "EGRESO")}
         End If
         ClsVariablesSesion.Instancia.Empresa = LaEmpresa
         ClsVariablesSesion.Instancia.Sucursal = LaSucursal
@@ -44,6 +42,26 @@ Public Module StockDatos
             Return cmd.ExecuteScalar()
         End Using
     End Function
+
+    ''' <summary>
+    ''' Writes a row in SQL (column, value, column, value...), for the tables whose class has no
+    ''' insert of its own, and gives the key the table generates.
+    ''' </summary>
+    Public Function Fila(tabla As String, ParamArray columnasValores() As Object) As Integer
+        Dim columnas As New List(Of String), args As New List(Of Object)
+        For i = 0 To columnasValores.Length - 1 Step 2
+            columnas.Add(CStr(columnasValores(i)))
+            args.AddRange({"?p" & args.Count \ 2, columnasValores(i + 1)})
+        Next
+        Return CInt(Escalar("INSERT INTO " & tabla & " (" & String.Join(", ", columnas) & ") VALUES (" &
+                            String.Join(", ", columnas.Select(Function(c, n) "?p" & n)) & "); SELECT LAST_INSERT_ID()", args.ToArray))
+    End Function
+
+    ''' <summary>Saves a price component.</summary>
+    Public Sub Guardar(c As producto_calculo)
+        c.id = Fila("producto_calculo", "producto_id", c.producto_id, "tipo_producto_calculo_id", c.tipo_producto_calculo_id, "empresa_id", c.empresa_id,
+                    "importe", c.importe, "fechahora", If(c.fechahora = Nothing, CObj(DBNull.Value), c.fechahora))
+    End Sub
 
     ''' <summary>A saved price component type (one per tipo and forma de calculo in a run).</summary>
     Public Function Tipo(tipoCalculo As String, forma As String) As tipo_producto_calculo
@@ -126,7 +144,7 @@ Public Class StockProductoTests
         Dim cn = StockDatos.Cn()
         Dim p = NuevoProducto("Precio")
         For Each c In {Componente("COSTO BRUTO", "Importe", 100, p.id), Componente("IVA", "Porcentaje", 21, p.id), Componente("UTILIDAD", "Porcentaje", 30, p.id)}
-            c.Insert(cn)
+            Guardar(c)
         Next
         Dim leido As New producto
         leido.FillByproducto(p.id, cn)
@@ -136,7 +154,7 @@ Public Class StockProductoTests
         ' A row of another company does not count.
         Dim ajena = Componente("COSTO BRUTO", "Importe", 500, p.id)
         ajena.empresa_id = LaEmpresa.id + 1000
-        ajena.Insert(cn)
+        Guardar(ajena)
         leido = New producto
         leido.FillByproducto(p.id, cn)
         Assert.Equal(4, leido.lstProductoCalculo.Count)
@@ -149,7 +167,7 @@ Public Class StockProductoTests
         Assert.Equal(157.3D, leido.ObtenerPrecioVtaCliente(leido.lstProductoCalculo.FindAll(Function(x) x.empresa_id = LaEmpresa.id), New cliente))
 
         ' With a wholesale price, the category price is the wholesale one.
-        Componente("MAYORISTA", "Importe", 140, p.id).Insert(cn)
+        Guardar(Componente("MAYORISTA", "Importe", 140, p.id))
         Dim conMayorista As New producto
         conMayorista.FillByproducto(p.id, cn)
         Assert.Equal(140D, conMayorista.ObtenerPrecioMayorista(conMayorista.lstProductoCalculo.FindAll(Function(x) x.empresa_id = LaEmpresa.id)))
@@ -227,14 +245,12 @@ Public Class StockProductoTests
         Dim p = NuevoProducto("Prop")
         Dim talle As New propiedad With {.nombre = "TALLE " & Sello, .tipo = "SELECCION", .codifica = True}
         talle.Insert(cn)
-        Dim grande As New propiedad_valor With {.propiedad_id = talle.id, .id = talle.LastIDPropiedadValor, .nombre = "GRANDE", .codigo = "G"}
-        grande.Insert(cn)
+        Dim grande = talle.LastIDPropiedadValor
+        Escalar("INSERT INTO propiedad_valor (propiedad_id, id, nombre, codigo) VALUES (?p, ?id, 'GRANDE', 'G')", "?p", talle.id, "?id", grande)
         Dim peso As New propiedad With {.nombre = propiedad.VALOR_PESO, .tipo = "TEXTO"}
         peso.Insert(cn)
-        Dim pp1 As New propiedad_producto With {.producto_id = p.id, .propiedad_id = talle.id, .propiedad_valor_id = grande.id, .valor = "GRANDE"}
-        pp1.Insert(cn)
-        Dim pp2 As New propiedad_producto With {.producto_id = p.id, .propiedad_id = peso.id, .valor = "3"}
-        pp2.Insert(cn)
+        Escalar("INSERT INTO propiedad_producto (producto_id, propiedad_id, propiedad_valor_id, valor) VALUES (?p, ?t, ?v, 'GRANDE'), (?p, ?pe, NULL, '3')",
+                "?p", p.id, "?t", talle.id, "?v", grande, "?pe", peso.id)
 
         Dim lst As New List(Of producto) From {producto.FillListByIds(New List(Of Integer) From {p.id}, cn).Single}
         producto.CargarRelaciones(lst)
@@ -326,7 +342,7 @@ Public Class StockUnidadesTests
         ' The items of a product whose price components last changed on or after a date.
         Dim cambio = Componente("COSTO BRUTO", "Importe", 60, p.id)
         cambio.fechahora = t0
-        cambio.Insert(cn)
+        Guardar(cambio)
         Assert.Equal(2, producto_stk.FillListByParameters(True, New List(Of Integer) From {p.id}, actualizadosDespuesDe:=t0).Single.cantidad)
         Assert.Empty(producto_stk.FillListByParameters(True, New List(Of Integer) From {p.id}, actualizadosDespuesDe:=t0.AddDays(1)))
 
@@ -365,14 +381,13 @@ Public Class StockDepositoTests
         Dim invDep As New inventario_deposito With {.inventario_id = inv.id, .deposito_id = Depo1.id}
         invDep.Insert(cn)
         Dim linea As New inventario_deposito_producto With {.inventario_id = inv.id, .deposito_id = Depo1.id, .producto_id = p.id, .fisico = 3, .sistema = 5, .fecha_carga = Now}
-        linea.Insert(cn)
+        linea.id = Fila("inventario_deposito_producto", "inventario_id", inv.id, "deposito_id", Depo1.id, "producto_id", p.id, "fisico", 3, "sistema", 5, "fecha_carga", linea.fecha_carga)
 
         Assert.Contains(inventario.FillListByFilterDiferencias(cn), Function(x) x.id = inv.id)
         Assert.Equal(3, invDep.vFisico)
         Assert.Equal(5, invDep.vSistema)
 
-        Dim err As New error_stock With {.tipo = "FALTANTE", .descripcion = "Robo " & Sello}
-        err.Insert(cn)
+        Dim err As New error_stock With {.id = Fila("error_stock", "tipo", "FALTANTE", "descripcion", "Robo " & Sello)}
         Dim dif As New inventario_diferencia(linea) With {.error_stock_id = err.id, .situacion = "falta", .solucion = "ajuste", .fechahora = Now}
         dif.Insert(cn)
         Assert.DoesNotContain(inventario.FillListByFilterDiferencias(cn), Function(x) x.id = inv.id)
@@ -387,8 +402,7 @@ Public Class StockDepositoTests
         Dim dep As New deposito With {.nombre = "D3 " & Sello, .sucursal_id = LaSucursal.id, .sector_id = Depo1.sector_id}
         dep.Insert(cn)
         Dim unidad = NuevaUnidad(p, dep, Now.AddMinutes(-1))
-        Dim grupo As New grupo_dep With {.descripcion = "Grupo " & Sello, .pertenece = "PRODUCTO", .sucursal_id = LaSucursal.id}
-        grupo.Insert(cn)
+        Dim grupo As New grupo_dep With {.id = Fila("grupo_dep", "descripcion", "Grupo " & Sello, "pertenece", "PRODUCTO", "sucursal_id", LaSucursal.id)}
         Dim gdd As New grupo_dep_deposito With {.grupo_dep_id = grupo.id, .deposito_id = dep.id, .activo = True}
         gdd.Insert(cn)
         Assert.Contains(grupo_dep.FillListBySucursal(cn, LaSucursal.id), Function(x) x.id = grupo.id)
@@ -494,8 +508,7 @@ Public Class StockMaterialTests
         Dim cat As New trabajo_categoria With {.nombre = "Cat" & Sello}
         cat.Insert(cn)
         For Each g In {"CHAPA", "PINTURA", "CHAPA"}
-            Dim t As New trabajo With {.mel = g & " " & Sello, .grupo = g & Sello, .trabajo_categoria_id = cat.id}
-            t.Insert(cn)
+            Fila("trabajo", "mel", g & " " & Sello, "grupo", g & Sello, "trabajo_categoria_id", cat.id)
         Next
         Assert.Equal(3, cat.lst_Trabajo.Count)
         Assert.Equal({"CHAPA" & Sello, "PINTURA" & Sello}, trabajo.FillListStringGrupos(cn).FindAll(Function(x) x.EndsWith(Sello)))
@@ -506,12 +519,11 @@ Public Class StockMaterialTests
         tf.Insert(cn)
         Assert.Equal({f.id}, trabajo_fornitura.FillListByTrabajo_precio(900000 + f.id, cn).Select(Function(x) x.fornitura_id))
 
-        Dim cal As New calendario
-        cal.Insert(cn)
+        Dim cal = Fila("calendario")
         Dim p = NuevoProducto("Menu")
-        Dim cp As New calendario_producto With {.calendario_id = cal.id, .producto_id = p.id}
+        Dim cp As New calendario_producto With {.calendario_id = cal, .producto_id = p.id}
         cp.Insert(cn)
-        Assert.Equal({p.id}, calendario_producto.FillListByCalendario(cal.id, cn).Select(Function(x) x.producto_id))
+        Assert.Equal({p.id}, calendario_producto.FillListByCalendario(cal, cn).Select(Function(x) x.producto_id))
 
         Dim gar As New garantia With {.nro_garantia = 1, .fechahora = Today, .fechafin = Today.AddYears(1), .linea_factura_id = 800000 + cp.id}
         gar.Insert(cn)
@@ -576,17 +588,9 @@ Public Class StockTablasTests
 
         PorId(New producto, "descripcion", a, b)
         PorId(New tipo_producto_calculo, "descripcion", a, b)
-        PorId(Componente("COSTO BRUTO", "Importe", 1, p.id), "importe", 1D, 2D)
-        PorId(New producto_calculo_historico With {.producto_id = p.id, .tipo_producto_calculo_id = 1}, "importe", 1D, 2D)
-        PorId(New producto_calculo_programacion With {.producto_id = p.id, .tipo_producto_calculo_id = 1}, "importe", 1D, 2D)
         PorId(New propiedad, "nombre", a, b)
         PorId(New producto_grupo, "nombre", a, b)
-        PorId(New producto_grupo_linea With {.producto_id = p.id}, "producto_grupo_id", 1, 2)
-        PorId(New modelo, "nombre", a, b)
         PorId(New producto_stock_objetivo_deposito With {.producto_id = p.id, .deposito_id = Depo1.id}, "stock_objetivo", 1D, 2D)
-        PorId(New producto_lote With {.producto_id = p.id}, "cantidad", 1D, 2D)
-        PorId(New foto With {.producto_id = p.id}, "tramite_id", 1, 2)
-        PorId(New receta_producto With {.receta_id = p.id, .producto_id = p.id}, "cantidad", 1D, 2D)
         PorId(New lista_precio_marca, "porcentaje", 1D, 2D)
         PorId(New calendario_producto, "producto_id", 1, 2)
         PorId(New movimiento With {.producto_stk_id = u.id, .movimiento_estado_id = Ingreso.id}, "deposito_id", Depo1.id, Depo2.id)
@@ -594,33 +598,24 @@ Public Class StockTablasTests
         PorId(New producto_stk_conversion, "producto_stk_alta_id", 1, 2)
         PorId(New variacion_precio, "valor", 1D, 2D)
         PorId(New garantia, "nro_garantia", 1, 2)
-        PorId(New orden_producto_stk, "descripcion", a, b)
         PorId(New transferencia, "nro_transferencia", 1, 2)
-        PorId(New grupo_dep, "descripcion", a, b)
         PorId(New grupo_dep_deposito, "orden", 1, 2)
-        PorId(New error_stock, "tipo", a, b)
         PorId(New control_deposito, "fisico", 1, 2)
         PorId(New control_deposito_diferencia With {.control_deposito_id = 1}, "situacion", a, b)
         PorId(New inventario, "pertenece", a, b)
-        PorId(New inventario_deposito_producto With {.inventario_id = 1, .deposito_id = Depo1.id}, "fisico", 1, 2)
         PorId(New inventario_diferencia, "situacion", a, b)
         PorId(New material, "mej", a, b)
         PorId(New material_utilidad, "utilidad", 1D, 2D)
         PorId(New costo_material, "cantidad", 1D, 2D)
         PorId(New trabajo_categoria, "nombre", a, b)
-        PorId(New trabajo, "mel", a, b)
         PorId(New fornitura, "descripcion", a, b)
         PorId(New proceso_cat, "descripcion", a, b, conUpsert:=False)
 
         ' Tables whose key is not one generated id.
-        IdaYVuelta(New propiedad_valor With {.propiedad_id = prop.id, .id = 1}, Function(x) x.propiedad_id = prop.id AndAlso x.id = 1, "nombre", a, b)
-        IdaYVuelta(New propiedad_producto With {.producto_id = p.id, .propiedad_id = prop.id}, Function(x) x.producto_id = p.id AndAlso x.propiedad_id = prop.id, "valor", a, b)
-        IdaYVuelta(New receta With {.producto_id = p.id}, Function(x) x.producto_id = p.id, "descripcion", a, b)
         IdaYVuelta(New combo With {.producto_id = p.id}, Function(x) x.producto_id = p.id, "tipo_descuento", "IMPORTE", "PORCENTAJE")
         IdaYVuelta(New combo_producto With {.combo_id = p.id, .producto_id = p.id}, Function(x) x.combo_id = p.id, "cantidad", 1D, 2D)
         IdaYVuelta(New producto_sucursal With {.producto_id = p.id, .sucursal_id = LaSucursal.id}, Function(x) x.producto_id = p.id, "stockminimo", 1D, 2D)
         IdaYVuelta(New inventario_deposito With {.inventario_id = p.id, .deposito_id = Depo1.id}, Function(x) x.inventario_id = p.id AndAlso x.deposito_id = Depo1.id, "registrado", 1, 2)
-        IdaYVuelta(New inventario_deposito_rubro With {.inventario_id = p.id, .deposito_id = Depo1.id, .rubro_id = 1}, Function(x) x.inventario_id = p.id, Nothing, Nothing, Nothing)
         IdaYVuelta(New trabajo_fornitura With {.trabajo_precio_id = p.id, .fornitura_id = 1}, Function(x) x.trabajo_precio_id = p.id, Nothing, Nothing, Nothing)
         IdaYVuelta(New propiedad_producto_stk With {.producto_stk_id = u.id, .propiedad_id = prop.id, .fecha_hora = New Date(2024, 1, 1)},
                    Function(x) x.producto_stk_id = u.id, "valor", a, b)

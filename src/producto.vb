@@ -164,7 +164,7 @@ Partial Public Class producto
         End Get
     End Property
     ''' <summary>
-    ''' The number held by the product's property of that name (PESO, VOLUMEN, BULTO), or 0.
+    ''' The number held by the product's property of that name (PESO, VOLUMEN), or 0.
     ''' </summary>
     Private Function ValorPropiedadNumerica(ByVal nombre As String) As Decimal
         Dim pp As propiedad_producto = lst_PropiedadProducto.Find(Function(x) x.Propiedad.nombre.ToUpper = nombre)
@@ -179,11 +179,6 @@ Partial Public Class producto
     Public ReadOnly Property vPropiedadProductoVolumenValor As Decimal
         Get
             Return ValorPropiedadNumerica(propiedad.VALOR_VOLUMEN)
-        End Get
-    End Property
-    Public ReadOnly Property vPropiedadProductoBultoValor As Decimal
-        Get
-            Return ValorPropiedadNumerica("BULTO")
         End Get
     End Property
     ''' <summary>

@@ -532,8 +532,8 @@ Public Class StockMaterialTests
 End Class
 
 ''' <summary>
-''' Each table of the part makes the round trip through its own class: insert, list and load back,
-''' update, upsert (still one row), clone and delete.
+''' Each table of the part whose class writes it makes the round trip through that class: insert,
+''' list and load back, update, upsert (still one row), clone and delete.
 ''' </summary>
 Public Class StockTablasTests
 

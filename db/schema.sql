@@ -1976,11 +1976,10 @@ CREATE TABLE IF NOT EXISTS factura_caracteristica (
   PRIMARY KEY (id)
 );
 CREATE TABLE IF NOT EXISTS factura_extra (
-  factura_id INT NULL,
-  moneda_id INT NULL,
+  factura_id INT NOT NULL,
+  moneda_id INT NOT NULL,
   importe DECIMAL(18,4) NULL,
-  id INT NOT NULL AUTO_INCREMENT,
-  PRIMARY KEY (id)
+  PRIMARY KEY (factura_id, moneda_id)
 );
 CREATE TABLE IF NOT EXISTS factura_impuesto (
   id INT NOT NULL AUTO_INCREMENT,
@@ -2027,26 +2026,23 @@ CREATE TABLE IF NOT EXISTS factura_linea_orden (
   PRIMARY KEY (id)
 );
 CREATE TABLE IF NOT EXISTS factura_linea_precio (
-  factura_linea_id INT NULL,
-  moneda_id INT NULL,
-  conciliado TINYINT(1) NULL,
+  factura_linea_id INT NOT NULL,
+  moneda_id INT NOT NULL,
+  conciliado TINYINT(1) NOT NULL,
   importe DECIMAL(18,4) NULL,
-  id INT NOT NULL AUTO_INCREMENT,
-  PRIMARY KEY (id)
+  PRIMARY KEY (factura_linea_id, moneda_id, conciliado)
 );
 CREATE TABLE IF NOT EXISTS factura_linea_remito_linea (
-  factura_linea_id INT NULL,
-  remito_linea_id INT NULL,
+  factura_linea_id INT NOT NULL,
+  remito_linea_id INT NOT NULL,
   cantidad DECIMAL(18,4) NULL,
-  id INT NOT NULL AUTO_INCREMENT,
-  PRIMARY KEY (id)
+  PRIMARY KEY (factura_linea_id, remito_linea_id)
 );
 CREATE TABLE IF NOT EXISTS factura_pendiente (
   factura_linea_id INT NOT NULL,
   producto_id INT NULL,
   pendiente TINYINT(1) NULL,
   cantidad DECIMAL(18,4) NULL,
-  id INT NULL,
   PRIMARY KEY (factura_linea_id)
 );
 CREATE TABLE IF NOT EXISTS fiscal (
@@ -2079,10 +2075,9 @@ CREATE TABLE IF NOT EXISTS fiscal_lote_linea (
   PRIMARY KEY (id)
 );
 CREATE TABLE IF NOT EXISTS forma_pago_sucursal (
-  forma_pago_id INT NULL,
-  sucursal_id INT NULL,
-  id INT NOT NULL AUTO_INCREMENT,
-  PRIMARY KEY (id)
+  forma_pago_id INT NOT NULL,
+  sucursal_id INT NOT NULL,
+  PRIMARY KEY (forma_pago_id, sucursal_id)
 );
 CREATE TABLE IF NOT EXISTS habitacion (
   id INT NOT NULL AUTO_INCREMENT,
@@ -2203,12 +2198,11 @@ CREATE TABLE IF NOT EXISTS orden_caracteristica (
   PRIMARY KEY (id)
 );
 CREATE TABLE IF NOT EXISTS orden_costo_material (
-  orden_id INT NULL,
-  costo_material_id INT NULL,
+  orden_id INT NOT NULL,
+  costo_material_id INT NOT NULL,
   importe DECIMAL(18,4) NULL,
   cliente TINYINT(1) NULL,
-  id INT NOT NULL AUTO_INCREMENT,
-  PRIMARY KEY (id)
+  PRIMARY KEY (orden_id, costo_material_id)
 );
 CREATE TABLE IF NOT EXISTS orden_entrega (
   id INT NOT NULL AUTO_INCREMENT,
@@ -2245,12 +2239,11 @@ CREATE TABLE IF NOT EXISTS orden_entrega_retiro (
   PRIMARY KEY (id)
 );
 CREATE TABLE IF NOT EXISTS orden_entrega_retiro_linea (
-  orden_entrega_retiro_id INT NULL,
-  orden_entrega_linea_id INT NULL,
+  orden_entrega_retiro_id INT NOT NULL,
+  orden_entrega_linea_id INT NOT NULL,
   cantidad_entregada DECIMAL(18,4) NULL,
   remito_linea_id INT NULL,
-  id INT NOT NULL AUTO_INCREMENT,
-  PRIMARY KEY (id)
+  PRIMARY KEY (orden_entrega_retiro_id, orden_entrega_linea_id)
 );
 CREATE TABLE IF NOT EXISTS orden_extraordinaria (
   id INT NOT NULL AUTO_INCREMENT,
@@ -2448,11 +2441,10 @@ CREATE TABLE IF NOT EXISTS pedido_linea (
   PRIMARY KEY (id)
 );
 CREATE TABLE IF NOT EXISTS prefactura_impuesto (
-  factura_id INT NULL,
-  impuesto_id INT NULL,
+  factura_id INT NOT NULL,
+  impuesto_id INT NOT NULL,
   importe DECIMAL(18,4) NULL,
-  id INT NOT NULL AUTO_INCREMENT,
-  PRIMARY KEY (id)
+  PRIMARY KEY (factura_id, impuesto_id)
 );
 CREATE TABLE IF NOT EXISTS prefactura_linea (
   id INT NOT NULL AUTO_INCREMENT,
@@ -2542,14 +2534,13 @@ CREATE TABLE IF NOT EXISTS promocion_linea (
   PRIMARY KEY (id)
 );
 CREATE TABLE IF NOT EXISTS pto_vta_fiscal (
-  pto_vta_id INT NULL,
+  pto_vta_id INT NOT NULL,
   marca VARCHAR(255) NULL,
   modelo INT NULL,
   baudios INT NULL,
   transporte VARCHAR(255) NULL,
   puerto INT NULL,
-  id INT NOT NULL AUTO_INCREMENT,
-  PRIMARY KEY (id)
+  PRIMARY KEY (pto_vta_id)
 );
 CREATE TABLE IF NOT EXISTS recibo (
   id INT NOT NULL AUTO_INCREMENT,

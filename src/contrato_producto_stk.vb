@@ -323,8 +323,8 @@ Public Class contrato_producto_stk
 
     Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
 
-        contrato_id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
-        Return contrato_id
+        id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
+        Return id
 
     End Function
     Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
@@ -335,9 +335,9 @@ Public Class contrato_producto_stk
 
         Dim Resultado As Integer = dbTABLAS.InsertUpdate(Me, tabla, _Conexion, _tran)
         If Resultado > 0 Then
-            contrato_id = Resultado
+            id = Resultado
         End If
-        Return contrato_id
+        Return id
 
     End Function
 

@@ -270,8 +270,8 @@ Public Class factura_extra
                 ' MySqlException type here.
                 Throw New Exception(ex.Message)
             End Try
-            ' factura_id is overwritten with the driver's LastInsertedId after the insert.
-            factura_id = CInt(cmm.LastInsertedId)
+            ' factura_id is kept when the driver reports no generated key.
+            If cmm.LastInsertedId > 0 Then factura_id = CInt(cmm.LastInsertedId)
             Return CInt(cmm.LastInsertedId)
 
         End Using

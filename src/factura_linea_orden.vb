@@ -318,6 +318,7 @@ Public Class factura_linea_orden
             ' Reached only after a successful ExecuteNonQuery, because any failure is rethrown
             ' above.
             oRetorno = command.LastInsertedId
+            id = oRetorno
             Return oRetorno
         End Using
     End Function
@@ -426,10 +427,9 @@ Public Class factura_linea_orden
                 End If
                 Throw New Exception(ex.Message)
             End Try
-            ' A positive LastInsertedId replaces factura_linea_id. A value of 0 leaves it
-            ' unchanged.
+            ' A positive LastInsertedId is the generated id. A value of 0 leaves it unchanged.
             If command.LastInsertedId > 0 Then
-                factura_linea_id = command.LastInsertedId
+                id = command.LastInsertedId
             End If
             Return id
         End Using

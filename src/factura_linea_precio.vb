@@ -253,9 +253,8 @@ Public Class factura_linea_precio
                 ' are not.
                 Throw New Exception(ex.Message)
             End Try
-            ' Both the returned value and factura_linea_id come from the id the server reports for
-            ' the insert, not from the value that was sent.
-            factura_linea_id = CInt(comm.LastInsertedId)
+            ' factura_linea_id is kept when the server reports no generated key.
+            If comm.LastInsertedId > 0 Then factura_linea_id = CInt(comm.LastInsertedId)
             Insert = CInt(comm.LastInsertedId)
         End Using
     End Function

@@ -40,8 +40,8 @@ Partial Public Class factura_pendiente
                     ' its type or stack.
                     Throw New Exception(ex.Message)
                 End Try
-                ' The key is overwritten with the id MySQL reports for this insert.
-                factura_linea_id = CInt(.LastInsertedId)
+                ' The key is kept when MySQL reports no generated id.
+                If .LastInsertedId > 0 Then factura_linea_id = CInt(.LastInsertedId)
                 Return CInt(.LastInsertedId)
             End With
         End Using

@@ -297,7 +297,7 @@ Public Class orden_costo_material
                 End If
                 Throw New Exception(ex.Message)
             End Try
-            _orden_id = Comando.LastInsertedId
+            If Comando.LastInsertedId > 0 Then _orden_id = Comando.LastInsertedId
             Return Comando.LastInsertedId
         Finally
             If Comando IsNot Nothing Then Comando.Dispose()

@@ -297,8 +297,8 @@ Public Class pto_vta_fiscal
             End Try
 
             ' This runs only after a successful execute, since the Catch block rethrows. The id is
-            ' overwritten with whatever value the driver reports.
-            Me.pto_vta_id = Comm.LastInsertedId
+            ' kept when the driver reports no generated key.
+            If Comm.LastInsertedId > 0 Then Me.pto_vta_id = Comm.LastInsertedId
             Return Comm.LastInsertedId
         End Using
     End Function

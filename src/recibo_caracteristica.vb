@@ -258,7 +258,7 @@ Public Class recibo_caracteristica
             Dim DbAdapter As MySqlDataAdapter
             Dim Dt As DataTable
             Dim Lista As New List(Of recibo_caracteristica)
-            Cmd.CommandText = "SELECT " & CAMPOS & " FROM recibo_caracteristica f"
+            Cmd.CommandText = "SELECT " & CAMPOS & " FROM recibo_caracteristica r"
             Cmd.Connection = _Conexion
             DbAdapter = New MySqlDataAdapter(Cmd)
             Dt = New DataTable
@@ -272,9 +272,9 @@ Public Class recibo_caracteristica
             Dim DbAdapter As MySqlDataAdapter
             Dim Dt As DataTable
             Dim Lista As New List(Of recibo_caracteristica)
-            ' The WHERE clause is added on a new line after the alias, giving "... f" followed by
+            ' The WHERE clause is added on a new line after the alias, giving "... r" followed by
             ' "WHERE usuario_fin_id = ?usuario_fin_id".
-            Cmd.CommandText = "SELECT " & CAMPOS & " FROM recibo_caracteristica f" & vbCrLf
+            Cmd.CommandText = "SELECT " & CAMPOS & " FROM recibo_caracteristica r" & vbCrLf
             Cmd.CommandText += "WHERE usuario_fin_id = ?usuario_fin_id"
             Cmd.Parameters.AddWithValue("?usuario_fin_id", usuario_fin_id)
             Cmd.Connection = _Conexion
@@ -309,7 +309,7 @@ Public Class recibo_caracteristica
             Dim DbAdapter As MySqlDataAdapter
             Dim Dt As DataTable
             Dim Lista As New List(Of recibo_caracteristica)
-            Cmd.CommandText = "SELECT " & CAMPOS & " FROM recibo_caracteristica f" & vbCrLf
+            Cmd.CommandText = "SELECT " & CAMPOS & " FROM recibo_caracteristica r" & vbCrLf
             Cmd.CommandText += "WHERE usuario_inicio_id = ?usuario_inicio_id"
             Cmd.Parameters.AddWithValue("?usuario_inicio_id", usuario_inicio_id)
             Cmd.Connection = _Conexion
@@ -433,7 +433,7 @@ Public Class recibo_caracteristica
                     Next
                     ' This drops the trailing comma, so ids {4, 9, 12} become "4,9,12".
                     idstring = idstring.Remove(idstring.Length - 1)
-                    .CommandText = "SELECT " & CAMPOS & " FROM recibo_caracteristica f" & vbCrLf
+                    .CommandText = "SELECT " & CAMPOS & " FROM recibo_caracteristica r" & vbCrLf
                     .CommandText += " WHERE recibo_id IN (" & idstring & ")"
                     .Connection = _Conexion
                 End With

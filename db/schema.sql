@@ -1906,7 +1906,7 @@ CREATE TABLE IF NOT EXISTS contrato_entrega (
 );
 CREATE TABLE IF NOT EXISTS contrato_excepcion (
   id INT NOT NULL AUTO_INCREMENT,
-  fecha DATETIME NULL,
+  fecha DATE NULL,
   cantidad INT NULL,
   importe_entrega DECIMAL(18,4) NULL,
   importe_servicio DECIMAL(18,4) NULL,
@@ -2116,12 +2116,6 @@ CREATE TABLE IF NOT EXISTS mesa_entrada_seguimiento (
   remito_id INT NULL,
   PRIMARY KEY (id)
 );
-CREATE TABLE IF NOT EXISTS modelo_imp_fiscal (
-  id INT NOT NULL AUTO_INCREMENT,
-  modelo VARCHAR(255) NULL,
-  marca VARCHAR(255) NULL,
-  PRIMARY KEY (id)
-);
 CREATE TABLE IF NOT EXISTS movimiento_cantidad (
   id INT NOT NULL AUTO_INCREMENT,
   cantidad DECIMAL(18,4) NULL,
@@ -2134,7 +2128,7 @@ CREATE TABLE IF NOT EXISTS movimiento_cantidad (
 );
 CREATE TABLE IF NOT EXISTS nota_contenido (
   numero VARCHAR(255) NULL,
-  fechahora DATETIME NULL,
+  fechahora DATE NULL,
   contenido VARCHAR(255) NULL,
   sucursal_origen_id INT NULL,
   sucursal_destino_id INT NULL,
@@ -2456,7 +2450,7 @@ CREATE TABLE IF NOT EXISTS preorden_entrega (
   nro_factura VARCHAR(255) NULL,
   retira_orden DATETIME NULL,
   observacion VARCHAR(255) NULL,
-  fecha_entrega DATETIME NULL,
+  fecha_entrega DATE NULL,
   horario VARCHAR(255) NULL,
   log_cambios VARCHAR(255) NULL,
   entidad_id INT NULL,

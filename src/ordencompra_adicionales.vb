@@ -359,7 +359,7 @@ Partial Public Class ordencompra
             If lst_OrdencompraLinea Is Nothing Then Return ""
             Dim facturas = (From ocl In lst_OrdencompraLinea
                             From oclcl In ocl.lst_ordencompra_linea_comprobante_linea
-                            Where oclcl.factura_linea_id > 0 AndAlso Not oclcl.Factura_linea.Factura.anulado
+                            Where oclcl.factura_linea_id > 0 AndAlso oclcl.Factura_linea.Factura.anulado = 0
                             Group By nro = oclcl.Factura_linea.Factura.nro_factura Into Group
                             Select nro).ToList()
             If facturas.Count > 0 Then

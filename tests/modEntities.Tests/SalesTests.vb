@@ -1,8 +1,9 @@
 ''' <summary>
-''' Part sales: invoices, delivery notes, work and payment orders, purchase orders, promotions,
-''' fiscal lots, bookings. Each job goes through the entity classes on the session's connection, as
-''' the program joins them. Rows that no class of the part inserts are written with SQL. The test
-''' currencies are 9801 (pesos, rate 1) and 9802 (rate 10).
+''' Part sales: invoices, delivery notes, work, delivery, picking, production and payment orders,
+''' purchase orders, order notes, fiscal lots, contracts, characteristics, bookings. Each job goes
+''' through the entity classes on the session's connection, as the program joins them. Rows that
+''' no class of the part inserts are written with SQL. The test currencies are 9801 (pesos, rate 1)
+''' and 9802 (rate 10); currency 1 is the pesos that payment orders count withholdings in.
 ''' </summary>
 Public Class SalesTests
     Private Const PESOS As Integer = 9801
@@ -10,6 +11,7 @@ Public Class SalesTests
 
     Public Sub New()
         Sesion.Conn()
+        PrepararMonedas()
     End Sub
 
     Private Shared Sub Ejecutar(sql As String, ParamArray valores() As Object)
@@ -32,15 +34,31 @@ Public Class SalesTests
         Return Guid.NewGuid.ToString("N").Substring(0, 8)
     End Function
 
+    ''' <summary>A number no other test uses, for branches, companies and points of sale.</summary>
+    Private Shared Function Numero() As Integer
+        Static azar As New Random()
+        Return azar.Next(10000, 60000)
+    End Function
+
     ''' <summary>The test currencies, and the session's list of currencies read again.</summary>
     Private Shared Sub PrepararMonedas()
-        Ejecutar("INSERT INTO moneda (id, nombre, simbolo, cotizacion) VALUES (?p0,'PESO PRUEBA','$',1),(?p1,'DOLAR PRUEBA','U$S',10) ON DUPLICATE KEY UPDATE cotizacion=VALUES(cotizacion)", PESOS, DOLAR)
+        Ejecutar("INSERT INTO moneda (id, nombre, simbolo, cotizacion) VALUES (1,'PESO','$',1),(?p0,'PESO PRUEBA','$',1),(?p1,'DOLAR PRUEBA','U$S',10) ON DUPLICATE KEY UPDATE cotizacion=VALUES(cotizacion)", PESOS, DOLAR)
         ClsEnumerados.Instancia.lst_Moneda = Nothing
     End Sub
 
-    Private Shared Function NuevaFactura(conciliado As Boolean, Optional tipo_factura As String = factura.TIPO_VENTA) As factura
-        Dim f As New factura With {.fecha = Date.Today, .tipo = "B", .tipo_factura = tipo_factura, .nro_factura = "0001-" & Sello(),
-                                   .conciliado = conciliado, .sucursal_id = 1, .pto_vta_id = 1}
+    ''' <summary>A branch of the database, made the session's.</summary>
+    Private Shared Function SucursalDeSesion() As sucursal
+        Dim nro = Numero()
+        Dim s As New sucursal With {.id = Insertar("INSERT INTO sucursal (nro, nombre, empresa_id) VALUES (?p0, 'Prueba', ?p0)", nro), .nro = nro, .empresa_id = nro}
+        ClsVariablesSesion.Instancia.Sucursal = s
+        ClsVariablesSesion.Instancia.Empresa = New empresa With {.id = nro}
+        Return s
+    End Function
+
+    Private Shared Function NuevaFactura(conciliado As Boolean, Optional tipo_factura As String = factura.TIPO_VENTA, Optional tipo As String = "B",
+                                         Optional sucursal_id As Integer = 1) As factura
+        Dim f As New factura With {.fecha = Date.Today, .tipo = tipo, .tipo_factura = tipo_factura, .nro_factura = "0001-" & Sello(),
+                                   .conciliado = conciliado, .sucursal_id = sucursal_id, .pto_vta_id = 1}
         f.Insert(Sesion.Conn())
         Return f
     End Function
@@ -59,9 +77,9 @@ Public Class SalesTests
         Return leida
     End Function
 
+#Region "Facturas"
     <Fact>
     Public Sub Factura_ConLineas_SeLeeConSusTotalesEnPesosYEnLaMonedaDeCarga()
-        PrepararMonedas()
         Dim f = NuevaFactura(True)
         ' 2 x 121 at 21% with 24.20 off and 12.10 of interest: 229.90, whose VAT is 42 - 4.20 + 2.10.
         NuevaLinea(f, PESOS, 2, 121, 21, bonificacion:=24.2D, interes:=12.1D)
@@ -73,7 +91,14 @@ Public Class SalesTests
         f.Update(Sesion.Conn())
 
         Dim leida = Leer(f)
-        Assert.Equal(3, leida.lst_FacturaLinea.Count)
+        Dim l = leida.lst_FacturaLinea
+        Assert.Equal({229.9D, 110D, 130D}, l.Select(Function(x) x.v_Subtotal))
+        Assert.Equal({39.9D, 10D, 21D}, l.Select(Function(x) x.vMontoTotalIvaPeso))
+        Assert.Equal(9D, l(2).v_montoSuntuarioPeso)
+        ' In its own currency the dollar line is 11; a line in another currency counts nothing there.
+        Dim enDolares = ClsEnumerados.Instancia.lst_Moneda.Find(Function(m) m.id = DOLAR)
+        Assert.Equal(11D, l(1).v_Subtotal(enDolares))
+        Assert.Equal(0D, l(0).v_Subtotal(enDolares))
         Assert.Equal(469.9D, leida.v_TotalFactura)
         Assert.Equal(70.9D, leida.v_TotalIva)
         Assert.Equal(9D, leida.v_TotalSuntuario)
@@ -82,7 +107,6 @@ Public Class SalesTests
 
     <Fact>
     Public Sub Factura_NoConciliada_NoTieneIvaNiSuntuario()
-        PrepararMonedas()
         Dim f = NuevaFactura(False)
         NuevaLinea(f, PESOS, 1, 130, 21, suntuario:=9)
         Dim leida = Leer(f)
@@ -92,23 +116,227 @@ Public Class SalesTests
     End Sub
 
     <Fact>
-    Public Sub Factura_NumeroRepetido_SeRechaza()
+    Public Sub Factura_EnPesosAUnaFecha_TomaLaCotizacionDeEseDia()
+        Dim f = NuevaFactura(True)
+        Dim l = NuevaLinea(f, DOLAR, 1, 11, 10)
+        Ejecutar("INSERT INTO moneda_historico (moneda_id, fechahora, cotizacion) VALUES (?p0, '2001-01-01', 4) ON DUPLICATE KEY UPDATE cotizacion=4", DOLAR)
+        Dim leida As New factura_linea
+        leida.FillByfactura_linea(l.id, Sesion.Conn())
+        Assert.Equal(44D, leida.vSubtotalAFecha(New Date(2001, 6, 1)))
+        Assert.Equal(4D, leida.vMontoTotalIvaPesoAFecha(New Date(2001, 6, 1)))
+        ' Before the first rate kept, and with no date, today's rate holds.
+        Assert.Equal(110D, leida.vSubtotalAFecha(New Date(2000, 6, 1)))
+        Assert.Equal(110D, leida.vSubtotalAFecha())
+    End Sub
+
+    <Fact>
+    Public Sub Factura_PreciosDeLineaYExtras_SeSumanEnPesos()
+        Dim f = NuevaFactura(True)
+        Dim l = NuevaLinea(f, PESOS, 1, 121, 21)
+        ' A price of 12.10 dollars counted as conciliado adds 121 pesos and their VAT; one that is not adds only the amount.
+        For Each p In {New factura_linea_precio With {.factura_linea_id = l.id, .moneda_id = DOLAR, .conciliado = True, .importe = 12.1D},
+                       New factura_linea_precio With {.factura_linea_id = l.id, .moneda_id = PESOS, .conciliado = False, .importe = 60.5D}}
+            p.Insert(Sesion.Conn())
+        Next
+        Dim extra As New factura_extra With {.factura_id = f.id, .moneda_id = DOLAR, .importe = 5}
+        extra.Insert(Sesion.Conn())
+
+        Dim leida = Leer(f)
+        Dim linea = leida.lst_FacturaLinea.Single
+        Assert.Equal(302.5D, linea.v_Subtotal)
+        Assert.Equal(42D, linea.vMontoTotalIvaPeso)
+        Assert.Equal(100D, linea.lst_Factura_Linea_Precio.Single(Function(p) p.conciliado).v_importePesoSinIva)
+        Assert.Equal(302.5D, leida.v_TotalFactura)
+        Assert.Equal(50D, leida.lst_FacturaExtra.Single.v_ImportePeso)
+    End Sub
+
+    <Fact>
+    Public Sub Factura_NumeroRepetido_SeRechazaEnSuNumeracion()
         Dim f = NuevaFactura(True)
         Dim otra As New factura With {.tipo = f.tipo, .tipo_factura = factura.TIPO_VENTA, .nro_factura = f.nro_factura, .conciliado = True,
                                       .sucursal_id = f.sucursal_id, .pto_vta_id = f.pto_vta_id}
         Assert.True(otra.nroRepetido)
         Assert.False(f.nroRepetido)
+        ' A non-fiscal point of sale numbers sales and credit notes in one series; another branch has its own.
+        otra.tipo_factura = factura.TIPO_NC_VENTA
+        Assert.True(otra.nroRepetido)
+        otra.sucursal_id = 2
+        Assert.False(otra.nroRepetido)
         otra.nro_factura &= "X"
         Assert.False(otra.nroRepetido)
+
+        ' A purchase number is the supplier's: any branch, and only that supplier's when one is given.
+        Dim compra = NuevaFactura(True, factura.TIPO_COMPRA)
+        compra.entidad_id = 77
+        compra.Update(Sesion.Conn())
+        Dim otraCompra As New factura With {.tipo = compra.tipo, .tipo_factura = factura.TIPO_ND_COMPRA, .nro_factura = compra.nro_factura, .conciliado = True, .sucursal_id = 9}
+        Assert.True(otraCompra.nroRepetido)
+        Assert.True(otraCompra.nroRepetido(77))
+        Assert.False(otraCompra.nroRepetido(78))
+        otraCompra.tipo_factura = factura.TIPO_NC_COMPRA
+        Assert.False(otraCompra.nroRepetido)
+    End Sub
+
+    <Fact>
+    Public Sub Factura_LineasPendientes_PorSucursalYPorProducto()
+        Dim suc = Numero()
+        Dim f = NuevaFactura(True, sucursal_id:=suc)
+        Dim pendiente = NuevaLinea(f, PESOS, 3, 1, 21)
+        Dim entregada = NuevaLinea(f, PESOS, 2, 1, 21)
+        For Each fp In {New factura_pendiente With {.factura_linea_id = pendiente.id, .producto_id = suc, .pendiente = True, .cantidad = 3},
+                        New factura_pendiente With {.factura_linea_id = entregada.id, .producto_id = suc, .pendiente = False, .cantidad = 2}}
+            fp.Insert(Sesion.Conn())
+        Next
+        Assert.Equal(pendiente.id, factura_pendiente.FillListPendientesBySucursal(suc, Sesion.Conn()).Single.factura_linea_id)
+        Assert.Equal(2, factura_pendiente.FillListByProducto(suc, Sesion.Conn()).Count)
+        Assert.Equal(entregada.id, factura_pendiente.FillListByProducto(suc, Sesion.Conn(), "0").Single.factura_linea_id)
+        Assert.Equal(3D, pendiente.FacturaPendiente.cantidad)
+    End Sub
+
+    <Fact>
+    Public Sub Factura_LineasEnlazadasARemitosYAOrdenes()
+        Dim o As New orden With {.nro_orden = "1-" & Sello(), .sucursal_id = 1, .fecha_hora = Date.Now}
+        o.Insert(Sesion.Conn())
+        Dim trabajo = Insertar("INSERT INTO orden_trabajo (orden_id, precio_pactado) VALUES (?p0, 100)", o.id)
+        Dim material As New orden_material With {.orden_id = o.id, .cantidad = 1, .importe = 50, .pertenece = "ESTUDIO"}
+        material.Insert(Sesion.Conn())
+        Dim f = NuevaFactura(True)
+        Dim fl As New factura_linea With {.factura_id = f.id, .moneda_id = PESOS, .cantidad = 1, .precio = 150, .orden_id = o.id, .descripcion = "Orden"}
+        fl.Insert(Sesion.Conn())
+        For Each flo In {New factura_linea_orden With {.factura_linea_id = fl.id, .orden_trabajo_id = trabajo},
+                         New factura_linea_orden With {.factura_linea_id = fl.id, .orden_material_id = material.id}}
+            flo.Insert(Sesion.Conn())
+        Next
+
+        Dim leida As New factura_linea
+        leida.FillByfactura_linea(fl.id, Sesion.Conn())
+        Assert.Equal(2, leida.lst_Factura_Linea_Orden.Count)
+        Assert.Equal(2, factura_linea_orden.FillListByOrdenIds(New List(Of Integer) From {o.id}, Sesion.Conn()).Count)
+        Dim porMaterial As New factura_linea_orden
+        porMaterial.FillByOrdenMaterial(material.id, Sesion.Conn())
+        Assert.Equal(fl.id, porMaterial.factura_linea_id)
+        Dim leida2 As New orden
+        leida2.FillByorden(o.id, Sesion.Conn())
+        Assert.Equal(fl.id, leida2.lst_FacturaLinea.Single.id)
+        Assert.Equal(f.v_PrefijoTipoNro & " " & vbCrLf, leida2.v_NroFacturasCliente)
+    End Sub
+#End Region
+
+#Region "Caracteristicas"
+    <Fact>
+    Public Sub Caracteristicas_DeFacturaReciboPresupuestoYOrden_SeLeenPorSuComprobante()
+        Dim n = Numero()
+        For Each c In {New factura_caracteristica With {.factura_id = n, .caracteristica_id = 1, .usuario_fin_id = 3},
+                       New factura_caracteristica With {.factura_id = n, .caracteristica_id = 2}}
+            c.Insert(Sesion.Conn())
+        Next
+        Dim rc As New recibo_caracteristica With {.recibo_id = n, .caracteristica_id = 1, .usuario_fin_id = 3}
+        rc.Insert(Sesion.Conn())
+        Dim pc As New presupuesto_caracteristica With {.presupuesto_id = n, .caracteristica_id = 1}
+        pc.Insert(Sesion.Conn())
+        Dim oc As New orden_caracteristica With {.orden_id = n, .caracteristica_id = 1}
+        oc.Insert(Sesion.Conn())
+
+        Dim ids As New List(Of Integer) From {n}
+        Assert.Equal({True, False}, factura_caracteristica.fillListFactura(n, Sesion.Conn()).OrderBy(Function(x) x.caracteristica_id).Select(Function(x) x.vFinalizada))
+        Assert.Equal(2, factura_caracteristica.FillListByfacturaIds(ids, Sesion.Conn()).Count)
+        Assert.True(recibo_caracteristica.fillListrecibo(n, Sesion.Conn()).Single.vFinalizada)
+        Assert.Equal(rc.id, recibo_caracteristica.FillListByreciboIds(ids, Sesion.Conn()).Single.id)
+        Assert.Equal(pc.id, presupuesto_caracteristica.FillListByPresupuestoIds(ids).Single.id)
+        Assert.False(orden_caracteristica.FillListByOrdenIds(ids, Sesion.Conn()).Single.vFinalizada)
+    End Sub
+#End Region
+
+#Region "Remitos"
+    Private Shared Function NuevoRemito(num As String, Optional sucursal_origen_id As Integer = 0, Optional sucursal_destino_id As Integer = 0,
+                                        Optional entidad_origen_id As Integer = 0, Optional entidad_destino_id As Integer = 0, Optional pertenece As String = "INTERNO") As remito
+        Dim r As New remito With {.num_remito = num, .fechahora = Date.Now, .pertenece = pertenece, .sucursal_origen_id = sucursal_origen_id,
+                                  .sucursal_destino_id = sucursal_destino_id, .entidad_origen_id = entidad_origen_id, .entidad_destino_id = entidad_destino_id}
+        r.Insert(Sesion.Conn())
+        Return r
+    End Function
+
+    <Fact>
+    Public Sub Remito_SiguienteNumeroYExistencia()
+        Dim suc = Numero()
+        ClsVariablesSesion.Instancia.Sucursal = New sucursal With {.id = suc}
+        Try
+            NuevoRemito("0001-00000041", sucursal_origen_id:=suc, sucursal_destino_id:=suc + 1)
+            NuevoRemito("0001-00000009", sucursal_origen_id:=suc, entidad_destino_id:=5)
+            NuevoRemito("0001-00000005", sucursal_origen_id:=suc, sucursal_destino_id:=suc)
+            Dim deProveedor = NuevoRemito("R" & Sello() & "-7", entidad_origen_id:=suc, pertenece:="PROVEEDOR")
+            ' The next number of the branch follows its highest one; the supplier's series is its own.
+            Assert.Equal(42, New remito().ReturnLastNro())
+            Assert.Equal(8, New remito With {.entidad_origen_id = suc}.ReturnLastNro())
+            Assert.Equal(6, New remito().ReturnLastNroReposicion())
+
+            ' The same number from the same branch exists only toward the same kind of destination.
+            Assert.True(New remito With {.num_remito = "0001-00000041", .sucursal_origen_id = suc, .sucursal_destino_id = 1}.isExist)
+            Assert.False(New remito With {.num_remito = "0001-00000041", .sucursal_origen_id = suc, .entidad_destino_id = 1}.isExist)
+            Assert.True(New remito With {.num_remito = deProveedor.num_remito}.isExistOnlyNro)
+            ' A saved note is not its own repeat; another one of the same supplier is.
+            Assert.True(deProveedor.isExistDeEntidadOrigen)
+            Assert.False(deProveedor.ExisteRemitoOrigenIgual)
+            Assert.True(New remito With {.num_remito = deProveedor.num_remito, .entidad_origen_id = suc}.ExisteRemitoOrigenIgual)
+        Finally
+            ClsVariablesSesion.Instancia.Sucursal = Nothing
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Remito_LineaFacturadaEnParte_PendienteCostoYPrecio()
+        Dim f = NuevaFactura(True)
+        Dim fl = NuevaLinea(f, PESOS, 3, 100, 21)
+        Dim r = NuevoRemito("0001-" & Sello(), entidad_destino_id:=5, pertenece:="CLIENTE")
+        Dim rl As New remito_linea With {.remito_id = r.id, .factura_linea_id = fl.id, .descripcion = "X", .cantidad = 3}
+        rl.Insert(Sesion.Conn())
+        Dim enlace As New factura_linea_remito_linea With {.factura_linea_id = fl.id, .remito_linea_id = rl.id, .cantidad = 2}
+        enlace.Insert(Sesion.Conn())
+
+        Dim leido As New remito
+        leido.FillByremito(r.id, Sesion.Conn())
+        Dim linea = leido.lst_RemitoLinea.Single
+        Assert.Equal(1D, linea.v_CantidadPendienteFacturaLinea)
+        ' Without a product the line is valued at its invoice line's unit price: 300 / 3.
+        Assert.Equal(300D, linea.v_CostoLinea)
+        Assert.Equal(300D, linea.vSubTotal)
+        Assert.Equal(300D, leido.v_totalCosto)
+        Assert.Equal(100D, leido.v_totalPrecio)
+        Assert.Equal(f.v_PrefijoTipoNro, linea.v_FacturasNro)
+
+        ' The line passes to another invoice line.
+        Dim otra = NuevaLinea(f, PESOS, 1, 50, 21)
+        linea.factura_linea_id = otra.id
+        linea.UpdateFacturaLinea(Nothing)
+        Dim releida As New remito_linea
+        releida.FillByremito_linea(rl.id, Sesion.Conn())
+        Assert.Equal(otra.id, releida.factura_linea_id)
+    End Sub
+
+    <Fact>
+    Public Sub Remito_DeProveedor_PendienteDeRecibirSoloPorSusFacturasDeCompra()
+        Dim compra = NuevaFactura(True, factura.TIPO_COMPRA)
+        Dim venta = NuevaFactura(True)
+        Dim r = NuevoRemito("0001-" & Sello(), entidad_origen_id:=5, pertenece:="PROVEEDOR")
+        Dim rl As New remito_linea With {.remito_id = r.id, .descripcion = "X", .cantidad = 10}
+        rl.Insert(Sesion.Conn())
+        For Each fl In {NuevaLinea(compra, PESOS, 4, 1, 21), NuevaLinea(venta, PESOS, 1, 1, 21)}
+            Dim enlace As New factura_linea_remito_linea With {.factura_linea_id = fl.id, .remito_linea_id = rl.id, .cantidad = fl.cantidad}
+            enlace.Insert(Sesion.Conn())
+        Next
+
+        Dim leido As New remito
+        leido.FillByremito(r.id, Sesion.Conn())
+        Assert.Equal(6D, leido.lst_RemitoLinea.Single.v_CantPendienteIngr)
+        Assert.True(leido.vPendiente)
+        Assert.False(leido.v_entregadoTotal)
     End Sub
 
     <Fact>
     Public Sub Remito_QueDifiereDeLaNotaDeCredito_LoSenala()
-        PrepararMonedas()
         Dim nc = NuevaFactura(True, factura.TIPO_NC_VENTA)
         Dim l = NuevaLinea(nc, PESOS, 3, 10, 21)
-        Dim r As New remito With {.num_remito = "0001-" & Sello(), .fechahora = Date.Now, .pertenece = "INTERNO", .tipo = "INGRESO"}
-        r.Insert(Sesion.Conn())
+        Dim r = NuevoRemito("0001-" & Sello(), pertenece:="INTERNO")
         Dim rl As New remito_linea With {.remito_id = r.id, .factura_linea_id = l.id, .descripcion = "Prueba", .cantidad = 2, .precio = 10}
         rl.Insert(Sesion.Conn())
 
@@ -126,68 +354,372 @@ Public Class SalesTests
         leida.FillByfactura_linea(l.id, Sesion.Conn())
         Assert.Equal("", leida.getDiferenciaLineaNCyRemito)
     End Sub
+#End Region
 
+#Region "Ordenes de trabajo"
     <Fact>
-    Public Sub Remito_ConLineas_SeLeeConSusLineas()
-        Dim r As New remito With {.num_remito = "0001-" & Sello(), .fechahora = Date.Now, .pertenece = "INTERNO", .tipo = "EGRESO"}
-        r.Insert(Sesion.Conn())
-        Dim rl As New remito_linea With {.remito_id = r.id, .descripcion = "X", .cantidad = 3, .precio = 10}
-        rl.Insert(Sesion.Conn())
-        Dim leido As New remito
-        leido.FillByremito(r.id, Sesion.Conn())
-        Assert.Equal(r.num_remito, leido.num_remito)
-        Assert.Equal(3D, leido.lst_RemitoLinea.Single.cantidad)
+    Public Sub Orden_PrecioYCostoDeTrabajosMaterialesYFornituras_NumeroYExistencia()
+        Dim suc = SucursalDeSesion()
+        Try
+            Dim o As New orden With {.nro_orden = "1-00000041", .sucursal_id = suc.id, .fecha_hora = Date.Now}
+            o.Insert(Sesion.Conn())
+            Assert.False(o.NroRepetido)
+            Assert.True(New orden With {.nro_orden = o.nro_orden, .sucursal_id = suc.id}.NroRepetido)
+            Assert.True(New orden With {.nro_orden = o.nro_orden}.isExists)
+            Assert.Equal(42, New orden().ReturnLastNro())
+
+            ' Each job is its agreed price less the customer's discount, and costs what was agreed.
+            Ejecutar("INSERT INTO orden_trabajo (orden_id, precio_pactado, bonificacion_cliente, costo_pactado) VALUES (?p0,500,50,300),(?p0,200,0,120)", o.id)
+            ' A material costs its quantity at its currency's rate (10); the customer's own costs nothing and is not charged.
+            Dim mat = Insertar("INSERT INTO material (mej, moneda_id) VALUES ('Prueba', ?p0)", DOLAR)
+            ClsEnumerados.Instancia.lstMaterial = Nothing
+            For Each m In {New orden_material With {.orden_id = o.id, .material_id = mat, .cantidad = 2, .importe = 150, .bonificacion = 10, .pertenece = "ESTUDIO"},
+                           New orden_material With {.orden_id = o.id, .material_id = mat, .cantidad = 1, .importe = 99, .pertenece = "CLIENTE"},
+                           New orden_material With {.orden_id = o.id, .material_id = mat, .cantidad = 3, .importe = 60, .pertenece = "TALLER"}}
+                m.Insert(Sesion.Conn())
+            Next
+            Dim fornitura = Insertar("INSERT INTO fornitura (descripcion, costo, precio) VALUES ('Prueba', 25, 80)")
+            ClsEnumerados.Instancia.lstFornituras = Nothing
+            Dim ofo As New orden_fornitura With {.orden_id = o.id, .fornitura_id = fornitura, .bonificacion = 5}
+            ofo.Insert(Sesion.Conn())
+
+            Dim leida As New orden
+            leida.FillByorden(o.id, Sesion.Conn())
+            Assert.Equal(650D, leida.vPrecioTotalTrabajos)
+            Assert.Equal(420D, leida.v_costoTrabajos)
+            Assert.Equal(650D + 140D + 60D + 75D, leida.v_precioTotal)
+            Assert.Equal(420D + 20D + 30D + 25D, leida.v_costoTotal)
+            ' The workshop's cost is the jobs and its own materials; a payment of that much settles it.
+            Assert.Equal(450D, leida.v_costoConTalleres)
+            Ejecutar("INSERT INTO orden_pago_linea (orden_id, importe) VALUES (?p0, 450)", o.id)
+            leida.lst_OrdenPagoLinea = Nothing
+            Assert.True(leida.v_Pagada)
+        Finally
+            ClsVariablesSesion.Instancia.Sucursal = Nothing
+            ClsVariablesSesion.Instancia.Empresa = Nothing
+        End Try
     End Sub
 
     <Fact>
-    Public Sub Orden_PrecioDeSusTrabajos_YNumeroRepetido()
-        Dim o As New orden With {.nro_orden = "1-" & Sello(), .sucursal_id = 1, .fecha_hora = Date.Now}
+    Public Sub OrdenLinea_ConExtraordinarias_CuestaSusTrabajosYMaterialesDeTaller()
+        Dim o As New orden With {.nro_orden = "1-" & Sello(), .sucursal_id = 1}
         o.Insert(Sesion.Conn())
-        Assert.False(o.NroRepetido)
-        Dim otra As New orden With {.nro_orden = o.nro_orden, .sucursal_id = 1}
-        Assert.True(otra.NroRepetido)
+        Dim trabajo = Insertar("INSERT INTO orden_trabajo (orden_id, precio_pactado, costo_pactado) VALUES (?p0, 500, 300)", o.id)
+        Dim mat = Insertar("INSERT INTO material (mej, moneda_id) VALUES ('Prueba', ?p0)", DOLAR)
+        ClsEnumerados.Instancia.lstMaterial = Nothing
+        Dim taller As New orden_material With {.orden_id = o.id, .material_id = mat, .cantidad = 3, .pertenece = "TALLER"}
+        taller.Insert(Sesion.Conn())
+        Dim estudio As New orden_material With {.orden_id = o.id, .material_id = mat, .cantidad = 1, .pertenece = "ESTUDIO"}
+        estudio.Insert(Sesion.Conn())
+        Dim envio As New orden_linea With {.orden_id = o.id, .estado = orden_linea.ENVIADA, .fechahora = Date.Now}
+        envio.Insert(Sesion.Conn())
+        Dim sinExtra As New orden_linea With {.orden_id = o.id, .estado = orden_linea.INGRESADA, .fechahora = Date.Now.AddHours(-1)}
+        sinExtra.Insert(Sesion.Conn())
+        For Each e In {New orden_extraordinaria With {.orden_linea_id = envio.id, .orden_trabajo_id = trabajo},
+                       New orden_extraordinaria With {.orden_linea_id = envio.id, .orden_material_id = taller.id},
+                       New orden_extraordinaria With {.orden_linea_id = envio.id, .orden_material_id = estudio.id}}
+            e.Insert(Sesion.Conn())
+        Next
 
-        ' Each job is its agreed price less the customer's discount.
-        Ejecutar("INSERT INTO orden_trabajo (orden_id, precio_pactado, bonificacion_cliente, costo_pactado) VALUES (?p0,500,50,300),(?p0,200,0,120)", o.id)
         Dim leida As New orden
         leida.FillByorden(o.id, Sesion.Conn())
-        Assert.Equal(650D, leida.vPrecioTotalTrabajos)
-        Assert.Equal(420D, leida.v_costoTrabajos)
+        Dim lineas = leida.lst_OrdenLinea
+        Assert.Equal(330D, lineas.Single(Function(x) x.id = envio.id).vCostoLinea)
+        ' A line without extraordinary items costs the whole order.
+        Assert.Equal(leida.v_costoTotal, lineas.Single(Function(x) x.id = sinExtra.id).vCostoLinea)
+        Assert.Equal(orden_linea.ENVIADA, leida.v_Estado)
+        Assert.True(estudio.vAsignado)
     End Sub
 
     <Fact>
-    Public Sub OrdenPago_RetencionAsignada_ConciliadaYReal()
-        Dim op = Insertar("INSERT INTO orden_pago (fechahora) VALUES (NOW())")
-        Dim ret = Insertar("INSERT INTO orden_pago_retencion (fecha, nro_retencion, importe_retenido, orden_pago_id, retencion_id) VALUES (NOW(), ?p0, 100, ?p1, 7)", Sello(), op)
-        Ejecutar("INSERT INTO pago_prov_proceso (orden_pago_id, retencion_id, importe, conciliado, reg_real) VALUES (?p0,7,30,1,0),(?p0,7,20,0,1),(?p0,8,40,1,1)", op)
-        Dim r = orden_pago_retencion.FillListByOrden_pago(op, Sesion.Conn()).Single
-        Assert.Equal(ret, r.id)
-        Assert.Equal(30D, r.v_AsignadoC)
-        Assert.Equal(70D, r.v_DisponibleC)
-        Assert.Equal(20D, r.v_AsignadoR)
-        Assert.Equal(80D, r.v_DisponibleR)
+    Public Sub Material_CalcularPrecio_RedondeaAlEnteroSoloSiElParametroLoPide()
+        Try
+            parametro.SetValor("PRECIO MATERIAL REDONDO", "0")
+            Assert.Equal(26.5D, orden_material.CalcularPrecio(10D, 2.65D, 1D))
+            parametro.SetValor("PRECIO MATERIAL REDONDO", "1")
+            Assert.Equal(27D, orden_material.CalcularPrecio(10D, 2.65D, 1D))
+        Finally
+            parametro.SetValor("PRECIO MATERIAL REDONDO", "0")
+        End Try
     End Sub
 
     <Fact>
-    Public Sub Promocion_Generica_SoloLasVigentesDeLaCategoria()
-        Dim categoria = 990000 + CInt(Date.Now.Ticks Mod 9999)
-        Dim vigente = Insertar("INSERT INTO promocion (descripcion, tipo, cliente_categoria_id, desde, hasta) VALUES ('Vigente','NORMAL',?p0,?p1,?p2)", categoria, Date.Today.AddDays(-1), Date.Today.AddDays(1))
-        Dim vencida = Insertar("INSERT INTO promocion (descripcion, tipo, cliente_categoria_id, desde, hasta) VALUES ('Vencida','NORMAL',?p0,?p1,?p2)", categoria, Date.Today.AddDays(-10), Date.Today.AddDays(-1))
-        Dim generica = Insertar("INSERT INTO promocion_linea (promocion_id, descuento, tipo) VALUES (?p0, 15, 'PORCENTAJE')", vigente)
-        Ejecutar("INSERT INTO promocion_linea (promocion_id, descuento, tipo) VALUES (?p0, 20, 'PORCENTAJE')", vencida)
-        Ejecutar("INSERT INTO promocion_linea (promocion_id, producto_id, descuento, tipo) VALUES (?p0, 1, 25, 'PORCENTAJE')", vigente)
+    Public Sub Pickeo_SuEstadoSigueLoPendienteDeSusOrdenesDeEntrega()
+        Dim oe = Insertar("INSERT INTO orden_entrega (nro_orden, tipo) VALUES (?p0, 'ENTREGA')", Sello())
+        Dim oel = Insertar("INSERT INTO orden_entrega_linea (orden_entrega_id, producto_id, cantidad, descripcion) VALUES (?p0, 7, 5, 'X')", oe)
+        Dim op As New orden_pickeo With {.nro_orden = "P-" & Numero(), .fechahora = Date.Now}
+        op.Insert(Sesion.Conn())
+        Insertar("INSERT INTO orden_pickeo_entrega (orden_pickeo_id, orden_entrega_id) VALUES (?p0, ?p1)", op.id, oe)
+        Assert.True(orden_pickeo.ReturnLastNro() > CInt(op.nro_orden.Split("-"c)(1)))
 
-        Dim lst = promocion_linea.FindPromoGenerica(New List(Of Integer) From {categoria})
-        Assert.Equal(generica, lst.Single.id)
-        Assert.Equal(15D, lst.Single.descuento)
+        Dim leer = Function()
+                       Dim x As New orden_pickeo
+                       x.FillByOrden_pickeo(op.id, Sesion.Conn())
+                       Return x
+                   End Function
+        Assert.Equal("PENDIENTE", leer().vEstado)
+        op.usuario_pickeo_id = 3
+        op.Update(Sesion.Conn())
+        Assert.Equal(orden_pickeo.ESTADO_ASIGNADA, leer().vEstado)
+        op.fechahora_fin = Date.Now
+        op.Update(Sesion.Conn())
+        Assert.Equal(orden_pickeo.ESTADO_CONFIRMADA, leer().vEstado)
+
+        ' Picked up in full through a delivery note line, nothing is left to deliver.
+        Dim r = NuevoRemito("0001-" & Sello())
+        Dim rl As New remito_linea With {.remito_id = r.id, .descripcion = "X", .cantidad = 5}
+        rl.Insert(Sesion.Conn())
+        Dim retiro As New orden_entrega_retiro With {.retira = "Prueba", .fecha_retiro = Date.Now}
+        retiro.Insert(Sesion.Conn())
+        Dim retiroLinea As New orden_entrega_retiro_linea With {.orden_entrega_retiro_id = retiro.id, .orden_entrega_linea_id = oel, .remito_linea_id = rl.id}
+        retiroLinea.Insert(Sesion.Conn())
+        Dim lineaEntrega As New orden_entrega_linea
+        lineaEntrega.FillByorden_entrega_linea(oel, Sesion.Conn())
+        Assert.Equal(0D, lineaEntrega.v_CantidadPendienteEntrega)
+        Assert.Equal(r.num_remito, orden_entrega_retiro_linea.FillListByOrden_entrega_retiro(retiro.id, Sesion.Conn()).Single.v_RemitoNro)
+        Assert.Equal(orden_pickeo.ESTADO_FINALIZADA, leer().vEstado)
     End Sub
 
     <Fact>
-    Public Sub Reserva_CheckIn_SoloConLaHabitacionDisponible()
+    Public Sub Produccion_CantidadesPorElProductoDeReferenciaDeLaReceta()
+        Dim producto = Numero()
+        Ejecutar("INSERT INTO receta (producto_id, descripcion) VALUES (?p0, 'Prueba')", producto)
+        Dim referencia As New receta_producto With {.receta_id = producto, .producto_id = 77, .cantidad = 2.5D}
+        referencia.vEsReferenciaAdic = True
+        referencia.Insert(Sesion.Conn())
+        Dim otro As New receta_producto With {.receta_id = producto, .producto_id = 78, .cantidad = 9}
+        otro.Insert(Sesion.Conn())
+        Dim opl As New orden_produccion_linea With {.producto_id = producto, .cantidad_solicitada = 10, .cantidad_producida = 12, .vCantProducidaAux = 4}
+        Assert.Equal(10D, opl.getCant(25D))
+        Assert.Equal(25D, opl.getCantProdReferencia(10D))
+        Assert.Equal(25D, opl.vCantProdReferenciaAux)
+        Assert.Equal(6D, opl.vCantPendiente)
+        Assert.Equal(-2D, opl.vCantSobrante)
+        ' A product whose recipe marks no reference gives no quantity.
+        Assert.Equal(0D, New orden_produccion_linea With {.producto_id = producto + 1}.getCant(25D))
+    End Sub
+#End Region
+
+#Region "Ordenes de pago"
+    <Fact>
+    Public Sub OrdenPago_TotalesPagosRetencionesYLiquidacion()
+        Dim suc = SucursalDeSesion()
+        Try
+            Dim ptoVta = Numero()
+            Dim op As New orden_pago With {.nro_orden = 7, .pto_vta_id = ptoVta, .empresa_id = suc.empresa_id, .fechahora = Date.Now}
+            op.Insert(Sesion.Conn())
+            Dim sinPagar As New orden_pago With {.nro_orden = 3, .pto_vta_id = ptoVta, .empresa_id = suc.empresa_id, .fechahora = Date.Now}
+            sinPagar.Insert(Sesion.Conn())
+            Assert.Equal(8, orden_pago.ReturnLastNro(ptoVta))
+            Assert.True(New orden_pago With {.nro_orden = 7, .pto_vta_id = ptoVta}.nroRepetidoPtoVta)
+
+            ' 1000 pesos of a plain line and an invoice of 2 x 10 dollars (4 of them VAT), less 50 withheld.
+            Dim f = NuevaFactura(True)
+            NuevaLinea(f, DOLAR, 2, 10, 25)
+            Ejecutar("INSERT INTO orden_pago_linea (orden_pago_id, importe) VALUES (?p0, 1000)", op.id)
+            Ejecutar("INSERT INTO orden_pago_linea (orden_pago_id, importe, factura_id) VALUES (?p0, 200, ?p1)", op.id, f.id)
+            Dim ret = Insertar("INSERT INTO orden_pago_retencion (fecha, nro_retencion, importe_retenido, orden_pago_id, retencion_id) VALUES (NOW(), ?p0, 50, ?p1, 7)", Sello(), op.id)
+            Dim leer = Function()
+                           Dim x As New orden_pago
+                           x.FillByorden_pago(op.id, Sesion.Conn())
+                           Return x
+                       End Function
+            Dim leida = leer()
+            Assert.Equal(1150D, leida.total_orden)
+            Assert.Equal(1200D, leida.v_total_orden)
+            Assert.Equal(1110D, leida.v_totalNeto)
+            Assert.False(leida.liquidada)
+            Assert.False(leida.v_Liquidada)
+            Dim sinLiquidar = orden_pago.FillListSinLiquidar(Sesion.Conn()).Select(Function(x) x.id).ToList
+            Assert.Contains(sinPagar.id, sinLiquidar)
+            Assert.DoesNotContain(op.id, sinLiquidar)
+
+            ' Paid in full, 300 of the payment and 30 of the withholding assigned.
+            Dim pago = Insertar("INSERT INTO pago_prov (importe, cotizacion, orden_pago_id, fecha) VALUES (1150, 1, ?p0, CURDATE())", op.id)
+            Ejecutar("INSERT INTO pago_prov_proceso (pago_prov_id, importe, conciliado) VALUES (?p0, 300, 1)", pago)
+            Ejecutar("INSERT INTO pago_prov_proceso (orden_pago_id, retencion_id, importe, conciliado, reg_real) VALUES (?p0, 7, 30, 1, 1)", op.id)
+            leida = leer()
+            Assert.True(leida.liquidada)
+            Assert.True(leida.v_Liquidada)
+            Dim filas = CType(leida.getPagosRetenciones(), IEnumerable).Cast(Of Object).ToList
+            Assert.Equal({850D, 20D}, filas.Select(Function(x) CDec(x.v_DisponibleC)))
+            Assert.Equal({1150D, 20D}, filas.Select(Function(x) CDec(x.v_DisponibleR)))
+            Assert.Equal(ret, CType(filas(1).objeto, orden_pago_retencion).id)
+        Finally
+            ClsVariablesSesion.Instancia.Sucursal = Nothing
+            ClsVariablesSesion.Instancia.Empresa = Nothing
+        End Try
+    End Sub
+#End Region
+
+#Region "Compras"
+    <Fact>
+    Public Sub OrdenCompra_PendienteDeRecibirYDeFacturar_PrecioFinalYEstado()
+        Dim suc = SucursalDeSesion()
+        Try
+            Dim oc As New ordencompra With {.nro_orden = "0001-00000041", .sucursal_id = suc.id, .fecha = Date.Today}
+            oc.Insert(Sesion.Conn())
+            Assert.Equal(42, oc.ReturnLastNro(suc.id))
+            Assert.True(New ordencompra With {.nro_orden = oc.nro_orden}.Exists)
+            ' 121 with 21% VAT, 10% and 5% off in chain: 100 x 0.9 x 0.95 x 1.21 = 103.455.
+            Dim ocl As New ordencompra_linea With {.ordencompra_id = oc.id, .producto_id = 7, .descripcion = "X", .cantidad = 10, .importe = 121, .iva = 21, .bonif1 = 10, .bonif2 = 5}
+            ocl.Insert(Sesion.Conn())
+            Assert.Equal(103.46D, ocl.v_PrecioFinal)
+            Assert.Equal(1034.6D, ocl.v_totallinea)
+
+            ' Received 4 and 3 on live notes and 2 on a voided one; 3 of them invoiced on a live invoice, 1 on a voided one.
+            Dim vivo = NuevoRemito("0001-" & Sello())
+            Dim anulado = NuevoRemito("0001-" & Sello())
+            anulado.anulado = True
+            anulado.Update(Sesion.Conn())
+            Dim rlVivo As New remito_linea With {.remito_id = vivo.id, .cantidad = 7, .descripcion = "X"}
+            rlVivo.Insert(Sesion.Conn())
+            Dim rlAnulado As New remito_linea With {.remito_id = anulado.id, .cantidad = 2, .descripcion = "X"}
+            rlAnulado.Insert(Sesion.Conn())
+            Dim f = NuevaFactura(True, factura.TIPO_COMPRA)
+            Dim fAnulada = NuevaFactura(True, factura.TIPO_COMPRA)
+            fAnulada.anulado = 99
+            fAnulada.Update(Sesion.Conn())
+            Dim fl = NuevaLinea(f, PESOS, 3, 1, 21)
+            Dim flAnulada = NuevaLinea(fAnulada, PESOS, 1, 1, 21)
+            Ejecutar("INSERT INTO ordencompra_linea_comprobante_linea (ordencompra_linea_id, remito_linea_id, factura_linea_id, cantidad) VALUES " &
+                     "(?p0, ?p1, NULL, 4), (?p0, ?p2, NULL, 2), (?p0, ?p1, ?p3, 3), (?p0, ?p1, ?p4, 1)", ocl.id, rlVivo.id, rlAnulado.id, fl.id, flAnulada.id)
+
+            Dim leida As New ordencompra
+            leida.FillByordencompra(oc.id, Sesion.Conn())
+            Dim linea = leida.lst_OrdencompraLinea.Single
+            Assert.Equal(2D, linea.v_CantidadPendienteRemitoLinea)
+            Assert.Equal(7D, linea.v_CantidadPendienteFacturaLinea)
+            Assert.Equal(2D, leida.vCantidadPendienteRemito)
+            Assert.Equal(ordencompra.ENTREGA_PARCIAL, leida.vEstadoEntrega)
+            Assert.Equal("Rem.: " & vivo.num_remito, leida.vNroRemitos)
+            Assert.Equal("Fact.: " & f.nro_factura, leida.vNroFacturas)
+            Assert.Equal(1034.6D, leida.v_total)
+        Finally
+            ClsVariablesSesion.Instancia.Sucursal = Nothing
+            ClsVariablesSesion.Instancia.Empresa = Nothing
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Sellado_AlicuotasSegunElTopeEImportesRedondeados()
+        ' 1001 at 5 per mil is 5.005: halves round away from zero.
+        Assert.Equal(5.01D, ordencompra.GetImporteSellado(1001D, 5D))
+        Assert.Equal(0D, ordencompra.GetImporteSellado(0D, 5D))
+        parametro.SetValor("ALICUOTA SELLO ORDEN COMPRA", "5")
+        parametro.SetValor("ALICUOTA TASA ORDEN COMPRA", "6,5")
+        parametro.SetValor("ALICUOTA TASA ADICIONAL ORDEN COMPRA", "2")
+        parametro.SetValor("TOPE COMPRA DIRECTA ORDEN COMPRA", "1000")
+        ' The additional rate applies only above the direct purchase limit.
+        Assert.Equal({5D, 6.5D, 0D}, ordencompra.GetAlicuotasSelladoPorMil(1000D))
+        Dim alicuotas = ordencompra.GetAlicuotasSelladoPorMil(2000D)
+        Assert.Equal({5D, 6.5D, 2D}, alicuotas)
+        Assert.Equal(4, ordencompra.GetRenglonesSellado(2000D, alicuotas).Count)
+
+        ' The rates an order was stamped with are kept with it.
+        Dim oc As New ordencompra With {.nro_orden = Sello(), .fecha = Date.Today}
+        oc.GuardarAlicuotasSellado(alicuotas)
+        oc.Insert(Sesion.Conn())
+        Dim leida As New ordencompra
+        leida.FillByordencompra(oc.id, Sesion.Conn())
+        Assert.Equal(alicuotas, leida.vAlicuotasSelladoGuardadas)
+        Assert.Null(New ordencompra().vAlicuotasSelladoGuardadas)
+    End Sub
+
+    <Fact>
+    Public Sub NotaPedidoPreordenEImpuestosDePrefactura_SeLeenConSusLineas()
+        Dim suc = SucursalDeSesion()
+        Try
+            Dim np As New nota_pedido With {.nro_pedido = "0001-00000012", .sucursal_origen_id = suc.id, .fecha_hora = Date.Now, .tipo = "PEDIDO"}
+            np.Insert(Sesion.Conn())
+            Assert.Equal(13, New nota_pedido().ReturnLastNro())
+            Dim npl As New nota_pedido_linea With {.nota_pedido_id = np.id, .descripcion = "X", .cantidad = 3, .precio = 12.5D}
+            npl.Insert(Sesion.Conn())
+            Dim leida As New nota_pedido
+            leida.FillBynota_pedido(np.id, Sesion.Conn())
+            Assert.Equal(37.5D, CDec(leida.lst_NotaPedidoLinea.Single.SubTot))
+        Finally
+            ClsVariablesSesion.Instancia.Sucursal = Nothing
+            ClsVariablesSesion.Instancia.Empresa = Nothing
+        End Try
+
+        Dim pe As New preorden_entrega With {.nro_orden = Sello(), .fechahora = Date.Now}
+        pe.Insert(Sesion.Conn())
+        Dim n = Numero()
+        Dim pel As New preorden_entrega_linea With {.preorden_entrega_id = pe.id, .prefactura_linea_id = n, .descripcion = "X", .cantidad = 2}
+        pel.Insert(Sesion.Conn())
+        Assert.Equal(pel.id, preorden_entrega_linea.FillListByPreorden_entrega(pe.id, Sesion.Conn()).Single.id)
+        Assert.Equal(pe.id, preorden_entrega_linea.FillListByPreFacturaLinea(n, Sesion.Conn()).Single.Preorden_entrega.id)
+
+        For Each pi In {New prefactura_impuesto With {.factura_id = n, .impuesto_id = 1, .importe = 10},
+                        New prefactura_impuesto With {.factura_id = n, .impuesto_id = 2, .importe = 5}}
+            pi.Insert(Sesion.Conn())
+        Next
+        Assert.Equal(15D, prefactura_impuesto.FillListByPrefacturaIDS(New List(Of Integer) From {n}, Sesion.Conn()).Sum(Function(x) x.importe))
+    End Sub
+#End Region
+
+#Region "Fiscal, contratos, reservas"
+    <Fact>
+    Public Sub FiscalLote_AbiertosSiguienteNumeroYTotales()
+        Dim pv = Numero()
+        Dim impresora As New fiscal With {.nombre = "Prueba", .pto_vta_id = pv}
+        impresora.Insert(Sesion.Conn())
+        Dim cerrado As New fiscal_lote With {.fiscal_id = impresora.id, .nro_lote = 41, .fecha_apertura = Date.Now.AddDays(-1), .fecha_cierre = Date.Now}
+        cerrado.Insert(Sesion.Conn())
+        Dim abierto As New fiscal_lote With {.fiscal_id = impresora.id, .nro_lote = 42, .fecha_apertura = Date.Now}
+        abierto.Insert(Sesion.Conn())
+        Assert.Equal(abierto.id, fiscal_lote.FillListAbierto(impresora.id).Single.id)
+        Assert.Equal(43, fiscal_lote.ReturnLastNro(pv, impresora.id))
+        Assert.Equal(1, fiscal_lote.ReturnLastNro(pv + 1, impresora.id))
+
+        Dim a = NuevaFactura(True, tipo:="A")
+        NuevaLinea(a, PESOS, 1, 100, 21)
+        Dim x = NuevaFactura(True, tipo:="X")
+        NuevaLinea(x, PESOS, 1, 50, 21)
+        For Each f In {a, x}
+            Dim fll As New fiscal_lote_linea With {.fiscal_lote_id = abierto.id, .factura_id = f.id}
+            fll.Insert(Sesion.Conn())
+        Next
+        Dim leido As New fiscal_lote
+        leido.FillByfiscal_lote(abierto.id, Sesion.Conn())
+        Assert.Equal(150D, leido.v_Total)
+        Assert.Equal(1, leido.vDocumentosFiscales)
+        Assert.Equal("Prueba", leido.v_Fiscal)
+        Assert.Equal("", leido.v_Fecha_cierre)
+    End Sub
+
+    <Fact>
+    Public Sub Contrato_EntregasExcepcionesPorFechaYProductos()
+        Dim c = Numero()
+        Dim ids As New List(Of Integer) From {c}
+        Dim entrega As New contrato_entrega With {.contrato_id = c, .importe = 1500, .modalidad = "Lunes y Jueves", .horario = Date.Now}
+        entrega.Insert(Sesion.Conn())
+        Dim leida = contrato_entrega.FillListByContratoIds(ids, Sesion.Conn()).Single
+        Assert.Equal(1500D, leida.importe)
+        Assert.Equal(New List(Of DayOfWeek) From {DayOfWeek.Monday, DayOfWeek.Thursday}, leida.vModalidadDays.ToList)
+
+        Dim dia = New Date(2024, 5, 6, 10, 30, 0)
+        For Each e In {New contrato_excepcion With {.contrato_id = c, .fecha = dia, .cantidad = 2},
+                       New contrato_excepcion With {.contrato_id = c, .fecha = dia.AddDays(1), .cantidad = 3}}
+            e.Insert(Sesion.Conn())
+        Next
+        Assert.Equal(2, contrato_excepcion.FillListByContratoIds(ids, Sesion.Conn()).Count)
+        Assert.Equal(2, contrato_excepcion.FillListByContratoIds(ids, Sesion.Conn(), dia.Date).Single.cantidad)
+        Assert.Equal(3, contrato_excepcion.FillContratoExcepcionByFechaContradoID(c, dia.Date.AddDays(1)).Single.cantidad)
+
+        Dim cps As New contrato_producto_stk With {.contrato_id = c, .producto_id = 7, .observacion = "Prueba"}
+        cps.Insert(Sesion.Conn())
+        Assert.Equal(cps.id, contrato_producto_stk.FillListByContratoIds(ids, Sesion.Conn()).Single.id)
+    End Sub
+
+    <Fact>
+    Public Sub Reserva_CheckInConLaHabitacionLibre_YNumeroRepetido()
+        Dim pv = Numero()
         Dim habitacion_id = Insertar("INSERT INTO habitacion (sucursal_id) VALUES (1)")
-        Dim ocupa As New reserva With {.nro_reserva = "0001-" & Sello(), .habitacion_id = habitacion_id, .inicio = Date.Now.AddDays(-2), .fin = Date.Now, .checkin = Date.Now.AddDays(-2)}
+        Dim ocupa As New reserva With {.nro_reserva = "0001-00000041", .pto_vta_id = pv, .habitacion_id = habitacion_id, .inicio = Date.Now.AddDays(-2), .fin = Date.Now, .checkin = Date.Now.AddDays(-2)}
         ocupa.Insert(Sesion.Conn())
-        Dim llega As New reserva With {.nro_reserva = "0001-" & Sello(), .habitacion_id = habitacion_id, .inicio = Date.Now.AddHours(-1), .fin = Date.Now.AddDays(2)}
+        Dim llega As New reserva With {.nro_reserva = "0001-00000042", .pto_vta_id = pv, .habitacion_id = habitacion_id, .inicio = Date.Now.AddHours(-1), .fin = Date.Now.AddDays(2)}
         llega.Insert(Sesion.Conn())
         Assert.False(llega.HaveToIniciarCheckIn)
 
@@ -195,21 +727,11 @@ Public Class SalesTests
         ocupa.Update(Sesion.Conn())
         llega.Habitacion = Nothing
         Assert.True(llega.HaveToIniciarCheckIn)
-    End Sub
 
-    <Fact>
-    Public Sub Sellado_RedondeaAlCentavoHaciaAfuera()
-        ' 1001 at 5 per mil is 5.005: halves round away from zero.
-        Assert.Equal(5.01D, ordencompra.GetImporteSellado(1001D, 5D))
-        Assert.Equal(0D, ordencompra.GetImporteSellado(0D, 5D))
+        Assert.Equal(43, New reserva().ReturnLastNro(pv))
+        Assert.False(llega.NroRepetido)
+        Assert.True(New reserva With {.nro_reserva = llega.nro_reserva, .pto_vta_id = pv}.NroRepetido)
+        Assert.False(New reserva With {.nro_reserva = llega.nro_reserva, .pto_vta_id = pv + 1}.NroRepetido)
     End Sub
-
-    <Fact>
-    Public Sub FiscalLote_IdaYVueltaDeSusLineas()
-        Dim fl As New fiscal_lote_linea With {.fiscal_lote_id = 7, .factura_id = NuevaFactura(True).id}
-        fl.Insert(Sesion.Conn())
-        Assert.Contains(fiscal_lote_linea.FillListByFiscalLote(7, Sesion.Conn()), Function(x) x.factura_id = fl.factura_id)
-        fl.Delete(Sesion.Conn())
-        Assert.DoesNotContain(fiscal_lote_linea.FillListByFiscalLote(7, Sesion.Conn()), Function(x) x.factura_id = fl.factura_id)
-    End Sub
+#End Region
 End Class

@@ -810,7 +810,7 @@ WHERE empresa_id=?empresa_id AND proveedor_id = ?proveedor_id AND id NOT IN (SEL
                     Dim str As String = String.Join(",", PagoProvProcesoIDs)
                     .CommandText =
                         "SELECT " & CAMPOS & "
- FROM (SELECT " & CAMPOS & "
+ FROM ((SELECT " & CAMPOS & "
  FROM pago_prov_proceso p " & "
  JOIN pago_prov pp ON pp.id=p.pago_prov_id
  JOIN orden_pago o ON o.id=p.orden_pago_id
@@ -821,7 +821,7 @@ WHERE empresa_id=?empresa_id AND proveedor_id = ?proveedor_id AND id NOT IN (SEL
  JOIN orden_pago_retencion opr ON opr.orden_pago_id=p.orden_pago_id AND opr.retencion_id=p.retencion_id
  JOIN orden_pago o ON o.id=opr.orden_pago_id
 WHERE p.id IN (" & str & ")
-) GROUP BY id"
+)) o GROUP BY id"
                     .Connection = _Conexion
                     Dim da As New MySqlDataAdapter(cmd)
                     Dim Dt As New DataTable()

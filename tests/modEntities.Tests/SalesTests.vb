@@ -536,8 +536,11 @@ Public Class SalesTests
 
             ' Paid in full, 300 of the payment and 30 of the withholding assigned.
             Dim pago = Insertar("INSERT INTO pago_prov (importe, cotizacion, orden_pago_id, fecha) VALUES (1150, 1, ?p0, CURDATE())", op.id)
-            Ejecutar("INSERT INTO pago_prov_proceso (pago_prov_id, importe, conciliado) VALUES (?p0, 300, 1)", pago)
-            Ejecutar("INSERT INTO pago_prov_proceso (orden_pago_id, retencion_id, importe, conciliado, reg_real) VALUES (?p0, 7, 30, 1, 1)", op.id)
+            Dim asignaciones As New List(Of Integer) From {
+                Insertar("INSERT INTO pago_prov_proceso (pago_prov_id, orden_pago_id, importe, conciliado) VALUES (?p0, ?p1, 300, 1)", pago, op.id),
+                Insertar("INSERT INTO pago_prov_proceso (orden_pago_id, retencion_id, importe, conciliado, reg_real) VALUES (?p0, 7, 30, 1, 1)", op.id)}
+            ' Reached through both assignments, the order comes once.
+            Assert.Equal(op.id, orden_pago.FillListByPagoProvProceso(asignaciones, Sesion.Conn()).Single.id)
             leida = leer()
             Assert.True(leida.liquidada)
             Assert.True(leida.v_Liquidada)

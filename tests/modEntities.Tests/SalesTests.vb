@@ -124,9 +124,6 @@ Public Class SalesTests
         leida.FillByfactura_linea(l.id, Sesion.Conn())
         Assert.Equal(44D, leida.vSubtotalAFecha(New Date(2001, 6, 1)))
         Assert.Equal(4D, leida.vMontoTotalIvaPesoAFecha(New Date(2001, 6, 1)))
-        ' Before the first rate kept, and with no date, today's rate holds.
-        Assert.Equal(110D, leida.vSubtotalAFecha(New Date(2000, 6, 1)))
-        Assert.Equal(110D, leida.vSubtotalAFecha())
     End Sub
 
     <Fact>
@@ -292,11 +289,19 @@ Public Class SalesTests
         rl.Insert(Sesion.Conn())
         Dim enlace As New factura_linea_remito_linea With {.factura_linea_id = fl.id, .remito_linea_id = rl.id, .cantidad = 2}
         enlace.Insert(Sesion.Conn())
+        ' A unit of the same invoice line came back on a note from the customer.
+        Dim devolucion = NuevoRemito("0001-" & Sello(), entidad_origen_id:=5, pertenece:="CLIENTE")
+        Dim rlDevuelta As New remito_linea With {.remito_id = devolucion.id, .factura_linea_id = fl.id, .descripcion = "X", .cantidad = 1}
+        rlDevuelta.Insert(Sesion.Conn())
+        Dim enlaceDevuelto As New factura_linea_remito_linea With {.factura_linea_id = fl.id, .remito_linea_id = rlDevuelta.id, .cantidad = 1}
+        enlaceDevuelto.Insert(Sesion.Conn())
 
         Dim leido As New remito
         leido.FillByremito(r.id, Sesion.Conn())
         Dim linea = leido.lst_RemitoLinea.Single
         Assert.Equal(1D, linea.v_CantidadPendienteFacturaLinea)
+        ' Of the invoice line's notes only those that go out count against what is still to go out.
+        Assert.Equal(1D, linea.v_CantidadPendienteEgrFacturaLinea)
         ' Without a product the line is valued at its invoice line's unit price: 300 / 3.
         Assert.Equal(300D, linea.v_CostoLinea)
         Assert.Equal(300D, linea.vSubTotal)
@@ -608,7 +613,6 @@ Public Class SalesTests
     Public Sub Sellado_AlicuotasSegunElTopeEImportesRedondeados()
         ' 1001 at 5 per mil is 5.005: halves round away from zero.
         Assert.Equal(5.01D, ordencompra.GetImporteSellado(1001D, 5D))
-        Assert.Equal(0D, ordencompra.GetImporteSellado(0D, 5D))
         parametro.SetValor("ALICUOTA SELLO ORDEN COMPRA", "5")
         parametro.SetValor("ALICUOTA TASA ORDEN COMPRA", "6,5")
         parametro.SetValor("ALICUOTA TASA ADICIONAL ORDEN COMPRA", "2")

@@ -1908,7 +1908,7 @@ CREATE TABLE IF NOT EXISTS contrato_entrega (
 );
 CREATE TABLE IF NOT EXISTS contrato_excepcion (
   id INT NOT NULL AUTO_INCREMENT,
-  fecha DATETIME NULL,
+  fecha DATE NULL,
   cantidad INT NULL,
   importe_entrega DECIMAL(18,4) NULL,
   importe_servicio DECIMAL(18,4) NULL,
@@ -1978,11 +1978,10 @@ CREATE TABLE IF NOT EXISTS factura_caracteristica (
   PRIMARY KEY (id)
 );
 CREATE TABLE IF NOT EXISTS factura_extra (
-  factura_id INT NULL,
-  moneda_id INT NULL,
+  factura_id INT NOT NULL,
+  moneda_id INT NOT NULL,
   importe DECIMAL(18,4) NULL,
-  id INT NOT NULL AUTO_INCREMENT,
-  PRIMARY KEY (id)
+  PRIMARY KEY (factura_id, moneda_id)
 );
 CREATE TABLE IF NOT EXISTS factura_impuesto (
   id INT NOT NULL AUTO_INCREMENT,
@@ -2029,26 +2028,23 @@ CREATE TABLE IF NOT EXISTS factura_linea_orden (
   PRIMARY KEY (id)
 );
 CREATE TABLE IF NOT EXISTS factura_linea_precio (
-  factura_linea_id INT NULL,
-  moneda_id INT NULL,
-  conciliado TINYINT(1) NULL,
+  factura_linea_id INT NOT NULL,
+  moneda_id INT NOT NULL,
+  conciliado TINYINT(1) NOT NULL,
   importe DECIMAL(18,4) NULL,
-  id INT NOT NULL AUTO_INCREMENT,
-  PRIMARY KEY (id)
+  PRIMARY KEY (factura_linea_id, moneda_id, conciliado)
 );
 CREATE TABLE IF NOT EXISTS factura_linea_remito_linea (
-  factura_linea_id INT NULL,
-  remito_linea_id INT NULL,
+  factura_linea_id INT NOT NULL,
+  remito_linea_id INT NOT NULL,
   cantidad DECIMAL(18,4) NULL,
-  id INT NOT NULL AUTO_INCREMENT,
-  PRIMARY KEY (id)
+  PRIMARY KEY (factura_linea_id, remito_linea_id)
 );
 CREATE TABLE IF NOT EXISTS factura_pendiente (
   factura_linea_id INT NOT NULL,
   producto_id INT NULL,
   pendiente TINYINT(1) NULL,
   cantidad DECIMAL(18,4) NULL,
-  id INT NULL,
   PRIMARY KEY (factura_linea_id)
 );
 CREATE TABLE IF NOT EXISTS fiscal (
@@ -2081,10 +2077,9 @@ CREATE TABLE IF NOT EXISTS fiscal_lote_linea (
   PRIMARY KEY (id)
 );
 CREATE TABLE IF NOT EXISTS forma_pago_sucursal (
-  forma_pago_id INT NULL,
-  sucursal_id INT NULL,
-  id INT NOT NULL AUTO_INCREMENT,
-  PRIMARY KEY (id)
+  forma_pago_id INT NOT NULL,
+  sucursal_id INT NOT NULL,
+  PRIMARY KEY (forma_pago_id, sucursal_id)
 );
 CREATE TABLE IF NOT EXISTS habitacion (
   id INT NOT NULL AUTO_INCREMENT,
@@ -2123,12 +2118,6 @@ CREATE TABLE IF NOT EXISTS mesa_entrada_seguimiento (
   remito_id INT NULL,
   PRIMARY KEY (id)
 );
-CREATE TABLE IF NOT EXISTS modelo_imp_fiscal (
-  id INT NOT NULL AUTO_INCREMENT,
-  modelo VARCHAR(255) NULL,
-  marca VARCHAR(255) NULL,
-  PRIMARY KEY (id)
-);
 CREATE TABLE IF NOT EXISTS movimiento_cantidad (
   id INT NOT NULL AUTO_INCREMENT,
   cantidad DECIMAL(18,4) NULL,
@@ -2141,7 +2130,7 @@ CREATE TABLE IF NOT EXISTS movimiento_cantidad (
 );
 CREATE TABLE IF NOT EXISTS nota_contenido (
   numero VARCHAR(255) NULL,
-  fechahora DATETIME NULL,
+  fechahora DATE NULL,
   contenido VARCHAR(255) NULL,
   sucursal_origen_id INT NULL,
   sucursal_destino_id INT NULL,
@@ -2205,12 +2194,11 @@ CREATE TABLE IF NOT EXISTS orden_caracteristica (
   PRIMARY KEY (id)
 );
 CREATE TABLE IF NOT EXISTS orden_costo_material (
-  orden_id INT NULL,
-  costo_material_id INT NULL,
+  orden_id INT NOT NULL,
+  costo_material_id INT NOT NULL,
   importe DECIMAL(18,4) NULL,
   cliente TINYINT(1) NULL,
-  id INT NOT NULL AUTO_INCREMENT,
-  PRIMARY KEY (id)
+  PRIMARY KEY (orden_id, costo_material_id)
 );
 CREATE TABLE IF NOT EXISTS orden_entrega (
   id INT NOT NULL AUTO_INCREMENT,
@@ -2247,12 +2235,11 @@ CREATE TABLE IF NOT EXISTS orden_entrega_retiro (
   PRIMARY KEY (id)
 );
 CREATE TABLE IF NOT EXISTS orden_entrega_retiro_linea (
-  orden_entrega_retiro_id INT NULL,
-  orden_entrega_linea_id INT NULL,
+  orden_entrega_retiro_id INT NOT NULL,
+  orden_entrega_linea_id INT NOT NULL,
   cantidad_entregada DECIMAL(18,4) NULL,
   remito_linea_id INT NULL,
-  id INT NOT NULL AUTO_INCREMENT,
-  PRIMARY KEY (id)
+  PRIMARY KEY (orden_entrega_retiro_id, orden_entrega_linea_id)
 );
 CREATE TABLE IF NOT EXISTS orden_extraordinaria (
   id INT NOT NULL AUTO_INCREMENT,
@@ -2450,11 +2437,10 @@ CREATE TABLE IF NOT EXISTS pedido_linea (
   PRIMARY KEY (id)
 );
 CREATE TABLE IF NOT EXISTS prefactura_impuesto (
-  factura_id INT NULL,
-  impuesto_id INT NULL,
+  factura_id INT NOT NULL,
+  impuesto_id INT NOT NULL,
   importe DECIMAL(18,4) NULL,
-  id INT NOT NULL AUTO_INCREMENT,
-  PRIMARY KEY (id)
+  PRIMARY KEY (factura_id, impuesto_id)
 );
 CREATE TABLE IF NOT EXISTS prefactura_linea (
   id INT NOT NULL AUTO_INCREMENT,
@@ -2466,7 +2452,7 @@ CREATE TABLE IF NOT EXISTS preorden_entrega (
   nro_factura VARCHAR(255) NULL,
   retira_orden DATETIME NULL,
   observacion VARCHAR(255) NULL,
-  fecha_entrega DATETIME NULL,
+  fecha_entrega DATE NULL,
   horario VARCHAR(255) NULL,
   log_cambios VARCHAR(255) NULL,
   entidad_id INT NULL,
@@ -2544,14 +2530,13 @@ CREATE TABLE IF NOT EXISTS promocion_linea (
   PRIMARY KEY (id)
 );
 CREATE TABLE IF NOT EXISTS pto_vta_fiscal (
-  pto_vta_id INT NULL,
+  pto_vta_id INT NOT NULL,
   marca VARCHAR(255) NULL,
   modelo INT NULL,
   baudios INT NULL,
   transporte VARCHAR(255) NULL,
   puerto INT NULL,
-  id INT NOT NULL AUTO_INCREMENT,
-  PRIMARY KEY (id)
+  PRIMARY KEY (pto_vta_id)
 );
 CREATE TABLE IF NOT EXISTS recibo (
   id INT NOT NULL AUTO_INCREMENT,

@@ -108,4 +108,9 @@ Public Class receta_producto
     Private Shared Sub CargarFila(ByRef Fila As DataRow, ByRef O As receta_producto)
         dbTABLAS.CargarFila(O, tabla, Fila)
     End Sub
+
+    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
+        id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
+        Return id
+    End Function
 End Class

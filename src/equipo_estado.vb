@@ -1,5 +1,5 @@
 Imports MySql.Data.MySqlClient
-Imports modRecursos.dbTABLAS
+Imports modEntities.dbTABLAS
 
 ''' <summary>
 ''' One dated status record for an installed unit, with its stored readings in json and lazy access

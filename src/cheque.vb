@@ -13,7 +13,6 @@ Public Class cheque
     Public Property pertenece As String
     Public Property banco_sucursal_cuenta_id As Integer
     Public Property tarjeta_liquidacion_id As Integer
-    Public Property EstadoFila As Char
 
     Private Shared ReadOnly Property tabla As String
         Get
@@ -34,12 +33,6 @@ Public Class cheque
     Public Sub New()
         dbTABLAS.Nuevo(Me, tabla)
     End Sub
-
-    Public Function Clone() As cheque
-        Dim Copia As New cheque
-        dbTABLAS.Clone(Me, tabla, Copia)
-        Return Copia
-    End Function
 
     ''' <summary>
     ''' Every row of the table, or the rows that the WHERE clause (with its parameters) selects.
@@ -62,10 +55,6 @@ Public Class cheque
         End Using
     End Function
 
-    Public Shared Function FillList(ByRef _Conexion As MySqlConnection) As List(Of cheque)
-        Return Listar(_Conexion, "")
-    End Function
-
     ''' <summary>Loads the row with this key; with no such row the object keeps its values.</summary>
     Public Sub FillBycheque(Id As Integer, ByRef _Conexion As MySqlConnection)
         Dim lst = Listar(_Conexion, prefijo & ".id=?id", New MySqlParameter("?id", Id))
@@ -78,20 +67,9 @@ Public Class cheque
         Return Me.id
     End Function
 
-    Public Function InsertUpdate(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        Dim Resultado = dbTABLAS.InsertUpdate(Me, tabla, _Conexion, _tran)
-        If Resultado > 0 Then Me.id = Resultado
-        Return Me.id
-    End Function
-
-    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
-    End Function
-
     Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
         Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
     End Function
-
 
     Private _Banco_Sucursal_Cuenta As banco_sucursal_cuenta
     ''' <summary>Loaded on first read through the session connection; an empty banco_sucursal_cuenta while banco_sucursal_cuenta_id is 0.</summary>

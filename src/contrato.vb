@@ -8,8 +8,6 @@ Public Class contrato
     Public Property id As Integer
     Public Property numero As String
     Public Property cliente_id As Integer
-    Public Property fecha As Date
-    Public Property EstadoFila As Char
 
     Private Shared ReadOnly Property tabla As String
         Get
@@ -30,12 +28,6 @@ Public Class contrato
     Public Sub New()
         dbTABLAS.Nuevo(Me, tabla)
     End Sub
-
-    Public Function Clone() As contrato
-        Dim Copia As New contrato
-        dbTABLAS.Clone(Me, tabla, Copia)
-        Return Copia
-    End Function
 
     ''' <summary>
     ''' Every row of the table, or the rows that the WHERE clause (with its parameters) selects.
@@ -58,35 +50,11 @@ Public Class contrato
         End Using
     End Function
 
-    Public Shared Function FillList(ByRef _Conexion As MySqlConnection) As List(Of contrato)
-        Return Listar(_Conexion, "")
-    End Function
-
     ''' <summary>Loads the row with this key; with no such row the object keeps its values.</summary>
     Public Sub FillBycontrato(Id As Integer, ByRef _Conexion As MySqlConnection)
         Dim lst = Listar(_Conexion, prefijo & ".id=?id", New MySqlParameter("?id", Id))
         If lst.Count > 0 Then dbTABLAS.Clone(lst(0), tabla, Me)
     End Sub
-
-    ''' <summary>The key that the table generates is stored in id.</summary>
-    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        Me.id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
-        Return Me.id
-    End Function
-
-    Public Function InsertUpdate(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        Dim Resultado = dbTABLAS.InsertUpdate(Me, tabla, _Conexion, _tran)
-        If Resultado > 0 Then Me.id = Resultado
-        Return Me.id
-    End Function
-
-    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
-    End Function
-
-    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
-    End Function
 
     Private _Cliente As cliente
     ''' <summary>Loaded on first read through the session connection; an empty cliente while cliente_id is 0.</summary>

@@ -236,8 +236,8 @@ Public Module dbTABLAS
 #Region "Escritura"
     ''' <summary>
     ''' Inserts the object. An auto-increment key of 0 is left to the database, and the generated
-    ''' key is written into the object and returned; without one, a single numeric key's value is
-    ''' returned, else 0.
+    ''' key is written into the object and returned; without one, the value of the first key column
+    ''' is returned when it is a number, else 0.
     ''' </summary>
     Public Function Insert(obj As Object, tabla As String, ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
         Using cmd = dbtComando(_Conexion, _tran)
@@ -316,7 +316,7 @@ Public Module dbTABLAS
             Return CInt(actual)
         End If
         Dim claves = cols.Where(Function(cm) dbtEsPrimaria(cm.Key)).ToList()
-        If claves.Count = 1 Then
+        If claves.Count > 0 Then
             Dim v = dbtLeer(claves(0).Value, obj)
             If v IsNot Nothing AndAlso (TypeOf v Is Integer OrElse TypeOf v Is Long OrElse TypeOf v Is Short OrElse TypeOf v Is UInteger) Then Return CInt(v)
         End If

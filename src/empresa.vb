@@ -7,8 +7,6 @@ Public Class empresa
 
     Public Property id As Integer
     Public Property nombre As String
-    Public Property entidad_id As Integer
-    Public Property EstadoFila As Char
 
     Private Shared ReadOnly Property tabla As String
         Get
@@ -29,12 +27,6 @@ Public Class empresa
     Public Sub New()
         dbTABLAS.Nuevo(Me, tabla)
     End Sub
-
-    Public Function Clone() As empresa
-        Dim Copia As New empresa
-        dbTABLAS.Clone(Me, tabla, Copia)
-        Return Copia
-    End Function
 
     ''' <summary>
     ''' Every row of the table, or the rows that the WHERE clause (with its parameters) selects.
@@ -72,21 +64,6 @@ Public Class empresa
         Me.id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
         Return Me.id
     End Function
-
-    Public Function InsertUpdate(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        Dim Resultado = dbTABLAS.InsertUpdate(Me, tabla, _Conexion, _tran)
-        If Resultado > 0 Then Me.id = Resultado
-        Return Me.id
-    End Function
-
-    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
-    End Function
-
-    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
-    End Function
-
 
     Private _lstSucursal As List(Of sucursal)
     Public Property lstSucursal As List(Of sucursal)

@@ -24,7 +24,6 @@ Public Class entidad
     Public Property localidad_id As Integer Implements IEntidad.localidad_id
     Public Property banco_sucursal_id As Integer
     Public Property baja As Boolean Implements IEntidad.baja
-    Public Property EstadoFila As Char
 
     Private Shared ReadOnly Property tabla As String
         Get
@@ -73,10 +72,6 @@ Public Class entidad
         End Using
     End Function
 
-    Public Shared Function FillList(ByRef _Conexion As MySqlConnection) As List(Of entidad)
-        Return Listar(_Conexion, "")
-    End Function
-
     ''' <summary>Loads the row with this key; with no such row the object keeps its values.</summary>
     Public Sub FillByentidad(Id As Integer, ByRef _Conexion As MySqlConnection)
         Dim lst = Listar(_Conexion, prefijo & ".id=?id", New MySqlParameter("?id", Id))
@@ -102,8 +97,6 @@ Public Class entidad
     Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
         Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
     End Function
-
-
 
     Private _Localidad As localidad
     ''' <summary>Loaded on first read through the session connection; an empty localidad while localidad_id is 0.</summary>
@@ -248,7 +241,6 @@ Public Class entidad
             Return If(String.IsNullOrWhiteSpace(cuil), nro_documento.ToString, cuil)
         End Get
     End Property
-
 
     ''' <summary>The rows whose id is in the list; an empty list asks nothing.</summary>
     Public Shared Function FillListByEntidadIds(ids As List(Of Integer), ByRef _Conexion As MySqlConnection) As List(Of entidad)

@@ -11,7 +11,6 @@ Public Class impuesto
     Public Property tipo As String
     Public Property valor As Decimal
     Public Property cuenta_id As Integer
-    Public Property EstadoFila As Char
 
     Private Shared ReadOnly Property tabla As String
         Get
@@ -32,12 +31,6 @@ Public Class impuesto
     Public Sub New()
         dbTABLAS.Nuevo(Me, tabla)
     End Sub
-
-    Public Function Clone() As impuesto
-        Dim Copia As New impuesto
-        dbTABLAS.Clone(Me, tabla, Copia)
-        Return Copia
-    End Function
 
     ''' <summary>
     ''' Every row of the table, or the rows that the WHERE clause (with its parameters) selects.
@@ -63,33 +56,6 @@ Public Class impuesto
     Public Shared Function FillList(ByRef _Conexion As MySqlConnection) As List(Of impuesto)
         Return Listar(_Conexion, "")
     End Function
-
-    ''' <summary>Loads the row with this key; with no such row the object keeps its values.</summary>
-    Public Sub FillByimpuesto(Id As Integer, ByRef _Conexion As MySqlConnection)
-        Dim lst = Listar(_Conexion, prefijo & ".id=?id", New MySqlParameter("?id", Id))
-        If lst.Count > 0 Then dbTABLAS.Clone(lst(0), tabla, Me)
-    End Sub
-
-    ''' <summary>The key that the table generates is stored in id.</summary>
-    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        Me.id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
-        Return Me.id
-    End Function
-
-    Public Function InsertUpdate(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        Dim Resultado = dbTABLAS.InsertUpdate(Me, tabla, _Conexion, _tran)
-        If Resultado > 0 Then Me.id = Resultado
-        Return Me.id
-    End Function
-
-    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
-    End Function
-
-    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
-    End Function
-
 
     ''' <summary>"nombre valor%".</summary>
     Public ReadOnly Property v_nombre As String

@@ -12,7 +12,6 @@ Public Class moneda
     Public Property cotizacion As Decimal
     Public Property moneda_depende_id As Integer
     Public Property moneda_base_id As Integer
-    Public Property EstadoFila As Char
 
     Private Shared ReadOnly Property tabla As String
         Get
@@ -38,12 +37,6 @@ Public Class moneda
         Me.New()
         FillBymoneda(id, ClsVariablesSesion.Instancia.getConn)
     End Sub
-
-    Public Function Clone() As moneda
-        Dim Copia As New moneda
-        dbTABLAS.Clone(Me, tabla, Copia)
-        Return Copia
-    End Function
 
     ''' <summary>
     ''' Every row of the table, or the rows that the WHERE clause (with its parameters) selects.
@@ -82,20 +75,9 @@ Public Class moneda
         Return Me.id
     End Function
 
-    Public Function InsertUpdate(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        Dim Resultado = dbTABLAS.InsertUpdate(Me, tabla, _Conexion, _tran)
-        If Resultado > 0 Then Me.id = Resultado
-        Return Me.id
-    End Function
-
-    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
-    End Function
-
     Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
         Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
     End Function
-
 
     Private _Moneda_Depende As moneda
     ''' <summary>Loaded on first read through the session connection; an empty moneda while moneda_depende_id is 0.</summary>

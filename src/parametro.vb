@@ -12,7 +12,6 @@ Public Class parametro
     Public Property acceso As String
     Public Property modulo As String
     Public Property sucursal_id As Integer
-    Public Property EstadoFila As Char
 
     Private Shared ReadOnly Property tabla As String
         Get
@@ -33,12 +32,6 @@ Public Class parametro
     Public Sub New()
         dbTABLAS.Nuevo(Me, tabla)
     End Sub
-
-    Public Function Clone() As parametro
-        Dim Copia As New parametro
-        dbTABLAS.Clone(Me, tabla, Copia)
-        Return Copia
-    End Function
 
     ''' <summary>
     ''' Every row of the table, or the rows that the WHERE clause (with its parameters) selects.
@@ -65,12 +58,6 @@ Public Class parametro
         Return Listar(_Conexion, "")
     End Function
 
-    ''' <summary>Loads the row with this key; with no such row the object keeps its values.</summary>
-    Public Sub FillByparametro(Id As Integer, ByRef _Conexion As MySqlConnection)
-        Dim lst = Listar(_Conexion, prefijo & ".id=?id", New MySqlParameter("?id", Id))
-        If lst.Count > 0 Then dbTABLAS.Clone(lst(0), tabla, Me)
-    End Sub
-
     ''' <summary>The key that the table generates is stored in id.</summary>
     Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
         Me.id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
@@ -82,15 +69,6 @@ Public Class parametro
         If Resultado > 0 Then Me.id = Resultado
         Return Me.id
     End Function
-
-    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
-    End Function
-
-    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
-    End Function
-
 
     ''' <summary>
     ''' The stored value of the setting. A setting not stored yet is stored with the default, its

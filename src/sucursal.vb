@@ -20,7 +20,6 @@ Public Class sucursal
     Public Property activa As Boolean
     Public Property conciliado As Boolean
     Public Property adicionales As String
-    Public Property EstadoFila As Char
 
     Private Shared ReadOnly Property tabla As String
         Get
@@ -41,12 +40,6 @@ Public Class sucursal
     Public Sub New()
         dbTABLAS.Nuevo(Me, tabla)
     End Sub
-
-    Public Function Clone() As sucursal
-        Dim Copia As New sucursal
-        dbTABLAS.Clone(Me, tabla, Copia)
-        Return Copia
-    End Function
 
     ''' <summary>
     ''' Every row of the table, or the rows that the WHERE clause (with its parameters) selects.
@@ -84,21 +77,6 @@ Public Class sucursal
         Me.id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
         Return Me.id
     End Function
-
-    Public Function InsertUpdate(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        Dim Resultado = dbTABLAS.InsertUpdate(Me, tabla, _Conexion, _tran)
-        If Resultado > 0 Then Me.id = Resultado
-        Return Me.id
-    End Function
-
-    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
-    End Function
-
-    Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
-    End Function
-
 
     Private _Entidad As entidad
     ''' <summary>Loaded on first read through the session connection; an empty entidad while entidad_id is 0.</summary>
@@ -189,23 +167,8 @@ Public Class sucursal
 
 #Region "Adicionales"
     Private _adicional As New adicional(Me)
-    Public Function getAdicional(nombreAdicional As String) As String
-        Return _adicional.getAdicional(nombreAdicional)
-    End Function
-    Public Function getAdicionales(nombreAdicional As String) As List(Of String)
-        Return _adicional.getAdicionales(nombreAdicional)
-    End Function
-    Public Sub setAdicional(nombreAdicional As String, valor As String)
-        _adicional.setAdicional(nombreAdicional, valor)
-    End Sub
-    Public Sub setAdicional(nombreAdicional As String, valores() As String)
-        _adicional.setAdicional(nombreAdicional, valores)
-    End Sub
     Public Function hasAdicional(nombreAdicional As String, unValor As String) As Boolean
         Return _adicional.hasAdicional(nombreAdicional, unValor)
-    End Function
-    Public Function vLstNombresAdicionales() As List(Of String)
-        Return _adicional.vLstNombresAdicionales()
     End Function
 #End Region
 

@@ -8,11 +8,9 @@ Public Class telefono
 
     Public Property id As Integer
     Public Property entidad_id As Integer
-    Public Property tipo As String
     Public Property cod_area As String
     Public Property numero As String
     Public Property adicionales As String
-    Public Property EstadoFila As Char
 
     Private Shared ReadOnly Property tabla As String
         Get
@@ -33,12 +31,6 @@ Public Class telefono
     Public Sub New()
         dbTABLAS.Nuevo(Me, tabla)
     End Sub
-
-    Public Function Clone() As telefono
-        Dim Copia As New telefono
-        dbTABLAS.Clone(Me, tabla, Copia)
-        Return Copia
-    End Function
 
     ''' <summary>
     ''' Every row of the table, or the rows that the WHERE clause (with its parameters) selects.
@@ -61,25 +53,9 @@ Public Class telefono
         End Using
     End Function
 
-    Public Shared Function FillList(ByRef _Conexion As MySqlConnection) As List(Of telefono)
-        Return Listar(_Conexion, "")
-    End Function
-
-    ''' <summary>Loads the row with this key; with no such row the object keeps its values.</summary>
-    Public Sub FillBytelefono(Id As Integer, ByRef _Conexion As MySqlConnection)
-        Dim lst = Listar(_Conexion, prefijo & ".id=?id", New MySqlParameter("?id", Id))
-        If lst.Count > 0 Then dbTABLAS.Clone(lst(0), tabla, Me)
-    End Sub
-
     ''' <summary>The key that the table generates is stored in id.</summary>
     Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
         Me.id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
-        Return Me.id
-    End Function
-
-    Public Function InsertUpdate(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        Dim Resultado = dbTABLAS.InsertUpdate(Me, tabla, _Conexion, _tran)
-        If Resultado > 0 Then Me.id = Resultado
         Return Me.id
     End Function
 
@@ -90,8 +66,6 @@ Public Class telefono
     Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
         Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
     End Function
-
-
 
     Private Function ITelefono_Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer Implements ITelefono.Insert
         Return Insert(_Conexion, _tran)
@@ -131,21 +105,6 @@ Public Class telefono
     Private _adicional As New adicional(Me)
     Public Function getAdicional(nombreAdicional As String) As String
         Return _adicional.getAdicional(nombreAdicional)
-    End Function
-    Public Function getAdicionales(nombreAdicional As String) As List(Of String)
-        Return _adicional.getAdicionales(nombreAdicional)
-    End Function
-    Public Sub setAdicional(nombreAdicional As String, valor As String)
-        _adicional.setAdicional(nombreAdicional, valor)
-    End Sub
-    Public Sub setAdicional(nombreAdicional As String, valores() As String)
-        _adicional.setAdicional(nombreAdicional, valores)
-    End Sub
-    Public Function hasAdicional(nombreAdicional As String, unValor As String) As Boolean
-        Return _adicional.hasAdicional(nombreAdicional, unValor)
-    End Function
-    Public Function vLstNombresAdicionales() As List(Of String)
-        Return _adicional.vLstNombresAdicionales()
     End Function
 #End Region
 

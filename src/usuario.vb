@@ -10,10 +10,7 @@ Public Class usuario
     Public Property activo As Boolean
     Public Property ltj As String
     Public Property mem As String
-    Public Property user_id As Integer
-    Public Property adicionales As String
     Public Property json As String
-    Public Property EstadoFila As Char
 
     Private Shared ReadOnly Property tabla As String
         Get
@@ -34,12 +31,6 @@ Public Class usuario
     Public Sub New()
         dbTABLAS.Nuevo(Me, tabla)
     End Sub
-
-    Public Function Clone() As usuario
-        Dim Copia As New usuario
-        dbTABLAS.Clone(Me, tabla, Copia)
-        Return Copia
-    End Function
 
     ''' <summary>
     ''' Every row of the table, or the rows that the WHERE clause (with its parameters) selects.
@@ -78,19 +69,9 @@ Public Class usuario
         Return Me.entidad_id
     End Function
 
-    Public Function InsertUpdate(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        dbTABLAS.InsertUpdate(Me, tabla, _Conexion, _tran)
-        Return Me.entidad_id
-    End Function
-
-    Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
-    End Function
-
     Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
         Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
     End Function
-
 
     Private _Entidad As entidad
     ''' <summary>Loaded on first read through the session connection; an empty entidad while entidad_id is 0.</summary>
@@ -211,27 +192,5 @@ Public Class usuario
             cmd.ExecuteNonQuery()
         End Using
     End Sub
-
-#Region "Adicionales"
-    Private _adicional As New adicional(Me)
-    Public Function getAdicional(nombreAdicional As String) As String
-        Return _adicional.getAdicional(nombreAdicional)
-    End Function
-    Public Function getAdicionales(nombreAdicional As String) As List(Of String)
-        Return _adicional.getAdicionales(nombreAdicional)
-    End Function
-    Public Sub setAdicional(nombreAdicional As String, valor As String)
-        _adicional.setAdicional(nombreAdicional, valor)
-    End Sub
-    Public Sub setAdicional(nombreAdicional As String, valores() As String)
-        _adicional.setAdicional(nombreAdicional, valores)
-    End Sub
-    Public Function hasAdicional(nombreAdicional As String, unValor As String) As Boolean
-        Return _adicional.hasAdicional(nombreAdicional, unValor)
-    End Function
-    Public Function vLstNombresAdicionales() As List(Of String)
-        Return _adicional.vLstNombresAdicionales()
-    End Function
-#End Region
 
 End Class

@@ -108,41 +108,45 @@ Public Class SharedTests
     <Fact>
     Public Sub UnValorExtraSeGuardaEnAdicionalesYLoLeeSfGetAdicional()
         Dim conn = Sesion.Conn()
-        Dim s As New sucursal With {.nombre = "Prueba adicionales"}
-        s.setAdicional("permiso", {"SIN_LOGIN", "OTRO"})
-        s.setAdicional("orden", "3")
-        s.setAdicional("orden", "4")
-        Dim id = s.Insert(conn)
+        Dim o As New log_categoria_relacion With {.tipo = "PRUEBA"}
+        o.setAdicional("permiso", {"SIN_LOGIN", "OTRO"})
+        o.setAdicional("orden", "3")
+        o.setAdicional("orden", "4")
+        Dim id = o.Insert(conn)
         Try
-            Dim leida As New sucursal
-            leida.FillBysucursal(id, conn)
+            Dim leida As New log_categoria_relacion
+            leida.FillBylog_categoria_relacion(id, conn)
+            Assert.Equal("permiso=SIN_LOGIN|OTRO,orden=4", leida.adicionales)
             Assert.True(leida.hasAdicional("PERMISO", "SIN_LOGIN"))
-            Assert.Equal("4", leida.getAdicional("orden"))
-            Assert.Equal({"permiso", "orden"}, leida.vLstNombresAdicionales())
+            Assert.Equal({"SIN_LOGIN", "OTRO"}, leida.getAdicionales("permiso"))
             Assert.Equal("", leida.getAdicional("no_esta"))
-            Assert.Equal("SIN_LOGIN|OTRO", Escalar(conn, "SELECT sfGetAdicional(adicionales, 'permiso') FROM sucursal WHERE id=?v", id))
+            Assert.Equal("SIN_LOGIN|OTRO", Escalar(conn, "SELECT sfGetAdicional(adicionales, 'permiso') FROM log_categoria_relacion WHERE id=?v", id))
             leida.setAdicional("orden", "")
-            Assert.Equal({"permiso"}, leida.vLstNombresAdicionales())
+            Assert.Equal("permiso=SIN_LOGIN|OTRO", leida.adicionales)
         Finally
-            s.Delete(conn)
+            o.Delete(conn)
         End Try
     End Sub
 
     <Fact>
     Public Sub UnaClaveQueNoEsAutoincrementalSeEscribeComoEstaYElUpsertLaRespeta()
         Dim conn = Sesion.Conn()
-        Dim entidadId = New Random().Next(1000000, 9999999)
-        Dim u As New usuario With {.entidad_id = entidadId, .ltj = "A"}
-        Assert.Equal(entidadId, u.Insert(conn))
+        Dim producto = New Random().Next(1000000, 9999999)
+        ' The key (producto_id, deposito_id) goes in as it is, and Insert gives back its first column.
+        Dim s As New yg_productos_en_stock With {.producto_id = producto, .deposito_id = 3, .cantidad = 5}
+        Assert.Equal(producto, s.Insert(conn))
         Try
-            u.ltj = "B"
-            Assert.Equal(entidadId, u.InsertUpdate(conn))
-            Dim leido As New usuario
-            leido.FillByusuario(entidadId, conn)
-            Assert.Equal(entidadId, leido.id)
-            Assert.Equal("B", leido.ltj)
+            s.cantidad = 8
+            Assert.Equal(producto, s.InsertUpdate(conn))
+            Dim otro As New yg_productos_en_stock With {.producto_id = producto, .deposito_id = 4, .cantidad = 1}
+            otro.InsertUpdate(conn)
+            Dim stock = Function() String.Join(" ", yg_productos_en_stock.FillListByProducto(producto).OrderBy(Function(x) x.deposito_id).Select(Function(x) x.deposito_id & ":" & x.cantidad))
+            Assert.Equal("3:8 4:1", stock())
+            ' A row is found by its whole key.
+            Assert.True(s.Delete(conn))
+            Assert.Equal("4:1", stock())
         Finally
-            u.Delete(conn)
+            Sql(conn, "DELETE FROM yg_productos_en_stock WHERE producto_id=?p0", producto)
         End Try
     End Sub
 
@@ -164,50 +168,6 @@ Public Class SharedTests
     End Sub
 
     <Fact>
-    Public Sub UnParametroQueNoEstaSeGuardaConSuValorPorDefecto()
-        Dim conn = Sesion.Conn()
-        Dim nombre = "PRUEBA " & Guid.NewGuid.ToString("N")
-        Assert.Equal("7", parametro.GetValor(nombre, "7", "Parámetro de prueba"))
-        Assert.Equal("7", Convert.ToString(Escalar(conn, "SELECT valor FROM parametro WHERE nombre=?v", nombre)))
-        Sql(conn, "UPDATE parametro SET valor='9' WHERE nombre=?p0", nombre)
-        Assert.Equal("9", parametro.GetValor(nombre, "7", "Parámetro de prueba"))
-        Assert.Single(parametro.FillList(conn).FindAll(Function(p) p.nombre = nombre))
-        Sql(conn, "DELETE FROM parametro WHERE nombre=?p0", nombre)
-
-        ' The end consumer that the settings give is the one that the customers read.
-        Dim antes = cfg_Configuracion.Param_ID_CLIENTE_CONSUMIDOR_FINAL
-        Sql(conn, "UPDATE parametro SET valor='77' WHERE nombre='ID_CLIENTE_CONSUMIDOR_FINAL' AND IFNULL(sucursal_id,0)=0")
-        Try
-            Assert.Equal(77, cfg_Configuracion.Param_ID_CLIENTE_CONSUMIDOR_FINAL)
-        Finally
-            Sql(conn, "UPDATE parametro SET valor=?p0 WHERE nombre='ID_CLIENTE_CONSUMIDOR_FINAL' AND IFNULL(sucursal_id,0)=0", antes.ToString)
-        End Try
-    End Sub
-
-    <Fact>
-    Public Sub UnParametroDeUnaSucursalSeGuardaAparteConSuAccesoYSuModulo()
-        Dim conn = Sesion.Conn()
-        Const NOMBRE = "USA REMITOS INTERNOS"
-        Dim antes = ClsVariablesSesion.Instancia.Sucursal
-        Dim suc = New Random().Next(1000000, 9999999)
-        Try
-            ' cfg_Configuracion reads it for the session's branch, with its access level and module.
-            ClsVariablesSesion.Instancia.Sucursal = New sucursal With {.id = suc}
-            Assert.Equal("1", cfg_Configuracion.Param_USA_REMITOS_INTERNOS)
-            Dim guardado = parametro.FillList(conn).Single(Function(p) p.nombre = NOMBRE AndAlso p.sucursal_id = suc)
-            Assert.Equal({"TOTAL", "SISTEMA"}, {guardado.acceso, guardado.modulo})
-            ' The branch keeps its own value; another branch gets a row of its own.
-            Sql(conn, "UPDATE parametro SET valor='0' WHERE id=?p0", guardado.id)
-            Assert.Equal("0", cfg_Configuracion.Param_USA_REMITOS_INTERNOS)
-            ClsVariablesSesion.Instancia.Sucursal = New sucursal With {.id = suc + 1}
-            Assert.Equal("1", cfg_Configuracion.Param_USA_REMITOS_INTERNOS)
-        Finally
-            ClsVariablesSesion.Instancia.Sucursal = antes
-            Sql(conn, "DELETE FROM parametro WHERE nombre=?p0 AND sucursal_id IN (?p1, ?p2)", NOMBRE, suc, suc + 1)
-        End Try
-    End Sub
-
-    <Fact>
     Public Sub UnRubroDaSusPadresDesdeArribaYSuDescripcionConEllos()
         Dim conn = Sesion.Conn()
         Dim abuelo As New rubro With {.descripcion = "Hogar", .cod_bar = "1"}
@@ -222,9 +182,7 @@ Public Class SharedTests
             Assert.Equal("Hogar Cocina: Hornos", hijo(" ", ": "))
             Assert.Equal("Hogar", abuelo(" ", ": "))
         Finally
-            hijo.Delete(conn)
-            padre.Delete(conn)
-            abuelo.Delete(conn)
+            Sql(conn, "DELETE FROM rubro WHERE id IN (?p0, ?p1, ?p2)", hijo.id, padre.id, abuelo.id)
         End Try
     End Sub
 
@@ -257,23 +215,12 @@ Public Class SharedTests
     End Sub
 
     <Fact>
-    Public Sub LaConfiguracionAnteriorDeUnUsuarioSeLeeDeSuJson()
-        Dim u As New usuario With {.json = "{""lstFrmSettings"":[{""FrmName"":""frmA"",""GridName"":""dgv"",""ColumnName"":""nombre"",""ColumnDisplayIndex"":2,""ColumnWidth"":80}]}"}
-        Dim c = u.JsonUsuario.lstFrmSettings.Single
-        Assert.Equal({"frmA", "dgv", "nombre"}, {c.FrmName, c.GridName, c.ColumnName})
-        Assert.Equal({2, 80}, {c.ColumnDisplayIndex, c.ColumnWidth})
-        ' Nothing kept: no settings.
-        Assert.Null(New usuario().JsonUsuario.lstFrmSettings)
-    End Sub
-
-    <Fact>
     Public Sub UnLoteFiscalTomaLaCajaDeLaSesionSoloMientrasElUsuarioLaTieneAbierta()
         Dim conn = Sesion.Conn()
         Dim antes = ClsVariablesSesion.Instancia.Usuario
         Dim u As New usuario With {.entidad_id = New Random().Next(1000000, 9999999)}
         u.Insert(conn)
-        Dim co As New caja_operacion With {.caja_id = 1, .usuario_id = u.id, .apertura = Now}
-        co.Insert(conn)
+        Dim co As New caja_operacion With {.id = CInt(Sql(conn, "INSERT INTO caja_operacion (caja_id, usuario_id) VALUES (1, ?p0); SELECT LAST_INSERT_ID()", u.id))}
         Dim abierto As New fiscal_lote With {.fiscal_id = 1}
         Dim cerrado As New fiscal_lote With {.fiscal_id = 1}
         Try
@@ -282,8 +229,7 @@ Public Class SharedTests
             abierto.Insert(conn)
             Assert.Equal(co.id, abierto.caja_operacion_id)
             ' Once the register is closed, a new batch is stored with no cash operation.
-            co.cierre = Now
-            co.Update(conn)
+            Sql(conn, "UPDATE caja_operacion SET cierre=NOW() WHERE id=?p0", co.id)
             cerrado.Insert(conn)
             Assert.Equal(0, cerrado.caja_operacion_id)
         Finally
@@ -291,7 +237,7 @@ Public Class SharedTests
             ClsVariablesSesion.Instancia.CajaOperacion = Nothing
             abierto.Delete(conn)
             cerrado.Delete(conn)
-            co.Delete(conn)
+            Sql(conn, "DELETE FROM caja_operacion WHERE id=?p0", co.id)
             u.Delete(conn)
         End Try
     End Sub
@@ -317,7 +263,7 @@ Public Class SharedTests
             Sql(conn, "DELETE FROM movimiento WHERE producto_stk_id IN (?p0, ?p1)", unidad, otra)
             Sql(conn, "DELETE FROM producto_stk WHERE id IN (?p0, ?p1)", unidad, otra)
             Sql(conn, "DELETE FROM movimiento_estado WHERE id IN (?p0, ?p1)", ingreso, egreso)
-            d.Delete(conn)
+            Sql(conn, "DELETE FROM deposito WHERE id=?p0", d.id)
         End Try
     End Sub
 

@@ -882,11 +882,4 @@ Partial Public Class ClsEnumerados
         End Set
     End Property
 
-    ''' <summary>
-    ''' Finds, as a predicate of lstServicio.Find, the service that parameter SERVICIO SENA names.
-    ''' </summary>
-    Public Function FindServicioId(s As servicio) As Boolean
-        Return s.id = CInt(parametro.GetValor("SERVICIO SENA", 1, "Servicio para tomar Señas"))
-    End Function
-
 End Class

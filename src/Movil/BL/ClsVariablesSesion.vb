@@ -124,14 +124,17 @@ Partial Public Class ClsVariablesSesion
     End Property
 
     ''' <summary>
-    ''' Opens and closes a connection to ip with the session's database and credential; err holds
-    ''' the server's message when it fails.
+    ''' Opens and closes a connection to ip with the session's database and credential, waiting 5
+    ''' seconds at most as the setup dialog's other probes do; err holds the server's message when
+    ''' it fails.
     ''' </summary>
     Public Shared Function ProbarConexion(ByVal ip As String, ByRef err As String) As Boolean
         Dim dominio As String = _DbDomain
         Try
             _DbDomain = ip
-            Using cnx As MySqlConnection = New ClsVariablesSesion()._conn
+            Dim constructor As New MySqlConnectionStringBuilder(New ClsVariablesSesion()._conn.ConnectionString)
+            constructor.ConnectionTimeout = 5
+            Using cnx As New MySqlConnection(constructor.ConnectionString)
                 cnx.Open()
             End Using
             Return True

@@ -2771,9 +2771,7 @@ CREATE TABLE IF NOT EXISTS moneda_historico (
   usuario_id INT NULL
 );
 CREATE TABLE IF NOT EXISTS operacion_moneda (
-  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
-  fechahora DATETIME NULL,
-  proceso_id INT NULL
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY
 );
 CREATE TABLE IF NOT EXISTS operacion_moneda_linea (
   id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
@@ -3114,10 +3112,7 @@ CREATE TABLE IF NOT EXISTS cred_deb_tipo (
 
 -- Pre-payments announced on a pre-invoice.
 CREATE TABLE IF NOT EXISTS prefactura_pago (
-  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
-  prefactura_id INT NULL,
-  forma_pago_id INT NULL,
-  importe DECIMAL(18,2) NULL
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY
 );
 CREATE TABLE IF NOT EXISTS prepago_ctacte (
   id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
@@ -3310,7 +3305,6 @@ CREATE TABLE IF NOT EXISTS gasto_tipo (
   id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
   descripcion VARCHAR(100) NULL,
   tipo VARCHAR(50) NULL,
-  pertenece VARCHAR(50) NULL,
   cuenta_id INT NULL,
   baja TINYINT(1) NULL
 );
@@ -3323,8 +3317,7 @@ CREATE TABLE IF NOT EXISTS prestamo_linea (
 CREATE TABLE IF NOT EXISTS forma_pago_combinacion (
   id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
   convenio_id INT NULL,
-  tarjeta_promocion_id INT NULL,
-  forma_pago_id INT NULL
+  tarjeta_promocion_id INT NULL
 );
 
 -- ===== end treasury

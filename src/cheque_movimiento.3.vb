@@ -485,13 +485,13 @@ Public Class cheque_movimiento
 
     Private Shared ReadOnly Property lstColumnas As List(Of dbCOLUMNS)
         Get
-            Return dbTABLAS.lstColumnas(tabla)
+            Return modRecursos.dbTABLAS.lstColumnas(tabla)
         End Get
     End Property
 
     Protected Shared ReadOnly Property misColumnas(Optional esPrimary As Boolean? = Nothing, Optional esAutoIncrement As Boolean? = Nothing) As List(Of String)
         Get
-            Return dbTABLAS.misColumnas(tabla, esPrimary, esAutoIncrement, True)
+            Return modRecursos.dbTABLAS.misColumnas(tabla, esPrimary, esAutoIncrement, True)
         End Get
     End Property
 

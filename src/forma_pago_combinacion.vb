@@ -1,8 +1,8 @@
 Imports MySql.Data.MySqlClient
 
 ''' <summary>
-''' Links an agreement (convenio) or a card promotion to a payment method it can be combined with.
-''' CaracterIncompatible marks, in a name list, an agreement that cannot be combined.
+''' A payment combination of an agreement (convenio) or of a card promotion, each loading its rows
+''' by its own id. CaracterIncompatible marks, in a name list, an agreement that cannot be combined.
 ''' </summary>
 Public Class forma_pago_combinacion
 
@@ -28,7 +28,6 @@ Public Class forma_pago_combinacion
     Public Property id As Integer
     Public Property convenio_id As Integer
     Public Property tarjeta_promocion_id As Integer
-    Public Property forma_pago_id As Integer
     Public Property EstadoFila As Char
 #End Region
 

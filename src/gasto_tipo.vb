@@ -28,7 +28,6 @@ Public Class gasto_tipo
     Public Property id As Integer
     Public Property descripcion As String
     Public Property tipo As String
-    Public Property pertenece As String
     Public Property cuenta_id As Integer
     Public Property baja As Boolean
     Public Property EstadoFila As Char

@@ -433,24 +433,14 @@ Partial Public Class libro_diario
 			End With
 		End Using
 	End Sub
-	Public Function Clone() As libro_diario
-		Clone = New libro_diario
-		dbTABLAS.Clone(Me, tabla, Clone)
-	End Function
 	Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
 		id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
 		Return id
-	End Function
-	Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-		Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
 	End Function
 	Public Function InsertUpdate(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
 		Dim iID As Integer = dbTABLAS.InsertUpdate(Me, tabla, _Conexion, _tran)
 		If iID > 0 Then id = iID
 		Return id
-	End Function
-	Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-		Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
 	End Function
 
 	''' <summary>

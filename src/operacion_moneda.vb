@@ -26,8 +26,6 @@ Public Class operacion_moneda
 
 #Region "Campos"
     Public Property id As Integer
-    Public Property fechahora As Date
-    Public Property proceso_id As Integer
     Public Property EstadoFila As Char
 #End Region
 

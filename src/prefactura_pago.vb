@@ -26,9 +26,6 @@ Public Class prefactura_pago
 
 #Region "Campos"
     Public Property id As Integer
-    Public Property prefactura_id As Integer
-    Public Property forma_pago_id As Integer
-    Public Property importe As Decimal
     Public Property EstadoFila As Char
 #End Region
 

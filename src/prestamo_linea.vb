@@ -106,10 +106,5 @@ Public Class prestamo_linea
             If Dt.Rows.Count > 0 Then CargarFila(Dt.Rows(0), Me)
         End Using
     End Sub
-
-    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        Me.id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
-        Return Me.id
-    End Function
 #End Region
 End Class

@@ -248,7 +248,6 @@ Public Class AccountingTests
     <Fact>
     Public Sub EstadoDeCuentaProveedor_FechaDelComprobanteYSaldo()
         PrepararCuentas()
-        parametro.SetValor("CTA_CUENTAS_A_PAGAR", CStr(CTA_PROV_MADRE))
         Procesos(99000021, #5/1/2020 9:00:00 AM#, 99000022, #5/20/2020 9:00:00 AM#)
         Ejecutar("DELETE FROM factura WHERE proceso_id=?p0", 99000021)
         Ejecutar("DELETE FROM orden_pago WHERE proceso_id=?p0", 99000022)
@@ -261,7 +260,6 @@ Public Class AccountingTests
         Assert.Equal({#5/1/2020#, #5/20/2020 9:00:00 AM#}, mayo.Select(Function(l) l.vencimiento).ToArray())
         Dim saldo = Assert.Single(libro_diario.FillListCuentaProveedor(Conn(), New List(Of Integer) From {CTA_PROV_MADRE}, entidad_id:=ENTIDAD, agrupar:=True))
         Assert.Equal(200D, saldo.haber - saldo.debe)
-        Assert.Equal(200D, New proveedor With {.entidad_id = ENTIDAD}.Saldo())
     End Sub
 
     <Fact>

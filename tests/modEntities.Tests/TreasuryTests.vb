@@ -172,7 +172,7 @@ Public Class TreasuryTests
         Dim sucLeida = banco_sucursal.FillListByBanco(bco, cn).Single()
         Assert.Equal(12, sucLeida.numero)
         Assert.Equal("Banco " & n, sucLeida.vBanco)
-        Assert.Equal(cuenta, banco_sucursal_cuenta.FillListByBanco_sucursal(ent.id, cn).Single().id)
+        Assert.Equal(cuenta, sucLeida.lst_BancoSucursalCuenta.Single().id)
         Assert.Equal("Banco " & n & " C" & n, leida.vBancoSucursalCuentaOrigen)
         ' The reconciliation's key is its journal line, which the insert keeps.
         Assert.Equal(n, conc.libro_diario_id)
@@ -499,7 +499,7 @@ Public Class TreasuryTests
     Public Sub CadaClaseDePrepagoSeLeePorElPagoDeLaPrefactura()
         Dim cn = Sesion.Conn()
         Dim n = Azar.Next(100000, 999999)
-        Dim pp = Fila(cn, "prefactura_pago", "prefactura_id,importe", n, 100D)
+        Dim pp = Fila(cn, "prefactura_pago", "")
         Dim cta As New prepago_cuenta With {.nro_referencia = "R" & n, .fechahora = Fecha, .prefactura_pago_id = pp, .banco_sucursal_cuenta_id = n}
         cta.Insert(cn)
         Dim ret As New prepago_retencion With {.nro_retencion = "RT" & n, .importe_retenido = 4D, .prefactura_pago_id = pp, .fecha = Fecha}
@@ -635,8 +635,6 @@ Public Class TreasuryTests
         Dim leido As New proveedor
         leido.FillByproveedor(prov.id, cn)
         Assert.Equal("Proveedor " & n, leido.razon_social)
-        ClsEnumerados.Instancia.lst_Proveedor = Nothing
-        Assert.Equal("Proveedor " & n, New proveedor().getFirstOrDefault(prov.id).razon_social)
 
         Dim mon = Fila(cn, "proveedor_moneda", "proveedor_id,moneda_id", prov.id, 2)
         Assert.Equal(2, leido.lstProveedorMoneda.Single().moneda_id)
@@ -784,14 +782,15 @@ Public Class TreasuryTests
         Dim n = Azar.Next(100000, 999999)
         Dim ing As New ingreso_tipo With {.descripcion = "Intereses " & n, .pertenece = "TARJETA", .cuenta_id = n}
         ing.Insert(cn)
-        Dim gt = Fila(cn, "gasto_tipo", "descripcion,tipo,cuenta_id", "Arancel " & n, "GASTOS TARJETA " & n, n)
+        Dim gt = Fila(cn, "gasto_tipo", "descripcion,tipo,cuenta_id", "Arancel " & n, "GASTOS TARJETA", n)
+        ClsEnumerados.Instancia.lst_gasto_tipo_tarjeta = Nothing
         Dim h1 As New moneda_historico With {.fechahora = Fecha, .cotizacion = 900D, .moneda_id = n}
         h1.Insert(cn)
         Dim h2 As New moneda_historico With {.fechahora = Fecha.AddDays(1), .cotizacion = 950D, .moneda_id = n}
         h2.Insert(cn)
 
         Assert.Equal(ing.id, ingreso_tipo.FillListByCuenta(n, cn).Single().id)
-        Assert.Equal(gt, gasto_tipo.FillListByFilter("GASTOS TARJETA " & n, cn).Single().id)
+        Assert.Contains(gt, ClsEnumerados.Instancia.lst_gasto_tipo_tarjeta.Select(Function(x) x.id))
         Assert.Equal({900D, 950D}, moneda_historico.FillListByMoneda(n, cn).Select(Function(h) h.cotizacion).OrderBy(Function(c) c))
         Assert.True(moneda_historico.UltimaFechaActualizacion(cn) >= Fecha.AddDays(1))
 

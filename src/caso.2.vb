@@ -149,7 +149,8 @@ Public Class caso
     Public ReadOnly Property UltimaLineaCaso() As caso_linea
         Get
             ' Picks the entry with the latest fechahora. An empty list yields a new caso_linea
-            ' rather than Nothing.
+            ' rather than Nothing. No loader in this class fills lstCasoLinea, so it holds only
+            ' what a caller has assigned.
             If lstCasoLinea.Count > 0 Then
                 Return lstCasoLinea.OrderByDescending(Function(l) l.fechahora).First
             Else
@@ -207,12 +208,9 @@ Public Class caso
     Private _lstCasoLinea As List(Of caso_linea)
     Public Property lstCasoLinea() As List(Of caso_linea)
         Get
-            ' Loaded on first read with the case's lines through the session connection, so the
-            ' getter never returns Nothing, even after Nothing has been assigned.
-            If _lstCasoLinea Is Nothing Then
-                _lstCasoLinea = New List(Of caso_linea)
-                If id > 0 Then _lstCasoLinea = caso_linea.FillListByCaso(id, ClsVariablesSesion.Instancia.getConn)
-            End If
+            ' Created on first read, so the getter never returns Nothing, even after Nothing has
+            ' been assigned.
+            If _lstCasoLinea Is Nothing Then _lstCasoLinea = New List(Of caso_linea)
             Return _lstCasoLinea
         End Get
         Set(value As List(Of caso_linea))

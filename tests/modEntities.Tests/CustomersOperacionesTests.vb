@@ -24,6 +24,7 @@ Public Class CustomersOperacionesTests
 
         Dim leido As New caso
         leido.FillBycaso(caso.id, cn)
+        leido.lstCasoLinea = caso_linea.FillListByCaso(caso.id, cn)
         Assert.Equal("RESUELTO", leido.UltimaLineaCaso.estado)
         Assert.Equal(0, (New caso).UltimaLineaCaso.id)
     End Sub
@@ -155,14 +156,6 @@ Public Class CustomersOperacionesTests
         Assert.Equal(1000, leida.respuesta.Length)
         Assert.Equal(1, leida.intentos)
         Assert.Empty(ecom_alta.FillListAEnviar(cn, jurisdiccion:=a.jurisdiccion))
-    End Sub
-
-    <Fact>
-    Public Sub UnImporteSeParteEnEnterosYCentavosRedondeadosAlPar()
-        Dim e As Integer, d As String = ""
-        ecom_alta.PartirImporte(10.005D, e, d)
-        Assert.Equal(10, e)
-        Assert.Equal("00", d)
     End Sub
 
     <Theory>

@@ -270,15 +270,15 @@ Partial Public Class cliente
     End Sub
 
     ''' <summary>
-    ''' The customers whose entidad_id is in the list; an empty list returns an empty list. The ids
-    ''' are integers, so joining them into the IN list adds only digits and commas.
+    ''' The customers whose entidad_id is in the list; an empty list returns an empty list.
     ''' </summary>
     Public Shared Function FillListByClienteIds(lstIds As List(Of Integer), ByRef _Conexion As MySqlConnection) As List(Of cliente)
         Dim _lst As New List(Of cliente)
         If lstIds.Count = 0 Then Return _lst
         Using _Command As New MySqlCommand
             With _Command
-                .CommandText = "SELECT " & CAMPOS & " FROM cliente c JOIN entidad e ON c.entidad_id=e.id WHERE c.entidad_id IN (" & String.Join(",", lstIds) & ")"
+                .CommandText = "SELECT " & CAMPOS & " FROM cliente c JOIN entidad e ON c.entidad_id=e.id WHERE c.entidad_id IN (" & String.Join(",", lstIds.Select(Function(x, n) "?id" & n)) & ")"
+                For n = 0 To lstIds.Count - 1 : .Parameters.AddWithValue("?id" & n, lstIds(n)) : Next
                 .Connection = _Conexion
                 Dim da As New MySqlDataAdapter(_Command)
                 Dim dt As New DataTable

@@ -62,7 +62,8 @@ Public Class cliente_cliente_cat
         If lstIds.Count = 0 Then Return lst
         Using cmd As New MySqlCommand
             With cmd
-                .CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & " WHERE " & prefijo & ".entidad_id IN (" & String.Join(",", lstIds) & ")"
+                .CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & " WHERE " & prefijo & ".entidad_id IN (" & String.Join(",", lstIds.Select(Function(x, n) "?id" & n)) & ")"
+                For n = 0 To lstIds.Count - 1 : .Parameters.AddWithValue("?id" & n, lstIds(n)) : Next
                 .Connection = _Conexion
                 Dim da As New MySqlDataAdapter(cmd)
                 Dim Dt As New DataTable

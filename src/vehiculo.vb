@@ -91,15 +91,15 @@ Public Class vehiculo
     End Function
 
     ''' <summary>
-    ''' The vehicles whose id is in the list; an empty list gives an empty list. The ids are integers,
-    ''' so the IN list holds only digits and commas.
+    ''' The vehicles whose id is in the list; an empty list gives an empty list.
     ''' </summary>
     Public Shared Function FillListByIds(lstIds As List(Of Integer), ByRef _Conexion As MySqlConnection) As List(Of vehiculo)
         Dim lst As New List(Of vehiculo)
         If lstIds.Count = 0 Then Return lst
         Using cmd As New MySqlCommand
             With cmd
-                .CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & " WHERE " & prefijo & ".id IN (" & String.Join(",", lstIds) & ")"
+                .CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & " WHERE " & prefijo & ".id IN (" & String.Join(",", lstIds.Select(Function(x, n) "?id" & n)) & ")"
+                For n = 0 To lstIds.Count - 1 : .Parameters.AddWithValue("?id" & n, lstIds(n)) : Next
                 .Connection = _Conexion
                 Dim da As New MySqlDataAdapter(cmd)
                 Dim Dt As New DataTable

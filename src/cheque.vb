@@ -100,7 +100,8 @@ Public Class cheque
     ''' <summary>The rows whose id is in the list; an empty list asks nothing.</summary>
     Public Shared Function FillListByIds(ids As List(Of Integer), ByRef _Conexion As MySqlConnection) As List(Of cheque)
         If ids Is Nothing OrElse ids.Count = 0 Then Return New List(Of cheque)
-        Return Listar(_Conexion, prefijo & ".id IN (" & String.Join(",", ids) & ")")
+        Return Listar(_Conexion, prefijo & ".id IN (" & String.Join(",", ids.Select(Function(x, i) "?id" & i)) & ")",
+                      ids.Select(Function(x, i) New MySqlParameter("?id" & i, x)).ToArray())
     End Function
 
     Public Sub FillByTarjetaLiquidacion(tarjeta_liquidacion_id As Integer, ByRef _Conexion As MySqlConnection)

@@ -245,7 +245,8 @@ Public Class entidad
     ''' <summary>The rows whose id is in the list; an empty list asks nothing.</summary>
     Public Shared Function FillListByEntidadIds(ids As List(Of Integer), ByRef _Conexion As MySqlConnection) As List(Of entidad)
         If ids Is Nothing OrElse ids.Count = 0 Then Return New List(Of entidad)
-        Return Listar(_Conexion, prefijo & ".id IN (" & String.Join(",", ids) & ")")
+        Return Listar(_Conexion, prefijo & ".id IN (" & String.Join(",", ids.Select(Function(x, i) "?id" & i)) & ")",
+                      ids.Select(Function(x, i) New MySqlParameter("?id" & i, x)).ToArray())
     End Function
 
     Private _lstEntidadRetencionPercepcion As List(Of entidad_retencion_percepcion)

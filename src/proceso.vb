@@ -143,7 +143,8 @@ Public Class proceso
     ''' <summary>The rows whose id is in the list; an empty list asks nothing.</summary>
     Public Shared Function FillListByProcesoIds(ids As List(Of Integer), ByRef _Conexion As MySqlConnection) As List(Of proceso)
         If ids Is Nothing OrElse ids.Count = 0 Then Return New List(Of proceso)
-        Return Listar(_Conexion, prefijo & ".id IN (" & String.Join(",", ids) & ")")
+        Return Listar(_Conexion, prefijo & ".id IN (" & String.Join(",", ids.Select(Function(x, i) "?id" & i)) & ")",
+                      ids.Select(Function(x, i) New MySqlParameter("?id" & i, x)).ToArray())
     End Function
 
 End Class

@@ -104,7 +104,12 @@ Public Class salutacion
                 cmd.CommandText &= " AND s.salutacion_categoria_id=?salutacion_categoria_id"
                 cmd.Parameters.AddWithValue("?salutacion_categoria_id", salutacion_categoria_id)
             End If
-            If lstIds IsNot Nothing AndAlso lstIds.Count > 0 Then cmd.CommandText &= " AND s.id IN (" & String.Join(",", lstIds) & ")"
+            If lstIds IsNot Nothing AndAlso lstIds.Count > 0 Then
+                cmd.CommandText &= " AND s.id IN (" & String.Join(",", lstIds.Select(Function(x, i) "?id" & i)) & ")"
+                For i = 0 To lstIds.Count - 1
+                    cmd.Parameters.AddWithValue("?id" & i, lstIds(i))
+                Next
+            End If
             If nombre <> "" Then
                 cmd.CommandText &= " AND s.nombre LIKE ?nombre"
                 cmd.Parameters.AddWithValue("?nombre", "%" & nombre & "%")

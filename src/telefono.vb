@@ -98,7 +98,8 @@ Public Class telefono
     ''' <summary>The rows whose entidad_id is in the list; an empty list asks nothing.</summary>
     Public Shared Function FillListByEntidadIds(ids As List(Of Integer), ByRef _Conexion As MySqlConnection) As List(Of telefono)
         If ids Is Nothing OrElse ids.Count = 0 Then Return New List(Of telefono)
-        Return Listar(_Conexion, prefijo & ".entidad_id IN (" & String.Join(",", ids) & ")")
+        Return Listar(_Conexion, prefijo & ".entidad_id IN (" & String.Join(",", ids.Select(Function(x, i) "?id" & i)) & ")",
+                      ids.Select(Function(x, i) New MySqlParameter("?id" & i, x)).ToArray())
     End Function
 
 #Region "Adicionales"

@@ -1417,7 +1417,6 @@ CREATE TABLE IF NOT EXISTS producto_calculo_programacion (
   lista_precio_id INT NULL,
   importe DECIMAL(18,4) NULL,
   texto VARCHAR(255) NULL,
-  fecha_programacion DATETIME NULL,
   KEY (producto_id)
 );
 

@@ -2,8 +2,8 @@ Imports MySql.Data.MySqlClient
 Imports modFunciones
 
 ''' <summary>
-''' A price component of a product scheduled to take effect at fecha_programacion, with the columns of
-''' producto_calculo; its grid text is that of producto_calculo.
+''' A scheduled price component of a product, with the columns of producto_calculo; its grid text is
+''' that of producto_calculo.
 ''' </summary>
 Public Class producto_calculo_programacion
     Public Property id As Integer
@@ -15,7 +15,6 @@ Public Class producto_calculo_programacion
     Public Property lista_precio_id As Integer
     Public Property importe As Decimal
     Public Property texto As String
-    Public Property fecha_programacion As Date
     Public Property EstadoFila As Char
     ''' <summary>
     ''' The component as a producto_calculo row (not saved).

@@ -16,21 +16,15 @@ Public Class receta_producto
     Public Function getAdicional(ByVal nombreAdicional As String) As String
         Return _adicional.getAdicional(nombreAdicional)
     End Function
-    Public Sub setAdicional(ByVal nombreAdicional As String, ByVal valor As String)
-        _adicional.setAdicional(nombreAdicional, valor)
-    End Sub
     Public ReadOnly Property vNombreAdicEsReferencia As String
         Get
             Return "es_referencia"
         End Get
     End Property
-    Public Property vEsReferenciaAdic As Boolean
+    Public ReadOnly Property vEsReferenciaAdic As Boolean
         Get
             Return getAdicional(vNombreAdicEsReferencia) = "1"
         End Get
-        Set(ByVal value As Boolean)
-            setAdicional(vNombreAdicEsReferencia, IIf(value, "1", "0"))
-        End Set
     End Property
     Private _Producto As producto
     Public Property Producto As producto
@@ -108,9 +102,4 @@ Public Class receta_producto
     Private Shared Sub CargarFila(ByRef Fila As DataRow, ByRef O As receta_producto)
         dbTABLAS.CargarFila(O, tabla, Fila)
     End Sub
-
-    Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
-        Return id
-    End Function
 End Class

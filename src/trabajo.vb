@@ -2,8 +2,7 @@ Imports MySql.Data.MySqlClient
 Imports modFunciones
 
 ''' <summary>
-''' A job the workshop does, in a job category and a product category. mel holds its name;
-''' lti reads the same name.
+''' A job the workshop does, in a job category and a product category. mel holds its name.
 ''' </summary>
 Public Class trabajo
     Public Property id As Integer
@@ -12,12 +11,6 @@ Public Class trabajo
     Public Property trabajo_categoria_id As Integer
     Public Property rubro_id As Integer
     Public Property EstadoFila As Char
-
-    Public ReadOnly Property lti As String
-        Get
-            Return mel
-        End Get
-    End Property
 
     Private Shared ReadOnly Property tabla As String
         Get

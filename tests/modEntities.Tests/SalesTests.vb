@@ -489,11 +489,8 @@ Public Class SalesTests
     Public Sub Produccion_CantidadesPorElProductoDeReferenciaDeLaReceta()
         Dim producto = Numero()
         Ejecutar("INSERT INTO receta (producto_id, descripcion) VALUES (?p0, 'Prueba')", producto)
-        Dim referencia As New receta_producto With {.receta_id = producto, .producto_id = 77, .cantidad = 2.5D}
-        referencia.vEsReferenciaAdic = True
-        referencia.Insert(Sesion.Conn())
-        Dim otro As New receta_producto With {.receta_id = producto, .producto_id = 78, .cantidad = 9}
-        otro.Insert(Sesion.Conn())
+        ' The first line is the recipe's reference (its adicional es_referencia).
+        Ejecutar("INSERT INTO receta_producto (receta_id, producto_id, cantidad, adicionales) VALUES (?p0, 77, 2.5, 'es_referencia=1'), (?p0, 78, 9, NULL)", producto)
         Dim opl As New orden_produccion_linea With {.producto_id = producto, .cantidad_solicitada = 10, .cantidad_producida = 12, .vCantProducidaAux = 4}
         Assert.Equal(10D, opl.getCant(25D))
         Assert.Equal(25D, opl.getCantProdReferencia(10D))

@@ -380,7 +380,7 @@ Public Class StockDepositoTests
         inv.Insert(cn)
         Dim invDep As New inventario_deposito With {.inventario_id = inv.id, .deposito_id = Depo1.id}
         invDep.Insert(cn)
-        Dim linea As New inventario_deposito_producto With {.inventario_id = inv.id, .deposito_id = Depo1.id, .producto_id = p.id, .fisico = 3, .sistema = 5, .fecha_carga = Now}
+        Dim linea As New inventario_deposito_producto With {.inventario_id = inv.id, .deposito_id = Depo1.id, .producto_id = p.id, .fisico = 3, .sistema = 5, .fecha_carga = New Date(2024, 3, 4, 9, 30, 0)}
         linea.id = Fila("inventario_deposito_producto", "inventario_id", inv.id, "deposito_id", Depo1.id, "producto_id", p.id, "fisico", 3, "sistema", 5, "fecha_carga", linea.fecha_carga)
 
         Assert.Contains(inventario.FillListByFilterDiferencias(cn), Function(x) x.id = inv.id)
@@ -395,7 +395,13 @@ Public Class StockDepositoTests
         recargado.FillByinventario(inv.id, cn)
         inventario.CargarRelaciones(recargado)
         Assert.Equal(dif.id, recargado.lstInventarioDeposito.Single.lst_InventarioDepositoProducto.Single.lst_InventarioDiferencia.Single.id)
-        Assert.Equal(linea.id, inventario_deposito_producto.FillUltimoByProducto(p.id, cn).id)
+        ' With random stock control on, the product shows when its stock was last counted.
+        parametro.SetValor("USA CONTROL ALEATORIO DE STOCK", "1")
+        Try
+            Assert.Equal(New Date?(linea.fecha_carga), New producto With {.id = p.id}.vFechaUltimoControlStock)
+        Finally
+            parametro.SetValor("USA CONTROL ALEATORIO DE STOCK", "0")
+        End Try
 
         ' A depot check is made against the system's stock of the depot, read anew each time, and
         ' a difference waits for its explanation.
@@ -405,7 +411,6 @@ Public Class StockDepositoTests
         Dim grupo As New grupo_dep With {.id = Fila("grupo_dep", "descripcion", "Grupo " & Sello, "pertenece", "PRODUCTO", "sucursal_id", LaSucursal.id)}
         Dim gdd As New grupo_dep_deposito With {.grupo_dep_id = grupo.id, .deposito_id = dep.id, .activo = True}
         gdd.Insert(cn)
-        Assert.Contains(grupo_dep.FillListBySucursal(cn, LaSucursal.id), Function(x) x.id = grupo.id)
         Assert.Equal({dep.id}, grupo_dep_deposito.FillListByGrupo_dep(cn, grupo.id).Select(Function(x) x.deposito_id))
         ClsEnumerados.Instancia.lst_Deposito = Nothing
         ClsEnumerados.Instancia.lst_GruposDepSucursal = Nothing
@@ -511,7 +516,8 @@ Public Class StockMaterialTests
             Fila("trabajo", "mel", g & " " & Sello, "grupo", g & Sello, "trabajo_categoria_id", cat.id)
         Next
         Assert.Equal(3, cat.lst_Trabajo.Count)
-        Assert.Equal({"CHAPA" & Sello, "PINTURA" & Sello}, trabajo.FillListStringGrupos(cn).FindAll(Function(x) x.EndsWith(Sello)))
+        ClsEnumerados.Instancia.lstTrabajoGrupos = Nothing
+        Assert.Equal({"CHAPA" & Sello, "PINTURA" & Sello}, ClsEnumerados.Instancia.lstTrabajoGrupos.FindAll(Function(x) x.EndsWith(Sello)))
 
         Dim f As New fornitura With {.descripcion = "Tornillo " & Sello, .costo = 1, .precio = 2}
         f.Insert(cn)

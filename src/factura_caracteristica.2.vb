@@ -113,14 +113,14 @@ Public Class factura_caracteristica
             Return factura_caracteristica.tabla.Substring(0, 1)
         End Get
     End Property
-    Private Shared ReadOnly Property lstColumnas As List(Of dbCOLUMNS)
+    Private Shared ReadOnly Property lstColumnas As List(Of ModFunciones.dbCOLUMNS)
         Get
-            Return dbTABLAS.lstColumnas(factura_caracteristica.tabla)
+            Return modFunciones.dbTABLAS.lstColumnas(factura_caracteristica.tabla)
         End Get
     End Property
     Protected Shared ReadOnly Property misColumnas(Optional esPrimary As Boolean? = Nothing, Optional esAutoIncrement As Boolean? = Nothing) As List(Of String)
         Get
-            Return dbTABLAS.misColumnas(factura_caracteristica.tabla, esPrimary, esAutoIncrement, True)
+            Return modFunciones.dbTABLAS.misColumnas(factura_caracteristica.tabla, esPrimary, esAutoIncrement, True)
         End Get
     End Property
     Public Shared ReadOnly Property CAMPOS() As String

@@ -104,29 +104,29 @@ Public Class grupo_dep_deposito
     End Property
     Protected Shared ReadOnly Property prefijo As String
         Get
-            Return dbTABLAS.prefijo(tabla)
+            Return dbBase.dbTABLAS.prefijo(tabla)
         End Get
     End Property
-    Protected Shared ReadOnly Property lstColumnas As List(Of dbCOLUMNS)
+    Protected Shared ReadOnly Property lstColumnas As List(Of dbBase.dbCOLUMNS)
         Get
-            Return dbTABLAS.lstColumnas(tabla)
+            Return dbBase.dbTABLAS.lstColumnas(tabla)
         End Get
     End Property
     Protected Shared ReadOnly Property misColumnas(Optional ByVal esPrimary As Boolean? = Nothing, Optional ByVal esAutoIncrement As Boolean? = Nothing) As List(Of String)
         Get
-            Return dbTABLAS.misColumnas(tabla, esPrimary, esAutoIncrement, True)
+            Return dbBase.dbTABLAS.misColumnas(tabla, esPrimary, esAutoIncrement, True)
         End Get
     End Property
     Protected Shared ReadOnly Property CAMPOS As String
         Get
-            Return dbTABLAS.CAMPOS(tabla)
+            Return dbBase.dbTABLAS.CAMPOS(tabla)
         End Get
     End Property
     '---------------------------------------------------
     Public Sub New()
         ' Every new instance is set up through dbTABLAS for this table, including the ones built
         ' while loading rows.
-        dbTABLAS.Nuevo(Me, tabla)
+        dbBase.dbTABLAS.Nuevo(Me, tabla)
     End Sub
     '---------------------------------------------------
     Public Shared Function FillList(ByRef _Conexion As MySqlConnection) As List(Of grupo_dep_deposito)

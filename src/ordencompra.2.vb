@@ -815,7 +815,7 @@ Public Class ordencompra
     ''' </summary>
     Public Shared ReadOnly Property vDiasVencimiento As Integer
         Get
-            Dim dias As String = parametro.GetValor(
+            Dim dias As String = modFunciones.parametro.GetValor(
             "DIAS VENCIMIENTO ORDEN COMPRA",
              "30",
              "Cantidad de días a partir de la cual se considera vencida una Orden de Compra.",

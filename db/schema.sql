@@ -1515,8 +1515,7 @@ CREATE TABLE IF NOT EXISTS foto (
 );
 
 CREATE TABLE IF NOT EXISTS receta (
-  producto_id INT NOT NULL PRIMARY KEY,
-  descripcion VARCHAR(255) NULL
+  producto_id INT NOT NULL PRIMARY KEY
 );
 
 CREATE TABLE IF NOT EXISTS receta_producto (

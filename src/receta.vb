@@ -7,7 +7,6 @@ Imports modFunciones
 ''' </summary>
 Public Class receta
     Public Property producto_id As Integer
-    Public Property descripcion As String
     Public Property EstadoFila As Char
     Private _lstRecetaProducto As List(Of receta_producto)
     Public Property lstRecetaProducto As List(Of receta_producto)

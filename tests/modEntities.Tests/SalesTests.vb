@@ -488,7 +488,7 @@ Public Class SalesTests
     <Fact>
     Public Sub Produccion_CantidadesPorElProductoDeReferenciaDeLaReceta()
         Dim producto = Numero()
-        Ejecutar("INSERT INTO receta (producto_id, descripcion) VALUES (?p0, 'Prueba')", producto)
+        Ejecutar("INSERT INTO receta (producto_id) VALUES (?p0)", producto)
         ' The first line is the recipe's reference (its adicional es_referencia).
         Ejecutar("INSERT INTO receta_producto (receta_id, producto_id, cantidad, adicionales) VALUES (?p0, 77, 2.5, 'es_referencia=1'), (?p0, 78, 9, NULL)", producto)
         Dim opl As New orden_produccion_linea With {.producto_id = producto, .cantidad_solicitada = 10, .cantidad_producida = 12, .vCantProducidaAux = 4}

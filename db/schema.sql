@@ -1409,7 +1409,6 @@ CREATE TABLE IF NOT EXISTS producto_calculo_programacion (
   lista_precio_id INT NULL,
   importe DECIMAL(18,4) NULL,
   texto VARCHAR(255) NULL,
-  fecha_programacion DATETIME NULL,
   KEY (producto_id)
 );
 
@@ -1508,8 +1507,7 @@ CREATE TABLE IF NOT EXISTS foto (
 );
 
 CREATE TABLE IF NOT EXISTS receta (
-  producto_id INT NOT NULL PRIMARY KEY,
-  descripcion VARCHAR(255) NULL
+  producto_id INT NOT NULL PRIMARY KEY
 );
 
 CREATE TABLE IF NOT EXISTS receta_producto (

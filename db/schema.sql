@@ -1943,7 +1943,6 @@ CREATE TABLE IF NOT EXISTS factura (
   marcado TINYINT(1) NULL,
   conciliado TINYINT(1) NULL,
   pagado TINYINT(1) NULL,
-  modo_cotizacion TINYINT(1) NULL,
   entrega_local TINYINT(1) NULL,
   nro_cuotas INT NULL,
   vencimiento DATETIME NULL,

@@ -866,16 +866,6 @@ Partial Public Class factura
         End Set
     End Property
 
-    Private _modo_cotizacion As Boolean
-    Public Property modo_cotizacion() As Boolean
-        Get
-            Return Me._modo_cotizacion
-        End Get
-        Set(ByVal Value As Boolean)
-            Me._modo_cotizacion = Value
-        End Set
-    End Property
-
     Private _entrega_local As Boolean
     Public Property entrega_local() As Boolean
         Get

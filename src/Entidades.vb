@@ -195,7 +195,7 @@ Public Class sucursal_grupo
                 .Transaction = _traAdd
                 .Connection = _Conexion
                 Try
-                    .CommandText = "INSERT INTO sucursal_grupo (nombre) VALUES (?nombre)"
+                    .CommandText = "INSERT INTO sucursal_grupo (sucursal_id,nombre) VALUES (?sucursal_id,?nombre)"
                     _Param = .Parameters.Add("?sucursal_id", MySqlDbType.UInt24, 5)
                     _Param.Value = Me.sucursal_id
                     _Param = .Parameters.Add("?nombre", MySqlDbType.VarChar, 80)
@@ -239,7 +239,7 @@ Public Class sucursal_grupo
                 .Transaction = _traAdd
                 .Connection = _Conexion
                 Try
-                    .CommandText = "UPDATE sucursal_grupo SET nombre=?nombre WHERE id=?id"
+                    .CommandText = "UPDATE sucursal_grupo SET sucursal_id=?sucursal_id,nombre=?nombre WHERE id=?id"
                     _Param = .Parameters.Add("?id", MySqlDbType.UInt16, 3)
                     _Param.Value = Me.id
                     _Param = .Parameters.Add("?sucursal_id", MySqlDbType.UInt24, 5)
@@ -277,8 +277,8 @@ Public Class sucursal_grupo
                 .Connection = _Conexion
                 Try
                     ' Upsert by id: an existing row keeps its id and only nombre changes.
-                    .CommandText = "INSERT INTO sucursal_grupo (id,nombre) VALUES (?id,?nombre)" & vbCrLf &
-                     " ON DUPLICATE KEY UPDATE nombre=?nombre"
+                    .CommandText = "INSERT INTO sucursal_grupo (id,sucursal_id,nombre) VALUES (?id,?sucursal_id,?nombre)" & vbCrLf &
+                     " ON DUPLICATE KEY UPDATE sucursal_id=?sucursal_id,nombre=?nombre"
                     _Param = .Parameters.Add("?id", MySqlDbType.UInt16, 3)
                     _Param.Value = Me.id
                     _Param = .Parameters.Add("?sucursal_id", MySqlDbType.UInt24, 5)
@@ -545,7 +545,8 @@ Public Class usuario_pto_vta
             With cmd
                 .CommandText = "SELECT " & CAMPOS & " FROM usuario_pto_vta u WHERE pto_vta_id=?pto_vta_id AND usuario_id=?usuario_id"
                 .Connection = _Conexion
-                .Parameters.AddWithValue("id", Id)
+                .Parameters.AddWithValue("pto_vta_id", pto_vta_id)
+                .Parameters.AddWithValue("usuario_id", usuario_id)
                 Dim da As New MySqlDataAdapter(cmd)
                 Dim Dt As New DataTable
                 da.Fill(Dt)

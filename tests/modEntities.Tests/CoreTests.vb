@@ -650,19 +650,26 @@ Public Class CoreTablasTests
             fa.Insert(cn)
             Assert.Equal("PRUEBA CORE", Assert.Single(formulario_argumento.FillListByFormulario(99001, cn)).argumento)
 
-            Dim sg As New sucursal_grupo With {.nombre = "PRUEBA CORE"}
+            Dim sg As New sucursal_grupo With {.nombre = "PRUEBA CORE", .sucursal_id = 3}
             sg.Insert(cn)
-            sg.nombre = "PRUEBA CORE 2"
-            sg.Update(cn)
             Dim sgLeido As New sucursal_grupo
             sgLeido.FillBysucursal_grupo(sg.id, cn)
+            Assert.Equal(3, CInt(sgLeido.sucursal_id))
+            sg.nombre = "PRUEBA CORE 2"
+            sg.sucursal_id = 4
+            sg.Update(cn)
+            sgLeido.FillBysucursal_grupo(sg.id, cn)
             Assert.Equal("PRUEBA CORE 2", sgLeido.nombre)
+            Assert.Equal(4, CInt(sgLeido.sucursal_id))
 
             Dim upv As New usuario_pto_vta With {.pto_vta_id = 77, .usuario_id = 99001, .baja = False}
             upv.Insert(cn)
             upv.baja = True
             upv.Update(cn)
             Assert.True(Assert.Single(usuario_pto_vta.FillListByUsuario(99001, cn)).baja)
+            Dim upvLeido As New usuario_pto_vta With {.pto_vta_id = 77, .usuario_id = 99001}
+            upvLeido.FillByusuario_pto_vta(0, cn)
+            Assert.True(upvLeido.baja)
 
             Dim ci As New condicion_iva With {.nombre = "PRUEBA CORE", .afip_id = 6}
             ci.Insert(cn)

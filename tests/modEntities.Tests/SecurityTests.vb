@@ -38,6 +38,9 @@ Public Class SecurityTests
         u.InsertUpdate(cn)
         u2.FillBysf_guard_user(CInt(u.id), cn)
         Assert.Equal("Apellido", u2.last_name)
+        ' an active user loaded and saved stays active, and so listed for activation
+        u2.Update(cn)
+        Assert.Contains("seg" & n, ClsCredencialBd.ListarUsuarios(ClsVariablesSesion.DbDomain, ClsVariablesSesion.Db))
 
         ' groups and permissions, keyed by id
         Dim g As New sf_guard_group With {.name = "grupo" & n, .description = "d", .created_at = Fecha, .updated_at = Fecha}

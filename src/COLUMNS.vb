@@ -78,15 +78,15 @@ Public Class dbCOLUMNS
         clon.EstadoFila = Me.EstadoFila
         Return clon
     End Function
-    Public Shared Function FillList(ByRef _Conexion As MySqlConnection) As List(Of dbCOLUMNS)
+    Public Shared Function FillList(ByRef _Conexion As MySqlConnection, Optional baseDatos As String = Nothing) As List(Of dbCOLUMNS)
         Using objComando As New MySqlCommand
             Dim Lista As New List(Of dbCOLUMNS)
             ' There is no ORDER BY, so rows can come back in any order. Callers that need columns
             ' in table order must sort on ORDINAL_POSITION.
             objComando.CommandText = "SELECT " & CAMPOS & " FROM information_schema.COLUMNS C WHERE TABLE_SCHEMA=?baseDatos"
-            ' Only the current session database is listed. Surrounding spaces in its name are
-            ' dropped before matching.
-            objComando.Parameters.AddWithValue("?baseDatos", ClsVariablesSesion.Db.Trim)
+            ' Only the database given, else the current session database, is listed. Surrounding
+            ' spaces in its name are dropped before matching.
+            objComando.Parameters.AddWithValue("?baseDatos", If(baseDatos, ClsVariablesSesion.Db).Trim)
             objComando.Connection = _Conexion
             Dim adapter As New MySqlDataAdapter(objComando)
             Dim dt As New DataTable

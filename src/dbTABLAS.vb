@@ -4,39 +4,43 @@ Imports MySql.Data.MySqlClient
 Imports MySql.Data.Types
 
 ''' <summary>
-''' Maps an entity to its table. The columns come from information_schema for the session's
-''' database (ClsVariablesSesion.Db) and are matched by name to the entity's properties; a column
+''' Maps an entity to its table. The columns come from information_schema for the database of the
+''' connection a write is handed, else for the session's database (ClsVariablesSesion.Db), and are
+''' matched by name to the entity's properties; a column
 ''' with no property is left to the database. The table alias is the table's first letter. Values go
 ''' in as parameters. An empty value (0, "", 1900-01-01) goes in as NULL where the column allows
 ''' NULL, and a NULL comes back as that empty value. A generated key comes back into the object.
 ''' </summary>
 Public Module dbTABLAS
 
-    Private ReadOnly _dbtColumnas As New Dictionary(Of String, List(Of dbCOLUMNS))(StringComparer.OrdinalIgnoreCase)
-    Private _dbtColumnasDb As String
+    ''' <summary>The columns of each table, per database.</summary>
+    Private ReadOnly _dbtColumnas As New Dictionary(Of String, Dictionary(Of String, List(Of dbCOLUMNS)))(StringComparer.OrdinalIgnoreCase)
     ''' <summary>The entity type that Nuevo registered for each table.</summary>
     Private ReadOnly _dbtTipos As New Dictionary(Of String, Type)(StringComparer.OrdinalIgnoreCase)
     Private ReadOnly _dbtMiembros As New Dictionary(Of String, MemberInfo)
 
 #Region "Columnas"
     ''' <summary>
-    ''' The table's columns in table order. The whole database is read once; a table not found is
-    ''' looked up again, so a table created later is seen.
+    ''' The table's columns in table order, in the database of the connection given, else in the
+    ''' session's. Each database is read once; a table not found is looked up again, so a table
+    ''' created later is seen.
     ''' </summary>
-    Public Function lstColumnas(table As String) As List(Of dbCOLUMNS)
+    Public Function lstColumnas(table As String, Optional cn As MySqlConnection = Nothing) As List(Of dbCOLUMNS)
+        Dim db = If(cn Is Nothing, ClsVariablesSesion.Db, cn.Database)
         SyncLock _dbtColumnas
-            If _dbtColumnasDb <> ClsVariablesSesion.Db OrElse Not _dbtColumnas.ContainsKey(table) Then
-                _dbtColumnas.Clear()
-                For Each c In dbCOLUMNS.FillList(ClsVariablesSesion.Instancia.getConn)
-                    If Not _dbtColumnas.ContainsKey(c.TABLE_NAME) Then _dbtColumnas(c.TABLE_NAME) = New List(Of dbCOLUMNS)
-                    _dbtColumnas(c.TABLE_NAME).Add(c)
+            Dim tablas As Dictionary(Of String, List(Of dbCOLUMNS)) = Nothing
+            If Not _dbtColumnas.TryGetValue(db, tablas) OrElse Not tablas.ContainsKey(table) Then
+                tablas = New Dictionary(Of String, List(Of dbCOLUMNS))(StringComparer.OrdinalIgnoreCase)
+                For Each c In dbCOLUMNS.FillList(If(cn, ClsVariablesSesion.Instancia.getConn), db)
+                    If Not tablas.ContainsKey(c.TABLE_NAME) Then tablas(c.TABLE_NAME) = New List(Of dbCOLUMNS)
+                    tablas(c.TABLE_NAME).Add(c)
                 Next
-                For Each l In _dbtColumnas.Values
+                For Each l In tablas.Values
                     l.Sort(Function(a, b) CInt(a.ORDINAL_POSITION).CompareTo(CInt(b.ORDINAL_POSITION)))
                 Next
-                _dbtColumnasDb = ClsVariablesSesion.Db
+                _dbtColumnas(db) = tablas
             End If
-            If _dbtColumnas.ContainsKey(table) Then Return _dbtColumnas(table)
+            If tablas.ContainsKey(table) Then Return tablas(table)
             Return New List(Of dbCOLUMNS)
         End SyncLock
     End Function
@@ -48,10 +52,10 @@ Public Module dbTABLAS
     ''' The names of the table's columns. Each filter left at Nothing is not applied;
     ''' SoloCamposEntidad keeps only the columns that the entity registered by Nuevo has a property for.
     ''' </summary>
-    Public Function misColumnas(table As String, Optional esPrimary As Boolean? = Nothing, Optional esAutoIncrement As Boolean? = Nothing, Optional SoloCamposEntidad As Boolean = False) As List(Of String)
+    Public Function misColumnas(table As String, Optional esPrimary As Boolean? = Nothing, Optional esAutoIncrement As Boolean? = Nothing, Optional SoloCamposEntidad As Boolean = False, Optional cn As MySqlConnection = Nothing) As List(Of String)
         Dim tipo As Type = Nothing
         If SoloCamposEntidad Then _dbtTipos.TryGetValue(table, tipo)
-        Return lstColumnas(table).Where(Function(c) (esPrimary Is Nothing OrElse dbtEsPrimaria(c) = esPrimary.Value) AndAlso
+        Return lstColumnas(table, cn).Where(Function(c) (esPrimary Is Nothing OrElse dbtEsPrimaria(c) = esPrimary.Value) AndAlso
                                                     (esAutoIncrement Is Nothing OrElse dbtEsAutoIncremental(c) = esAutoIncrement.Value) AndAlso
                                                     (tipo Is Nothing OrElse dbtMiembro(tipo, c.COLUMN_NAME) IsNot Nothing)).
                                   Select(Function(c) c.COLUMN_NAME).ToList()
@@ -132,9 +136,9 @@ Public Module dbTABLAS
         Return m IsNot Nothing AndAlso (Not TypeOf m Is PropertyInfo OrElse DirectCast(m, PropertyInfo).CanRead)
     End Function
 
-    ''' <summary>The columns of the table that the object has a member for, with that member.</summary>
-    Private Function dbtMapeo(tipo As Type, tabla As String) As List(Of KeyValuePair(Of dbCOLUMNS, MemberInfo))
-        Return lstColumnas(tabla).Select(Function(c) New KeyValuePair(Of dbCOLUMNS, MemberInfo)(c, dbtMiembro(tipo, c.COLUMN_NAME))).
+    ''' <summary>The columns of the table (in the connection's database, if one is given) that the object has a member for, with that member.</summary>
+    Private Function dbtMapeo(tipo As Type, tabla As String, Optional cn As MySqlConnection = Nothing) As List(Of KeyValuePair(Of dbCOLUMNS, MemberInfo))
+        Return lstColumnas(tabla, cn).Select(Function(c) New KeyValuePair(Of dbCOLUMNS, MemberInfo)(c, dbtMiembro(tipo, c.COLUMN_NAME))).
             Where(Function(cm) dbtLegible(cm.Value)).ToList()
     End Function
 
@@ -243,14 +247,14 @@ Public Module dbTABLAS
         Using cmd = dbtComando(_Conexion, _tran)
             cmd.CommandText = ArmarInsert(obj, tabla, "", cmd)
             cmd.ExecuteNonQuery()
-            Return dbtClave(obj, tabla, cmd.LastInsertedId)
+            Return dbtClave(obj, tabla, cmd.LastInsertedId, _Conexion)
         End Using
     End Function
 
     ''' <summary>Updates the row of the object's primary key; True when the row is there.</summary>
     Public Function Update(obj As Object, tabla As String, ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
         Using cmd = dbtComando(_Conexion, _tran)
-            Dim cols = dbtMapeo(obj.GetType, tabla)
+            Dim cols = dbtMapeo(obj.GetType, tabla, _Conexion)
             Dim sets = cols.Where(Function(cm) Not dbtEsPrimaria(cm.Key)).Select(Function(cm) $"`{cm.Key.COLUMN_NAME}`=" & dbtParametro(cmd, cm, obj, ""))
             cmd.CommandText = $"UPDATE `{tabla}` SET " & String.Join(",", sets) & dbtDonde(cmd, obj, tabla)
             Return cmd.ExecuteNonQuery() > 0
@@ -263,7 +267,7 @@ Public Module dbTABLAS
     ''' </summary>
     Public Function InsertUpdate(obj As Object, tabla As String, ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
         Using cmd = dbtComando(_Conexion, _tran)
-            Dim cols = dbtMapeo(obj.GetType, tabla)
+            Dim cols = dbtMapeo(obj.GetType, tabla, _Conexion)
             Dim sets = cols.Where(Function(cm) Not dbtEsPrimaria(cm.Key)).Select(Function(cm) $"`{cm.Key.COLUMN_NAME}`=VALUES(`{cm.Key.COLUMN_NAME}`)").ToList()
             For Each cm In cols.Where(Function(y) dbtEsAutoIncremental(y.Key))
                 sets.Add($"`{cm.Key.COLUMN_NAME}`=LAST_INSERT_ID(`{cm.Key.COLUMN_NAME}`)")
@@ -271,7 +275,7 @@ Public Module dbTABLAS
             If sets.Count = 0 Then sets.AddRange(cols.Select(Function(cm) $"`{cm.Key.COLUMN_NAME}`=`{cm.Key.COLUMN_NAME}`"))
             cmd.CommandText = ArmarInsert(obj, tabla, "", cmd) & " ON DUPLICATE KEY UPDATE " & String.Join(",", sets)
             cmd.ExecuteNonQuery()
-            Return dbtClave(obj, tabla, cmd.LastInsertedId)
+            Return dbtClave(obj, tabla, cmd.LastInsertedId, _Conexion)
         End Using
     End Function
 
@@ -298,14 +302,14 @@ Public Module dbTABLAS
     End Function
 
     Private Function dbtDonde(cmd As MySqlCommand, obj As Object, tabla As String) As String
-        Dim claves = dbtMapeo(obj.GetType, tabla).Where(Function(cm) dbtEsPrimaria(cm.Key)).ToList()
+        Dim claves = dbtMapeo(obj.GetType, tabla, cmd.Connection).Where(Function(cm) dbtEsPrimaria(cm.Key)).ToList()
         If claves.Count = 0 Then Throw New Exception("La tabla " & tabla & " no tiene clave primaria en la entidad " & obj.GetType.Name)
         Return " WHERE " & String.Join(" AND ", claves.Select(Function(cm) $"`{cm.Key.COLUMN_NAME}`=" & dbtParametro(cmd, cm, obj, "k")).ToList())
     End Function
 
     ''' <summary>Writes a generated key into the object and returns the key as Insert describes.</summary>
-    Private Function dbtClave(obj As Object, tabla As String, generado As Long) As Integer
-        Dim cols = dbtMapeo(obj.GetType, tabla)
+    Private Function dbtClave(obj As Object, tabla As String, generado As Long, cn As MySqlConnection) As Integer
+        Dim cols = dbtMapeo(obj.GetType, tabla, cn)
         Dim ai = cols.FirstOrDefault(Function(cm) dbtEsAutoIncremental(cm.Key))
         If ai.Key IsNot Nothing Then
             Dim actual = Convert.ToInt64(dbtLeer(ai.Value, obj))
@@ -329,8 +333,8 @@ Public Module dbTABLAS
     ''' The columns a row of several goes in with: those the registered entity has, less the
     ''' auto-increment key, which the database assigns.
     ''' </summary>
-    Private Function dbtColumnasLote(tipo As Type, tabla As String) As List(Of KeyValuePair(Of dbCOLUMNS, MemberInfo))
-        Return dbtMapeo(tipo, tabla).Where(Function(cm) Not dbtEsAutoIncremental(cm.Key)).ToList()
+    Private Function dbtColumnasLote(tipo As Type, tabla As String, Optional cn As MySqlConnection = Nothing) As List(Of KeyValuePair(Of dbCOLUMNS, MemberInfo))
+        Return dbtMapeo(tipo, tabla, cn).Where(Function(cm) Not dbtEsAutoIncremental(cm.Key)).ToList()
     End Function
 
     ''' <summary>"INSERT INTO `t` (`a`,`b`) VALUES " for the entity that Nuevo registered for the table.</summary>
@@ -340,12 +344,12 @@ Public Module dbTABLAS
 
     ''' <summary>"(?a,?b)": one row of values for EncabezadoInsert, its parameters added to cmd with the suffix.</summary>
     Public Function ArmarValoresInsert(obj As Object, tabla As String, suf As String, cmd As MySqlCommand) As String
-        Return "(" & String.Join(",", dbtColumnasLote(obj.GetType, tabla).Select(Function(cm) dbtParametro(cmd, cm, obj, suf))) & ")"
+        Return "(" & String.Join(",", dbtColumnasLote(obj.GetType, tabla, cmd.Connection).Select(Function(cm) dbtParametro(cmd, cm, obj, suf))) & ")"
     End Function
 
     ''' <summary>The INSERT of one object, its parameters added to cmd with the suffix. An auto-increment key of 0 is left out.</summary>
     Public Function ArmarInsert(obj As Object, tabla As String, suf As String, cmd As MySqlCommand) As String
-        Dim cols = dbtMapeo(obj.GetType, tabla).Where(Function(cm) Not (dbtEsAutoIncremental(cm.Key) AndAlso Convert.ToInt64(dbtLeer(cm.Value, obj)) = 0)).ToList()
+        Dim cols = dbtMapeo(obj.GetType, tabla, cmd.Connection).Where(Function(cm) Not (dbtEsAutoIncremental(cm.Key) AndAlso Convert.ToInt64(dbtLeer(cm.Value, obj)) = 0)).ToList()
         Return $"INSERT INTO `{tabla}` (" & String.Join(",", cols.Select(Function(cm) $"`{cm.Key.COLUMN_NAME}`")) & ") VALUES (" &
             String.Join(",", cols.Select(Function(cm) dbtParametro(cmd, cm, obj, suf))) & ")"
     End Function
@@ -357,7 +361,7 @@ Public Module dbTABLAS
     ''' </summary>
     Public Function InsertarMultiFila(Of T)(lista As List(Of T), tabla As String, encabezado As String, armarValores As Func(Of T, String, MySqlCommand, String), ByRef _Conexion As MySqlConnection, _tran As MySqlTransaction, filtro As String, tamanoLote As Integer) As List(Of Long)
         Dim ids As New List(Of Long)
-        Dim ai = misColumnas(tabla, esAutoIncrement:=True).FirstOrDefault()
+        Dim ai = misColumnas(tabla, esAutoIncrement:=True, cn:=_Conexion).FirstOrDefault()
         For desde = 0 To lista.Count - 1 Step Math.Max(tamanoLote, 1)
             Dim lote = lista.Skip(desde).Take(Math.Max(tamanoLote, 1)).ToList()
             Using cmd = dbtComando(_Conexion, _tran)

@@ -493,6 +493,21 @@ Public Class CoreAsteriskTests
             Limpiar(cn)
         End Try
     End Sub
+
+    <Fact>
+    Public Sub UnaLlamadaSeGuardaConSusCamposEnLaBaseDeLasLlamadas()
+        Dim cn = Cdr()
+        Limpiar(cn)
+        Try
+            Dim nueva As New asterisk_cdr With {.calldate = #2031-03-04 10:00:00#, .src = "204", .dst = "100", .duration = 61, .disposition = "BUSY", .uniqueid = "prueba-core"}
+            nueva.Insert(cn)
+            Dim una = Assert.Single(asterisk_cdr.FillListByFilter(#2031-03-04#, #2031-03-04#, New List(Of String) From {"204"}, Nothing))
+            Assert.Equal("1 min. 1 seg.", una.v_duracion)
+            Assert.Equal("OCUPADO", una.vDispositionEsp)
+        Finally
+            Limpiar(cn)
+        End Try
+    End Sub
 End Class
 
 Public Class CoreJsonTests

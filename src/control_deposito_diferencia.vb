@@ -808,7 +808,7 @@ Public Class control_deposito_diferencia
 				' A grupo_dep_id of 0 means all groups; the group join is added only when
 				' filtering.
 				If grupo_dep_id > 0 Then
-					.CommandText += "JOIN grupo_dep_deposito as g ON g.id=cd.grupo_dep_deposito_id " & vbCrLf
+					.CommandText += "JOIN grupo_dep_deposito as g ON g.id=cd.grupo_linea_id " & vbCrLf
 					.CommandText += " WHERE g.grupo_dep_id=?grupo_dep_id"
 					.Parameters.AddWithValue("?grupo_dep_id", grupo_dep_id)
 				Else
@@ -853,7 +853,7 @@ Public Class control_deposito_diferencia
 				.CommandText += " JOIN deposito d ON d.id=cd.deposito_id" & vbCrLf
 				.CommandText += " JOIN sector s ON s.id=d.sector_id" & vbCrLf
 				If grupo_dep_id > 0 Then
-					.CommandText += "JOIN grupo_dep_deposito as g ON g.id=cd.grupo_dep_deposito_id " & vbCrLf
+					.CommandText += "JOIN grupo_dep_deposito as g ON g.id=cd.grupo_linea_id " & vbCrLf
 					.CommandText += " WHERE g.grupo_dep_id=?grupo_dep_id"
 					.Parameters.AddWithValue("?grupo_dep_id", grupo_dep_id)
 				Else

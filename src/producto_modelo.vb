@@ -214,9 +214,10 @@ Public Class producto_modelo
             With com
                 .CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & "
 "
-                .CommandText &= "producto_id=?producto_id AND modelo_id=?modelo_id"
+                .CommandText &= "WHERE producto_id=?producto_id AND modelo_id=?modelo_id"
                 .Connection = ClsVariablesSesion.Instancia.getConn
-                .Parameters.AddWithValue("id", Id)
+                .Parameters.AddWithValue("producto_id", producto_id)
+                .Parameters.AddWithValue("modelo_id", modelo_id)
                 Dim da As New MySqlDataAdapter(com)
                 Dim dt As New DataTable
                 da.Fill(dt)

@@ -272,9 +272,9 @@ Public Class producto_stk_datos
 			Cmd.Connection = _Conexion
 
 			Try
-				' This statement only inserts. It has no ON DUPLICATE KEY clause, so it never
-				' updates an existing row.
-				Cmd.CommandText = "INSERT INTO producto_stk_datos (producto_stk_id,mac,version,numeroserie) VALUES (?producto_stk_id,?mac,?version,?numeroserie)"
+				' The item's row is inserted, or updated when it is already there.
+				Cmd.CommandText = "INSERT INTO producto_stk_datos (producto_stk_id,mac,version,numeroserie) VALUES (?producto_stk_id,?mac,?version,?numeroserie)" &
+					" ON DUPLICATE KEY UPDATE mac=?mac,version=?version,numeroserie=?numeroserie"
 
 				param = Cmd.Parameters.Add("?producto_stk_id", MySqlDbType.UInt32, 10)
 				param.Value = producto_stk_id
@@ -311,9 +311,7 @@ Public Class producto_stk_datos
 				End If
 				Throw New Exception(ex.Message)
 			End Try
-			Me.producto_stk_id = Cmd.LastInsertedId
-
-			Return Cmd.LastInsertedId
+			Return producto_stk_id
 		End Using
 	End Function
 End Class

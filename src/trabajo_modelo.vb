@@ -219,9 +219,10 @@ Public Class trabajo_modelo
         Using Comando As New MySqlCommand
             With Comando
                 .CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & vbCrLf
-                .CommandText &= "trabajo_precio_id=?trabajo_precio_id AND modelo_id=?modelo_id"
+                .CommandText &= "WHERE trabajo_precio_id=?trabajo_precio_id AND modelo_id=?modelo_id"
                 .Connection = ClsVariablesSesion.Instancia.getConn
-                .Parameters.AddWithValue("id", Id)
+                .Parameters.AddWithValue("trabajo_precio_id", trabajo_precio_id)
+                .Parameters.AddWithValue("modelo_id", modelo_id)
                 Dim Adaptador As New MySqlDataAdapter(Comando)
                 Dim Dt As New DataTable
                 Adaptador.Fill(Dt)

@@ -363,6 +363,11 @@ Public Class StockUnidadesTests
         Dim datos As New producto_stk_datos With {.producto_stk_id = u1.id, .numeroserie = "NS" & Sello}
         datos.InsertUpdate(cn)
         Assert.Equal("NS" & Sello, producto_stk_datos.FillListByProducto_stk(u1.id, cn).Single.numeroserie)
+        ' Saved again, the item's row changes and the data keep their key.
+        datos.mac = "M" & Sello
+        datos.InsertUpdate(cn)
+        Assert.Equal(u1.id, datos.producto_stk_id)
+        Assert.Equal("M" & Sello, producto_stk_datos.FillListByProducto_stk(u1.id, cn).Single.mac)
         ' Saving an item again writes the producto_stk row, not the product's.
         u1.precio = 99
         u1.InsertUpdate(cn)
@@ -415,7 +420,7 @@ Public Class StockDepositoTests
         ClsEnumerados.Instancia.lst_Deposito = Nothing
         ClsEnumerados.Instancia.lst_GruposDepSucursal = Nothing
         ClsEnumerados.Instancia.lst_GrupoDepDeposito = Nothing
-        Dim control As New control_deposito With {.fecha = Now, .fisico = 4, .sistema = 6, .deposito_id = dep.id, .grupo_dep_id = grupo.id}
+        Dim control As New control_deposito With {.fecha = Now, .fisico = 4, .sistema = 6, .deposito_id = dep.id, .grupo_dep_id = grupo.id, .grupo_linea_id = gdd.id}
         Assert.Equal(1, control.GetStockSistemaActual)
         Mover(unidad, dep, Egreso, Now)
         Assert.Equal(0, control.GetStockSistemaActual)
@@ -425,6 +430,9 @@ Public Class StockDepositoTests
         explicacion.Insert(cn)
         Assert.DoesNotContain(control_deposito.FillListByDiferencias(cn), Function(x) x.id = control.id)
         Assert.Equal(err.id, control_deposito_diferencia.FillListByControl_deposito(control.id, cn).Single.error_stock_id)
+        ' The explanations are listed by the depot group the check was made for.
+        Assert.Equal({explicacion.id}, control_deposito_diferencia.FillListDiferencias(cn, grupo.id).Select(Function(x) x.id))
+        Assert.Equal({explicacion.id}, control_deposito_diferencia.FillListDiferenciaByFecha(cn, control.fecha.Date, control.fecha.Date, grupo.id).Select(Function(x) x.id))
     End Sub
 
     <Fact>
@@ -534,6 +542,21 @@ Public Class StockMaterialTests
         Dim gar As New garantia With {.nro_garantia = 1, .fechahora = Today, .fechafin = Today.AddYears(1), .linea_factura_id = 800000 + cp.id}
         gar.Insert(cn)
         Assert.Equal(Today.AddYears(1), garantia.FillListByFactura_linea(800000 + cp.id, cn).Single.fechafin)
+    End Sub
+
+    <Fact>
+    Public Sub UnEnlaceConUnModeloSeCargaPorSuPar()
+        Dim cn = StockDatos.Cn()
+        Dim m = Fila("modelo", "nombre", "Modelo " & Sello)
+        Dim p = NuevoProducto("Modelo")
+        Dim pm As New producto_modelo With {.producto_id = p.id, .modelo_id = m}
+        pm.Insert(cn)
+        pm.FillByproducto_modelo(0)
+        Assert.Equal({p.id, m}, {pm.producto_id, pm.modelo_id})
+        Dim tm As New trabajo_modelo With {.trabajo_precio_id = 900000 + m, .modelo_id = m}
+        tm.Insert(cn)
+        tm.FillBytrabajo_modelo(0)
+        Assert.Equal({900000 + m, m}, {tm.trabajo_precio_id, tm.modelo_id})
     End Sub
 End Class
 

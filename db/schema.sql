@@ -2731,7 +2731,8 @@ CREATE TABLE IF NOT EXISTS cheque_movimiento (
   factura_linea_id INT NULL,
   banco_operacion_id INT NULL,
   libro_diario_id INT NULL,
-  caja_operacion_id INT NULL
+  caja_operacion_id INT NULL,
+  cheque_movimiento_id INT NULL
 );
 CREATE TABLE IF NOT EXISTS precheque (
   id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,

@@ -311,7 +311,7 @@ Public Class banco_operacion_cheque
             Try
 
                 comm.CommandText = "INSERT INTO banco_operacion_cheque (banco_operacion_id,cheque_id) VALUES (?banco_operacion_id,?cheque_id)" & vbCrLf &
-                                   " ON DUPLICATE KEY UPDATE"
+                                   " ON DUPLICATE KEY UPDATE cheque_id=?cheque_id"
                 comm.Parameters.Add("?banco_operacion_id", MySqlDbType.Int32, 10).Value = Me.banco_operacion_id
                 comm.Parameters.Add("?cheque_id", MySqlDbType.Int32, 10).Value = Me.cheque_id
                 comm.ExecuteNonQuery()

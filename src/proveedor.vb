@@ -78,10 +78,6 @@ Public Class proveedor
         End Get
     End Property
 
-    Public Function CuentaCte(ByVal Fecha As Date) As Decimal
-        Return 0
-    End Function
-
     Public ReadOnly Property v_ProveedorAyN As String
         Get
             Dim ProveedorAyN As String
@@ -623,6 +619,12 @@ Public Class proveedor
 
 
     Public Function Saldo() As Decimal
+        ' Date.MaxValue as the cutoff makes every ledger entry up to any date count toward the
+        ' balance.
+        Return CuentaCte(Date.MaxValue)
+    End Function
+
+    Public Function CuentaCte(ByVal Fecha As Date) As Decimal
         ' Without an entidad_id there is no ledger account to read, so the balance is 0.
         If entidad_id > 0 Then
             Dim Cls As New ClsMain
@@ -630,9 +632,8 @@ Public Class proveedor
             ' CInt below throws if the stored parameter value is not numeric.
             Dim cta_aCobrar As String = parametro.GetValor("CTA_CUENTAS_A_PAGAR", "21100000", "Valor de la cuenta madre para la cta cte de proveedores")
 
-            ' Date.MaxValue as the cutoff makes every ledger entry up to any date count toward the
-            ' balance.
-            Dim lstlibro_diario = libro_diario.FillListSaldoAnterior(Date.MaxValue, CInt(cta_aCobrar), entidad_id, Nothing, True, Nothing, True)
+            ' Only the entries due before Fecha count toward the balance.
+            Dim lstlibro_diario = libro_diario.FillListSaldoAnterior(Fecha, CInt(cta_aCobrar), entidad_id, Nothing, True, Nothing, True)
 
 
             ' Balance is haber minus debe, each rounded to 2 decimals before subtracting, and is

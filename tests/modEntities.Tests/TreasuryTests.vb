@@ -399,6 +399,30 @@ Public Class TreasuryTests
         percepciones(1).Delete(cn) : empresas(1).Delete(cn) : cheques(1).Delete(cn)
     End Sub
 
+    ''' <summary>
+    ''' The movements that hang from a cheque movement are listed by it (cheque_movimiento_id, which no
+    ''' class writes); the link of a cheque to a bank operation, saved twice with InsertUpdate, is one row.
+    ''' </summary>
+    <Fact>
+    Public Sub UnMovimientoDeChequeListaLosQueCuelganDeElYUnChequeSeVinculaUnaVezALaOperacion()
+        Dim cn = Sesion.Conn()
+        Dim n = Azar.Next(100000, 999999)
+        Dim padre As New cheque_movimiento With {.cheque_id = n}
+        padre.Insert(cn)
+        Dim hijo As New cheque_movimiento With {.cheque_id = n}
+        hijo.Insert(cn)
+        Escalar(cn, "UPDATE cheque_movimiento SET cheque_movimiento_id=?p0 WHERE id=?p1", padre.id, hijo.id)
+        Assert.Equal(hijo.id, cheque_movimiento.FillListByChequeMovimiento(padre.id, cn).Single().id)
+
+        Dim par As New banco_operacion_cheque With {.banco_operacion_id = n, .cheque_id = n}
+        par.InsertUpdate(cn)
+        par.InsertUpdate(cn)
+        Assert.Equal(n, banco_operacion_cheque.FillListByBanco_operacion(n, cn).Single().cheque_id)
+        For Each borrar As Action In {Sub() par.Delete(cn), Sub() hijo.Delete(cn), Sub() padre.Delete(cn)}
+            borrar()
+        Next
+    End Sub
+
     <Fact>
     Public Sub UnaCuentaDeTarjetaLlevaSuFormulaRestriccionesComerciosYPosnets()
         Dim cn = Sesion.Conn()
@@ -695,7 +719,8 @@ Public Class TreasuryTests
     ''' <summary>
     ''' The balance of a supplier is haber minus debe of its real entries in the payables account
     ''' (the setting CTA_CUENTAS_A_PAGAR) and its child accounts, at every branch of the company,
-    ''' each account's sums rounded to cents; a supplier with entries can no longer be deleted.
+    ''' each account's sums rounded to cents; at a date (CuentaCte) only its entries due before it count;
+    ''' a supplier with entries can no longer be deleted.
     ''' </summary>
     <Fact>
     Public Sub ElSaldoDeUnProveedorSaleDeSusAsientosEnCuentasAPagarYLoHaceImborrable()
@@ -722,6 +747,8 @@ Public Class TreasuryTests
 
         Assert.Equal(59.88D, prov.Saldo())
         Assert.Equal(0D, sinAsientos.Saldo())
+        Assert.Equal(59.88D, prov.CuentaCte(Fecha.AddDays(1)))
+        Assert.Equal(0D, prov.CuentaCte(Fecha))
 #Disable Warning BC40008
         Assert.False(prov.isCanDelete)
         Assert.True(sinAsientos.isCanDelete)

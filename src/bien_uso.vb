@@ -149,14 +149,14 @@ _Rubro = Value
 End Set
 End Property
 ''' <summary>
-''' This matches other rows on this record's bien_uso_mejora_id, not on its id. The result is cached
+''' The improvements of this asset: the rows whose bien_uso_mejora_id is its id. The result is cached
 ''' after the first read.
 ''' </summary>
 Public Property lstBienUsoMejora() As List(Of modEntities.bien_uso)
 Get
 If _lstBienUsoMejora Is Nothing Then
 _lstBienUsoMejora = New List(Of modEntities.bien_uso)
-_lstBienUsoMejora = FillListByBienesUsoMejora(bien_uso_mejora_id, ClsVariablesSesion.Instancia.getConn)
+_lstBienUsoMejora = FillListByBienesUsoMejora(id, ClsVariablesSesion.Instancia.getConn)
 End If
 Return _lstBienUsoMejora
 End Get

@@ -346,9 +346,7 @@ Public Class comision
             Dim Lista As New List(Of comision)
             With Cmd
                 .CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & vbNewLine
-                ' The filter runs against the proceso_id column, using the value passed as
-                ' proceso_id.
-                .CommandText &= "WHERE proceso_id = ?proceso_id"
+                .CommandText &= "WHERE proceso_cat_id = ?proceso_id"
                 .Parameters.AddWithValue("?proceso_id", proceso_id)
                 .Connection = _Conexion
                 Dim _Dt As New DataTable

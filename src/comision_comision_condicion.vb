@@ -156,7 +156,8 @@ Public Class comision_comision_condicion
             With cmd
                 .CommandText = "SELECT " & CAMPOS & " FROM comision_comision_condicion c WHERE comision_condicion_id=?comision_condicion_id AND comision_id=?comision_id"
                 .Connection = _Conexion
-                .Parameters.AddWithValue("id", Id)
+                .Parameters.AddWithValue("comision_condicion_id", comision_condicion_id)
+                .Parameters.AddWithValue("comision_id", comision_id)
                 Dim Da As New MySql.Data.MySqlClient.MySqlDataAdapter(cmd)
                 Dim Dt As New DataTable
                 Da.Fill(Dt)

@@ -213,7 +213,8 @@ Public Class comision_forma_pago
         Using Comando As New MySqlCommand
             Comando.CommandText = "SELECT " & CAMPOS & " FROM comision_forma_pago c WHERE comision_id=?comision_id AND forma_pago_id=?forma_pago_id"
             Comando.Connection = _Conexion
-            Comando.Parameters.AddWithValue("id", Id)
+            Comando.Parameters.AddWithValue("comision_id", comision_id)
+            Comando.Parameters.AddWithValue("forma_pago_id", forma_pago_id)
             Dim da As New MySqlDataAdapter(Comando)
             Dim Dt As New DataTable
             da.Fill(Dt)

@@ -161,7 +161,8 @@ Public Class comision_marca
             Comando.CommandText = "SELECT " & CAMPOS &
                                     " FROM comision_marca c WHERE comision_id=?comision_id AND marca_id=?marca_id"
             Comando.Connection = _Conexion
-            Comando.Parameters.AddWithValue("id", Id)
+            Comando.Parameters.AddWithValue("comision_id", comision_id)
+            Comando.Parameters.AddWithValue("marca_id", marca_id)
 
             Dim Adapter As New MySqlDataAdapter(Comando)
             Dim Dt As New DataTable

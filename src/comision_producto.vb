@@ -114,7 +114,8 @@ Public Class comision_producto
         Using Cmd As New MySql.Data.MySqlClient.MySqlCommand
             Cmd.CommandText = "SELECT " + CAMPOS + " FROM comision_producto c WHERE comision_id=?comision_id AND producto_id=?producto_id"
             Cmd.Connection = _Conexion
-            Cmd.Parameters.AddWithValue("id", Id)
+            Cmd.Parameters.AddWithValue("comision_id", comision_id)
+            Cmd.Parameters.AddWithValue("producto_id", producto_id)
             Dim Dt As New DataTable
             Dim Da As New MySql.Data.MySqlClient.MySqlDataAdapter(Cmd)
             Da.Fill(Dt)

@@ -115,7 +115,8 @@ Public Class comision_rubro
         Using Cmd As New MySql.Data.MySqlClient.MySqlCommand
             Cmd.CommandText = "SELECT " + CAMPOS + " FROM comision_rubro c WHERE rubro_id=?rubro_id AND comision_id=?comision_id"
             Cmd.Connection = _Conexion
-            Cmd.Parameters.AddWithValue("id", Id)
+            Cmd.Parameters.AddWithValue("rubro_id", rubro_id)
+            Cmd.Parameters.AddWithValue("comision_id", comision_id)
             Dim Dt As New DataTable
             Dim Da As New MySql.Data.MySqlClient.MySqlDataAdapter(Cmd)
             Da.Fill(Dt)

@@ -154,7 +154,8 @@ Public Class comision_sucursal
         Using Cmd As New MySqlCommand
             Cmd.CommandText = "SELECT " & CAMPOS & " FROM comision_sucursal c WHERE comision_id=?comision_id AND sucursal_id=?sucursal_id"
             Cmd.Connection = _Conexion
-            Cmd.Parameters.AddWithValue("id", Id)
+            Cmd.Parameters.AddWithValue("comision_id", comision_id)
+            Cmd.Parameters.AddWithValue("sucursal_id", sucursal_id)
             Dim da As New MySqlDataAdapter(Cmd)
             Dim Dt As New DataTable
             da.Fill(Dt)

@@ -194,6 +194,51 @@ Public Class AccountingCuentasTests
         c.Delete(cn)
     End Sub
 
+    <Fact>
+    Public Sub Comision_PorCategoriaDeProceso()
+        Dim cn = Conn()
+        Dim cat = New Random().Next(100000, 999999)
+        Dim c As New comision With {.nombre = "PRUEBA", .periodo = "MENSUAL", .proceso_cat_id = cat}
+        c.Insert(cn)
+        Assert.Equal(c.id, Assert.Single(comision.FillListByProceso_cat(cat, cn)).id)
+        c.Delete(cn)
+    End Sub
+
+    ''' <summary>Each link of a commission loads by the pair that names it.</summary>
+    <Fact>
+    Public Sub ComisionEnlaces_SeCarganPorSuPar()
+        Dim cn = Conn()
+        Dim c As New comision With {.nombre = "PRUEBA", .periodo = "MENSUAL"}
+        c.Insert(cn)
+        Dim cond As New comision_condicion With {.descripcion = "PRUEBA", .tipo = "VENTA"}
+        cond.Insert(cn)
+        Dim ccc As New comision_comision_condicion With {.comision_condicion_id = cond.id, .comision_id = c.id, .orden = 3}
+        Dim cf As New comision_forma_pago With {.comision_id = c.id, .forma_pago_id = 8}
+        Dim cm As New comision_marca With {.comision_id = c.id, .marca_id = 4}
+        Dim cp As New comision_producto With {.comision_id = c.id, .producto_id = 5}
+        Dim cr As New comision_rubro With {.comision_id = c.id, .rubro_id = 6}
+        Dim cs As New comision_sucursal With {.comision_id = c.id, .sucursal_id = 7}
+        ccc.Insert(cn) : cf.Insert(cn) : cm.Insert(cn) : cp.Insert(cn) : cr.Insert(cn) : cs.Insert(cn)
+        ccc.orden = 0
+        ccc.FillBycomision_comision_condicion(0, cn)
+        Assert.Equal(3, ccc.orden)
+        cf.FillBycomision_forma_pago(0, cn) : cm.FillBycomision_marca(0, cn) : cp.FillBycomision_producto(0, cn)
+        cr.FillBycomision_rubro(0, cn) : cs.FillBycomision_sucursal(0, cn)
+        ccc.Delete(cn) : cf.Delete(cn) : cm.Delete(cn) : cp.Delete(cn) : cr.Delete(cn) : cs.Delete(cn)
+        cond.Delete(cn) : c.Delete(cn)
+    End Sub
+
+    <Fact>
+    Public Sub BienUso_MejorasDeUnBien()
+        Dim cn = Conn()
+        Dim servidor As New bien_uso With {.fechaalta = #6/1/2020#, .nro_serie = "PRUEBA", .valor_nuevo = 1000D, .vida_util = 5}
+        servidor.Insert(cn)
+        Dim mejora As New bien_uso With {.bien_uso_mejora_id = servidor.id, .fechaalta = #6/1/2020#, .nro_serie = "PRUEBA", .valor_nuevo = 100D, .vida_util = 5}
+        mejora.Insert(cn)
+        Assert.Equal(mejora.id, Assert.Single(servidor.lstBienUsoMejora).id)
+        mejora.Delete(cn) : servidor.Delete(cn)
+    End Sub
+
     ''' <summary>
     ''' Insert, load, update and delete through each class of the part.
     ''' </summary>

@@ -335,7 +335,8 @@ Public Class caso
             Dim Lista As New List(Of caso)
             With _Cmd
                 .CommandText = "SELECT " & CAMPOS & " FROM caso c" & vbCrLf
-                .CommandText &= "WHERE ISNULL(plazo_resolucion) "
+                .CommandText &= "WHERE ISNULL(c.fecha_resolucion) OR c.fecha_resolucion = ?sin_resolucion "
+                .Parameters.AddWithValue("?sin_resolucion", "1900-01-01 00:00:00")
                 .Connection = _Conexion
                 Dim _Da As New MySqlDataAdapter(_Cmd)
                 Dim Dt As New DataTable

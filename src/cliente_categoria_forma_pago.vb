@@ -166,7 +166,8 @@ Public Class cliente_categoria_forma_pago
         Using cmd As New MySqlCommand()
             cmd.CommandText = "SELECT " & CAMPOS & " FROM cliente_categoria_forma_pago c WHERE cliente_categoria_id=?cliente_categoria_id AND forma_pago_id=?forma_pago_id"
             cmd.Connection = _Conexion
-            cmd.Parameters.AddWithValue("id", Id)
+            cmd.Parameters.AddWithValue("cliente_categoria_id", cliente_categoria_id)
+            cmd.Parameters.AddWithValue("forma_pago_id", forma_pago_id)
             Dim da As New MySqlDataAdapter(cmd)
             Dim Dt As New DataTable()
             da.Fill(Dt)

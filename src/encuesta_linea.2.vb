@@ -167,7 +167,8 @@ Public Class encuesta_linea
             With cmd
                 .CommandText = "SELECT " & CAMPOS & " FROM encuesta_linea e WHERE encuesta_id=?encuesta_id AND nro_pregunta=?nro_pregunta"
                 .Connection = _Conexion
-                .Parameters.AddWithValue("id", Id)
+                .Parameters.AddWithValue("encuesta_id", encuesta_id)
+                .Parameters.AddWithValue("nro_pregunta", nro_pregunta)
                 Dim da As New MySqlDataAdapter(cmd)
                 Dim Dt As New DataTable
                 da.Fill(Dt)

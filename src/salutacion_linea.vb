@@ -828,6 +828,7 @@ Public Class salutacion_linea
                 mjeMail = "El destinatario no tiene configurado un mail al cual enviar."
                 Return String.Empty
             End If
+            Return lstMails.First.v_email
         Else
             mjeMail = "El destinatario no tiene configurado un mail al cual enviar."
         End If

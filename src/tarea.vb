@@ -146,7 +146,7 @@ Public Class tarea
             ' Hour and Minute are not zero-padded, so 09:05 is shown as 9:5.
             .Add("Diariamente (a las " & Me.fecha_hora_tarea.Hour & ":" & Me.fecha_hora_tarea.Minute & ")")
             .Add("De lunes a viernes")
-            .Add("Mensualmente (el primer " & Me.fecha_hora_tarea.DayOfWeek & ")")
+            .Add("Mensualmente (el primer " & ClsEnumerados.Instancia.lstDiasSemana((Me.fecha_hora_tarea.DayOfWeek + 6) Mod 7) & ")")
             .Add("Mensualmente (el día " & Me.fecha_hora_tarea.Day & ")")
             .Add("Anualmente (el " & Me.fecha_hora_tarea.Date & ")")
 

@@ -120,4 +120,18 @@ Public Class CustomersCrmTests
         Assert.Equal("Hola Juan", linea.vAsuntoSinVariables)
         Assert.Equal("Pérez, Juan (DNI 30123456)", linea.vMensajeSinVariables)
     End Sub
+
+    <Fact>
+    Public Sub UnSaludoSeEnviaAlPrimerMailValidoDelCliente()
+        Dim c = CustomersTests.NuevoCliente("Mail" & CustomersTests.Azar.Next())
+        For Each m In {"segundo@x.com|orden=2", "no-es-mail|orden=0", "primero@x.com|orden=1"}
+            CustomersTests.Escalar("INSERT INTO mail (entidad_id,direccion,adicionales) VALUES (?p0,?p1,?p2)", c.id, m.Split("|"c)(0), m.Split("|"c)(1))
+        Next
+        Dim linea As New salutacion_linea With {.cliente_id = c.id, .Salutacion = New salutacion}
+        Assert.Equal("primero@x.com", linea.vMailEnviar())
+        Dim mje = ""
+        Dim sinMail As New salutacion_linea With {.cliente_id = CustomersTests.NuevoCliente("SinMail").id, .Salutacion = New salutacion}
+        Assert.Equal("", sinMail.vMailEnviar(False, mje))
+        Assert.Equal("El destinatario no tiene configurado un mail al cual enviar.", mje)
+    End Sub
 End Class

@@ -30,11 +30,37 @@ Public Class CustomersOperacionesTests
     End Sub
 
     <Fact>
+    Public Sub SoloLosCasosSinFechaDeResolucionEstanAbiertos()
+        Dim cn = Sesion.Conn()
+        Dim abierto As New caso With {.descripcion = "Abierto", .fechahora = Now}
+        abierto.Insert(cn)
+        Dim resuelto As New caso With {.descripcion = "Resuelto", .fechahora = Now, .fecha_resolucion = Today}
+        resuelto.Insert(cn)
+        Dim abiertos = caso.FillListByAbiertos(cn)
+        Assert.Contains(abiertos, Function(x) x.id = abierto.id)
+        Assert.DoesNotContain(abiertos, Function(x) x.id = resuelto.id)
+    End Sub
+
+    <Fact>
+    Public Sub LasTablasDeClaveDobleSeCarganPorSuPar()
+        Dim cn = Sesion.Conn()
+        Dim n = CustomersTests.Azar.Next(100000, 999999)
+        Call New cliente_categoria_forma_pago With {.cliente_categoria_id = n, .forma_pago_id = 4}.Insert(cn)
+        Dim ccfp As New cliente_categoria_forma_pago With {.cliente_categoria_id = n, .forma_pago_id = 4}
+        ccfp.FillBycliente_categoria_forma_pago(0, cn)
+        Assert.Equal(4, ccfp.forma_pago_id)
+        Call New encuesta_linea With {.encuesta_id = n, .nro_pregunta = 2, .pregunta = "¿Cuándo?"}.Insert(cn)
+        Dim el As New encuesta_linea With {.encuesta_id = n, .nro_pregunta = 2}
+        el.FillByencuesta_linea(0, cn)
+        Assert.Equal("¿Cuándo?", el.pregunta)
+    End Sub
+
+    <Fact>
     Public Sub UnaTareaOfreceSusRepeticionesYGuardaSusFinalizaciones()
         Dim cn = Sesion.Conn()
         Dim t As New tarea With {.descripcion = "Llamar", .fecha_hora = Now, .fecha_hora_tarea = New Date(2024, 7, 15, 9, 5, 0), .estado = "PENDIENTE"}
         t.Insert(cn)
-        Assert.Equal(New String() {"No", "Diariamente (a las 9:5)", "De lunes a viernes", "Mensualmente (el primer 1)",
+        Assert.Equal(New String() {"No", "Diariamente (a las 9:5)", "De lunes a viernes", "Mensualmente (el primer LUNES)",
                                    "Mensualmente (el día 15)", "Anualmente (el " & New Date(2024, 7, 15) & ")"}, t.lst_Repeticiones())
 
         Dim fin As New tarea_finalizacion With {.descripcion = "Contestó"}

@@ -272,7 +272,8 @@ Public Class factura_linea_remito_linea
             Cmd.CommandText = "SELECT " & CAMPOS & " FROM factura_linea_remito_linea f WHERE factura_linea_id=?factura_linea_id AND remito_linea_id=?remito_linea_id"
 
             Cmd.Connection = _Conexion
-            Cmd.Parameters.AddWithValue("id", Id)
+            Cmd.Parameters.AddWithValue("factura_linea_id", factura_linea_id)
+            Cmd.Parameters.AddWithValue("remito_linea_id", remito_linea_id)
 
 
             Dim Da As New MySql.Data.MySqlClient.MySqlDataAdapter(Cmd)

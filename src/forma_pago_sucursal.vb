@@ -130,7 +130,8 @@ Public Class forma_pago_sucursal
 		Using cmd As New MySql.Data.MySqlClient.MySqlCommand
 			cmd.CommandText = "SELECT " + CAMPOS + " FROM forma_pago_sucursal f WHERE forma_pago_id=?forma_pago_id AND sucursal_id=?sucursal_id"
 			cmd.Connection = _Conexion
-			cmd.Parameters.AddWithValue("id", Id)
+			cmd.Parameters.AddWithValue("forma_pago_id", forma_pago_id)
+			cmd.Parameters.AddWithValue("sucursal_id", sucursal_id)
 			Dim Da As New MySql.Data.MySqlClient.MySqlDataAdapter(cmd)
 			Dim Dt As New DataTable
 			Da.Fill(Dt)

@@ -228,7 +228,8 @@ WHERE factura_id IN (" & strIds & ")"
             With com
                 .CommandText = "SELECT " & CAMPOS & " FROM prefactura_impuesto f WHERE factura_id=?factura_id AND impuesto_id=?impuesto_id"
                 .Connection = _Conexion
-                .Parameters.AddWithValue("id", Id)
+                .Parameters.AddWithValue("factura_id", factura_id)
+                .Parameters.AddWithValue("impuesto_id", impuesto_id)
                 Dim da As New MySqlDataAdapter(com)
                 Dim dt As New DataTable
                 da.Fill(dt)

@@ -1560,9 +1560,7 @@ Public Class remito_linea
                 With cmd
                     Dim strIds As String = String.Join(",", (From x In FacturaLineaIDs Select s = x.ToString))
                     .CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & remito_linea.prefijo & modEntities.strSQL.ENTER _
-                       & " JOIN " & modEntities.strSQL.ENTER _
-                       & " WHERE factura_linea_id IN (" & strIds & ")" & modEntities.strSQL.ENTER _
-                       & " AND  "
+                       & " WHERE factura_linea_id IN (" & strIds & ")"
                     .Connection = _Conexion
                     Dim DA As New MySqlDataAdapter(cmd)
                     Dim dt As New DataTable

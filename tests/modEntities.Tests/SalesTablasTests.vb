@@ -134,4 +134,33 @@ Public Class SalesTablasTests
         Next
         Assert.True(fallas.Count = 0, String.Join(Environment.NewLine, fallas))
     End Sub
+
+    <Fact>
+    Public Sub TablasDeDosClaves_UnaFilaSeCargaPorSuPar()
+        Dim cn = Sesion.Conn()
+        Dim n = Azar.Next(100000, 999999)
+        For Each k In {1, 2}
+            Dim flrl As New factura_linea_remito_linea With {.factura_linea_id = n, .remito_linea_id = n + k, .cantidad = k}
+            flrl.Insert(cn)
+            Dim oerl As New orden_entrega_retiro_linea With {.orden_entrega_retiro_id = n, .orden_entrega_linea_id = n + k, .remito_linea_id = k}
+            oerl.Insert(cn)
+            Dim pi As New prefactura_impuesto With {.factura_id = n, .impuesto_id = k, .importe = k}
+            pi.Insert(cn)
+        Next
+        Dim fps As New forma_pago_sucursal With {.forma_pago_id = n, .sucursal_id = 2}
+        fps.Insert(cn)
+
+        Dim a As New factura_linea_remito_linea With {.factura_linea_id = n, .remito_linea_id = n + 2}
+        a.FillByfactura_linea_remito_linea(0, cn)
+        Assert.Equal(2D, a.cantidad)
+        Dim b As New orden_entrega_retiro_linea With {.orden_entrega_retiro_id = n, .orden_entrega_linea_id = n + 2}
+        b.FillByorden_entrega_retiro_linea(0, cn)
+        Assert.Equal(2, b.remito_linea_id)
+        Dim c As New prefactura_impuesto With {.factura_id = n, .impuesto_id = 2}
+        c.FillByprefactura_impuesto(0, cn)
+        Assert.Equal(2D, c.importe)
+        Dim d As New forma_pago_sucursal With {.forma_pago_id = n, .sucursal_id = 2}
+        d.FillByforma_pago_sucursal(0, cn)
+        Assert.Equal(2, d.sucursal_id)
+    End Sub
 End Class

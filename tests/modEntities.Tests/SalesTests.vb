@@ -319,6 +319,19 @@ Public Class SalesTests
     End Sub
 
     <Fact>
+    Public Sub RemitoLinea_DeVariasLineasDeFactura_SeLeenPorSusIds()
+        Dim f = NuevaFactura(True)
+        Dim ids As New List(Of Integer)
+        For Each fl In {NuevaLinea(f, PESOS, 1, 10, 21), NuevaLinea(f, PESOS, 2, 10, 21)}
+            Dim rl As New remito_linea With {.factura_linea_id = fl.id, .descripcion = "X", .cantidad = fl.cantidad}
+            rl.Insert(Sesion.Conn())
+            ids.Add(fl.id)
+        Next
+        Dim leidas = remito_linea.FillListByVNLFacturaLineaIds(ids, Sesion.Conn())
+        Assert.Equal(ids, leidas.Select(Function(x) x.factura_linea_id).OrderBy(Function(x) x))
+    End Sub
+
+    <Fact>
     Public Sub Remito_DeProveedor_PendienteDeRecibirSoloPorSusFacturasDeCompra()
         Dim compra = NuevaFactura(True, factura.TIPO_COMPRA)
         Dim venta = NuevaFactura(True)

@@ -418,9 +418,7 @@ Public Class TreasuryTests
         par.InsertUpdate(cn)
         par.InsertUpdate(cn)
         Assert.Equal(n, banco_operacion_cheque.FillListByBanco_operacion(n, cn).Single().cheque_id)
-        For Each borrar As Action In {Sub() par.Delete(cn), Sub() hijo.Delete(cn), Sub() padre.Delete(cn)}
-            borrar()
-        Next
+        par.Delete(cn) : hijo.Delete(cn) : padre.Delete(cn)
     End Sub
 
     <Fact>

@@ -460,7 +460,8 @@ Partial Public Class libro_diario
 				If todaLaEmpresa Then
 					.CommandText &= " AND l.sucursal_id IN (" & ClsVariablesSesion.Instancia.Empresa.StringIdsSucursales & ")"
 				ElseIf lstSucursalIds IsNot Nothing AndAlso lstSucursalIds.Count > 0 Then
-					.CommandText &= " AND l.sucursal_id IN (" & String.Join(",", lstSucursalIds) & ")"
+					.CommandText &= " AND l.sucursal_id IN (" & String.Join(",", lstSucursalIds.Select(Function(s, i) "?sucursal" & i)) & ")"
+					For i = 0 To lstSucursalIds.Count - 1 : .Parameters.AddWithValue("?sucursal" & i, lstSucursalIds(i)) : Next
 				Else
 					.CommandText &= " AND l.sucursal_id=?sucursal_id"
 					.Parameters.AddWithValue("?sucursal_id", ClsVariablesSesion.Instancia.Sucursal.id)

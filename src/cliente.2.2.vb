@@ -209,12 +209,6 @@ Partial Public Class cliente
     Public Function getAdicional(nombreAdicional As String) As String
         Return _adicional.getAdicional(nombreAdicional)
     End Function
-    Public Sub setAdicional(nombreAdicional As String, valor As String)
-        _adicional.setAdicional(nombreAdicional, valor)
-    End Sub
-    Public Function hasAdicional(nombreAdicional As String, unValor As String) As Boolean
-        Return _adicional.hasAdicional(nombreAdicional, unValor)
-    End Function
 #End Region
 
 #Region "Constructor"
@@ -230,9 +224,7 @@ Partial Public Class cliente
     ''' </summary>
     Public Shared Shadows ReadOnly Property CAMPOS As String
         Get
-            Return "c.entidad_id,c.legajo,c.fecha_alta,c.cupo,c.domicilio_laboral,c.fecha_actualizacion,c.fecha_casamiento," &
-                   "c.fecha_bloqueo,c.valora,c.exdomicilio,c.personalidad,c.baja_cliente,c.adicionales,c.sucursal_id," &
-                   "c.profesion_id,c.ocupacion_id,c.estado_id,c.usuario_id,c.lista_precio_id," & entidad.CAMPOS
+            Return dbTABLAS.CAMPOS(tabla) & "," & entidad.CAMPOS
         End Get
     End Property
 

@@ -970,21 +970,12 @@ Partial Public Class factura
         dbTABLAS.CargarFila(O, tabla, Fila)
     End Sub
     Public Sub FillByfactura(ByVal Id As Integer, ByRef _Conexion As MySqlConnection)
-        FillByCampo("id", Id, _Conexion)
+        Dim lst = FillListByIds(New List(Of Integer) From {Id}, _Conexion)
+        If lst.Count > 0 Then dbTABLAS.Clone(lst(0), tabla, Me)
     End Sub
     Public Sub FillByComunicacion_linea(ByVal comunicacion_linea_id As Integer, ByRef _Conexion As MySqlConnection)
-        FillByCampo("comunicacion_linea_id", comunicacion_linea_id, _Conexion)
-    End Sub
-    Private Sub FillByCampo(ByVal campo As String, ByVal valor As Integer, ByRef _Conexion As MySqlConnection)
-        Using _Cmd As New MySqlCommand
-            _Cmd.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & vbCrLf & " WHERE " & campo & " = ?valor"
-            _Cmd.Parameters.AddWithValue("?valor", valor)
-            _Cmd.Connection = _Conexion
-            Dim dt As New DataTable
-            Dim da As New MySqlDataAdapter(_Cmd)
-            da.Fill(dt)
-            If dt.Rows.Count > 0 Then CargarFila(dt.Rows(0), Me)
-        End Using
+        Dim lst = FillListByComunicacion_linea(comunicacion_linea_id, _Conexion)
+        If lst.Count > 0 Then dbTABLAS.Clone(lst(0), tabla, Me)
     End Sub
     Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
         Me.id = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)

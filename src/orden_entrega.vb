@@ -136,8 +136,7 @@ Public Class orden_entrega
     End Property
     Public ReadOnly Property vStrPaisEntrega() As String
         Get
-            Dim p = pais.FillList(ClsVariablesSesion.Instancia.getConn).Find(Function(x) x.id = Localidad.Provincia.pais_id)
-            Return If(p Is Nothing, "", p.nombre)
+            Return Localidad.Provincia.Pais.nombre
         End Get
     End Property
     ''' <summary>The delivery date, e.g. "25-01-2023"; "" when there is none.</summary>

@@ -48,18 +48,13 @@ Public Class prefactura
         Return FillListBy("comunicacion_linea_id", comunicacion_linea_id, _Conexion)
     End Function
 
-    ''' <summary>
-    ''' Every row, or the rows whose column equals valor when a column is named.
-    ''' </summary>
+    ''' <summary>The rows whose column equals valor.</summary>
     Private Shared Function FillListBy(columna As String, valor As Object, ByRef _Conexion As MySqlConnection) As List(Of prefactura)
         Using cmd As New MySqlCommand
             Dim lst As New List(Of prefactura)
             With cmd
-                .CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & vbCrLf
-                If columna <> "" Then
-                    .CommandText &= " WHERE " & prefijo & "." & columna & "=?valor"
-                    .Parameters.AddWithValue("?valor", valor)
-                End If
+                .CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & vbCrLf & " WHERE " & prefijo & "." & columna & "=?valor"
+                .Parameters.AddWithValue("?valor", valor)
                 .Connection = _Conexion
                 Dim da As New MySqlDataAdapter(cmd)
                 Dim Dt As New DataTable
@@ -86,17 +81,8 @@ Public Class prefactura
     ''' With no row of that id this object keeps its values.
     ''' </summary>
     Public Sub FillByprefactura(ByVal id As Integer, ByRef _Conexion As MySqlConnection)
-        Using cmd As New MySqlCommand
-            With cmd
-                .CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & " WHERE " & prefijo & ".id=?id"
-                .Parameters.AddWithValue("?id", id)
-                .Connection = _Conexion
-                Dim da As New MySqlDataAdapter(cmd)
-                Dim Dt As New DataTable
-                da.Fill(Dt)
-                If Dt.Rows.Count > 0 Then CargarFila(Dt.Rows(0), Me)
-            End With
-        End Using
+        Dim lst = FillListBy("id", id, _Conexion)
+        If lst.Count > 0 Then dbTABLAS.Clone(lst(0), tabla, Me)
     End Sub
 
     Private _Cliente As cliente

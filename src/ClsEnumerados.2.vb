@@ -48,18 +48,12 @@ Partial Public Class ClsEnumerados
     ''' </summary>
     Public Function BuscarEnumeradoEnBD(tabla As String, campo As String) As List(Of String)
         Dim lst As New List(Of String)
-        Using cmd As New MySqlCommand
-            cmd.Connection = ClsVariablesSesion.Instancia.getConn
-            cmd.CommandText = "SELECT COLUMN_TYPE FROM information_schema.COLUMNS WHERE TABLE_SCHEMA = DATABASE() AND TABLE_NAME = ?tabla AND COLUMN_NAME = ?campo"
-            cmd.Parameters.AddWithValue("?tabla", tabla)
-            cmd.Parameters.AddWithValue("?campo", campo)
-            Dim tipo = cmd.ExecuteScalar()
-            If tipo IsNot Nothing AndAlso tipo IsNot DBNull.Value Then
-                For Each m As System.Text.RegularExpressions.Match In System.Text.RegularExpressions.Regex.Matches(tipo.ToString, "'((?:[^']|'')*)'")
-                    lst.Add(m.Groups(1).Value.Replace("''", "'"))
-                Next
-            End If
-        End Using
+        Dim c = dbTABLAS.lstColumnas(tabla).FirstOrDefault(Function(x) String.Equals(x.COLUMN_NAME, campo, StringComparison.OrdinalIgnoreCase))
+        If c IsNot Nothing Then
+            For Each m As System.Text.RegularExpressions.Match In System.Text.RegularExpressions.Regex.Matches(c.COLUMN_TYPE, "'((?:[^']|'')*)'")
+                lst.Add(m.Groups(1).Value.Replace("''", "'"))
+            Next
+        End If
         Return lst
     End Function
 

@@ -6,10 +6,10 @@ Imports modRecursos
 Partial Public Class cfg_Configuracion
     Public Shared Property Param_MAIL_TEXTO_REEMPLAZABLE_DEFECTO As String
         Get
-            Return Parametro.GetValor("MAIL TEXTO REEMPLAZABLE", recurso.EMAIL_TEXTO_REEMPLAZABLE)
+            Return modFunciones.Parametro.GetValor("MAIL TEXTO REEMPLAZABLE", recurso.EMAIL_TEXTO_REEMPLAZABLE)
         End Get
         Set(value As String)
-            Parametro.SetValor("MAIL TEXTO REEMPLAZABLE", value)
+            modFunciones.Parametro.SetValor("MAIL TEXTO REEMPLAZABLE", value)
         End Set
     End Property
 

@@ -16,7 +16,6 @@ Module Programa
 
         ClsVariablesSesion.Instancia = Nothing
         With ClsVariablesSesion.Instancia
-            Dim cn = .getConn
             MessageBox.Show("Servidor: " & ClsVariablesSesion.DbDomain & " / " & ClsVariablesSesion.Db & vbCrLf &
                             "Fecha del servidor: " & .FechaHora.ToString("yyyy-MM-dd HH:mm:ss") & vbCrLf &
                             "Usuario: " & .Usuario.id & vbCrLf &

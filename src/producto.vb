@@ -22,18 +22,9 @@ Partial Public Class producto
 #Region "Relaciones y adicionales"
     Public Property stockminimo As Integer
 
-    Public Function getAdicional(ByVal nombreAdicional As String) As String
-        Return _adicional.getAdicional(nombreAdicional)
-    End Function
-    Public Sub setAdicional(ByVal nombreAdicional As String, ByVal valor As String)
-        _adicional.setAdicional(nombreAdicional, valor)
-    End Sub
     Public Sub setAdicional(ByVal nombreAdicional As String, ByVal valor As Decimal)
         _adicional.setAdicional(nombreAdicional, valor)
     End Sub
-    Public Function hasAdicional(ByVal nombreAdicional As String, ByVal unValor As String) As Boolean
-        Return _adicional.hasAdicional(nombreAdicional, unValor)
-    End Function
 
     ''' <summary>
     ''' The price components of the product, of every company; loaded once, empty for an unsaved product.

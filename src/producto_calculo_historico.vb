@@ -58,51 +58,8 @@ Public Class producto_calculo_historico
             Return "producto_calculo_historico"
         End Get
     End Property
-    Protected Shared ReadOnly Property prefijo As String
-        Get
-            Return dbTABLAS.prefijo(tabla)
-        End Get
-    End Property
-    Public Shared ReadOnly Property CAMPOS As String
-        Get
-            Return dbTABLAS.CAMPOS(tabla)
-        End Get
-    End Property
 
     Public Sub New()
         dbTABLAS.Nuevo(Me, tabla)
-    End Sub
-
-    Public Shared Function FillListByProducto(ByVal producto_id As Integer, ByRef _Conexion As MySqlConnection) As List(Of producto_calculo_historico)
-        Dim Lista As New List(Of producto_calculo_historico)
-        CargarLista(Consultar("producto_id=?producto_id", _Conexion, New MySqlParameter("?producto_id", producto_id)), Lista)
-        Return Lista
-    End Function
-    ''' <summary>
-    ''' The filter goes after WHERE (none when empty); its values come as parameters.
-    ''' </summary>
-    Private Shared Function Consultar(ByVal filtro As String, ByRef _Conexion As MySqlConnection, ParamArray parametros() As MySqlParameter) As DataTable
-        Using cmd As New MySqlCommand
-            Dim Dt As New DataTable
-            With cmd
-                .CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo
-                If filtro <> "" Then .CommandText &= " WHERE " & filtro
-                .Parameters.AddRange(parametros)
-                .Connection = _Conexion
-                Dim da As New MySqlDataAdapter(cmd)
-                da.Fill(Dt)
-            End With
-            Return Dt
-        End Using
-    End Function
-    Private Shared Sub CargarLista(ByRef Dt As DataTable, ByRef Lista As List(Of producto_calculo_historico))
-        For Each Fila As DataRow In Dt.Rows
-            Dim O As New producto_calculo_historico
-            CargarFila(Fila, O)
-            Lista.Add(O)
-        Next
-    End Sub
-    Private Shared Sub CargarFila(ByRef Fila As DataRow, ByRef O As producto_calculo_historico)
-        dbTABLAS.CargarFila(O, tabla, Fila)
     End Sub
 End Class

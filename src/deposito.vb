@@ -112,19 +112,7 @@ Public Class deposito
     Public Property lst_DepositoEntidad As List(Of deposito_entidad)
         Get
             If _lst_DepositoEntidad Is Nothing Then
-                _lst_DepositoEntidad = New List(Of deposito_entidad)
-                Using cmd As New MySqlCommand("SELECT " & deposito_entidad.CAMPOS & " FROM deposito_entidad d WHERE d.deposito_id=?id", ClsVariablesSesion.Instancia.getConn)
-                    cmd.Parameters.AddWithValue("?id", id)
-                    Dim Dt As New DataTable
-                    Using da As New MySqlDataAdapter(cmd)
-                        da.Fill(Dt)
-                    End Using
-                    For Each Fila As DataRow In Dt.Rows
-                        Dim O As New deposito_entidad
-                        dbTABLAS.CargarFila(O, "deposito_entidad", Fila)
-                        _lst_DepositoEntidad.Add(O)
-                    Next
-                End Using
+                _lst_DepositoEntidad = deposito_entidad.FillListByDeposito(id, ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lst_DepositoEntidad
         End Get

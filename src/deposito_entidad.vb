@@ -37,6 +37,13 @@ Public Class deposito_entidad
         End Using
     End Function
 
+    Public Shared Function FillListByDeposito(deposito_id As Integer, ByRef _Conexion As MySqlConnection) As List(Of deposito_entidad)
+        Using cmd As New MySqlCommand("SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & " WHERE " & prefijo & ".deposito_id=?id", _Conexion)
+            cmd.Parameters.AddWithValue("?id", deposito_id)
+            Return Leer(cmd)
+        End Using
+    End Function
+
     Private Shared Function Leer(cmd As MySqlCommand) As List(Of deposito_entidad)
         Dim lst As New List(Of deposito_entidad)
         Dim Dt As New DataTable

@@ -88,41 +88,24 @@ Public Class transferencia_linea
     End Sub
 
     Public Shared Function FillListByTransferencia(transferencia_id As Integer, ByRef _Conexion As MySqlConnection) As List(Of transferencia_linea)
-        Using cmd As New MySqlCommand
-            Dim Lista As New List(Of transferencia_linea)
-            cmd.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & vbCrLf
-            cmd.CommandText &= "WHERE transferencia_id = ?transferencia_id"
-            cmd.Parameters.AddWithValue("?transferencia_id", transferencia_id)
-            cmd.Connection = _Conexion
-            Dim da As New MySqlDataAdapter(cmd)
-            Dim Dt As New DataTable
-            da.Fill(Dt)
-            CargarLista(Dt, Lista)
-            Return Lista
-        End Using
+        Return FillListBy("transferencia_id", transferencia_id, _Conexion)
     End Function
 
     Public Shared Function FillListByPago_tarjeta(pago_tarjeta_id As Integer, ByRef _Conexion As MySqlConnection) As List(Of transferencia_linea)
-        Using cmd As New MySqlCommand
-            Dim Lista As New List(Of transferencia_linea)
-            cmd.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & vbCrLf
-            cmd.CommandText &= "WHERE pago_tarjeta_id = ?pago_tarjeta_id"
-            cmd.Parameters.AddWithValue("?pago_tarjeta_id", pago_tarjeta_id)
-            cmd.Connection = _Conexion
-            Dim da As New MySqlDataAdapter(cmd)
-            Dim Dt As New DataTable
-            da.Fill(Dt)
-            CargarLista(Dt, Lista)
-            Return Lista
-        End Using
+        Return FillListBy("pago_tarjeta_id", pago_tarjeta_id, _Conexion)
     End Function
 
     Public Shared Function FillListByPago_vale(pago_vale_id As Integer, ByRef _Conexion As MySqlConnection) As List(Of transferencia_linea)
+        Return FillListBy("pago_vale_id", pago_vale_id, _Conexion)
+    End Function
+
+    ''' <summary>The lines whose column (named by the loaders above) holds the id.</summary>
+    Private Shared Function FillListBy(columna As String, id As Integer, ByRef _Conexion As MySqlConnection) As List(Of transferencia_linea)
         Using cmd As New MySqlCommand
             Dim Lista As New List(Of transferencia_linea)
             cmd.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & vbCrLf
-            cmd.CommandText &= "WHERE pago_vale_id = ?pago_vale_id"
-            cmd.Parameters.AddWithValue("?pago_vale_id", pago_vale_id)
+            cmd.CommandText &= "WHERE " & columna & " = ?id"
+            cmd.Parameters.AddWithValue("?id", id)
             cmd.Connection = _Conexion
             Dim da As New MySqlDataAdapter(cmd)
             Dim Dt As New DataTable

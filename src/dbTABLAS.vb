@@ -237,6 +237,64 @@ Public Module dbTABLAS
     End Sub
 #End Region
 
+#Region "Lectura"
+    ''' <summary>Loads each row that the command gives into a new T, through the table's columns.</summary>
+    Public Function Leer(Of T As New)(tabla As String, cmd As MySqlCommand) As List(Of T)
+        Dim lst As New List(Of T)
+        Dim Dt As New DataTable
+        Using da As New MySqlDataAdapter(cmd)
+            da.Fill(Dt)
+        End Using
+        For Each Fila As DataRow In Dt.Rows
+            Dim O As New T
+            CargarFila(O, tabla, Fila)
+            lst.Add(O)
+        Next
+        Return lst
+    End Function
+
+    ''' <summary>The table's columns for the rows that meet donde (every row when it is empty).</summary>
+    Private Function dbtSelect(tabla As String, donde As String, _Conexion As MySqlConnection, parametros() As MySqlParameter) As MySqlCommand
+        Dim cmd As New MySqlCommand("SELECT " & CAMPOS(tabla) & " FROM " & tabla & " " & prefijo(tabla) & If(donde = "", "", " WHERE " & donde), _Conexion)
+        cmd.Parameters.AddRange(parametros)
+        Return cmd
+    End Function
+
+    Public Function Consultar(tabla As String, donde As String, ByRef _Conexion As MySqlConnection, ParamArray parametros() As MySqlParameter) As DataTable
+        Using cmd = dbtSelect(tabla, donde, _Conexion, parametros), da As New MySqlDataAdapter(cmd)
+            Dim Dt As New DataTable
+            da.Fill(Dt)
+            Return Dt
+        End Using
+    End Function
+
+    Public Function Listar(Of T As New)(tabla As String, donde As String, ByRef _Conexion As MySqlConnection, ParamArray parametros() As MySqlParameter) As List(Of T)
+        Using cmd = dbtSelect(tabla, donde, _Conexion, parametros)
+            Return Leer(Of T)(tabla, cmd)
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' The rows that meet donde, where ?valor stands for valor; a List(Of Integer) goes as one
+    ''' parameter per id, and an empty list gives no rows.
+    ''' </summary>
+    Public Function ListarDonde(Of T As New)(tabla As String, donde As String, valor As Object, ByRef _Conexion As MySqlConnection) As List(Of T)
+        Using cmd = dbtSelect(tabla, donde, _Conexion, {})
+            If TypeOf valor Is List(Of Integer) Then
+                Dim ids = DirectCast(valor, List(Of Integer))
+                If ids.Count = 0 Then Return New List(Of T)
+                cmd.CommandText = cmd.CommandText.Replace("?valor", String.Join(",", ids.Select(Function(x, i) "?valor" & i)))
+                For i = 0 To ids.Count - 1
+                    cmd.Parameters.AddWithValue("?valor" & i, ids(i))
+                Next
+            ElseIf valor IsNot Nothing Then
+                cmd.Parameters.AddWithValue("?valor", valor)
+            End If
+            Return Leer(Of T)(tabla, cmd)
+        End Using
+    End Function
+#End Region
+
 #Region "Escritura"
     ''' <summary>
     ''' Inserts the object. An auto-increment key of 0 is left to the database, and the generated

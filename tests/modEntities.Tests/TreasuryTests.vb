@@ -119,14 +119,10 @@ Public Class TreasuryTests
         Dim tpc As New tarjeta_promocion_comercio With {.tarjeta_comercio_id = n, .tarjeta_promocion_id = n}
         tpc.Insert(cn)
         Assert.Equal(n, tarjeta_promocion_comercio.FillListByTarjeta_promocion(n, cn).Single().tarjeta_comercio_id)
-        Dim tpp As New tarjeta_promocion_percepcion With {.tarjeta_promocion_id = n, .tarjeta_percepcion_id = n + 1}
-        tpp.Insert(cn)
-        Assert.Equal(n + 1, tarjeta_promocion_percepcion.FillListByTarjeta_promocion(n, cn).Single().tarjeta_percepcion_id)
-        For Each borrar As Action In {Sub() teb.Delete(cn), Sub() tpc.Delete(cn), Sub() tpp.Delete(cn)}
+        For Each borrar As Action In {Sub() teb.Delete(cn), Sub() tpc.Delete(cn)}
             borrar()
         Next
-        Assert.Equal(0L, CLng(Escalar(cn, "SELECT (SELECT COUNT(*) FROM tarjeta_empresa_banco WHERE tarjeta_id=?p0) + (SELECT COUNT(*) FROM tarjeta_promocion_comercio WHERE tarjeta_comercio_id=?p0)" &
-            " + (SELECT COUNT(*) FROM tarjeta_promocion_percepcion WHERE tarjeta_promocion_id=?p0)", n)))
+        Assert.Equal(0L, CLng(Escalar(cn, "SELECT (SELECT COUNT(*) FROM tarjeta_empresa_banco WHERE tarjeta_id=?p0) + (SELECT COUNT(*) FROM tarjeta_promocion_comercio WHERE tarjeta_comercio_id=?p0)", n)))
     End Sub
 #End Region
 

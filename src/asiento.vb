@@ -45,17 +45,7 @@ Public Class asiento
     End Sub
 
     Private Shared Function Leer(cmd As MySqlCommand) As List(Of asiento)
-        Dim lst As New List(Of asiento)
-        Dim Dt As New DataTable
-        Using da As New MySqlDataAdapter(cmd)
-            da.Fill(Dt)
-        End Using
-        For Each Fila As DataRow In Dt.Rows
-            Dim O As New asiento
-            dbTABLAS.CargarFila(O, tabla, Fila)
-            lst.Add(O)
-        Next
-        Return lst
+        Return dbTABLAS.Leer(Of asiento)(tabla, cmd)
     End Function
 
 End Class

@@ -35,17 +35,7 @@ Public Class caja_pto_vta
     End Function
 
     Private Shared Function Leer(cmd As MySqlCommand) As List(Of caja_pto_vta)
-        Dim lst As New List(Of caja_pto_vta)
-        Dim Dt As New DataTable
-        Using da As New MySqlDataAdapter(cmd)
-            da.Fill(Dt)
-        End Using
-        For Each Fila As DataRow In Dt.Rows
-            Dim O As New caja_pto_vta
-            dbTABLAS.CargarFila(O, tabla, Fila)
-            lst.Add(O)
-        Next
-        Return lst
+        Return dbTABLAS.Leer(Of caja_pto_vta)(tabla, cmd)
     End Function
 
 End Class

@@ -89,21 +89,7 @@ Public Class caracteristica
     End Sub
 
     Private Shared Function FillListWhere(ByVal where As String, ByVal valor As Object, ByRef _Conexion As MySqlConnection) As List(Of caracteristica)
-        Using cmd As New MySqlCommand
-            Dim lst As New List(Of caracteristica)
-            If valor IsNot Nothing Then cmd.Parameters.AddWithValue("?valor", valor)
-            cmd.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & vbCrLf & " WHERE " & where
-            cmd.Connection = _Conexion
-            Dim da As New MySqlDataAdapter(cmd)
-            Dim Dt As New DataTable
-            da.Fill(Dt)
-            For Each Fila As DataRow In Dt.Rows
-                Dim O As New caracteristica
-                dbTABLAS.CargarFila(O, tabla, Fila)
-                lst.Add(O)
-            Next
-            Return lst
-        End Using
+        Return dbTABLAS.ListarDonde(Of caracteristica)(tabla, where, valor, _Conexion)
     End Function
 
     Public Shared Function FillList(ByRef _Conexion As MySqlConnection) As List(Of caracteristica)

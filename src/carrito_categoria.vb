@@ -54,17 +54,7 @@ Public Class carrito_categoria
     End Sub
 
     Private Shared Function Leer(cmd As MySqlCommand) As List(Of carrito_categoria)
-        Dim lst As New List(Of carrito_categoria)
-        Dim Dt As New DataTable
-        Using da As New MySqlDataAdapter(cmd)
-            da.Fill(Dt)
-        End Using
-        For Each Fila As DataRow In Dt.Rows
-            Dim O As New carrito_categoria
-            dbTABLAS.CargarFila(O, tabla, Fila)
-            lst.Add(O)
-        Next
-        Return lst
+        Return dbTABLAS.Leer(Of carrito_categoria)(tabla, cmd)
     End Function
 
 End Class

@@ -35,17 +35,7 @@ Public Class carrito_estado_tipo
     End Function
 
     Private Shared Function Leer(cmd As MySqlCommand) As List(Of carrito_estado_tipo)
-        Dim lst As New List(Of carrito_estado_tipo)
-        Dim Dt As New DataTable
-        Using da As New MySqlDataAdapter(cmd)
-            da.Fill(Dt)
-        End Using
-        For Each Fila As DataRow In Dt.Rows
-            Dim O As New carrito_estado_tipo
-            dbTABLAS.CargarFila(O, tabla, Fila)
-            lst.Add(O)
-        Next
-        Return lst
+        Return dbTABLAS.Leer(Of carrito_estado_tipo)(tabla, cmd)
     End Function
 
 End Class

@@ -34,17 +34,7 @@ Public Class certificado
     End Function
 
     Private Shared Function Leer(cmd As MySqlCommand) As List(Of certificado)
-        Dim lst As New List(Of certificado)
-        Dim Dt As New DataTable
-        Using da As New MySqlDataAdapter(cmd)
-            da.Fill(Dt)
-        End Using
-        For Each Fila As DataRow In Dt.Rows
-            Dim O As New certificado
-            dbTABLAS.CargarFila(O, tabla, Fila)
-            lst.Add(O)
-        Next
-        Return lst
+        Return dbTABLAS.Leer(Of certificado)(tabla, cmd)
     End Function
 
 End Class

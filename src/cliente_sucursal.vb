@@ -193,21 +193,7 @@ Public Class cliente_sucursal
     End Sub
 
     Private Shared Function FillListWhere(ByVal where As String, ByVal valor As Object, ByRef _Conexion As MySqlConnection) As List(Of cliente_sucursal)
-        Using cmd As New MySqlCommand
-            Dim lst As New List(Of cliente_sucursal)
-            cmd.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & vbCrLf & " WHERE " & where
-            If valor IsNot Nothing Then cmd.Parameters.AddWithValue("?valor", valor)
-            cmd.Connection = _Conexion
-            Dim da As New MySqlDataAdapter(cmd)
-            Dim Dt As New DataTable
-            da.Fill(Dt)
-            For Each Fila As DataRow In Dt.Rows
-                Dim O As New cliente_sucursal
-                dbTABLAS.CargarFila(O, tabla, Fila)
-                lst.Add(O)
-            Next
-            Return lst
-        End Using
+        Return dbTABLAS.ListarDonde(Of cliente_sucursal)(tabla, where, valor, _Conexion)
     End Function
 
     Public Sub FillBycliente_sucursal(ByVal id As Integer, ByRef _Conexion As MySqlConnection)

@@ -42,17 +42,7 @@ Public Class comunicacion_cat
     End Function
 
     Private Shared Function Leer(cmd As MySqlCommand) As List(Of comunicacion_cat)
-        Dim lst As New List(Of comunicacion_cat)
-        Dim Dt As New DataTable
-        Using da As New MySqlDataAdapter(cmd)
-            da.Fill(Dt)
-        End Using
-        For Each Fila As DataRow In Dt.Rows
-            Dim O As New comunicacion_cat
-            dbTABLAS.CargarFila(O, tabla, Fila)
-            lst.Add(O)
-        Next
-        Return lst
+        Return dbTABLAS.Leer(Of comunicacion_cat)(tabla, cmd)
     End Function
 
 End Class

@@ -35,17 +35,7 @@ Public Class comunicacion_estado
     End Function
 
     Private Shared Function Leer(cmd As MySqlCommand) As List(Of comunicacion_estado)
-        Dim lst As New List(Of comunicacion_estado)
-        Dim Dt As New DataTable
-        Using da As New MySqlDataAdapter(cmd)
-            da.Fill(Dt)
-        End Using
-        For Each Fila As DataRow In Dt.Rows
-            Dim O As New comunicacion_estado
-            dbTABLAS.CargarFila(O, tabla, Fila)
-            lst.Add(O)
-        Next
-        Return lst
+        Return dbTABLAS.Leer(Of comunicacion_estado)(tabla, cmd)
     End Function
 
 End Class

@@ -33,21 +33,7 @@ Public Class contrato
     ''' Every row of the table, or the rows that the WHERE clause (with its parameters) selects.
     ''' </summary>
     Private Shared Function Listar(ByRef _Conexion As MySqlConnection, donde As String, ParamArray parametros() As MySqlParameter) As List(Of contrato)
-        Using cmd As New MySqlCommand
-            Dim lst As New List(Of contrato)
-            cmd.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & If(donde = "", "", " WHERE " & donde)
-            cmd.Parameters.AddRange(parametros)
-            cmd.Connection = _Conexion
-            Dim da As New MySqlDataAdapter(cmd)
-            Dim Dt As New DataTable
-            da.Fill(Dt)
-            For Each Fila As DataRow In Dt.Rows
-                Dim O As New contrato
-                dbTABLAS.CargarFila(O, tabla, Fila)
-                lst.Add(O)
-            Next
-            Return lst
-        End Using
+        Return dbTABLAS.Listar(Of contrato)(tabla, donde, _Conexion, parametros)
     End Function
 
     ''' <summary>Loads the row with this key; with no such row the object keeps its values.</summary>

@@ -36,21 +36,7 @@ Public Class contrato_calendario_producto
     End Sub
 
     Private Shared Function FillListWhere(ByVal where As String, ByVal valor As Object, ByRef _Conexion As MySqlConnection) As List(Of contrato_calendario_producto)
-        Using cmd As New MySqlCommand
-            Dim lst As New List(Of contrato_calendario_producto)
-            cmd.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & vbCrLf & " WHERE " & where
-            If valor IsNot Nothing Then cmd.Parameters.AddWithValue("?valor", valor)
-            cmd.Connection = _Conexion
-            Dim da As New MySqlDataAdapter(cmd)
-            Dim Dt As New DataTable
-            da.Fill(Dt)
-            For Each Fila As DataRow In Dt.Rows
-                Dim O As New contrato_calendario_producto
-                dbTABLAS.CargarFila(O, tabla, Fila)
-                lst.Add(O)
-            Next
-            Return lst
-        End Using
+        Return dbTABLAS.ListarDonde(Of contrato_calendario_producto)(tabla, where, valor, _Conexion)
     End Function
 
     Public Shared Function FillListByOrden_produccion_linea(ByVal orden_produccion_linea_id As Integer, ByRef _Conexion As MySqlConnection) As List(Of contrato_calendario_producto)

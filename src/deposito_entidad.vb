@@ -45,17 +45,7 @@ Public Class deposito_entidad
     End Function
 
     Private Shared Function Leer(cmd As MySqlCommand) As List(Of deposito_entidad)
-        Dim lst As New List(Of deposito_entidad)
-        Dim Dt As New DataTable
-        Using da As New MySqlDataAdapter(cmd)
-            da.Fill(Dt)
-        End Using
-        For Each Fila As DataRow In Dt.Rows
-            Dim O As New deposito_entidad
-            dbTABLAS.CargarFila(O, tabla, Fila)
-            lst.Add(O)
-        Next
-        Return lst
+        Return dbTABLAS.Leer(Of deposito_entidad)(tabla, cmd)
     End Function
 
 End Class

@@ -35,21 +35,7 @@ Public Class factura_impuesto
     End Sub
 
     Private Shared Function FillListWhere(ByVal where As String, ByVal valor As Object, ByRef _Conexion As MySqlConnection) As List(Of factura_impuesto)
-        Using cmd As New MySqlCommand
-            Dim lst As New List(Of factura_impuesto)
-            cmd.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & vbCrLf & " WHERE " & where
-            If valor IsNot Nothing Then cmd.Parameters.AddWithValue("?valor", valor)
-            cmd.Connection = _Conexion
-            Dim da As New MySqlDataAdapter(cmd)
-            Dim Dt As New DataTable
-            da.Fill(Dt)
-            For Each Fila As DataRow In Dt.Rows
-                Dim O As New factura_impuesto
-                dbTABLAS.CargarFila(O, tabla, Fila)
-                lst.Add(O)
-            Next
-            Return lst
-        End Using
+        Return dbTABLAS.ListarDonde(Of factura_impuesto)(tabla, where, valor, _Conexion)
     End Function
 
     Public Shared Function FillListByFactura(ByVal factura_id As Integer, ByRef _Conexion As MySqlConnection) As List(Of factura_impuesto)

@@ -36,17 +36,7 @@ Public Class feriado_linea
     End Function
 
     Private Shared Function Leer(cmd As MySqlCommand) As List(Of feriado_linea)
-        Dim lst As New List(Of feriado_linea)
-        Dim Dt As New DataTable
-        Using da As New MySqlDataAdapter(cmd)
-            da.Fill(Dt)
-        End Using
-        For Each Fila As DataRow In Dt.Rows
-            Dim O As New feriado_linea
-            dbTABLAS.CargarFila(O, tabla, Fila)
-            lst.Add(O)
-        Next
-        Return lst
+        Return dbTABLAS.Leer(Of feriado_linea)(tabla, cmd)
     End Function
 
 End Class

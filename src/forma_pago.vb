@@ -38,21 +38,7 @@ Public Class forma_pago
     ''' Every row of the table, or the rows that the WHERE clause (with its parameters) selects.
     ''' </summary>
     Private Shared Function Listar(ByRef _Conexion As MySqlConnection, donde As String, ParamArray parametros() As MySqlParameter) As List(Of forma_pago)
-        Using cmd As New MySqlCommand
-            Dim lst As New List(Of forma_pago)
-            cmd.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & If(donde = "", "", " WHERE " & donde)
-            cmd.Parameters.AddRange(parametros)
-            cmd.Connection = _Conexion
-            Dim da As New MySqlDataAdapter(cmd)
-            Dim Dt As New DataTable
-            da.Fill(Dt)
-            For Each Fila As DataRow In Dt.Rows
-                Dim O As New forma_pago
-                dbTABLAS.CargarFila(O, tabla, Fila)
-                lst.Add(O)
-            Next
-            Return lst
-        End Using
+        Return dbTABLAS.Listar(Of forma_pago)(tabla, donde, _Conexion, parametros)
     End Function
 
     Public Shared Function FillList(ByRef _Conexion As MySqlConnection) As List(Of forma_pago)

@@ -46,17 +46,7 @@ Public Class formulario
     End Sub
 
     Private Shared Function Leer(cmd As MySqlCommand) As List(Of formulario)
-        Dim lst As New List(Of formulario)
-        Dim Dt As New DataTable
-        Using da As New MySqlDataAdapter(cmd)
-            da.Fill(Dt)
-        End Using
-        For Each Fila As DataRow In Dt.Rows
-            Dim O As New formulario
-            dbTABLAS.CargarFila(O, tabla, Fila)
-            lst.Add(O)
-        Next
-        Return lst
+        Return dbTABLAS.Leer(Of formulario)(tabla, cmd)
     End Function
 
 End Class

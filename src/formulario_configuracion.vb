@@ -48,17 +48,7 @@ Public Class formulario_configuracion
     End Function
 
     Private Shared Function Leer(cmd As MySqlCommand) As List(Of formulario_configuracion)
-        Dim lst As New List(Of formulario_configuracion)
-        Dim Dt As New DataTable
-        Using da As New MySqlDataAdapter(cmd)
-            da.Fill(Dt)
-        End Using
-        For Each Fila As DataRow In Dt.Rows
-            Dim O As New formulario_configuracion
-            dbTABLAS.CargarFila(O, tabla, Fila)
-            lst.Add(O)
-        Next
-        Return lst
+        Return dbTABLAS.Leer(Of formulario_configuracion)(tabla, cmd)
     End Function
 
 End Class

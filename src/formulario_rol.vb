@@ -35,17 +35,7 @@ Public Class formulario_rol
     End Function
 
     Private Shared Function Leer(cmd As MySqlCommand) As List(Of formulario_rol)
-        Dim lst As New List(Of formulario_rol)
-        Dim Dt As New DataTable
-        Using da As New MySqlDataAdapter(cmd)
-            da.Fill(Dt)
-        End Using
-        For Each Fila As DataRow In Dt.Rows
-            Dim O As New formulario_rol
-            dbTABLAS.CargarFila(O, tabla, Fila)
-            lst.Add(O)
-        Next
-        Return lst
+        Return dbTABLAS.Leer(Of formulario_rol)(tabla, cmd)
     End Function
 
 End Class

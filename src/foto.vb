@@ -40,18 +40,7 @@ Public Class foto
     ''' The filter goes after WHERE (none when empty); its values come as parameters.
     ''' </summary>
     Private Shared Function Consultar(ByVal filtro As String, ByRef _Conexion As MySqlConnection, ParamArray parametros() As MySqlParameter) As DataTable
-        Using cmd As New MySqlCommand
-            Dim Dt As New DataTable
-            With cmd
-                .CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo
-                If filtro <> "" Then .CommandText &= " WHERE " & filtro
-                .Parameters.AddRange(parametros)
-                .Connection = _Conexion
-                Dim da As New MySqlDataAdapter(cmd)
-                da.Fill(Dt)
-            End With
-            Return Dt
-        End Using
+        Return dbTABLAS.Consultar(tabla, filtro, _Conexion, parametros)
     End Function
     Private Shared Sub CargarLista(ByRef Dt As DataTable, ByRef Lista As List(Of foto))
         For Each Fila As DataRow In Dt.Rows

@@ -35,17 +35,7 @@ Public Class habitacion_servicio
     End Function
 
     Private Shared Function Leer(cmd As MySqlCommand) As List(Of habitacion_servicio)
-        Dim lst As New List(Of habitacion_servicio)
-        Dim Dt As New DataTable
-        Using da As New MySqlDataAdapter(cmd)
-            da.Fill(Dt)
-        End Using
-        For Each Fila As DataRow In Dt.Rows
-            Dim O As New habitacion_servicio
-            dbTABLAS.CargarFila(O, tabla, Fila)
-            lst.Add(O)
-        Next
-        Return lst
+        Return dbTABLAS.Leer(Of habitacion_servicio)(tabla, cmd)
     End Function
 
 End Class

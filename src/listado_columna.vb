@@ -35,17 +35,7 @@ Public Class listado_columna
     End Function
 
     Private Shared Function Leer(cmd As MySqlCommand) As List(Of listado_columna)
-        Dim lst As New List(Of listado_columna)
-        Dim Dt As New DataTable
-        Using da As New MySqlDataAdapter(cmd)
-            da.Fill(Dt)
-        End Using
-        For Each Fila As DataRow In Dt.Rows
-            Dim O As New listado_columna
-            dbTABLAS.CargarFila(O, tabla, Fila)
-            lst.Add(O)
-        Next
-        Return lst
+        Return dbTABLAS.Leer(Of listado_columna)(tabla, cmd)
     End Function
 
 End Class

@@ -46,17 +46,7 @@ Public Class listado_condicion
     End Function
 
     Private Shared Function Leer(cmd As MySqlCommand) As List(Of listado_condicion)
-        Dim lst As New List(Of listado_condicion)
-        Dim Dt As New DataTable
-        Using da As New MySqlDataAdapter(cmd)
-            da.Fill(Dt)
-        End Using
-        For Each Fila As DataRow In Dt.Rows
-            Dim O As New listado_condicion
-            dbTABLAS.CargarFila(O, tabla, Fila)
-            lst.Add(O)
-        Next
-        Return lst
+        Return dbTABLAS.Leer(Of listado_condicion)(tabla, cmd)
     End Function
 
 End Class

@@ -35,17 +35,7 @@ Public Class motivo
     End Function
 
     Private Shared Function Leer(cmd As MySqlCommand) As List(Of motivo)
-        Dim lst As New List(Of motivo)
-        Dim Dt As New DataTable
-        Using da As New MySqlDataAdapter(cmd)
-            da.Fill(Dt)
-        End Using
-        For Each Fila As DataRow In Dt.Rows
-            Dim O As New motivo
-            dbTABLAS.CargarFila(O, tabla, Fila)
-            lst.Add(O)
-        Next
-        Return lst
+        Return dbTABLAS.Leer(Of motivo)(tabla, cmd)
     End Function
 
 End Class

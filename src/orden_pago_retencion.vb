@@ -136,21 +136,7 @@ Public Class orden_pago_retencion
     End Sub
 
     Private Shared Function FillListWhere(ByVal where As String, ByVal valor As Object, ByRef _Conexion As MySqlConnection) As List(Of orden_pago_retencion)
-        Using cmd As New MySqlCommand
-            Dim lst As New List(Of orden_pago_retencion)
-            If valor IsNot Nothing Then cmd.Parameters.AddWithValue("?valor", valor)
-            cmd.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & vbCrLf & " WHERE " & where
-            cmd.Connection = _Conexion
-            Dim da As New MySqlDataAdapter(cmd)
-            Dim Dt As New DataTable
-            da.Fill(Dt)
-            For Each Fila As DataRow In Dt.Rows
-                Dim O As New orden_pago_retencion
-                dbTABLAS.CargarFila(O, tabla, Fila)
-                lst.Add(O)
-            Next
-            Return lst
-        End Using
+        Return dbTABLAS.ListarDonde(Of orden_pago_retencion)(tabla, where, valor, _Conexion)
     End Function
 
     Public Shared Function FillListByOrden_pago(ByVal orden_pago_id As Integer, ByRef _Conexion As MySqlConnection) As List(Of orden_pago_retencion)

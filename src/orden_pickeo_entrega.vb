@@ -57,21 +57,7 @@ Public Class orden_pickeo_entrega
     End Sub
 
     Private Shared Function FillListWhere(ByVal where As String, ByVal valor As Object, ByRef _Conexion As MySqlConnection) As List(Of orden_pickeo_entrega)
-        Using cmd As New MySqlCommand
-            Dim lst As New List(Of orden_pickeo_entrega)
-            cmd.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & vbCrLf & " WHERE " & where
-            If valor IsNot Nothing Then cmd.Parameters.AddWithValue("?valor", valor)
-            cmd.Connection = _Conexion
-            Dim da As New MySqlDataAdapter(cmd)
-            Dim Dt As New DataTable
-            da.Fill(Dt)
-            For Each Fila As DataRow In Dt.Rows
-                Dim O As New orden_pickeo_entrega
-                dbTABLAS.CargarFila(O, tabla, Fila)
-                lst.Add(O)
-            Next
-            Return lst
-        End Using
+        Return dbTABLAS.ListarDonde(Of orden_pickeo_entrega)(tabla, where, valor, _Conexion)
     End Function
 
     Public Shared Function FillListByOrdenPickeo(ByVal orden_pickeo_id As Integer, ByRef _Conexion As MySqlConnection) As List(Of orden_pickeo_entrega)

@@ -34,17 +34,7 @@ Public Class pais
     End Function
 
     Private Shared Function Leer(cmd As MySqlCommand) As List(Of pais)
-        Dim lst As New List(Of pais)
-        Dim Dt As New DataTable
-        Using da As New MySqlDataAdapter(cmd)
-            da.Fill(Dt)
-        End Using
-        For Each Fila As DataRow In Dt.Rows
-            Dim O As New pais
-            dbTABLAS.CargarFila(O, tabla, Fila)
-            lst.Add(O)
-        Next
-        Return lst
+        Return dbTABLAS.Leer(Of pais)(tabla, cmd)
     End Function
 
 End Class

@@ -34,17 +34,7 @@ Public Class planes_financiacion
     End Function
 
     Private Shared Function Leer(cmd As MySqlCommand) As List(Of planes_financiacion)
-        Dim lst As New List(Of planes_financiacion)
-        Dim Dt As New DataTable
-        Using da As New MySqlDataAdapter(cmd)
-            da.Fill(Dt)
-        End Using
-        For Each Fila As DataRow In Dt.Rows
-            Dim O As New planes_financiacion
-            dbTABLAS.CargarFila(O, tabla, Fila)
-            lst.Add(O)
-        Next
-        Return lst
+        Return dbTABLAS.Leer(Of planes_financiacion)(tabla, cmd)
     End Function
 
 End Class

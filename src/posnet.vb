@@ -47,17 +47,7 @@ Public Class posnet
     End Sub
 
     Private Shared Function Leer(cmd As MySqlCommand) As List(Of posnet)
-        Dim lst As New List(Of posnet)
-        Dim Dt As New DataTable
-        Using da As New MySqlDataAdapter(cmd)
-            da.Fill(Dt)
-        End Using
-        For Each Fila As DataRow In Dt.Rows
-            Dim O As New posnet
-            dbTABLAS.CargarFila(O, tabla, Fila)
-            lst.Add(O)
-        Next
-        Return lst
+        Return dbTABLAS.Leer(Of posnet)(tabla, cmd)
     End Function
 
 End Class

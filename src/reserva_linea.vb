@@ -89,21 +89,7 @@ Public Class reserva_linea
     End Sub
 
     Private Shared Function FillListWhere(ByVal where As String, ByVal valor As Object, ByRef _Conexion As MySqlConnection) As List(Of reserva_linea)
-        Using cmd As New MySqlCommand
-            Dim lst As New List(Of reserva_linea)
-            If valor IsNot Nothing Then cmd.Parameters.AddWithValue("?valor", valor)
-            cmd.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & vbCrLf & " WHERE " & where
-            cmd.Connection = _Conexion
-            Dim da As New MySqlDataAdapter(cmd)
-            Dim Dt As New DataTable
-            da.Fill(Dt)
-            For Each Fila As DataRow In Dt.Rows
-                Dim O As New reserva_linea
-                dbTABLAS.CargarFila(O, tabla, Fila)
-                lst.Add(O)
-            Next
-            Return lst
-        End Using
+        Return dbTABLAS.ListarDonde(Of reserva_linea)(tabla, where, valor, _Conexion)
     End Function
 
     Public Shared Function FillListByReserva(ByVal reserva_id As Integer, ByRef _Conexion As MySqlConnection) As List(Of reserva_linea)

@@ -47,17 +47,7 @@ Public Class rol_restriccion
     End Sub
 
     Private Shared Function Leer(cmd As MySqlCommand) As List(Of rol_restriccion)
-        Dim lst As New List(Of rol_restriccion)
-        Dim Dt As New DataTable
-        Using da As New MySqlDataAdapter(cmd)
-            da.Fill(Dt)
-        End Using
-        For Each Fila As DataRow In Dt.Rows
-            Dim O As New rol_restriccion
-            dbTABLAS.CargarFila(O, tabla, Fila)
-            lst.Add(O)
-        Next
-        Return lst
+        Return dbTABLAS.Leer(Of rol_restriccion)(tabla, cmd)
     End Function
 
 End Class

@@ -51,17 +51,7 @@ Public Class rol_restriccion_seccion
     End Property
 
     Private Shared Function Leer(cmd As MySqlCommand) As List(Of rol_restriccion_seccion)
-        Dim lst As New List(Of rol_restriccion_seccion)
-        Dim Dt As New DataTable
-        Using da As New MySqlDataAdapter(cmd)
-            da.Fill(Dt)
-        End Using
-        For Each Fila As DataRow In Dt.Rows
-            Dim O As New rol_restriccion_seccion
-            dbTABLAS.CargarFila(O, tabla, Fila)
-            lst.Add(O)
-        Next
-        Return lst
+        Return dbTABLAS.Leer(Of rol_restriccion_seccion)(tabla, cmd)
     End Function
 
 End Class

@@ -35,17 +35,7 @@ Public Class rubro_carrito_categoria
     End Function
 
     Private Shared Function Leer(cmd As MySqlCommand) As List(Of rubro_carrito_categoria)
-        Dim lst As New List(Of rubro_carrito_categoria)
-        Dim Dt As New DataTable
-        Using da As New MySqlDataAdapter(cmd)
-            da.Fill(Dt)
-        End Using
-        For Each Fila As DataRow In Dt.Rows
-            Dim O As New rubro_carrito_categoria
-            dbTABLAS.CargarFila(O, tabla, Fila)
-            lst.Add(O)
-        Next
-        Return lst
+        Return dbTABLAS.Leer(Of rubro_carrito_categoria)(tabla, cmd)
     End Function
 
 End Class

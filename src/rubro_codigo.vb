@@ -56,17 +56,7 @@ Public Class rubro_codigo
     End Function
 
     Private Shared Function Leer(cmd As MySqlCommand) As List(Of rubro_codigo)
-        Dim lst As New List(Of rubro_codigo)
-        Dim Dt As New DataTable
-        Using da As New MySqlDataAdapter(cmd)
-            da.Fill(Dt)
-        End Using
-        For Each Fila As DataRow In Dt.Rows
-            Dim O As New rubro_codigo
-            dbTABLAS.CargarFila(O, tabla, Fila)
-            lst.Add(O)
-        Next
-        Return lst
+        Return dbTABLAS.Leer(Of rubro_codigo)(tabla, cmd)
     End Function
 
 End Class

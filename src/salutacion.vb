@@ -127,17 +127,7 @@ Public Class salutacion
     End Function
 
     Private Shared Function Leer(cmd As MySqlCommand) As List(Of salutacion)
-        Dim lst As New List(Of salutacion)
-        Dim Dt As New DataTable
-        Using da As New MySqlDataAdapter(cmd)
-            da.Fill(Dt)
-        End Using
-        For Each Fila As DataRow In Dt.Rows
-            Dim O As New salutacion
-            dbTABLAS.CargarFila(O, tabla, Fila)
-            lst.Add(O)
-        Next
-        Return lst
+        Return dbTABLAS.Leer(Of salutacion)(tabla, cmd)
     End Function
 
 End Class

@@ -46,17 +46,7 @@ Public Class salutacion_categoria
     End Property
 
     Private Shared Function Leer(cmd As MySqlCommand) As List(Of salutacion_categoria)
-        Dim lst As New List(Of salutacion_categoria)
-        Dim Dt As New DataTable
-        Using da As New MySqlDataAdapter(cmd)
-            da.Fill(Dt)
-        End Using
-        For Each Fila As DataRow In Dt.Rows
-            Dim O As New salutacion_categoria
-            dbTABLAS.CargarFila(O, tabla, Fila)
-            lst.Add(O)
-        Next
-        Return lst
+        Return dbTABLAS.Leer(Of salutacion_categoria)(tabla, cmd)
     End Function
 
 End Class

@@ -55,17 +55,7 @@ Public Class sector
     End Property
 
     Private Shared Function Leer(cmd As MySqlCommand) As List(Of sector)
-        Dim lst As New List(Of sector)
-        Dim Dt As New DataTable
-        Using da As New MySqlDataAdapter(cmd)
-            da.Fill(Dt)
-        End Using
-        For Each Fila As DataRow In Dt.Rows
-            Dim O As New sector
-            dbTABLAS.CargarFila(O, tabla, Fila)
-            lst.Add(O)
-        Next
-        Return lst
+        Return dbTABLAS.Leer(Of sector)(tabla, cmd)
     End Function
 
 End Class

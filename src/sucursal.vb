@@ -45,21 +45,7 @@ Public Class sucursal
     ''' Every row of the table, or the rows that the WHERE clause (with its parameters) selects.
     ''' </summary>
     Private Shared Function Listar(ByRef _Conexion As MySqlConnection, donde As String, ParamArray parametros() As MySqlParameter) As List(Of sucursal)
-        Using cmd As New MySqlCommand
-            Dim lst As New List(Of sucursal)
-            cmd.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & If(donde = "", "", " WHERE " & donde)
-            cmd.Parameters.AddRange(parametros)
-            cmd.Connection = _Conexion
-            Dim da As New MySqlDataAdapter(cmd)
-            Dim Dt As New DataTable
-            da.Fill(Dt)
-            For Each Fila As DataRow In Dt.Rows
-                Dim O As New sucursal
-                dbTABLAS.CargarFila(O, tabla, Fila)
-                lst.Add(O)
-            Next
-            Return lst
-        End Using
+        Return dbTABLAS.Listar(Of sucursal)(tabla, donde, _Conexion, parametros)
     End Function
 
     Public Shared Function FillList(ByRef _Conexion As MySqlConnection) As List(Of sucursal)

@@ -39,31 +39,8 @@ Public Class tarea_categoria
     ''' Every row, or the rows whose column equals valor when a column is named.
     ''' </summary>
     Private Shared Function FillListBy(columna As String, valor As Object, ByRef _Conexion As MySqlConnection) As List(Of tarea_categoria)
-        Using cmd As New MySqlCommand
-            Dim lst As New List(Of tarea_categoria)
-            With cmd
-                .CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & vbCrLf
-                If columna <> "" Then
-                    .CommandText &= " WHERE " & prefijo & "." & columna & "=?valor"
-                    .Parameters.AddWithValue("?valor", valor)
-                End If
-                .Connection = _Conexion
-                Dim da As New MySqlDataAdapter(cmd)
-                Dim Dt As New DataTable
-                da.Fill(Dt)
-                CargarLista(Dt, lst)
-            End With
-            Return lst
-        End Using
+        Return dbTABLAS.Listar(Of tarea_categoria)(tabla, If(columna = "", "", prefijo & "." & columna & "=?valor"), _Conexion, New MySqlParameter("?valor", valor))
     End Function
-
-    Private Shared Sub CargarLista(ByRef Dt As DataTable, ByRef Lista As List(Of tarea_categoria))
-        For Each Fila As DataRow In Dt.Rows
-            Dim O As New tarea_categoria
-            CargarFila(Fila, O)
-            Lista.Add(O)
-        Next
-    End Sub
 
     Private Shared Sub CargarFila(ByRef Fila As DataRow, ByRef O As tarea_categoria)
         dbTABLAS.CargarFila(O, tabla, Fila)

@@ -42,17 +42,7 @@ Public Class tarjeta_plastico
     End Property
 
     Private Shared Function Leer(cmd As MySqlCommand) As List(Of tarjeta_plastico)
-        Dim lst As New List(Of tarjeta_plastico)
-        Dim Dt As New DataTable
-        Using da As New MySqlDataAdapter(cmd)
-            da.Fill(Dt)
-        End Using
-        For Each Fila As DataRow In Dt.Rows
-            Dim O As New tarjeta_plastico
-            dbTABLAS.CargarFila(O, tabla, Fila)
-            lst.Add(O)
-        Next
-        Return lst
+        Return dbTABLAS.Leer(Of tarjeta_plastico)(tabla, cmd)
     End Function
 
 End Class

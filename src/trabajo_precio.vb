@@ -104,30 +104,7 @@ Public Class trabajo_precio
     ''' "IN (?valor)" one parameter each, and an empty list gives no rows.
     ''' </summary>
     Private Shared Function FillListWhere(ByVal where As String, ByVal valor As Object, ByRef _Conexion As MySqlConnection) As List(Of trabajo_precio)
-        Using cmd As New MySqlCommand
-            Dim lst As New List(Of trabajo_precio)
-            If TypeOf valor Is List(Of Integer) Then
-                Dim ids = DirectCast(valor, List(Of Integer))
-                If ids.Count = 0 Then Return lst
-                where = where.Replace("?valor", String.Join(",", ids.Select(Function(x, i) "?valor" & i)))
-                For i = 0 To ids.Count - 1
-                    cmd.Parameters.AddWithValue("?valor" & i, ids(i))
-                Next
-            ElseIf valor IsNot Nothing Then
-                cmd.Parameters.AddWithValue("?valor", valor)
-            End If
-            cmd.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & vbCrLf & " WHERE " & where
-            cmd.Connection = _Conexion
-            Dim da As New MySqlDataAdapter(cmd)
-            Dim Dt As New DataTable
-            da.Fill(Dt)
-            For Each Fila As DataRow In Dt.Rows
-                Dim O As New trabajo_precio
-                dbTABLAS.CargarFila(O, tabla, Fila)
-                lst.Add(O)
-            Next
-            Return lst
-        End Using
+        Return dbTABLAS.ListarDonde(Of trabajo_precio)(tabla, where, valor, _Conexion)
     End Function
 
     Public Sub FillBytrabajo_precio(ByVal id As Integer, ByRef _Conexion As MySqlConnection)

@@ -35,17 +35,7 @@ Public Class usuario_autorizado
     End Function
 
     Private Shared Function Leer(cmd As MySqlCommand) As List(Of usuario_autorizado)
-        Dim lst As New List(Of usuario_autorizado)
-        Dim Dt As New DataTable
-        Using da As New MySqlDataAdapter(cmd)
-            da.Fill(Dt)
-        End Using
-        For Each Fila As DataRow In Dt.Rows
-            Dim O As New usuario_autorizado
-            dbTABLAS.CargarFila(O, tabla, Fila)
-            lst.Add(O)
-        Next
-        Return lst
+        Return dbTABLAS.Leer(Of usuario_autorizado)(tabla, cmd)
     End Function
 
 End Class

@@ -35,17 +35,7 @@ Public Class usuario_rol
     End Function
 
     Private Shared Function Leer(cmd As MySqlCommand) As List(Of usuario_rol)
-        Dim lst As New List(Of usuario_rol)
-        Dim Dt As New DataTable
-        Using da As New MySqlDataAdapter(cmd)
-            da.Fill(Dt)
-        End Using
-        For Each Fila As DataRow In Dt.Rows
-            Dim O As New usuario_rol
-            dbTABLAS.CargarFila(O, tabla, Fila)
-            lst.Add(O)
-        Next
-        Return lst
+        Return dbTABLAS.Leer(Of usuario_rol)(tabla, cmd)
     End Function
 
 End Class

@@ -49,17 +49,7 @@ Public Class usuario_sucursal
     End Property
 
     Private Shared Function Leer(cmd As MySqlCommand) As List(Of usuario_sucursal)
-        Dim lst As New List(Of usuario_sucursal)
-        Dim Dt As New DataTable
-        Using da As New MySqlDataAdapter(cmd)
-            da.Fill(Dt)
-        End Using
-        For Each Fila As DataRow In Dt.Rows
-            Dim O As New usuario_sucursal
-            dbTABLAS.CargarFila(O, tabla, Fila)
-            lst.Add(O)
-        Next
-        Return lst
+        Return dbTABLAS.Leer(Of usuario_sucursal)(tabla, cmd)
     End Function
 
 End Class

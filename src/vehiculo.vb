@@ -39,22 +39,7 @@ Public Class vehiculo
     ''' Every row, or the rows whose column equals valor when a column is named.
     ''' </summary>
     Private Shared Function FillListBy(columna As String, valor As Object, ByRef _Conexion As MySqlConnection) As List(Of vehiculo)
-        Using cmd As New MySqlCommand
-            Dim lst As New List(Of vehiculo)
-            With cmd
-                .CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & vbCrLf
-                If columna <> "" Then
-                    .CommandText &= " WHERE " & prefijo & "." & columna & "=?valor"
-                    .Parameters.AddWithValue("?valor", valor)
-                End If
-                .Connection = _Conexion
-                Dim da As New MySqlDataAdapter(cmd)
-                Dim Dt As New DataTable
-                da.Fill(Dt)
-                CargarLista(Dt, lst)
-            End With
-            Return lst
-        End Using
+        Return dbTABLAS.Listar(Of vehiculo)(tabla, If(columna = "", "", prefijo & "." & columna & "=?valor"), _Conexion, New MySqlParameter("?valor", valor))
     End Function
 
     Private Shared Sub CargarLista(ByRef Dt As DataTable, ByRef Lista As List(Of vehiculo))

@@ -164,7 +164,7 @@ Public Class cliente_hobbie
             cmd.Transaction = tr
             cmd.Connection = _Conexion
             Try
-                cmd.CommandText = "UPDATE cliente_hobbie SET WHERE entidad_id=?entidad_id AND hobbie_id=?hobbie_id"
+                cmd.CommandText = "UPDATE cliente_hobbie SET hobbie_id=?hobbie_id WHERE entidad_id=?entidad_id AND hobbie_id=?hobbie_id"
                 param = cmd.Parameters.Add("?entidad_id", MySqlDbType.UInt32, 10)
                 param.Value = Me.entidad_id
                 param = cmd.Parameters.Add("?hobbie_id", MySqlDbType.UInt32, 10)

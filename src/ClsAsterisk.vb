@@ -43,7 +43,7 @@ Public Class ClsAsterisk
 					";Allow User Variables=True" &
 					";allow zero datetime=yes"
 		Catch ex As Exception
-
+			Throw
 		End Try
 	End Sub
 	ReadOnly Property getDbName() As String
@@ -120,7 +120,7 @@ Public Class ClsAsterisk
 			' getTrn.
 			_trn = getConn.BeginTransaction
 		Catch ex As Exception
-			_trn.Rollback()
+			If _trn IsNot Nothing Then _trn.Rollback()
 			_trn = getConn.BeginTransaction
 		End Try
 	End Sub

@@ -684,10 +684,11 @@ Partial Public Class ClsEnumerados
         End Get
     End Property
 
+    Private _lst_FacturaOperacionVenta As List(Of String)
     Public ReadOnly Property lst_FacturaTipoFacturaVenta As List(Of String)
         Get
-            If _lst_Factura_Operacion Is Nothing Then
-                _lst_Factura_Operacion = New List(Of String)
+            If _lst_FacturaOperacionVenta Is Nothing Then
+                _lst_FacturaOperacionVenta = New List(Of String)
 
                 For Each item As String In factura.EnumTipoFacturaOperacion()
 
@@ -695,13 +696,13 @@ Partial Public Class ClsEnumerados
                     ' order EnumTipoFacturaOperacion returns them. Every other operation is
                     ' dropped.
                     If {"VENTA", "NOTA DE CREDITO", "NOTA DE DEBITO"}.Contains(item) Then
-                        _lst_Factura_Operacion.Add(item)
+                        _lst_FacturaOperacionVenta.Add(item)
                     End If
 
                 Next
 
             End If
-            Return _lst_Factura_Operacion
+            Return _lst_FacturaOperacionVenta
         End Get
     End Property
 
@@ -784,10 +785,12 @@ Partial Public Class ClsEnumerados
     End Property
 
     Private Property _lst_CaracteristicaPresupuestoSituacion As List(Of caracteristica)
+    Private Property _lst_CaracteristicaPresupuestoSituacionTodas As List(Of caracteristica)
     Public ReadOnly Property lst_CaracteristicaPresupuestoSituacion(IncluirTodas As Boolean) As List(Of caracteristica)
         Get
-            If _lst_CaracteristicaPresupuestoSituacion Is Nothing Then
-                _lst_CaracteristicaPresupuestoSituacion = New List(Of caracteristica)
+            Dim lista As List(Of caracteristica) = If(IncluirTodas, _lst_CaracteristicaPresupuestoSituacionTodas, _lst_CaracteristicaPresupuestoSituacion)
+            If lista Is Nothing Then
+                lista = New List(Of caracteristica)
 
                 ' When requested, a "TODAS" entry with id 0 goes first, ahead of the stored
                 ' situations.
@@ -795,17 +798,22 @@ Partial Public Class ClsEnumerados
                     Dim caracteristicaTodas As New caracteristica
                     caracteristicaTodas.id = 0
                     caracteristicaTodas.descripcion = "TODAS"
-                    _lst_CaracteristicaPresupuestoSituacion.Add(caracteristicaTodas)
+                    lista.Add(caracteristicaTodas)
                 End If
 
                 ' Only entries whose tipo equals "PRESUPUESTO.SITUACION" are copied, in the order
                 ' they appear in lstCaracteristica.
-                _lst_CaracteristicaPresupuestoSituacion.AddRange(Instancia.lstCaracteristica.FindAll(Function(x)
+                lista.AddRange(Instancia.lstCaracteristica.FindAll(Function(x)
                                                                                                          Return x.tipo = "PRESUPUESTO.SITUACION"
                                                                                                      End Function))
 
+                If IncluirTodas Then
+                    _lst_CaracteristicaPresupuestoSituacionTodas = lista
+                Else
+                    _lst_CaracteristicaPresupuestoSituacion = lista
+                End If
             End If
-            Return _lst_CaracteristicaPresupuestoSituacion
+            Return lista
         End Get
     End Property
     Public ReadOnly Property lst_Promocion_Linea_Tipo As List(Of String)

@@ -5,9 +5,9 @@ Partial Public Class ClsEnumerados
 
     Public Property lst_RolRestriccion As List(Of rol_restriccion)
         Get
-            ' The empty list is only a placeholder: the next line replaces it. If FillList throws,
-            ' the field keeps that empty list, so later reads return it and do not query again.
-            If _lst_RolRestriccion Is Nothing Then _lst_RolRestriccion = New List(Of rol_restriccion) Else Return _lst_RolRestriccion
+            ' There is no empty placeholder here. If FillList throws, the field stays Nothing and
+            ' the next read tries the load again.
+            If _lst_RolRestriccion IsNot Nothing Then Return _lst_RolRestriccion
 
             _lst_RolRestriccion = rol_restriccion.FillList(ClsVariablesSesion.Instancia.getConn)
 
@@ -547,16 +547,11 @@ Partial Public Class ClsEnumerados
 
     Public Property lstParametrosSucursal() As List(Of parametro)
         Get
-            ' When the field is empty, lstParametros first stores the full list in it. The
-            ' filtered result then overwrites it. After this read, lstParametros also returns only
-            ' the branch rows.
-            If _lst_Parametros Is Nothing Then
+            ' When the field is empty, lstParametros first stores the full list in it. Each read
+            ' filters that list again, and the filtered result is not stored in the field.
 
-                'Filtro por Sucursal
-                _lst_Parametros = (lstParametros.Where(Function(p) p.sucursal_id = 0 Or p.sucursal_id = ClsVariablesSesion.Instancia.Sucursal.id)).ToList
-            End If
-
-            Return _lst_Parametros
+            'Filtro por Sucursal
+            Return (lstParametros.Where(Function(p) p.sucursal_id = 0 Or p.sucursal_id = ClsVariablesSesion.Instancia.Sucursal.id)).ToList
         End Get
         Set(ByVal value As List(Of parametro))
             _lst_Parametros = value
@@ -566,7 +561,7 @@ Partial Public Class ClsEnumerados
     <EnumRefresh(False)>
     Public Property lstParametros() As List(Of parametro)
         Get
-            ' If lst_Parametros or lstParametrosSucursal filled the field first, this returns only
+            ' If lst_Parametros filled the field first, this returns only
             ' the rows of that branch, not all of them.
             If _lst_Parametros Is Nothing Then _lst_Parametros = New List(Of parametro) Else Return _lst_Parametros
 

@@ -200,7 +200,7 @@ Public Class concesionario_cliente
         Dim param As New MySqlParameter
         Dim Transaccion As MySqlTransaction
         Using comm As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State <> ConnectionState.Open Then
                 _Conexion.Open()
             End If
             ' Without a caller transaction this method starts its own and commits or rolls it
@@ -246,7 +246,7 @@ Public Class concesionario_cliente
         Dim param As New MySqlParameter
         Dim Transaccion As MySqlTransaction
         Using comm As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State <> ConnectionState.Open Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -257,7 +257,7 @@ Public Class concesionario_cliente
             comm.Transaction = Transaccion
             comm.Connection = _Conexion
             Try
-                comm.CommandText = "UPDATE concesionario_cliente SET WHERE concesionario_id=?concesionario_id"
+                comm.CommandText = "UPDATE concesionario_cliente SET cliente_id=?cliente_id WHERE concesionario_id=?concesionario_id AND cliente_id=?cliente_id"
                 param = comm.Parameters.Add("?concesionario_id", MySqlDbType.UInt32, 10)
                 param.Value = Me.concesionario_id
                 param = comm.Parameters.Add("?cliente_id", MySqlDbType.UInt32, 10)
@@ -280,7 +280,7 @@ Public Class concesionario_cliente
         Dim param As New MySqlParameter
         Dim Transaccion As MySqlTransaction
         Using comm As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State <> ConnectionState.Open Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -294,7 +294,7 @@ Public Class concesionario_cliente
                 comm.CommandText = "INSERT INTO concesionario_cliente " & _
                 "(concesionario_id,cliente_id) " & _
                 "VALUES (?concesionario_id,?cliente_id)" & vbCrLf & _
-                " ON DUPLICATE KEY UPDATE"
+                " ON DUPLICATE KEY UPDATE cliente_id=VALUES(cliente_id)"
                 param = comm.Parameters.Add("?concesionario_id", MySqlDbType.UInt32, 10)
                 param.Value = Me.concesionario_id
 
@@ -328,7 +328,7 @@ Public Class concesionario_cliente
         Dim Transaccion As MySqlTransaction
         Using comm As New MySqlCommand
 
-            If _Conexion Is Nothing Then
+            If _Conexion.State <> ConnectionState.Open Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then

@@ -173,7 +173,7 @@ Public Class estado_enlace
         Dim param As New MySqlParameter
         Dim Transaccion As MySqlTransaction
         Using comm As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             ' Without a caller transaction this method owns one and commits or rolls it back
@@ -220,7 +220,7 @@ Public Class estado_enlace
         Dim param As New MySqlParameter
         Dim Transaccion As MySqlTransaction
         Using comm As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -257,7 +257,7 @@ Public Class estado_enlace
         Dim param As New MySqlParameter
         Dim Transaccion As MySqlTransaction
         Using comm As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -297,8 +297,10 @@ Public Class estado_enlace
                 End If
                 Throw New Exception(ex.Message)
             End Try
-            Me.id = comm.LastInsertedId
-            Return comm.LastInsertedId
+            If Me.id = 0 Then
+                Me.id = comm.LastInsertedId
+            End If
+            Return Me.id
         End Using
 
     End Function
@@ -307,7 +309,7 @@ Public Class estado_enlace
         Dim Transaccion As MySqlTransaction
         Using comm As New MySqlCommand
 
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then

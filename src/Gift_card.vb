@@ -552,8 +552,8 @@ Public Class gift_card
         If importe <= 0 Then Throw New Exception("El importe a descontar de la gift card debe ser mayor a cero.")
         Dim filasAfectadas As Integer
         Using cmd As New MySqlCommand
-            cmd.CommandText = "UPDATE gift_card SET saldo = saldo - ?importe," & vbCrLf &
-                              " estado = CASE WHEN saldo - ?importe <= 0 THEN ?consumida ELSE estado END" & vbCrLf &
+            cmd.CommandText = "UPDATE gift_card SET estado = CASE WHEN saldo - ?importe <= 0 THEN ?consumida ELSE estado END," & vbCrLf &
+                              " saldo = saldo - ?importe" & vbCrLf &
                               " WHERE id = ?id AND estado = ?activa AND saldo >= ?importe"
             cmd.Parameters.AddWithValue("?importe", importe)
             cmd.Parameters.AddWithValue("?consumida", ESTADO_CONSUMIDA)

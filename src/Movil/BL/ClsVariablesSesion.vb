@@ -177,7 +177,7 @@ Partial Public Class ClsVariablesSesion
             _trn = getConn.BeginTransaction()
         Catch ex As Exception
             ' Retries once, after rolling back the transaction still held from an earlier start.
-            _trn.Rollback()
+            If _trn IsNot Nothing Then _trn.Rollback()
             _trn = getConn.BeginTransaction()
         End Try
     End Sub
@@ -194,7 +194,7 @@ Partial Public Class ClsVariablesSesion
         Set(value As usuario)
             _Usuario = value
             ' Setting a user also pushes its id into the MySQL session of the shared connection.
-            _Usuario.setUsuarioIdMysqlSession()
+            If _Usuario IsNot Nothing Then _Usuario.setUsuarioIdMysqlSession()
         End Set
         Get
 

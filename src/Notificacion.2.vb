@@ -143,7 +143,7 @@ Public Class notificacion
         Dim _param As New MySql.Data.MySqlClient.MySqlParameter
         Dim Transaccion As MySqlTransaction
         Using _Comando As New MySqlCommand()
-            If _Conexion Is Nothing Then
+            If _Conexion.State <> ConnectionState.Open Then
                 _Conexion.Open()
             End If
             ' A transaction is opened here only when the caller passes none. Commit and rollback
@@ -189,7 +189,7 @@ Public Class notificacion
         Dim _param As New MySql.Data.MySqlClient.MySqlParameter
         Dim Transaccion As MySqlTransaction
         Using _Comando As New MySqlCommand()
-            If _Conexion Is Nothing Then
+            If _Conexion.State <> ConnectionState.Open Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -228,7 +228,7 @@ Public Class notificacion
         Dim _param As New MySql.Data.MySqlClient.MySqlParameter
         Dim Transaccion As MySqlTransaction
         Using _Comando As New MySqlCommand()
-            If _Conexion Is Nothing Then
+            If _Conexion.State <> ConnectionState.Open Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -281,7 +281,7 @@ Public Class notificacion
         Dim _param As New MySql.Data.MySqlClient.MySqlParameter
         Dim Transaccion As MySqlTransaction
         Using _Comando As New MySqlCommand()
-            If _Conexion Is Nothing Then
+            If _Conexion.State <> ConnectionState.Open Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then

@@ -161,7 +161,7 @@ Partial Public Class orden
 
                 If cargarClienteVeh Then
                     Dim _cliente = lst_cliente.Find(Function(x) x.id = orden.cliente_id)
-                    Dim _listTel = lst_telefono.FindAll(Function(x) x.entidad_id = _cliente.entidad_id)
+                    Dim _listTel = If(_cliente IsNot Nothing, lst_telefono.FindAll(Function(x) x.entidad_id = _cliente.entidad_id), Nothing)
                     If _cliente IsNot Nothing Then
                         orden.Cliente = _cliente
                     Else

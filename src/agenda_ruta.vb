@@ -176,7 +176,7 @@ Public Class agenda_ruta
         Dim Arg As New MySqlParameter
         Dim Trans As MySqlTransaction
         Using Comm As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             ' Commit and rollback happen here only when no transaction was passed in; a caller's
             ' transaction is left open for the caller to finish.
             If _tran Is Nothing Then
@@ -220,7 +220,7 @@ Public Class agenda_ruta
         Dim Arg As New MySqlParameter
         Dim Trans As MySqlTransaction
         Using Comm As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then
                 Trans = _Conexion.BeginTransaction
             Else
@@ -258,7 +258,7 @@ Public Class agenda_ruta
         Dim Arg As New MySqlParameter
         Dim Trans As MySqlTransaction
         Using Comm As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then
                 Trans = _Conexion.BeginTransaction
             Else
@@ -318,7 +318,7 @@ Public Class agenda_ruta
         Dim Arg As New MySqlParameter
         Dim Trans As MySqlTransaction
         Using Comm As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then
                 Trans = _Conexion.BeginTransaction
             Else

@@ -211,7 +211,7 @@ Public Class agenda_ruta_linea
         Dim tran As MySqlTransaction
 
         Using cmd As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             ' A transaction is opened here only when the caller passes none, and only that one is
             ' committed or rolled back. A caller's transaction must belong to _Conexion and is
             ' left for the caller to finish.
@@ -243,7 +243,7 @@ Public Class agenda_ruta_linea
                 If Me.horario = Nothing Then
                     prm.Value = DBNull.Value
                 Else
-                    prm.Value = Me.horario
+                    prm.Value = Me.horario.TimeOfDay
                 End If
                 cmd.ExecuteNonQuery()
 
@@ -265,7 +265,7 @@ Public Class agenda_ruta_linea
         Dim prm As New MySqlParameter
         Dim tran As MySqlTransaction
         Using cmd As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 tran = _Conexion.BeginTransaction()
             Else
@@ -310,7 +310,7 @@ Public Class agenda_ruta_linea
         Dim prm As New MySqlParameter
         Dim tran As MySqlTransaction
         Using cmd As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 tran = _Conexion.BeginTransaction()
             Else
@@ -372,7 +372,7 @@ Public Class agenda_ruta_linea
         Dim tran As MySqlTransaction
 
         Using cmd As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 tran = _Conexion.BeginTransaction()
             Else
@@ -400,6 +400,7 @@ Public Class agenda_ruta_linea
         Get
             ' There is no space before the parenthesis: nombre "A" and descripcion "B" give
             ' "A(B)".
+            If Zona Is Nothing Then Return ""
             Return Zona.nombre & "(" & Zona.descripcion & ")"
 
         End Get

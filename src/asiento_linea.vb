@@ -258,7 +258,7 @@ Public Class asiento_linea
 
         Try
 
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
 
             ' This method commits or rolls back only a transaction it began itself. When the
             ' caller passes _tran, the caller owns the commit and rollback, and a failure here
@@ -311,7 +311,7 @@ Public Class asiento_linea
 
         Try
 
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
 
             If _tran Is Nothing Then
                 tran = _Conexion.BeginTransaction()
@@ -355,7 +355,7 @@ Public Class asiento_linea
 
         Try
 
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
 
             If _tran Is Nothing Then
                 tran = _Conexion.BeginTransaction()
@@ -403,7 +403,7 @@ Public Class asiento_linea
 
         Try
 
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
 
             If _tran Is Nothing Then
                 tran = _Conexion.BeginTransaction()

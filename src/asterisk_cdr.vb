@@ -321,7 +321,7 @@ Public Class asterisk_cdr
                         ExtString = ExtString.Remove(ExtString.Length - 1)
                     End If
 
-                    If lst_ResultadoLlamada IsNot Nothing Then
+                    If lst_ResultadoLlamada IsNot Nothing AndAlso lst_ResultadoLlamada.Count > 0 Then
                         Dim _j As Integer = 0
                         For Each _e As String In lst_ResultadoLlamada
                             ResultadoString &= "?res" & _j & ","

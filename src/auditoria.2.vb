@@ -325,7 +325,7 @@ Public Class auditoria
 
         Try
 
-            If _Conexion Is Nothing Then
+            If _Conexion.State <> ConnectionState.Open Then
                 _Conexion.Open()
             End If
             ' A transaction is begun, committed and rolled back here only when the caller passed
@@ -413,7 +413,7 @@ Public Class auditoria
 
         Try
 
-            If _Conexion Is Nothing Then
+            If _Conexion.State <> ConnectionState.Open Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -494,7 +494,7 @@ Public Class auditoria
 
         Try
 
-            If _Conexion Is Nothing Then
+            If _Conexion.State <> ConnectionState.Open Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -556,8 +556,8 @@ Public Class auditoria
                     Throw New Exception(ex.Message)
 
                 End Try
-                id = CInt(.LastInsertedId)
-                Return CInt(.LastInsertedId)
+                If id = 0 Then id = CInt(.LastInsertedId)
+                Return id
             End With
         Finally
             If Cmd IsNot Nothing Then
@@ -575,7 +575,7 @@ Public Class auditoria
 
         Try
 
-            If _Conexion Is Nothing Then
+            If _Conexion.State <> ConnectionState.Open Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -644,19 +644,19 @@ Public Class auditoria
                 .CommandText = "SELECT id,fecha_hora,detalle,valoracion,entidad_id,usuario_id,comunicacion_id " & vbCrLf &
                     " FROM auditoria a "
 
-                ' Matching compares only month and day as text ("MM DD"), so the year is ignored.
-                ' With desde 15 Mar and hasta 20 Apr, every entry dated between "03 15" and "04
-                ' 20" matches, in any year. A range that crosses the new year, such as 20 Dec to
-                ' 10 Jan, gives "12 20" BETWEEN "01 10" and matches nothing.
+                ' Matching compares only month and day, so the year is ignored. With desde 15 Mar
+                ' and hasta 20 Apr, every entry dated between 03-15 and 04-20 matches, in any year.
+                ' Each entry's day is moved into desde's year and into hasta's year, so a range
+                ' that crosses the new year, such as 20 Dec to 10 Jan, keeps both of its ends.
                 If desde = Nothing And usuario_id <> 0 Then
                     .CommandText += "WHERE usuario_id = ?usuario_id"
                     .Parameters.AddWithValue("usuario_id", usuario_id)
                 ElseIf desde <> Nothing And usuario_id = 0 Then
-                    .CommandText += " WHERE DATE_FORMAT(a.fecha_hora, '%m %d') BETWEEN DATE_FORMAT(?desde, '%m %d') AND DATE_FORMAT(?hasta, '%m %d') "
+                    .CommandText += " WHERE (CONCAT(YEAR(?desde),DATE_FORMAT(a.fecha_hora,'-%m-%d')) BETWEEN DATE(?desde) AND DATE(?hasta) OR CONCAT(YEAR(?hasta),DATE_FORMAT(a.fecha_hora,'-%m-%d')) BETWEEN DATE(?desde) AND DATE(?hasta)) "
                     .Parameters.AddWithValue("?desde", desde.Date)
                     .Parameters.AddWithValue("?hasta", hasta.Date)
                 ElseIf desde <> Nothing And usuario_id <> 0 Then
-                    .CommandText += " WHERE usuario_id = ?usuario_id AND DATE_FORMAT(a.fecha_hora, '%m %d') BETWEEN DATE_FORMAT(?desde, '%m %d') AND DATE_FORMAT(?hasta, '%m %d') "
+                    .CommandText += " WHERE usuario_id = ?usuario_id AND (CONCAT(YEAR(?desde),DATE_FORMAT(a.fecha_hora,'-%m-%d')) BETWEEN DATE(?desde) AND DATE(?hasta) OR CONCAT(YEAR(?hasta),DATE_FORMAT(a.fecha_hora,'-%m-%d')) BETWEEN DATE(?desde) AND DATE(?hasta)) "
                     .Parameters.AddWithValue("?desde", desde.Date)
                     .Parameters.AddWithValue("?hasta", hasta.Date)
                     .Parameters.AddWithValue("usuario_id", usuario_id)

@@ -471,8 +471,10 @@ Public Class auditoria
                 Throw New Exception(ex.Message)
 
             End Try
-            Me.id = cmd.LastInsertedId
-            Return cmd.LastInsertedId
+            If Me.id = Nothing Then
+                Me.id = cmd.LastInsertedId
+            End If
+            Return Me.id
         End Using
     End Function
     Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean

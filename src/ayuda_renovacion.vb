@@ -244,7 +244,7 @@ Public Class ayuda_renovacion
         Dim _Rst As Integer
         Dim _Tr As MySqlTransaction
         Using cmd As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
 
@@ -296,7 +296,7 @@ Public Class ayuda_renovacion
         Dim _Err As New MySqlParameter
         Dim _Tr As MySqlTransaction
         Using cmd As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
 
@@ -344,7 +344,7 @@ Public Class ayuda_renovacion
         Dim _Rst As Integer
         Dim _Tr As MySqlTransaction
         Using cmd As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
 
@@ -394,7 +394,7 @@ Public Class ayuda_renovacion
         Dim _Err As New MySqlParameter
         Dim _Tr As MySqlTransaction
         Using cmd As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
 

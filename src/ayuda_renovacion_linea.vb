@@ -212,10 +212,10 @@ Public Class ayuda_renovacion_linea
                 .Transaction = _tranLocal
                 .Connection = _Conexion
                 Try
-                    ' Only importe is written. The line is matched by ayuda_economica_id.
+                    ' Only importe is written. The line is matched by ayuda_economica_id and libro_diario_id.
                     .CommandText = "UPDATE ayuda_renovacion_linea SET " +
                     "importe=?importe" +
-                    " WHERE ayuda_economica_id=?ayuda_economica_id"
+                    " WHERE ayuda_economica_id=?ayuda_economica_id AND libro_diario_id=?libro_diario_id"
                     .Parameters.Add("?ayuda_economica_id", MySqlDbType.UInt32, 10).Value = Me.ayuda_economica_id
                     .Parameters.Add("?libro_diario_id", MySqlDbType.UInt32, 10).Value = Me.libro_diario_id
                     .Parameters.Add("?importe", MySqlDbType.Decimal, 10).Value = Me.importe
@@ -288,7 +288,7 @@ Public Class ayuda_renovacion_linea
                 .Transaction = _tranLocal
                 .Connection = _Conexion
                 Try
-                    .CommandText = "DELETE FROM ayuda_renovacion_linea WHERE ayuda_economica_id=?ayuda_economica_id"
+                    .CommandText = "DELETE FROM ayuda_renovacion_linea WHERE ayuda_economica_id=?ayuda_economica_id AND libro_diario_id=?libro_diario_id"
                     .Parameters.Add("?ayuda_economica_id", MySqlDbType.UInt32, 10).Value = Me.ayuda_economica_id
                     .Parameters.Add("?libro_diario_id", MySqlDbType.UInt32, 10).Value = Me.libro_diario_id
                     .ExecuteNonQuery()

@@ -283,9 +283,9 @@ Public Class banco_conciliacion
                 ' catching by MySqlException type will not match.
                 Throw New Exception(ex.Message)
             End Try
-            ' The key is overwritten with the id the server reports for this insert.
-            Me.libro_diario_id = cmd.LastInsertedId
-            Return CInt(cmd.LastInsertedId)
+            ' The key is overwritten only when the server reports a generated id for this insert.
+            If cmd.LastInsertedId > 0 Then Me.libro_diario_id = cmd.LastInsertedId
+            Return Me.libro_diario_id
         End Using
     End Function
 

@@ -393,7 +393,7 @@ Public Class banco_operacion
         Dim Pm As New MySqlParameter
         Dim Tran As MySqlTransaction
         Using Comm As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then
                 Tran = _Conexion.BeginTransaction
             Else
@@ -458,7 +458,7 @@ Public Class banco_operacion
         Dim Pm As New MySqlParameter
         Dim Tran As MySqlTransaction
         Using Comm As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then
                 Tran = _Conexion.BeginTransaction
             Else
@@ -512,7 +512,7 @@ Public Class banco_operacion
         Dim Pm As New MySqlParameter
         Dim Tran As MySqlTransaction
         Using Comm As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then
                 Tran = _Conexion.BeginTransaction
             Else
@@ -571,7 +571,7 @@ Public Class banco_operacion
         Dim Pm As New MySqlParameter
         Dim Tran As MySqlTransaction
         Using Comm As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then
                 Tran = _Conexion.BeginTransaction
             Else

@@ -630,7 +630,7 @@ Public Class banco_operacion
 
             ' If no transaction is passed in, this method begins, commits and rolls back its own.
             ' If one is passed in, the caller owns commit and rollback.
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 Transaccion = _Conexion.BeginTransaction
             Else
@@ -706,7 +706,7 @@ Public Class banco_operacion
         Using cmd As New MySqlCommand()
             Dim Transaccion As MySqlTransaction
 
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 Transaccion = _Conexion.BeginTransaction
             Else
@@ -784,7 +784,7 @@ Public Class banco_operacion
         Using cmd As New MySqlCommand()
             Dim Transaccion As MySqlTransaction
 
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 Transaccion = _Conexion.BeginTransaction
             Else
@@ -872,7 +872,7 @@ Public Class banco_operacion
 
             Dim Transaccion As MySqlTransaction
 
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 Transaccion = _Conexion.BeginTransaction
             Else

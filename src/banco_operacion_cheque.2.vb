@@ -215,7 +215,7 @@ Public Class banco_operacion_cheque
         Dim parameter As New MySqlParameter
         Using cmd As New MySqlCommand
             Dim MyTrans As MySqlTransaction
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             ' A transaction is opened and committed here only when the caller passed none. A
             ' transaction passed in is never committed or rolled back here; the caller ends it.
             If _tran Is Nothing Then
@@ -239,7 +239,7 @@ Public Class banco_operacion_cheque
                 ' and the inner stack is not attached.
                 Throw New Exception(ex.Message)
             End Try
-            Me.banco_operacion_id = cmd.LastInsertedId
+            If cmd.LastInsertedId > 0 Then Me.banco_operacion_id = cmd.LastInsertedId
             Insert = cmd.LastInsertedId
         End Using
     End Function
@@ -247,7 +247,7 @@ Public Class banco_operacion_cheque
         Dim parameter As New MySqlParameter
         Using cmd As New MySqlCommand
             Dim MyTrans As MySqlTransaction
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 MyTrans = _Conexion.BeginTransaction()
             Else
@@ -256,7 +256,7 @@ Public Class banco_operacion_cheque
             cmd.Transaction = MyTrans
             cmd.Connection = _Conexion
             Try
-                cmd.CommandText = "UPDATE banco_operacion_cheque SET WHERE banco_operacion_id=?banco_operacion_id"
+                cmd.CommandText = "UPDATE banco_operacion_cheque SET cheque_id=?cheque_id WHERE banco_operacion_id=?banco_operacion_id AND cheque_id=?cheque_id"
                 parameter = cmd.Parameters.Add("?banco_operacion_id", MySqlDbType.Int32, 10)
                 parameter.Value = Me.banco_operacion_id
                 parameter = cmd.Parameters.Add("?cheque_id", MySqlDbType.Int32, 10)
@@ -274,7 +274,7 @@ Public Class banco_operacion_cheque
         Dim parameter As New MySqlParameter
         Using cmd As New MySqlCommand
             Dim MyTrans As MySqlTransaction
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 MyTrans = _Conexion.BeginTransaction()
             Else
@@ -284,7 +284,7 @@ Public Class banco_operacion_cheque
             cmd.Connection = _Conexion
             Try
                 cmd.CommandText = "INSERT INTO banco_operacion_cheque (banco_operacion_id,cheque_id) VALUES (?banco_operacion_id,?cheque_id)" & vbCrLf &
-                 " ON DUPLICATE KEY UPDATE"
+                 " ON DUPLICATE KEY UPDATE cheque_id=?cheque_id"
                 parameter = cmd.Parameters.Add("?banco_operacion_id", MySqlDbType.Int32, 10)
                 parameter.Value = Me.banco_operacion_id
                 parameter = cmd.Parameters.Add("?cheque_id", MySqlDbType.Int32, 10)
@@ -303,7 +303,7 @@ Public Class banco_operacion_cheque
         Dim parameter As New MySqlParameter
         Using cmd As New MySqlCommand
             Dim MyTrans As MySqlTransaction
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 MyTrans = _Conexion.BeginTransaction()
             Else
@@ -312,7 +312,7 @@ Public Class banco_operacion_cheque
             cmd.Transaction = MyTrans
             cmd.Connection = _Conexion
             Try
-                cmd.CommandText = "DELETE FROM banco_operacion_cheque WHERE banco_operacion_id=?banco_operacion_id"
+                cmd.CommandText = "DELETE FROM banco_operacion_cheque WHERE banco_operacion_id=?banco_operacion_id AND cheque_id=?cheque_id"
                 parameter = cmd.Parameters.Add("?banco_operacion_id", MySqlDbType.Int32, 10)
                 parameter.Value = Me.banco_operacion_id
                 parameter = cmd.Parameters.Add("?cheque_id", MySqlDbType.Int32, 10)

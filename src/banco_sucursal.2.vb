@@ -107,7 +107,7 @@ Public Class banco_sucursal
         Dim IdTransaccion As MySqlTransaction
         Using _Comando As New MySqlCommand
 
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             ' When the caller passes a transaction, it owns commit and rollback. Only a
             ' transaction opened here is committed or rolled back here.
             If _tran Is Nothing Then
@@ -146,7 +146,7 @@ Public Class banco_sucursal
         Dim IdTransaccion As MySqlTransaction
         Using _Comando As New MySqlCommand
 
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 IdTransaccion = _Conexion.BeginTransaction
             Else
@@ -179,7 +179,7 @@ Public Class banco_sucursal
         Dim IdTransaccion As MySqlTransaction
         Using _Comando As New MySqlCommand
 
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 IdTransaccion = _Conexion.BeginTransaction
             Else
@@ -217,7 +217,7 @@ Public Class banco_sucursal
         Dim IdTransaccion As MySqlTransaction
         Using _Comando As New MySqlCommand
 
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 IdTransaccion = _Conexion.BeginTransaction
             Else

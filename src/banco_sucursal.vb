@@ -131,7 +131,7 @@ Public Class banco_sucursal
         Dim insertTran As MySql.Data.MySqlClient.MySqlTransaction
 
         Try
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             ' Commit and rollback happen only on a transaction opened here. A caller's transaction
             ' is left for the caller to finish.
             If _tran Is Nothing Then
@@ -178,7 +178,7 @@ Public Class banco_sucursal
         Dim insertTran As MySql.Data.MySqlClient.MySqlTransaction
 
         Try
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then
                 insertTran = _Conexion.BeginTransaction()
             Else
@@ -216,7 +216,7 @@ Public Class banco_sucursal
         Dim insertTran As MySql.Data.MySqlClient.MySqlTransaction
 
         Try
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then
                 insertTran = _Conexion.BeginTransaction()
             Else
@@ -262,7 +262,7 @@ Public Class banco_sucursal
         Dim insertTran As MySql.Data.MySqlClient.MySqlTransaction
 
         Try
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then
                 insertTran = _Conexion.BeginTransaction()
             Else

@@ -181,14 +181,14 @@ Public Class bien_uso
 
     ''' <summary>
     ''' Loaded on the first read with the rows whose bien_uso_mejora_id equals this object's
-    ''' bien_uso_mejora_id, then cached. Setting it to Nothing forces a new query.
+    ''' id, then cached. Setting it to Nothing forces a new query.
     ''' </summary>
     Property lstBienUsoMejora() As List(Of bien_uso)
         Get
             If __lstBienUsoMejora Is Nothing Then
                 __lstBienUsoMejora = New List(Of bien_uso)()
                 With ClsVariablesSesion.Instancia
-                    __lstBienUsoMejora = FillListByBienesUsoMejora(bien_uso_mejora_id, .getConn)
+                    __lstBienUsoMejora = FillListByBienesUsoMejora(id, .getConn)
                 End With
             End If
             Return __lstBienUsoMejora
@@ -659,7 +659,9 @@ Public Class bien_uso
 			End Try
 
 			'en el caso de que tenga PK, y sea requerido obtenerla, para nuevos registros
-			id = _MySqlCommand.LastInsertedId
+			If _MySqlCommand.LastInsertedId <> 0 Then
+				id = _MySqlCommand.LastInsertedId
+			End If
 			Return _MySqlCommand.LastInsertedId
 		End Using
 	End Function

@@ -356,7 +356,7 @@ Public Class billete
     End Try
   End Function
   Public Sub CargarBilletes(conexion As MySqlConnection)
-    FillListDisponibles(ClsVariablesSesion.Instancia.getConn)
+    _lstBillete = FillListDisponibles(conexion)
   End Sub
 
   Public ReadOnly Property v_BaseOmonedaId As String
@@ -447,8 +447,8 @@ Public Class billete
     Using cmd = New MySqlCommand()
       Dim resp As New List(Of billete)
       With cmd
-        .CommandText = "SELECT " & CAMPOS & " FROM billete b" & vbCrLf
-        .CommandText &= "WHERE moneda_id = ?moneda_id GROUP BY denominacion "
+        .CommandText = "SELECT MIN(b.id) AS id,MIN(b.nro_serie) AS nro_serie,b.denominacion,b.moneda_id FROM billete b" & vbCrLf
+        .CommandText &= "WHERE moneda_id = ?moneda_id GROUP BY b.denominacion,b.moneda_id "
         .Parameters.AddWithValue("?moneda_id", moneda_id)
         .Connection = _Conexion
         Dim SqlData As New MySqlDataAdapter(cmd)

@@ -238,7 +238,7 @@ Public Class billete
         Dim comm As New MySqlCommand
 
         Try
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
 
             ' With no transaction passed in, this call owns one and commits or rolls it back
             ' itself. A caller-supplied transaction is left for the caller to finish.
@@ -280,7 +280,7 @@ Public Class billete
         Dim comm As New MySqlCommand
 
         Try
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
 
             If _tran Is Nothing Then tran = _Conexion.BeginTransaction() Else tran = _tran
 
@@ -318,7 +318,7 @@ Public Class billete
         Dim comm As New MySqlCommand
 
         Try
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
 
             If _tran Is Nothing Then tran = _Conexion.BeginTransaction() Else tran = _tran
 
@@ -367,7 +367,7 @@ Public Class billete
         Dim comm As New MySqlCommand
 
         Try
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
 
             If _tran Is Nothing Then tran = _Conexion.BeginTransaction() Else tran = _tran
 

@@ -370,9 +370,9 @@ Public Class caso
         Using _Cmd As New MySqlCommand
             Dim Lista As New List(Of caso)
             With _Cmd
-                ' The join to caso_linea is there only to order by entry date. DISTINCT collapses
+                ' The join to caso_linea is there only to order by entry date. GROUP BY collapses
                 ' the rows the join repeats for a case with several entries.
-                .CommandText = "SELECT DISTINCT " & CAMPOS & vbCrLf
+                .CommandText = "SELECT " & CAMPOS & vbCrLf
                 .CommandText &= " FROM caso c " & vbCrLf
                 .CommandText &= " LEFT JOIN caso_linea cl ON cl.caso_id=c.id" & vbCrLf
                 ' DATE() drops the time on both sides, so hasta covers its whole day: a case at
@@ -384,14 +384,15 @@ Public Class caso
                     .Parameters.AddWithValue("categoria_id", categoria_id)
                 End If
                 If resuelto = "Si" Then
-                    .CommandText &= "AND c.fecha_resolucion <> NULL "
-                ElseIf resuelto = "No then" Then
-                    .CommandText &= "AND c.fecha_resolucion = NULL "
+                    .CommandText &= "AND c.fecha_resolucion <> ?sin_resolucion "
+                ElseIf resuelto = "No" Then
+                    .CommandText &= "AND (ISNULL(c.fecha_resolucion) OR c.fecha_resolucion = ?sin_resolucion) "
                 End If
                 ' At most 100 cases are returned.
-                .CommandText &= " ORDER BY cl.fechahora  desc LIMIT 100 "
+                .CommandText &= " GROUP BY " & CAMPOS & " ORDER BY MAX(cl.fechahora) desc LIMIT 100 "
                 .Parameters.AddWithValue("desde", desde)
                 .Parameters.AddWithValue("hasta", hasta)
+                .Parameters.AddWithValue("sin_resolucion", "1900-01-01 00:00:00")
                 .Connection = _Conexion
                 Dim _Da As New MySqlDataAdapter(_Cmd)
                 Dim Dt As New DataTable

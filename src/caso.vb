@@ -275,7 +275,7 @@ End Property
         Dim _Param As New MySqlParameter
         Dim _Transaccion As MySqlTransaction
         Using _Comando As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -332,7 +332,7 @@ End Property
         Dim _Param As New MySqlParameter
         Dim _Transaccion As MySqlTransaction
         Using _Comando As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -390,7 +390,7 @@ End Property
         Dim _Param As New MySqlParameter
         Dim _Transaccion As MySqlTransaction
         Using _Comando As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -456,7 +456,7 @@ End Property
         Dim _Param As New MySqlParameter
         Dim _Transaccion As MySqlTransaction
         Using _Comando As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -599,14 +599,14 @@ End Property
     ''' <summary>
     ''' Dates are compared by day only, both ends inclusive, so when desde and hasta fall on the
     ''' same day the whole day is returned. A categoria_id of 0 or less applies no category filter.
-    ''' DISTINCT folds the one row per case line back to one row per case, and at most 100 cases
+    ''' Grouping on the selected columns folds the one row per case line back to one row per case, and at most 100 cases
     ''' come back.
     ''' </summary>
     Public Shared Function FillListByFilter(ByRef _Conexion As MySqlConnection,desde As DateTime,hasta As DateTime,categoria_id As integer,resuelto As String) As List(Of caso)
         Using _Comando As New MySqlCommand
             Dim _ListExp As New List(Of caso)
             With _Comando
-                 .CommandText = "SELECT DISTINCT " & CAMPOS & vbCrLf
+                 .CommandText = "SELECT " & CAMPOS & vbCrLf
                 .CommandText &= " FROM caso c " & vbCrLf
                 .CommandText &= " LEFT JOIN caso_linea cl ON cl.caso_id=c.id" & vbCrLf
                 .CommandText &= " WHERE DATE(c.fechahora) BETWEEN DATE(?desde) AND DATE(?hasta) "
@@ -615,13 +615,14 @@ End Property
                     .Parameters.AddWithValue("categoria_id", categoria_id )
                 End If
                 if ( resuelto = "Si" ) then 
-                    .CommandText &= "AND c.fecha_resolucion <> NULL "
-                ElseIf ( resuelto = "No then" ) then 
-                    .CommandText &= "AND c.fecha_resolucion = NULL "
+                    .CommandText &= "AND c.fecha_resolucion <> ?sin_resolucion "
+                ElseIf ( resuelto = "No" ) then 
+                    .CommandText &= "AND (ISNULL(c.fecha_resolucion) OR c.fecha_resolucion = ?sin_resolucion) "
                 End If
-                .CommandText &= " ORDER BY cl.fechahora  desc LIMIT 100 "
+                .CommandText &= " GROUP BY " & CAMPOS & " ORDER BY MAX(cl.fechahora)  desc LIMIT 100 "
                 .Parameters.AddWithValue("desde", desde )
                 .Parameters.AddWithValue("hasta", hasta )
+                .Parameters.AddWithValue("sin_resolucion", "1900-01-01 00:00:00" )
                 .Connection = _Conexion
             End With
            

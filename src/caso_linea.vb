@@ -262,7 +262,7 @@ Public Class caso_linea
         Dim fila As New MySqlParameter
         Dim tran As MySqlTransaction
         Using cmd As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -335,7 +335,7 @@ Public Class caso_linea
         Dim fila As New MySqlParameter
         Dim tran As MySqlTransaction
         Using cmd As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -408,7 +408,7 @@ Public Class caso_linea
         Dim fila As New MySqlParameter
         Dim tran As MySqlTransaction
         Using cmd As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -488,7 +488,7 @@ Public Class caso_linea
         Dim fila As New MySqlParameter
         Dim tran As MySqlTransaction
         Using cmd As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then

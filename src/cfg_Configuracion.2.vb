@@ -550,12 +550,14 @@ Public Class cfg_Configuracion
             Dim valor = parametro.GetValor("IVA VENTA POR DEFECTO", 21, "Porcentaje o TIPO (EX/NG) de IVA a tomar por defecto cuando no viene definido en los productos o conceptos de que se trate.")
             Dim numero As Decimal
             ' Parsing and formatting both follow the current culture, so 21 comes back as "21.00"
-            ' or "21,00" depending on the decimal mark. Type codes such as EX or NG are not
-            ' numeric and come back as "0.00", the same as unreadable text, so a type code is
-            ' never returned from here.
+            ' or "21,00" depending on the decimal mark. The type codes EX and NG are not
+            ' numeric and are returned as the code itself, in upper case. Other unreadable text
+            ' comes back as "0.00".
             If Decimal.TryParse(valor, numero) Then
                 Return numero.ToString("0.00")
             End If
+            Dim tipoIva As String = CStr(valor).Trim().ToUpper()
+            If tipoIva = "EX" OrElse tipoIva = "NG" Then Return tipoIva
             ' This literal always uses a dot, whereas a parsed value uses the culture's decimal
             ' mark.
             Return "0.00"

@@ -567,11 +567,13 @@ Public Class cfg_Configuracion
             Dim valor = parametro.GetValor("IVA VENTA POR DEFECTO", 21, "Porcentaje o TIPO (EX/NG) de IVA a tomar por defecto cuando no viene definido en los productos o conceptos de que se trate.")
             Dim valorDecimal As Decimal
             ' TryParse and ToString("0.00") both use the current culture. For example, "21" gives
-            ' "21,00" under a comma-decimal culture. Any value that does not parse returns the
-            ' literal "0.00".
+            ' "21,00" under a comma-decimal culture. The type codes EX and NG are returned in
+            ' upper case, and any other value that does not parse returns the literal "0.00".
             Dim convertido = Decimal.TryParse(valor, valorDecimal)
             If convertido Then
                 Return valorDecimal.ToString("0.00")
+            ElseIf valor.Trim.ToUpper = "EX" OrElse valor.Trim.ToUpper = "NG" Then
+                Return valor.Trim.ToUpper
             Else
                 Return "0.00"
             End If

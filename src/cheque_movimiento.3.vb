@@ -988,13 +988,13 @@ Public Class cheque_movimiento
                 ' Results are limited to the branches of the session company, whose ids are put
                 ' into the SQL text, not passed as a parameter.
                 .CommandText = "SELECT " & CAMPOS & " FROM cheque_movimiento c " & vbCrLf _
-                                & " WHERE fechahora BETWEEN ?desde AND ?hasta" _
+                                & " WHERE fechahora >= ?desde AND fechahora < ?hasta" _
                                 & " AND sucursal_id IN (" & ClsVariablesSesion.Instancia.Empresa.StringIdsSucursales & ")"
                 ' Both bounds are cut to midnight: a desde or hasta at 14:30 becomes 00:00 of that
-                ' day. BETWEEN includes both ends, so the window runs from desde 00:00:00 through
-                ' hasta 00:00:00.
+                ' day. The window runs from desde 00:00:00 up to, but not including, 00:00:00 of
+                ' the day after hasta, so the whole of the hasta day is included.
                 .Parameters.AddWithValue("?desde", desde.Date)
-                .Parameters.AddWithValue("?hasta", hasta.Date)
+                .Parameters.AddWithValue("?hasta", hasta.Date.AddDays(1))
                 .Connection = _Conexion
                 Dim da As New MySqlDataAdapter(com)
                 Dim Dt As New DataTable

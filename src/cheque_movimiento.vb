@@ -561,11 +561,11 @@ Partial Public Class cheque_movimiento
                 ' Rows are limited to the branches of the session's company, whose id list goes
                 ' into the SQL text as given; only the dates are parameters.
                 .CommandText = "SELECT " & CAMPOS & " FROM cheque_movimiento c " & vbCrLf &
-                " WHERE fechahora BETWEEN ?desde AND ?hasta AND sucursal_id IN (" & ClsVariablesSesion.Instancia.Empresa.StringIdsSucursales & ")"
-                ' .Date drops the time of day, so both bounds are compared at midnight of their
-                ' day.
+                " WHERE fechahora >= ?desde AND fechahora < ?hasta AND sucursal_id IN (" & ClsVariablesSesion.Instancia.Empresa.StringIdsSucursales & ")"
+                ' .Date drops the time of day; the range starts at midnight of desde and ends
+                ' before midnight after hasta, so the whole end day is included.
                 .Parameters.AddWithValue("?desde", desde.Date)
-                .Parameters.AddWithValue("?hasta", hasta.Date)
+                .Parameters.AddWithValue("?hasta", hasta.Date.AddDays(1))
 
                 .Connection = _Conexion
 

@@ -204,8 +204,8 @@ Public Class cita_recurso
         Dim p As New MySqlParameter
         Using command As New MySqlCommand
             Dim tran As MySqlTransaction
-            If _Conexion Is Nothing Then _Conexion.Open()
-            ' BeginTransaction needs an open connection, so callers pass one already opened.
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
+            ' BeginTransaction needs an open connection, so a closed one is opened above.
             If _tran Is Nothing Then tran = _Conexion.BeginTransaction Else tran = _tran
             command.Transaction = tran
             command.Connection = _Conexion
@@ -234,12 +234,12 @@ Public Class cita_recurso
         Dim p As New MySqlParameter
         Using command As New MySqlCommand
             Dim tran As MySqlTransaction
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then tran = _Conexion.BeginTransaction Else tran = _tran
             command.Transaction = tran
             command.Connection = _Conexion
             Try
-                command.CommandText = "UPDATE cita_recurso SET WHERE cita_id=?cita_id"
+                command.CommandText = "UPDATE cita_recurso SET recurso_id=?recurso_id WHERE cita_id=?cita_id AND recurso_id=?recurso_id"
                 command.Parameters.Add("?cita_id", MySqlDbType.Int32, 11).Value = Me.cita_id
                 command.Parameters.Add("?recurso_id", MySqlDbType.Int32, 11).Value = Me.recurso_id
                 command.ExecuteNonQuery()
@@ -256,13 +256,13 @@ Public Class cita_recurso
         Dim p As New MySqlParameter
         Using command As New MySqlCommand
             Dim tran As MySqlTransaction
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then tran = _Conexion.BeginTransaction Else tran = _tran
             command.Transaction = tran
             command.Connection = _Conexion
             Try
                 command.CommandText = "INSERT INTO cita_recurso (cita_id,recurso_id) VALUES (?cita_id,?recurso_id)" & vbCrLf &
-                    " ON DUPLICATE KEY UPDATE"
+                    " ON DUPLICATE KEY UPDATE recurso_id=?recurso_id"
                 command.Parameters.Add("?cita_id", MySqlDbType.Int32, 11).Value = Me.cita_id
                 command.Parameters.Add("?recurso_id", MySqlDbType.Int32, 11).Value = Me.recurso_id
                 command.ExecuteNonQuery()
@@ -284,12 +284,12 @@ Public Class cita_recurso
         Dim p As New MySqlParameter
         Using command As New MySqlCommand
             Dim tran As MySqlTransaction
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then tran = _Conexion.BeginTransaction Else tran = _tran
             command.Transaction = tran
             command.Connection = _Conexion
             Try
-                command.CommandText = "DELETE FROM cita_recurso WHERE cita_id=?cita_id"
+                command.CommandText = "DELETE FROM cita_recurso WHERE cita_id=?cita_id AND recurso_id=?recurso_id"
                 command.Parameters.Add("?cita_id", MySqlDbType.Int32, 11).Value = Me.cita_id
                 command.Parameters.Add("?recurso_id", MySqlDbType.Int32, 11).Value = Me.recurso_id
                 command.ExecuteNonQuery()

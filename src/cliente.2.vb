@@ -138,8 +138,8 @@ Partial Public Class cliente
     Public Shared Sub ReordenarNumerosDeLegajos(ByRef _Conexion As MySqlConnection, ByRef _tran As MySqlTransaction)
         Using cmd As New MySqlCommand()
             With cmd
-                If _Conexion Is Nothing Then _Conexion.Open()
-                If _tran Is Nothing Then _Conexion.BeginTransaction()
+                If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
+                Dim tranLocal As MySqlTransaction = If(_tran, _Conexion.BeginTransaction())
 
                 ' Numbers active customers 1, 2, 3… in the order MySQL walks the UPDATE, which no
                 ' ORDER BY fixes. Every customer removed at either level gets legajo 0. Example:
@@ -151,8 +151,10 @@ Partial Public Class cliente
                 "SET c.legajo = IF((ISNULL(c.baja_cliente) AND e.baja = 0), (@Var := @Var + 1), 0);" & vbNewLine
 
                 .Connection = _Conexion
+                .Transaction = tranLocal
 
                 .ExecuteNonQuery()
+                If _tran Is Nothing Then tranLocal.Commit()
             End With
         End Using
     End Sub

@@ -25,13 +25,13 @@ Partial Public Class cliente
                 ' The returned usuario_id comes from the assignment row in
                 ' cliente_usuario_sucursal, not from the cliente row.
                 Dim cmpUsuario As String = CAMPOS.Replace("c.usuario_id", "cu.usuario_id as usuario_id")
-                ' Each birth date is moved into fecha1's year and then compared as a date.
+                ' Each birth date is moved into fecha1's year, and also into fecha2's year, and then compared as a date.
                 ' Example: fecha1 2024-03-01, fecha2 2024-03-31 and birth date 1990-03-15 give
                 ' '2024-03-15', which is in range. The birth year itself never takes part.
                 .CommandText = "SELECT " & cmpUsuario & " FROM entidad e
  JOIN cliente c ON c.entidad_id=e.id
  LEFT JOIN cliente_usuario_sucursal cu ON cu.cliente_id=e.id 
- WHERE CONCAT(?anoFecha1,DATE_FORMAT(e.fecha_nacimiento,'-%m-%d')) BETWEEN DATE(?fecha1) AND DATE(?fecha2) AND e.baja=0 AND ISNULL(c.baja_cliente)
+ WHERE (CONCAT(?anoFecha1,DATE_FORMAT(e.fecha_nacimiento,'-%m-%d')) BETWEEN DATE(?fecha1) AND DATE(?fecha2) OR CONCAT(?anoFecha2,DATE_FORMAT(e.fecha_nacimiento,'-%m-%d')) BETWEEN DATE(?fecha1) AND DATE(?fecha2)) AND e.baja=0 AND ISNULL(c.baja_cliente)
 "
                 ' Because the join above is a LEFT JOIN, a client with no assignment row can still
                 ' match through its own c.sucursal_id.
@@ -57,6 +57,7 @@ Partial Public Class cliente
                 .CommandText &= " ORDER BY MONTH(e.fecha_nacimiento),DAY(e.fecha_nacimiento)
 "
                 .Parameters.AddWithValue("?anoFecha1", fecha1.Year)
+                .Parameters.AddWithValue("?anoFecha2", fecha2.Year)
                 .Parameters.AddWithValue("?fecha1", fecha1)
                 .Parameters.AddWithValue("?fecha2", fecha2)
                 ' Both update-date parameters are always added, but the SQL only uses them when
@@ -95,7 +96,7 @@ Partial Public Class cliente
                 .CommandText = "SELECT " & cmpUsuario & " FROM entidad e
  JOIN cliente c ON c.entidad_id=e.id
  JOIN cliente_usuario_sucursal cu ON cu.cliente_id=e.id AND cu.sucursal_id IN (" & ClsVariablesSesion.Instancia.Empresa.StringIdsSucursales & ")
- WHERE CONCAT(?anoFecha1,DATE_FORMAT(c.fecha_casamiento,'-%m-%d')) BETWEEN DATE(?fecha1) AND DATE(?fecha2) AND e.baja=0 AND ISNULL(c.baja_cliente)
+ WHERE (CONCAT(?anoFecha1,DATE_FORMAT(c.fecha_casamiento,'-%m-%d')) BETWEEN DATE(?fecha1) AND DATE(?fecha2) OR CONCAT(?anoFecha2,DATE_FORMAT(c.fecha_casamiento,'-%m-%d')) BETWEEN DATE(?fecha1) AND DATE(?fecha2)) AND e.baja=0 AND ISNULL(c.baja_cliente)
 "
 
                 If UsuarioID > 0 Then
@@ -115,6 +116,7 @@ Partial Public Class cliente
                 .CommandText &= " ORDER BY MONTH(c.fecha_casamiento),DAY(c.fecha_casamiento)
 "
                 .Parameters.AddWithValue("?anoFecha1", fecha1.Year)
+                .Parameters.AddWithValue("?anoFecha2", fecha2.Year)
                 .Parameters.AddWithValue("?fecha1", fecha1)
                 .Parameters.AddWithValue("?fecha2", fecha2)
                 .Parameters.AddWithValue("?fecha_actualizacion", fechaActualizacion)
@@ -147,7 +149,7 @@ Partial Public Class cliente
                 .CommandText = "SELECT " & cmpUsuario & " FROM entidad e
  JOIN cliente c ON c.entidad_id=e.id
  LEFT JOIN cliente_usuario_sucursal cu ON cu.cliente_id=e.id 
- WHERE CONCAT(?anoFecha1,DATE_FORMAT(c.fecha_casamiento,'-%m-%d')) BETWEEN ?fecha1 AND ?fecha2 AND e.baja=0 AND ISNULL(c.baja_cliente)
+ WHERE (CONCAT(?anoFecha1,DATE_FORMAT(c.fecha_casamiento,'-%m-%d')) BETWEEN ?fecha1 AND ?fecha2 OR CONCAT(?anoFecha2,DATE_FORMAT(c.fecha_casamiento,'-%m-%d')) BETWEEN ?fecha1 AND ?fecha2) AND e.baja=0 AND ISNULL(c.baja_cliente)
 "
                 ' The branch rule is the same as in FillListByCompleanosTelemarketing: either the
                 ' assignment branch or the client's own branch may match.
@@ -166,6 +168,7 @@ Partial Public Class cliente
                 .CommandText &= " ORDER BY MONTH(c.fecha_casamiento),DAY(c.fecha_casamiento)
 "
                 .Parameters.AddWithValue("?anoFecha1", fecha1.Year)
+                .Parameters.AddWithValue("?anoFecha2", fecha2.Year)
                 .Parameters.AddWithValue("?fecha1", fecha1)
                 .Parameters.AddWithValue("?fecha2", fecha2)
                 .Parameters.AddWithValue("?fecha_actualizacionDesde", fechaActualizacionDesde)
@@ -203,9 +206,9 @@ c.profesion_id,c.ocupacion_id,c.estado_id,c.usuario_id,c.personalidad,c.baja_cli
 e.sexo,e.domicilio,e.fecha_nacimiento,e.tipo_documento,e.nro_documento,e.mail,e.observacion,e.iva,e.foto,e.localidad_id,e.baja
  FROM entidad e JOIN cliente c ON c.entidad_id=e.id  where e.id not in
 (SELECT e.id FROM entidad e JOIN cliente c ON c.entidad_id=e.id join tarea t on e.id = t.entidad_id left join tarea_categoria tc on tc.id = t.tarea_categoria_id
-where DATE_FORMAT(e.fecha_nacimiento, '%m %d') BETWEEN DATE_FORMAT(?fecha1, '%m %d') and DATE_FORMAT(?fecha2, '%m %d') 
-and tc.id = ?tarea_categoria_id and DATEDIFF(e.fecha_nacimiento,t.fecha_hora_tarea) <= 90)
-and DATE_FORMAT(e.fecha_nacimiento, '%m %d') BETWEEN DATE_FORMAT(?fecha1, '%m %d') and DATE_FORMAT(?fecha2, '%m %d')
+where (CONCAT(YEAR(?fecha1),DATE_FORMAT(e.fecha_nacimiento,'-%m-%d')) BETWEEN DATE(?fecha1) AND DATE(?fecha2) OR CONCAT(YEAR(?fecha2),DATE_FORMAT(e.fecha_nacimiento,'-%m-%d')) BETWEEN DATE(?fecha1) AND DATE(?fecha2)) 
+and tc.id = ?tarea_categoria_id and DATEDIFF(?fecha1,t.fecha_hora_tarea) <= 90)
+and (CONCAT(YEAR(?fecha1),DATE_FORMAT(e.fecha_nacimiento,'-%m-%d')) BETWEEN DATE(?fecha1) AND DATE(?fecha2) OR CONCAT(YEAR(?fecha2),DATE_FORMAT(e.fecha_nacimiento,'-%m-%d')) BETWEEN DATE(?fecha1) AND DATE(?fecha2))
  AND e.baja = 0 AND ISNULL(c.baja_cliente) and not ISNULL(e.domicilio) AND not e.domicilio like '%mudo%'
 ORDER BY DATE_FORMAT(fecha_nacimiento, '%m %d'),e.apellido,e.nombre 
    "
@@ -217,9 +220,9 @@ c.profesion_id,c.ocupacion_id,c.estado_id,c.usuario_id,c.personalidad,c.baja_cli
 e.sexo,e.domicilio,e.fecha_nacimiento,e.tipo_documento,e.nro_documento,e.mail,e.observacion,e.iva,e.foto,e.localidad_id,e.baja
  FROM entidad e JOIN cliente c ON c.entidad_id=e.id  where e.id not in
 (SELECT e.id FROM entidad e JOIN cliente c ON c.entidad_id=e.id join tarea t on e.id = t.entidad_id left join tarea_categoria tc on tc.id = t.tarea_categoria_id
-where DATE_FORMAT(c.fecha_casamiento, '%m %d') BETWEEN DATE_FORMAT(?fecha1, '%m %d') and DATE_FORMAT(?fecha2, '%m %d') 
-and tc.id = ?tarea_categoria_id and DATEDIFF(c.fecha_casamiento,t.fecha_hora_tarea) <= 90)
-and DATE_FORMAT(c.fecha_casamiento, '%m %d') BETWEEN DATE_FORMAT(?fecha1, '%m %d') and DATE_FORMAT(?fecha2, '%m %d')
+where (CONCAT(YEAR(?fecha1),DATE_FORMAT(c.fecha_casamiento,'-%m-%d')) BETWEEN DATE(?fecha1) AND DATE(?fecha2) OR CONCAT(YEAR(?fecha2),DATE_FORMAT(c.fecha_casamiento,'-%m-%d')) BETWEEN DATE(?fecha1) AND DATE(?fecha2)) 
+and tc.id = ?tarea_categoria_id and DATEDIFF(?fecha1,t.fecha_hora_tarea) <= 90)
+and (CONCAT(YEAR(?fecha1),DATE_FORMAT(c.fecha_casamiento,'-%m-%d')) BETWEEN DATE(?fecha1) AND DATE(?fecha2) OR CONCAT(YEAR(?fecha2),DATE_FORMAT(c.fecha_casamiento,'-%m-%d')) BETWEEN DATE(?fecha1) AND DATE(?fecha2))
  AND e.baja = 0 AND ISNULL(c.baja_cliente) and not ISNULL(e.domicilio) AND not e.domicilio like '%mudo%'
 ORDER BY DATE_FORMAT(fecha_casamiento, '%m %d'),e.apellido,e.nombre 
    "
@@ -233,9 +236,9 @@ ORDER BY DATE_FORMAT(fecha_casamiento, '%m %d'),e.apellido,e.nombre
  FROM entidad e JOIN cliente c ON c.entidad_id=e.id  JOIN profesion p ON c.profesion_id = p.id
  WHERE e.id not in
  (SELECT e.id FROM entidad e JOIN cliente c ON c.entidad_id=e.id JOIN profesion p ON c.profesion_id = p.id  JOIN tarea t ON e.id = t.entidad_id LEFT JOIN tarea_categoria tc ON tc.id = t.tarea_categoria_id
- WHERE DATE_FORMAT(p.fecha_celebracion, '%m %d') BETWEEN DATE_FORMAT(?fecha1, '%m %d') and DATE_FORMAT(?fecha2, '%m %d') 
- and tc.id = ?tarea_categoria_id AND DATEDIFF(p.fecha_celebracion,t.fecha_hora_tarea) <= 90)
- and DATE_FORMAT(p.fecha_celebracion, '%m %d') BETWEEN DATE_FORMAT(?fecha1, '%m %d') and DATE_FORMAT(?fecha2, '%m %d') 
+ WHERE (CONCAT(YEAR(?fecha1),DATE_FORMAT(p.fecha_celebracion,'-%m-%d')) BETWEEN DATE(?fecha1) AND DATE(?fecha2) OR CONCAT(YEAR(?fecha2),DATE_FORMAT(p.fecha_celebracion,'-%m-%d')) BETWEEN DATE(?fecha1) AND DATE(?fecha2)) 
+ and tc.id = ?tarea_categoria_id AND DATEDIFF(?fecha1,t.fecha_hora_tarea) <= 90)
+ and (CONCAT(YEAR(?fecha1),DATE_FORMAT(p.fecha_celebracion,'-%m-%d')) BETWEEN DATE(?fecha1) AND DATE(?fecha2) OR CONCAT(YEAR(?fecha2),DATE_FORMAT(p.fecha_celebracion,'-%m-%d')) BETWEEN DATE(?fecha1) AND DATE(?fecha2)) 
  AND e.baja = 0 AND ISNULL(c.baja_cliente) and not ISNULL(e.domicilio) AND not e.domicilio like '%mudo%'
  ORDER BY DATE_FORMAT(p.fecha_celebracion, '%m %d'),e.apellido,e.nombre 
    "
@@ -243,7 +246,7 @@ ORDER BY DATE_FORMAT(fecha_casamiento, '%m %d'),e.apellido,e.nombre
 
                 .Connection = ClsVariablesSesion.Instancia.getConn
                 .Parameters.AddWithValue("?tarea_categoria_id", tarea_categoria_id)
-                ' Only the month and day of fecha1 and fecha2 are used, so the time part is
+                ' Only the date part of fecha1 and fecha2 is used, so the time part is
                 ' dropped.
                 .Parameters.AddWithValue("?fecha1", fecha1.Date)
                 .Parameters.AddWithValue("?fecha2", fecha2.Date)

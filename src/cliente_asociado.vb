@@ -163,7 +163,7 @@ Public Class cliente_asociado
         Dim p As New MySqlParameter
         Using command As New MySqlCommand
             Dim tran As MySqlTransaction
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             ' BeginTransaction needs an open connection.
             If _tran Is Nothing Then tran = _Conexion.BeginTransaction Else tran = _tran
             command.Transaction = tran
@@ -195,7 +195,7 @@ Public Class cliente_asociado
         Dim p As New MySqlParameter
         Using command As New MySqlCommand
             Dim tran As MySqlTransaction
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then tran = _Conexion.BeginTransaction Else tran = _tran
             command.Transaction = tran
             command.Connection = _Conexion
@@ -224,7 +224,7 @@ Public Class cliente_asociado
         Dim p As New MySqlParameter
         Using command As New MySqlCommand
             Dim tran As MySqlTransaction
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then tran = _Conexion.BeginTransaction Else tran = _tran
             command.Transaction = tran
             command.Connection = _Conexion
@@ -254,7 +254,7 @@ Public Class cliente_asociado
         Dim p As New MySqlParameter
         Using command As New MySqlCommand
             Dim tran As MySqlTransaction
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then tran = _Conexion.BeginTransaction Else tran = _tran
             command.Transaction = tran
             command.Connection = _Conexion

@@ -194,7 +194,8 @@ Public Class cliente_categoria_forma_pago
             With comm
                 .CommandText = "SELECT " + cliente_categoria_forma_pago.CAMPOS + " FROM cliente_categoria_forma_pago c WHERE cliente_categoria_id=?cliente_categoria_id AND forma_pago_id=?forma_pago_id"
                 .Connection = _Conexion
-                .Parameters.AddWithValue("id", Id)
+                .Parameters.AddWithValue("?cliente_categoria_id", cliente_categoria_id)
+                .Parameters.AddWithValue("?forma_pago_id", forma_pago_id)
 
                 Dim da As New MySqlDataAdapter(comm)
                 Dim Dt As New DataTable()
@@ -212,7 +213,7 @@ Public Class cliente_categoria_forma_pago
         Dim tran As MySqlTransaction
         Dim strsql As String
         Using cmd As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             ' When no transaction is passed in, this method opens its own and commits or rolls it
             ' back itself. When the caller passes one, the caller alone decides whether to commit
             ' or roll back, including after this method throws.
@@ -249,7 +250,7 @@ Public Class cliente_categoria_forma_pago
         Dim tran As MySqlTransaction
         Dim strsql As String
         Using cmd As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 tran = _Conexion.BeginTransaction
             Else
@@ -258,7 +259,7 @@ Public Class cliente_categoria_forma_pago
             cmd.Transaction = tran
             cmd.Connection = _Conexion
             Try
-                strsql = "UPDATE cliente_categoria_forma_pago SET WHERE cliente_categoria_id=?cliente_categoria_id AND forma_pago_id=?forma_pago_id"
+                strsql = "UPDATE cliente_categoria_forma_pago SET cliente_categoria_id=?cliente_categoria_id, forma_pago_id=?forma_pago_id WHERE cliente_categoria_id=?cliente_categoria_id AND forma_pago_id=?forma_pago_id"
                 cmd.CommandText = strsql
                 p = cmd.Parameters.Add("?cliente_categoria_id", MySqlDbType.UInt32, 10)
                 p.Value = cliente_categoria_id
@@ -280,7 +281,7 @@ Public Class cliente_categoria_forma_pago
         Dim tran As MySqlTransaction
         Dim strsql As String
         Using cmd As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 tran = _Conexion.BeginTransaction
             Else
@@ -290,7 +291,7 @@ Public Class cliente_categoria_forma_pago
             cmd.Connection = _Conexion
             Try
                 strsql = "INSERT INTO cliente_categoria_forma_pago (cliente_categoria_id,forma_pago_id) VALUES (?cliente_categoria_id,?forma_pago_id)
- ON DUPLICATE KEY UPDATE"
+ ON DUPLICATE KEY UPDATE forma_pago_id=?forma_pago_id"
                 cmd.CommandText = strsql
                 p = cmd.Parameters.Add("?cliente_categoria_id", MySqlDbType.UInt32, 10)
                 p.Value = cliente_categoria_id
@@ -318,7 +319,7 @@ Public Class cliente_categoria_forma_pago
         Dim tran As MySqlTransaction
         Dim strsql As String
         Using cmd As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 tran = _Conexion.BeginTransaction
             Else

@@ -180,7 +180,7 @@ Public Class cliente_categoria_forma_pago
     Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
         Dim _param As New MySqlParameter
         Using cmd As New MySqlCommand()
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             Dim _transaccion As MySqlTransaction
             ' Without a caller transaction this method begins, commits and rolls back its own.
             ' With one, it only enlists the command, and committing or rolling back is left to the
@@ -211,7 +211,7 @@ Public Class cliente_categoria_forma_pago
     Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
         Dim _param As New MySqlParameter
         Using cmd As New MySqlCommand()
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             Dim _transaccion As MySqlTransaction
             If _tran Is Nothing Then
                 _transaccion = _Conexion.BeginTransaction
@@ -221,7 +221,7 @@ Public Class cliente_categoria_forma_pago
             cmd.Transaction = _transaccion
             cmd.Connection = _Conexion
             Try
-                cmd.CommandText = "UPDATE cliente_categoria_forma_pago SET WHERE cliente_categoria_id=?cliente_categoria_id AND forma_pago_id=?forma_pago_id"
+                cmd.CommandText = "UPDATE cliente_categoria_forma_pago SET cliente_categoria_id=?cliente_categoria_id, forma_pago_id=?forma_pago_id WHERE cliente_categoria_id=?cliente_categoria_id AND forma_pago_id=?forma_pago_id"
                 cmd.Parameters.Add("?cliente_categoria_id", MySqlDbType.Int32, 10).Value = cliente_categoria_id
                 cmd.Parameters.Add("?forma_pago_id", MySqlDbType.Int32, 10).Value = forma_pago_id
                 cmd.ExecuteNonQuery()
@@ -237,7 +237,7 @@ Public Class cliente_categoria_forma_pago
     Public Function InsertUpdate(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
         Dim _param As New MySqlParameter
         Using cmd As New MySqlCommand()
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             Dim _transaccion As MySqlTransaction
             If _tran Is Nothing Then
                 _transaccion = _Conexion.BeginTransaction
@@ -247,7 +247,7 @@ Public Class cliente_categoria_forma_pago
             cmd.Transaction = _transaccion
             cmd.Connection = _Conexion
             Try
-                cmd.CommandText = "INSERT INTO cliente_categoria_forma_pago (cliente_categoria_id,forma_pago_id) VALUES (?cliente_categoria_id,?forma_pago_id)" & vbCrLf & " ON DUPLICATE KEY UPDATE"
+                cmd.CommandText = "INSERT INTO cliente_categoria_forma_pago (cliente_categoria_id,forma_pago_id) VALUES (?cliente_categoria_id,?forma_pago_id)" & vbCrLf & " ON DUPLICATE KEY UPDATE forma_pago_id=VALUES(forma_pago_id)"
                 cmd.Parameters.Add("?cliente_categoria_id", MySqlDbType.Int32, 10).Value = cliente_categoria_id
                 cmd.Parameters.Add("?forma_pago_id", MySqlDbType.Int32, 10).Value = forma_pago_id
                 cmd.ExecuteNonQuery()
@@ -270,7 +270,7 @@ Public Class cliente_categoria_forma_pago
     Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
         Dim _param As New MySqlParameter
         Using cmd As New MySqlCommand()
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             Dim _transaccion As MySqlTransaction
             If _tran Is Nothing Then
                 _transaccion = _Conexion.BeginTransaction

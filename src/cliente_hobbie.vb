@@ -208,7 +208,7 @@ Public Class cliente_hobbie
             'ACTUALIZA LA CABECERA
             Try
 
-                Comm.CommandText = "UPDATE cliente_hobbie SET WHERE entidad_id=?entidad_id AND hobbie_id=?hobbie_id"
+                Comm.CommandText = "UPDATE cliente_hobbie SET hobbie_id=?hobbie_id WHERE entidad_id=?entidad_id AND hobbie_id=?hobbie_id"
                 Comm.Parameters.Add("?entidad_id", MySqlDbType.UInt32, 10).Value = Me.entidad_id
                 Comm.Parameters.Add("?hobbie_id", MySqlDbType.UInt32, 10).Value = Me.hobbie_id
                 Comm.ExecuteNonQuery()

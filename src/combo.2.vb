@@ -158,8 +158,8 @@ Property baja As DateTime
         End Using
     End Sub
 
-    Public Shadows Function Clone() As cheque
-        Dim Copia As New cheque
+    Public Shadows Function Clone() As combo
+        Dim Copia As New combo
         dbTABLAS.Clone(Me, tabla, Copia)
         Return Copia
     End Function
@@ -168,8 +168,7 @@ Property baja As DateTime
         Return producto_id
     End Function
     Public Function Update(ByRef _Conexion As MySql.Data.MySqlClient.MySqlConnection, Optional ByRef _tran As MySql.Data.MySqlClient.MySqlTransaction = Nothing) As Boolean
-        dbTABLAS.Update(Me, tabla, _Conexion, _tran)
-        Return producto_id
+        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
     End Function
     Public Function InsertUpdate(ByRef _Conexion As MySql.Data.MySqlClient.MySqlConnection, Optional ByRef _tran As MySql.Data.MySqlClient.MySqlTransaction = Nothing) As Integer
         dbTABLAS.InsertUpdate(Me, tabla, _Conexion, _tran)

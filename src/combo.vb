@@ -172,9 +172,7 @@ Public Class combo
         Return producto_id
     End Function
     Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
-        dbTABLAS.Update(Me, tabla, _Conexion, _tran)
-        ' True only means producto_id is non-zero. It does not report whether a row was changed.
-        Return producto_id <> 0
+        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
     End Function
     Public Function InsertUpdate(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
         dbTABLAS.InsertUpdate(Me, tabla, _Conexion, _tran)
@@ -310,7 +308,7 @@ Public Class combo
                 If activos Then
                     .CommandText += " WHERE p.baja IS NULL AND c.baja IS NULL"
                 Else
-                    .CommandText += " WHERE p.baja IS NOT NULL OR c.baja IS NOT NULL"
+                    .CommandText += " WHERE (p.baja IS NOT NULL OR c.baja IS NOT NULL)"
                 End If
                 If comboProdId <> 0 Then
                     .CommandText += " AND c.producto_id = ?comboProdId "

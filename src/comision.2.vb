@@ -432,7 +432,7 @@ Public Class comision
             Dim lista As New List(Of comision)
             With cmd
                 .CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & vbCrLf
-                .CommandText &= "WHERE proceso_id = ?proceso_id"
+                .CommandText &= "WHERE proceso_cat_id = ?proceso_id"
                 .Parameters.AddWithValue("?proceso_id", proceso_id)
                 .Connection = _Conexion
                 Dim da As New MySqlDataAdapter(cmd)
@@ -634,7 +634,7 @@ Public Class comision
             cmd.Connection = _Conexion
             Try
                 cmd.CommandText = "UPDATE comision SET porcentaje=?porcentaje WHERE id=?id"
-                param = cmd.Parameters.Add("?id", MySqlDbType.UInt16, 3)
+                param = cmd.Parameters.Add("?id", MySqlDbType.Int32, 3)
                 param.Value = id
                 param = cmd.Parameters.Add("?porcentaje", MySqlDbType.Decimal, 10)
                 param.Value = porcentaje

@@ -126,7 +126,8 @@ Public Class comision_comision_condicion
                 .CommandText = "SELECT " & CAMPOS & " FROM comision_comision_condicion c" &
                     " WHERE comision_condicion_id=?comision_condicion_id AND comision_id=?comision_id"
                 .Connection = _Conexion
-                .Parameters.AddWithValue("id", Id)
+                .Parameters.AddWithValue("?comision_condicion_id", comision_condicion_id)
+                .Parameters.AddWithValue("?comision_id", comision_id)
                 Dim da As MySqlDataAdapter = New MySqlDataAdapter(command)
                 Dim Dt As DataTable = New DataTable()
                 da.Fill(Dt)

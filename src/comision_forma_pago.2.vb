@@ -221,7 +221,8 @@ Public Class comision_forma_pago
             With comm
                 .CommandText = "SELECT " & CAMPOS & " FROM comision_forma_pago c WHERE comision_id=?comision_id AND forma_pago_id=?forma_pago_id"
                 .Connection = _Conexion
-                .Parameters.AddWithValue("id", Id)
+                .Parameters.AddWithValue("?comision_id", comision_id)
+                .Parameters.AddWithValue("?forma_pago_id", forma_pago_id)
                 Dim da As New MySql.Data.MySqlClient.MySqlDataAdapter(comm)
                 Dim Dt As New DataTable
                 da.Fill(Dt)
@@ -241,8 +242,8 @@ Public Class comision_forma_pago
         Dim NewParam As New MySql.Data.MySqlClient.MySqlParameter
         Dim Tran As MySql.Data.MySqlClient.MySqlTransaction
         Using comm = New MySql.Data.MySqlClient.MySqlCommand()
-            If _Conexion Is Nothing Then _Conexion.Open()
-            ' BeginTransaction needs _Conexion to be open already. It is not opened on this path.
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
+            ' BeginTransaction needs _Conexion to be open already. It is opened above when closed.
             If _tran Is Nothing Then Tran = _Conexion.BeginTransaction Else Tran = _tran
 
             With comm
@@ -278,7 +279,7 @@ Public Class comision_forma_pago
         Dim NewParam As New MySql.Data.MySqlClient.MySqlParameter
         Dim Tran As MySql.Data.MySqlClient.MySqlTransaction
         Using comm = New MySql.Data.MySqlClient.MySqlCommand()
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then Tran = _Conexion.BeginTransaction Else Tran = _tran
 
             With comm
@@ -286,7 +287,7 @@ Public Class comision_forma_pago
                 .Connection = _Conexion
 
                 Try
-                    .CommandText = "UPDATE comision_forma_pago SET" &
+                    .CommandText = "UPDATE comision_forma_pago SET comision_id=?comision_id, forma_pago_id=?forma_pago_id" &
                                    " WHERE comision_id=?comision_id AND forma_pago_id=?forma_pago_id"
                     NewParam = .Parameters.Add("?comision_id", MySql.Data.MySqlClient.MySqlDbType.UInt16, 3)
                     NewParam.Value = comision_id
@@ -313,7 +314,7 @@ Public Class comision_forma_pago
         Dim NewParam As New MySql.Data.MySqlClient.MySqlParameter
         Dim Tran As MySql.Data.MySqlClient.MySqlTransaction
         Using comm = New MySql.Data.MySqlClient.MySqlCommand()
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then Tran = _Conexion.BeginTransaction Else Tran = _tran
 
             With comm
@@ -322,7 +323,7 @@ Public Class comision_forma_pago
 
                 Try
                     .CommandText = "INSERT INTO comision_forma_pago (comision_id,forma_pago_id) VALUES (?comision_id,?forma_pago_id)" & vbCrLf &
-                                   " ON DUPLICATE KEY UPDATE"
+                                   " ON DUPLICATE KEY UPDATE comision_id=VALUES(comision_id)"
                     NewParam = .Parameters.Add("?comision_id", MySql.Data.MySqlClient.MySqlDbType.UInt16, 3)
                     NewParam.Value = comision_id
                     NewParam = .Parameters.Add("?forma_pago_id", MySql.Data.MySqlClient.MySqlDbType.UInt32, 10)
@@ -351,7 +352,7 @@ Public Class comision_forma_pago
         Dim NewParam As New MySql.Data.MySqlClient.MySqlParameter
         Dim Tran As MySql.Data.MySqlClient.MySqlTransaction
         Using comm = New MySql.Data.MySqlClient.MySqlCommand()
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then Tran = _Conexion.BeginTransaction Else Tran = _tran
 
             With comm

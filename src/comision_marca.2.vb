@@ -111,7 +111,8 @@ Public Class comision_marca
             With comm
                 .CommandText = "SELECT " & CAMPOS & " FROM comision_marca c WHERE comision_id=?comision_id AND marca_id=?marca_id"
                 .Connection = _Conexion
-                .Parameters.AddWithValue("id", Id)
+                .Parameters.AddWithValue("?comision_id", comision_id)
+                .Parameters.AddWithValue("?marca_id", marca_id)
 
                 Dim da As New MySqlDataAdapter(comm)
                 Dim Dt As New DataTable
@@ -204,7 +205,7 @@ Public Class comision_marca
             cmd.Transaction = cmd_tran
             cmd.Connection = _Conexion
             Try
-                cmd.CommandText = "UPDATE comision_marca SET WHERE comision_id=?comision_id AND marca_id=?marca_id"
+                cmd.CommandText = "UPDATE comision_marca SET comision_id=?comision_id, marca_id=?marca_id WHERE comision_id=?comision_id AND marca_id=?marca_id"
 
                 sql_param = cmd.Parameters.Add("?comision_id", MySqlDbType.UInt16, 3)
                 sql_param.Value = comision_id
@@ -235,7 +236,7 @@ Public Class comision_marca
             Try
                 cmd.CommandText = "INSERT INTO comision_marca (comision_id,marca_id) VALUES "
                 cmd.CommandText &= "(?comision_id,?marca_id)
- ON DUPLICATE KEY UPDATE"
+ ON DUPLICATE KEY UPDATE marca_id=VALUES(marca_id)"
                 sql_param = cmd.Parameters.Add("?comision_id", MySqlDbType.UInt16, 3)
                 sql_param.Value = comision_id
                 sql_param = cmd.Parameters.Add("?marca_id", MySqlDbType.UInt32, 10)

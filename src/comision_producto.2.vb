@@ -133,7 +133,8 @@ Public Class comision_producto
          With cmdFill
             .CommandText = "SELECT " & CAMPOS & " FROM comision_producto c WHERE comision_id=?comision_id AND producto_id=?producto_id"
             .Connection = _Conexion
-            .Parameters.AddWithValue("id", Id)
+            .Parameters.AddWithValue("?comision_id", Me.comision_id)
+            .Parameters.AddWithValue("?producto_id", Me.producto_id)
             Dim da = New MySqlDataAdapter(cmdFill)
             Dim dt As New DataTable()
             da.Fill(dt)
@@ -196,7 +197,7 @@ Public Class comision_producto
       Dim NewParameter As New MySqlParameter
       Dim Tran As MySqlTransaction
       Using cmd As New MySqlCommand
-         If _Conexion Is Nothing Then _Conexion.Open()
+         If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
          If _tran Is Nothing Then Tran = _Conexion.BeginTransaction() Else Tran = _tran
          cmd.Transaction = Tran
          cmd.Connection = _Conexion
@@ -228,12 +229,12 @@ Public Class comision_producto
       Dim NewParameter As New MySqlParameter
       Dim Tran As MySqlTransaction
       Using cmd As New MySqlCommand
-         If _Conexion Is Nothing Then _Conexion.Open()
+         If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
          If _tran Is Nothing Then Tran = _Conexion.BeginTransaction() Else Tran = _tran
          cmd.Transaction = Tran
          cmd.Connection = _Conexion
          Try
-            cmd.CommandText = "UPDATE comision_producto SET WHERE comision_id=?comision_id AND producto_id=?producto_id"
+            cmd.CommandText = "UPDATE comision_producto SET comision_id=?comision_id, producto_id=?producto_id WHERE comision_id=?comision_id AND producto_id=?producto_id"
             NewParameter = cmd.Parameters.Add("?comision_id", MySqlDbType.UInt16, 3)
             NewParameter.Value = Me.comision_id
             NewParameter = cmd.Parameters.Add("?producto_id", MySqlDbType.UInt32, 10)
@@ -251,13 +252,13 @@ Public Class comision_producto
         Dim NewParameter As New MySqlParameter
         Dim Tran As MySqlTransaction
         Using cmd As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then Tran = _Conexion.BeginTransaction() Else Tran = _tran
             cmd.Transaction = Tran
             cmd.Connection = _Conexion
             Try
                 cmd.CommandText = "INSERT INTO comision_producto (comision_id,producto_id) VALUES (?comision_id,?producto_id)
- ON DUPLICATE KEY UPDATE"
+ ON DUPLICATE KEY UPDATE producto_id=VALUES(producto_id)"
                 NewParameter = cmd.Parameters.Add("?comision_id", MySqlDbType.UInt16, 3)
                 NewParameter.Value = Me.comision_id
                 NewParameter = cmd.Parameters.Add("?producto_id", MySqlDbType.UInt32, 10)
@@ -283,7 +284,7 @@ Public Class comision_producto
       Dim NewParameter As New MySqlParameter
       Dim Tran As MySqlTransaction
       Using cmd As New MySqlCommand
-      If _Conexion Is Nothing Then _Conexion.Open()
+      If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
       If _tran Is Nothing Then Tran = _Conexion.BeginTransaction() Else Tran = _tran
       cmd.Transaction = Tran
       cmd.Connection = _Conexion

@@ -166,7 +166,7 @@ Public Class comision_producto
         Dim oParam As New MySql.Data.MySqlClient.MySqlParameter
         Dim Tran As MySql.Data.MySqlClient.MySqlTransaction
         Using Cmd As New MySql.Data.MySqlClient.MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then Tran = _Conexion.BeginTransaction Else Tran = _tran
             Cmd.Transaction = Tran
             Cmd.Connection = _Conexion
@@ -195,12 +195,12 @@ Public Class comision_producto
         Dim oParam As New MySql.Data.MySqlClient.MySqlParameter
         Dim Tran As MySql.Data.MySqlClient.MySqlTransaction
         Using Cmd As New MySql.Data.MySqlClient.MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then Tran = _Conexion.BeginTransaction Else Tran = _tran
             Cmd.Transaction = Tran
             Cmd.Connection = _Conexion
             Try
-                Cmd.CommandText = "UPDATE comision_producto SET WHERE comision_id=?comision_id AND producto_id=?producto_id"
+                Cmd.CommandText = "UPDATE comision_producto SET comision_id=?comision_id, producto_id=?producto_id WHERE comision_id=?comision_id AND producto_id=?producto_id"
                 Cmd.Parameters.Add("?comision_id", MySql.Data.MySqlClient.MySqlDbType.UInt16, 3).Value = Me.comision_id
                 Cmd.Parameters.Add("?producto_id", MySql.Data.MySqlClient.MySqlDbType.UInt32, 10).Value = Me.producto_id
                 Cmd.ExecuteNonQuery()
@@ -219,13 +219,13 @@ Public Class comision_producto
         Dim oParam As New MySql.Data.MySqlClient.MySqlParameter
         Dim Tran As MySql.Data.MySqlClient.MySqlTransaction
         Using Cmd As New MySql.Data.MySqlClient.MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then Tran = _Conexion.BeginTransaction Else Tran = _tran
             Cmd.Transaction = Tran
             Cmd.Connection = _Conexion
             Try
                 Cmd.CommandText = "INSERT INTO comision_producto (comision_id,producto_id) VALUES (?comision_id,?producto_id)" & vbNewLine
-                Cmd.CommandText += " ON DUPLICATE KEY UPDATE"
+                Cmd.CommandText += " ON DUPLICATE KEY UPDATE producto_id=VALUES(producto_id)"
                 Cmd.Parameters.Add("?comision_id", MySql.Data.MySqlClient.MySqlDbType.UInt16, 3).Value = Me.comision_id
                 Cmd.Parameters.Add("?producto_id", MySql.Data.MySqlClient.MySqlDbType.UInt32, 10).Value = Me.producto_id
                 Cmd.ExecuteNonQuery()
@@ -251,7 +251,7 @@ Public Class comision_producto
         Dim oParam As New MySql.Data.MySqlClient.MySqlParameter
         Dim Tran As MySql.Data.MySqlClient.MySqlTransaction
         Using Cmd As New MySql.Data.MySqlClient.MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             ' With a caller transaction the delete stays pending until the caller commits. Without
             ' one it is committed before returning.
             If _tran Is Nothing Then Tran = _Conexion.BeginTransaction Else Tran = _tran

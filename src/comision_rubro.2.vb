@@ -130,7 +130,8 @@ Public Class comision_rubro
          With cmdFill
             .CommandText = "SELECT " & CAMPOS & " FROM comision_rubro c WHERE rubro_id=?rubro_id AND comision_id=?comision_id"
             .Connection = _Conexion
-            .Parameters.AddWithValue("id", Id)
+            .Parameters.AddWithValue("?rubro_id", Me.rubro_id)
+            .Parameters.AddWithValue("?comision_id", Me.comision_id)
             Dim da = New MySqlDataAdapter(cmdFill)
             Dim dt As New DataTable()
             da.Fill(dt)
@@ -190,7 +191,7 @@ Public Class comision_rubro
       Dim NewParameter As New MySqlParameter
       Dim Tran As MySqlTransaction
       Using cmd As New MySqlCommand
-         If _Conexion Is Nothing Then _Conexion.Open()
+         If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
          If _tran Is Nothing Then Tran = _Conexion.BeginTransaction() Else Tran = _tran
          cmd.Transaction = Tran
          cmd.Connection = _Conexion
@@ -219,12 +220,12 @@ Public Class comision_rubro
       Dim NewParameter As New MySqlParameter
       Dim Tran As MySqlTransaction
       Using cmd As New MySqlCommand
-         If _Conexion Is Nothing Then _Conexion.Open()
+         If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
          If _tran Is Nothing Then Tran = _Conexion.BeginTransaction() Else Tran = _tran
          cmd.Transaction = Tran
          cmd.Connection = _Conexion
          Try
-            cmd.CommandText = "UPDATE comision_rubro SET WHERE rubro_id=?rubro_id AND comision_id=?comision_id"
+            cmd.CommandText = "UPDATE comision_rubro SET rubro_id=?rubro_id, comision_id=?comision_id WHERE rubro_id=?rubro_id AND comision_id=?comision_id"
             NewParameter = cmd.Parameters.Add("?rubro_id", MySqlDbType.UInt24, 5)
             NewParameter.Value = Me.rubro_id
             NewParameter = cmd.Parameters.Add("?comision_id", MySqlDbType.UInt16, 3)
@@ -242,13 +243,13 @@ Public Class comision_rubro
         Dim NewParameter As New MySqlParameter
         Dim Tran As MySqlTransaction
         Using cmd As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then Tran = _Conexion.BeginTransaction() Else Tran = _tran
             cmd.Transaction = Tran
             cmd.Connection = _Conexion
             Try
                 cmd.CommandText = "INSERT INTO comision_rubro (rubro_id,comision_id) VALUES (?rubro_id,?comision_id)
- ON DUPLICATE KEY UPDATE"
+ ON DUPLICATE KEY UPDATE rubro_id=?rubro_id"
                 NewParameter = cmd.Parameters.Add("?rubro_id", MySqlDbType.UInt24, 5)
                 NewParameter.Value = Me.rubro_id
                 NewParameter = cmd.Parameters.Add("?comision_id", MySqlDbType.UInt16, 3)
@@ -274,7 +275,7 @@ Public Class comision_rubro
       Dim NewParameter As New MySqlParameter
       Dim Tran As MySqlTransaction
       Using cmd As New MySqlCommand
-      If _Conexion Is Nothing Then _Conexion.Open()
+      If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
       If _tran Is Nothing Then Tran = _Conexion.BeginTransaction() Else Tran = _tran
       cmd.Transaction = Tran
       cmd.Connection = _Conexion

@@ -168,7 +168,7 @@ Public Class comision_rubro
         Dim oParam As New MySql.Data.MySqlClient.MySqlParameter
         Dim Tran As MySql.Data.MySqlClient.MySqlTransaction
         Using Cmd As New MySql.Data.MySqlClient.MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then Tran = _Conexion.BeginTransaction Else Tran = _tran
             Cmd.Transaction = Tran
             Cmd.Connection = _Conexion
@@ -195,12 +195,12 @@ Public Class comision_rubro
         Dim oParam As New MySql.Data.MySqlClient.MySqlParameter
         Dim Tran As MySql.Data.MySqlClient.MySqlTransaction
         Using Cmd As New MySql.Data.MySqlClient.MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then Tran = _Conexion.BeginTransaction Else Tran = _tran
             Cmd.Transaction = Tran
             Cmd.Connection = _Conexion
             Try
-                Cmd.CommandText = "UPDATE comision_rubro SET WHERE rubro_id=?rubro_id AND comision_id=?comision_id"
+                Cmd.CommandText = "UPDATE comision_rubro SET rubro_id=?rubro_id, comision_id=?comision_id WHERE rubro_id=?rubro_id AND comision_id=?comision_id"
                 Cmd.Parameters.Add("?rubro_id", MySql.Data.MySqlClient.MySqlDbType.UInt24, 5).Value = Me.rubro_id
                 Cmd.Parameters.Add("?comision_id", MySql.Data.MySqlClient.MySqlDbType.UInt16, 3).Value = Me.comision_id
                 Cmd.ExecuteNonQuery()
@@ -219,13 +219,13 @@ Public Class comision_rubro
         Dim oParam As New MySql.Data.MySqlClient.MySqlParameter
         Dim Tran As MySql.Data.MySqlClient.MySqlTransaction
         Using Cmd As New MySql.Data.MySqlClient.MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then Tran = _Conexion.BeginTransaction Else Tran = _tran
             Cmd.Transaction = Tran
             Cmd.Connection = _Conexion
             Try
                 Cmd.CommandText = "INSERT INTO comision_rubro (rubro_id,comision_id) VALUES (?rubro_id,?comision_id)" & vbNewLine
-                Cmd.CommandText += " ON DUPLICATE KEY UPDATE"
+                Cmd.CommandText += " ON DUPLICATE KEY UPDATE rubro_id=VALUES(rubro_id)"
                 Cmd.Parameters.Add("?rubro_id", MySql.Data.MySqlClient.MySqlDbType.UInt24, 5).Value = Me.rubro_id
                 Cmd.Parameters.Add("?comision_id", MySql.Data.MySqlClient.MySqlDbType.UInt16, 3).Value = Me.comision_id
                 Cmd.ExecuteNonQuery()
@@ -252,7 +252,7 @@ Public Class comision_rubro
         Dim oParam As New MySql.Data.MySqlClient.MySqlParameter
         Dim Tran As MySql.Data.MySqlClient.MySqlTransaction
         Using Cmd As New MySql.Data.MySqlClient.MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             ' With a caller transaction the delete is uncommitted on return and is undone if the
             ' caller rolls back.
             If _tran Is Nothing Then Tran = _Conexion.BeginTransaction Else Tran = _tran

@@ -137,7 +137,8 @@ Public Class comision_sucursal
             With _Comando
                 .CommandText = "SELECT " & CAMPOS & " FROM comision_sucursal c WHERE comision_id=?comision_id AND sucursal_id=?sucursal_id"
                 .Connection = _Conexion
-                .Parameters.AddWithValue("id", Id)
+                .Parameters.AddWithValue("?comision_id", Me.comision_id)
+                .Parameters.AddWithValue("?sucursal_id", Me.sucursal_id)
                 Dim DbAdapter As New MySqlDataAdapter(_Comando)
                 Dim Dt As New DataTable()
                 DbAdapter.Fill(Dt)
@@ -186,7 +187,7 @@ Public Class comision_sucursal
         Dim _Param As New MySqlParameter()
         Dim _tran2 As MySqlTransaction
         Using _Comando As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             ' When the caller passes no transaction, this method owns one: it commits on
             ' success and rolls back on failure. When the caller passes a transaction, the
             ' method never commits or rolls back, so the caller decides the outcome.
@@ -225,7 +226,7 @@ Public Class comision_sucursal
         Dim _Param As New MySqlParameter()
         Dim _tran2 As MySqlTransaction
         Using _Comando As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then
                 _tran2 = _Conexion.BeginTransaction
             Else
@@ -234,7 +235,7 @@ Public Class comision_sucursal
             _Comando.Transaction = _tran2
             _Comando.Connection = _Conexion
             Try
-                _Comando.CommandText = "UPDATE comision_sucursal SET WHERE comision_id=?comision_id AND sucursal_id=?sucursal_id"
+                _Comando.CommandText = "UPDATE comision_sucursal SET comision_id=?comision_id, sucursal_id=?sucursal_id WHERE comision_id=?comision_id AND sucursal_id=?sucursal_id"
 
                 _Param = _Comando.Parameters.Add("?comision_id", MySqlDbType.UInt16, 3)
                 _Param.Value = comision_id
@@ -257,7 +258,7 @@ Public Class comision_sucursal
         Dim _Param As New MySqlParameter()
         Dim _tran2 As MySqlTransaction
         Using _Comando As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then
                 _tran2 = _Conexion.BeginTransaction
             Else
@@ -267,7 +268,7 @@ Public Class comision_sucursal
             _Comando.Connection = _Conexion
             Try
                 _Comando.CommandText = "INSERT INTO comision_sucursal (comision_id,sucursal_id) VALUES (?comision_id,?sucursal_id)" & vbNewLine &
-                                        " ON DUPLICATE KEY UPDATE"
+                                        " ON DUPLICATE KEY UPDATE comision_id=VALUES(comision_id)"
 
                 _Param = _Comando.Parameters.Add("?comision_id", MySqlDbType.UInt16, 3)
                 _Param.Value = comision_id
@@ -293,7 +294,7 @@ Public Class comision_sucursal
         Dim _Param As New MySqlParameter()
         Dim _tran2 As MySqlTransaction
         Using _Comando As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then
                 _tran2 = _Conexion.BeginTransaction
             Else

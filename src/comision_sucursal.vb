@@ -207,7 +207,7 @@ Public Class comision_sucursal
         Using cmd As New MySqlCommand
             Dim tran As MySqlTransaction
 
-            If _Conexion Is Nothing Then
+            If _Conexion.State <> ConnectionState.Open Then
                 _Conexion.Open()
             End If
 
@@ -251,7 +251,7 @@ Public Class comision_sucursal
         Using cmd As New MySqlCommand
             Dim tran As MySqlTransaction
 
-            If _Conexion Is Nothing Then
+            If _Conexion.State <> ConnectionState.Open Then
                 _Conexion.Open()
             End If
 
@@ -265,7 +265,7 @@ Public Class comision_sucursal
             cmd.Connection = _Conexion
 
             Try
-                cmd.CommandText = "UPDATE comision_sucursal SET WHERE comision_id=?comision_id AND sucursal_id=?sucursal_id"
+                cmd.CommandText = "UPDATE comision_sucursal SET comision_id=?comision_id, sucursal_id=?sucursal_id WHERE comision_id=?comision_id AND sucursal_id=?sucursal_id"
 
                 cmd.Parameters.Add("?comision_id", MySqlDbType.UInt16, 3).Value = comision_id
 
@@ -290,7 +290,7 @@ Public Class comision_sucursal
         Using cmd As New MySqlCommand
             Dim tran As MySqlTransaction
 
-            If _Conexion Is Nothing Then
+            If _Conexion.State <> ConnectionState.Open Then
                 _Conexion.Open()
             End If
 
@@ -305,7 +305,7 @@ Public Class comision_sucursal
 
             Try
                 cmd.CommandText = "INSERT INTO comision_sucursal (comision_id,sucursal_id) VALUES (?comision_id,?sucursal_id)
- ON DUPLICATE KEY UPDATE"
+ ON DUPLICATE KEY UPDATE sucursal_id=VALUES(sucursal_id)"
 
                 cmd.Parameters.Add("?comision_id", MySqlDbType.UInt16, 3).Value = comision_id
 
@@ -332,7 +332,7 @@ Public Class comision_sucursal
         Using cmd As New MySqlCommand
             Dim tran As MySqlTransaction
 
-            If _Conexion Is Nothing Then
+            If _Conexion.State <> ConnectionState.Open Then
                 _Conexion.Open()
             End If
 

@@ -279,6 +279,7 @@ Public Class comunicacion
             .entidad_id = Me.entidad_id
             .comunicacion_cat_id = Me.comunicacion_cat_id
             .comunicacion_estado_id = Me.comunicacion_estado_id
+            .fecha_vencimiento = Me.fecha_vencimiento
         End With
         Return n
     End Function
@@ -383,9 +384,9 @@ Public Class comunicacion
                 .Parameters.AddWithValue("desde", modFunciones.FechaHoraDesdeInicio(desde.Date))
                 .Parameters.AddWithValue("hasta", modFunciones.FechaHoraHastaFin(hasta.Date))
                 If filtraVencimiento Then
-                    ' The bounds are dates at midnight and the column is compared without DATE().
-                    ' A due date later in the day on vencHasta falls outside the range.
-                    .CommandText += " AND c.fecha_vencimiento BETWEEN ?vencDesde AND ?vencHasta "
+                    ' The bounds are dates at midnight and the column is compared with DATE(), so
+                    ' the whole vencHasta day is included.
+                    .CommandText += " AND DATE(c.fecha_vencimiento) BETWEEN ?vencDesde AND ?vencHasta "
                     .Parameters.AddWithValue("vencDesde", vencDesde.Date)
                     .Parameters.AddWithValue("vencHasta", vencHasta.Date)
                 End If
@@ -421,7 +422,11 @@ Public Class comunicacion
                         .CommandText += " AND cat.pertenece LIKE (?pertenece) " & vbCrLf
                         .Parameters.AddWithValue("pertenece", pertenece)
                     Else
-                        .CommandText += " AND cat.pertenece IN (" & String.Join(",", lstPertenece.Select(Function(x) x)) & ") " & vbCrLf
+                        .CommandText += " AND cat.pertenece IN (" & String.Join(",", lstPertenece.Select(Function(x, i) "?pertenece" & i)) & ") " & vbCrLf
+                        For i As Integer = 0 To lstPertenece.Count - 1
+                            ' Surrounding single quotes are stripped, so 'X' and X match the same value.
+                            .Parameters.AddWithValue("pertenece" & i, lstPertenece(i).Trim("'"c))
+                        Next
                     End If
 
                 End If
@@ -622,6 +627,9 @@ Public Class comunicacion
                 ' the user answered in their inbox even when the entity differs.
                 .CommandText += " WHERE (c." & "entidad_id = ?entidad_id OR cl.entidad_id=?entidad_id OR cl.usuario_id=?usuario_id) " & vbCrLf
                 .CommandText += " AND DATE(c.fecha_hora) >= DATE(?desde) AND DATE(c.fecha_hora) <= DATE(?hasta) "
+                If Not String.IsNullOrWhiteSpace(pertenece) Then
+                    .CommandText += " AND cat.pertenece LIKE ?pertenece " & vbCrLf
+                End If
                 If filtraVencimiento Then
                     .CommandText += " AND DATE(c.fecha_vencimiento) BETWEEN ?vencDesde AND ?vencHasta "
                     .Parameters.AddWithValue("vencDesde", vencDesde.Date)

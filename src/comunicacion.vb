@@ -246,6 +246,7 @@ Public Class comunicacion
         nObj.entidad_id = Me.entidad_id
         nObj.comunicacion_cat_id = Me.comunicacion_cat_id
         nObj.comunicacion_estado_id = Me.comunicacion_estado_id
+        nObj.fecha_vencimiento = Me.fecha_vencimiento
         Return nObj
     End Function
     Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
@@ -328,9 +329,9 @@ Public Class comunicacion
                 .Parameters.AddWithValue("desde", modFunciones.FuncUtiles.FechaHoraDesdeInicio(desde.Date))
                 .Parameters.AddWithValue("hasta", modFunciones.FuncUtiles.FechaHoraHastaFin(hasta.Date))
                 If filtraVencimiento Then
-                    ' Both bounds are midnight. A due date with a time later on the vencHasta day
-                    ' falls outside the range.
-                    .CommandText += " AND c.fecha_vencimiento BETWEEN ?vencDesde AND ?vencHasta "
+                    ' Both bounds are midnight and the column is compared with DATE(), so the whole
+                    ' vencHasta day is included.
+                    .CommandText += " AND DATE(c.fecha_vencimiento) BETWEEN ?vencDesde AND ?vencHasta "
                     .Parameters.AddWithValue("vencDesde", vencDesde.Date)
                     .Parameters.AddWithValue("vencHasta", vencHasta.Date)
                 End If

@@ -360,9 +360,9 @@ Public Class concesionario
         If Fila.Item("estado_civil") IsNot DBNull.Value Then O.Entidad.estado_civil = Fila.Item("estado_civil") Else O.Entidad.estado_civil = ""
         If Fila.Item("sexo") IsNot DBNull.Value Then O.Entidad.sexo = Fila.Item("sexo") Else O.Entidad.sexo = ""
         If Fila.Item("domicilio") IsNot DBNull.Value Then O.Entidad.domicilio = Fila.Item("domicilio") Else O.Entidad.domicilio = ""
-        ' The value is turned into text and parsed with the es-AR date format. A NULL value
-        ' becomes 1900-01-01.
-        If Fila.Item("fecha_nacimiento") IsNot DBNull.Value Then O.Entidad.fecha_nacimiento = Date.Parse(Fila.Item("fecha_nacimiento").ToString, Globalization.CultureInfo.GetCultureInfo("es-AR").DateTimeFormat) Else O.Entidad.fecha_nacimiento = "1900-01-01 00:00:00"
+        ' A Date value is used as is; any other value is turned into text and parsed with the es-AR
+        ' date format. A NULL value becomes 1900-01-01.
+        If Fila.Item("fecha_nacimiento") IsNot DBNull.Value Then O.Entidad.fecha_nacimiento = If(TypeOf Fila.Item("fecha_nacimiento") Is Date, CDate(Fila.Item("fecha_nacimiento")), Date.Parse(Fila.Item("fecha_nacimiento").ToString, Globalization.CultureInfo.GetCultureInfo("es-AR").DateTimeFormat)) Else O.Entidad.fecha_nacimiento = "1900-01-01 00:00:00"
         If Fila.Item("tipo_documento") IsNot DBNull.Value Then O.Entidad.tipo_documento = Fila.Item("tipo_documento") Else O.Entidad.tipo_documento = ""
         ' A NULL document number becomes 0.
         If Fila.Item("nro_documento") IsNot DBNull.Value Then O.Entidad.nro_documento = Fila.Item("nro_documento") Else O.Entidad.nro_documento = 0
@@ -387,6 +387,7 @@ Public Class concesionario
             End If
             cmd.Transaction = ltran
             cmd.Connection = _Conexion
+            Try
             'PADRE
             Dim padre As IEntidad = Entidad
             ' An entidad_id of 0 means an unsaved record. The entidad row is written first so that
@@ -400,7 +401,6 @@ Public Class concesionario
                 padre.Update(_Conexion, _tran)
             End If
 
-            Try
                 With cmd
 
                     ' This is a plain INSERT, so it fails if a concesionario row with this
@@ -449,13 +449,13 @@ Public Class concesionario
             End If
             cmd.Transaction = ltran
             cmd.Connection = _Conexion
+            Try
             ' The id is copied onto Entidad before its update, so the parent write targets the
             ' same id as this row.
             Entidad.id = entidad_id
             Dim padre As IEntidad = Entidad
             padre.Update(_Conexion, _tran)
 
-            Try
                 With cmd
                     .CommandText = "UPDATE concesionario SET " & _
                         "entidad_id=?entidad_id" & _

@@ -342,6 +342,7 @@ Public Class concesionario
             cmd.Transaction = tran
             cmd.Connection = _Conexion
 
+            Try
             ' The entidad row is written before the concesionario row so that the id the link row
             ' references already exists.
             With CType(Entidad, IEntidad)
@@ -354,8 +355,6 @@ Public Class concesionario
                     .Update(_Conexion, _tran)
                 End If
             End With
-
-            Try
 
                 cmd.CommandText = "INSERT INTO concesionario (entidad_id) VALUES (?entidad_id)"
 
@@ -390,6 +389,7 @@ Public Class concesionario
 
                 cmd.Transaction = tran
                 cmd.Connection = _Conexion
+                Try
                 ' Entidad.id is forced to entidad_id so the entidad row that gets updated is the
                 ' one linked to this dealership.
                 With Entidad
@@ -397,7 +397,6 @@ Public Class concesionario
                     .Update(_Conexion, _tran)
                 End With
 
-                Try
                     cmd.CommandText = "UPDATE concesionario SET entidad_id=?entidad_id WHERE entidad_id=?entidad_id"
 
                     cmd.Parameters.Add("?entidad_id", MySqlDbType.Int32, 10).Value = entidad_id

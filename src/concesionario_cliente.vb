@@ -201,7 +201,7 @@ Public Class concesionario_cliente
         Dim p As New MySqlParameter
         Using Comm As New MySqlCommand
             Dim T As MySqlTransaction
-            If _Conexion Is Nothing Then
+            If _Conexion.State <> ConnectionState.Open Then
                 _Conexion.Open()
             End If
             ' A transaction passed in belongs to the caller, who must commit or roll it back. A
@@ -239,7 +239,7 @@ Public Class concesionario_cliente
         Dim p As New MySqlParameter
         Using Comm As New MySqlCommand
             Dim T As MySqlTransaction
-            If _Conexion Is Nothing Then
+            If _Conexion.State <> ConnectionState.Open Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -250,7 +250,7 @@ Public Class concesionario_cliente
             Comm.Transaction = T
             Comm.Connection = _Conexion
             Try
-                Comm.CommandText = "UPDATE concesionario_cliente SET WHERE concesionario_id=?concesionario_id"
+                Comm.CommandText = "UPDATE concesionario_cliente SET cliente_id=?cliente_id WHERE concesionario_id=?concesionario_id AND cliente_id=?cliente_id"
                 Comm.Parameters.Add("?concesionario_id", MySqlDbType.UInt32, 10).Value = Me.concesionario_id
                 Comm.Parameters.Add("?cliente_id", MySqlDbType.UInt32, 10).Value = Me.cliente_id
                 Comm.ExecuteNonQuery()
@@ -271,7 +271,7 @@ Public Class concesionario_cliente
         Dim p As New MySqlParameter
         Using Comm As New MySqlCommand
             Dim T As MySqlTransaction
-            If _Conexion Is Nothing Then
+            If _Conexion.State <> ConnectionState.Open Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -283,7 +283,7 @@ Public Class concesionario_cliente
             Comm.Connection = _Conexion
             Try
                 Comm.CommandText = "INSERT INTO concesionario_cliente (concesionario_id,cliente_id) VALUES (?concesionario_id,?cliente_id)" & vbCrLf
-                Comm.CommandText &= " ON DUPLICATE KEY UPDATE"
+                Comm.CommandText &= " ON DUPLICATE KEY UPDATE cliente_id=VALUES(cliente_id)"
 
                 Comm.Parameters.Add("?concesionario_id", MySqlDbType.UInt32, 10).Value = Me.concesionario_id
                 Comm.Parameters.Add("?cliente_id", MySqlDbType.UInt32, 10).Value = Me.cliente_id
@@ -312,7 +312,7 @@ Public Class concesionario_cliente
         Dim P As New MySqlParameter
         Using comm As New MySqlCommand
             Dim T As MySqlTransaction
-            If _Conexion Is Nothing Then
+            If _Conexion.State <> ConnectionState.Open Then
                 _Conexion.Open()
             End If
             If _Tran Is Nothing Then

@@ -128,7 +128,7 @@ Public Class control_deposito_diferencia
                 _Error_Stock = New error_stock()
                 If _error_stock_id > 0 Then
                     Dim l_e As IEnumerable(Of error_stock) = ClsEnumerados.Instancia.lst_error_stock.Where(Function(e) e.id = _error_stock_id)
-                    If l_e IsNot Nothing Then
+                    If l_e.Any() Then
                         _Error_Stock = l_e.First()
                     End If
                 End If
@@ -170,7 +170,7 @@ Public Class control_deposito_diferencia
                 _UsuarioCorreccion = New usuario()
                 If _usuario_correccion_id > 0 Then
                     Dim l_u As IEnumerable(Of usuario) = ClsEnumerados.Instancia.lst_Usuario.Where(Function(u) u.id = _usuario_correccion_id)
-                    If Not l_u Is Nothing Then
+                    If l_u.Any() Then
                         _UsuarioCorreccion = l_u.First()
                     End If
                 End If
@@ -192,7 +192,7 @@ Public Class control_deposito_diferencia
                 _UsuarioDiferencia = New usuario()
                 If _usuario_diferencia_id > 0 Then
                     Dim l_u As IEnumerable(Of usuario) = ClsEnumerados.Instancia.lst_Usuario.Where(Function(u) u.id = _usuario_diferencia_id)
-                    If Not l_u Is Nothing Then
+                    If l_u.Any() Then
                         _UsuarioDiferencia = l_u.First()
                     End If
                 End If

@@ -134,7 +134,7 @@ Public Class control_deposito_diferencia
 					' Looked up in the in-memory list lst_error_stock, not in the database.
 					Dim obj = (From e As error_stock In ClsEnumerados.Instancia.lst_error_stock
 										Where (e.id = _error_stock_id))
-					If Not obj Is Nothing Then
+					If obj.Any() Then
 						_Error_Stock = obj.First()
 					End If
 				End If
@@ -168,7 +168,7 @@ Public Class control_deposito_diferencia
 				If _usuario_correccion_id > 0 Then
 					Dim obj = (From u As usuario In ClsEnumerados.Instancia.lst_Usuario
 										Where (u.id = _usuario_correccion_id))
-					If Not obj Is Nothing Then
+					If obj.Any() Then
 						_UsuarioCorreccion = obj.First()
 					End If
 				End If
@@ -186,7 +186,7 @@ Public Class control_deposito_diferencia
 				If _usuario_diferencia_id > 0 Then
 					Dim obj = (From u As usuario In ClsEnumerados.Instancia.lst_Usuario
 										Where (u.id = _usuario_diferencia_id))
-					If Not obj Is Nothing Then
+					If obj.Any() Then
 						_UsuarioDiferencia = obj.First()
 					End If
 				End If

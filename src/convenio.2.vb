@@ -200,7 +200,7 @@ Public Class convenio
         If Fila("alta_convenio") IsNot DBNull.Value Then O.alta_convenio = Date.Parse(Fila("alta_convenio").ToString) Else O.alta_convenio = "1900-01-01 00:00:00"
         If Fila("baja_convenio") IsNot DBNull.Value Then O.baja_convenio = Date.Parse(Fila("baja_convenio").ToString) Else O.baja_convenio = "1900-01-01 00:00:00"
         If Fila("comision") IsNot DBNull.Value Then O.comision = Fila("comision") Else O.comision = 0.0
-        If Fila("tipo_comprobante") IsNot DBNull.Value Then O.tipo_comprobante = Fila("tipo_comprobante") Else O.tipo_comprobante = 0
+        If Fila("tipo_comprobante") IsNot DBNull.Value Then O.tipo_comprobante = Fila("tipo_comprobante") Else O.tipo_comprobante = ""
         If Fila("cuenta_id") IsNot DBNull.Value Then O.cuenta_id = Fila("cuenta_id") Else O.cuenta_id = 0
         If Fila("centro_costo_id") IsNot DBNull.Value Then O.centro_costo_id = Fila("centro_costo_id") Else O.centro_costo_id = 0
         ' Entidad fields without an Else keep whatever value they already had when the column is
@@ -255,7 +255,7 @@ Public Class convenio
         Dim _UpdCmd As New MySqlCommand
 
         Try
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
 
             ' With no caller transaction this method opens, commits and rolls back its own. With a
             ' caller transaction, commit and rollback are left to the caller.
@@ -332,7 +332,7 @@ Public Class convenio
         Dim _UpdCmd As New MySqlCommand
 
         Try
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
 
             If _tran Is Nothing Then
                 CnTrans = _Conexion.BeginTransaction()
@@ -345,16 +345,21 @@ Public Class convenio
 
             ' The entidad row must be written before the convenio row, because its generated id
             ' becomes the convenio key.
-            If Me.entidad_id = 0 Then
-                'la primera vez que tenga instanciado el objeto de entidad ID será cero.
-                'creo la entidad, obtengo la ultima id insertada y la grabo como id, y con ela tb entidad_id
-                Me.entidad_id = CType(Me, IEntidad).Insert(_Conexion, _tran)
-                ' Keeps the inherited id equal to entidad_id, so later Update and
-                ' lstFormaPagoCombinacion see the saved record.
-                Me.id = Me.entidad_id
-            Else
-                CType(Me, IEntidad).Update(_Conexion, _tran)
-            End If
+            Try
+                If Me.entidad_id = 0 Then
+                    'la primera vez que tenga instanciado el objeto de entidad ID será cero.
+                    'creo la entidad, obtengo la ultima id insertada y la grabo como id, y con ela tb entidad_id
+                    Me.entidad_id = CType(Me, IEntidad).Insert(_Conexion, _tran)
+                    ' Keeps the inherited id equal to entidad_id, so later Update and
+                    ' lstFormaPagoCombinacion see the saved record.
+                    Me.id = Me.entidad_id
+                Else
+                    CType(Me, IEntidad).Update(_Conexion, _tran)
+                End If
+            Catch ex As Exception
+                If _tran Is Nothing Then CnTrans.Rollback()
+                Throw
+            End Try
 
             Try
                 With _UpdCmd
@@ -419,7 +424,7 @@ Public Class convenio
         Dim _UpdCmd As New MySqlCommand
 
         Try
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
 
             If _tran Is Nothing Then
                 CnTrans = _Conexion.BeginTransaction()
@@ -430,14 +435,13 @@ Public Class convenio
             _UpdCmd.Transaction = CnTrans
             _UpdCmd.Connection = _Conexion
 
-            ' The entidad part is always updated first. This method never inserts a new entidad.
-            CType(Me, IEntidad).Update(_Conexion, _tran)
-
-            ' Copies entidad_id into the inherited id so both hold the same key.
-            Me.id = Me.entidad_id
-            Me.entidad_id = Me.id
-
             Try
+                ' The entidad part is always updated first. This method never inserts a new entidad.
+                CType(Me, IEntidad).Update(_Conexion, _tran)
+
+                ' Copies entidad_id into the inherited id so both hold the same key.
+                Me.id = Me.entidad_id
+                Me.entidad_id = Me.id
 
 
                 With _UpdCmd
@@ -495,7 +499,7 @@ Public Class convenio
         Dim _UpdCmd As New MySqlCommand
 
         Try
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
 
             If _tran Is Nothing Then
                 CnTrans = _Conexion.BeginTransaction()
@@ -506,15 +510,14 @@ Public Class convenio
             _UpdCmd.Transaction = CnTrans
             _UpdCmd.Connection = _Conexion
 
-            If Me.entidad_id = 0 Then
-                'la primera vez que tenga instanciado el objeto de entidad ID será cero.
-                'creo la entidad, obtengo la ultima id insertada y la grabo como id, y con ela tb entidad_id
-                Me.entidad_id = CType(Me, IEntidad).Insert(_Conexion, _tran)
-            Else
-                CType(Me, IEntidad).Update(_Conexion, _tran)
-            End If
-
             Try
+                If Me.entidad_id = 0 Then
+                    'la primera vez que tenga instanciado el objeto de entidad ID será cero.
+                    'creo la entidad, obtengo la ultima id insertada y la grabo como id, y con ela tb entidad_id
+                    Me.entidad_id = CType(Me, IEntidad).Insert(_Conexion, _tran)
+                Else
+                    CType(Me, IEntidad).Update(_Conexion, _tran)
+                End If
                 With _UpdCmd
                     ' When a row with this entidad_id already exists, the same values overwrite it
                     ' instead of failing with a duplicate-key error. The key column itself is

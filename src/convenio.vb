@@ -262,7 +262,7 @@ Public Class convenio
         If Fila("tipo_comprobante") IsNot DBNull.Value Then
             O.tipo_comprobante = Fila("tipo_comprobante")
         Else
-            O.tipo_comprobante = 0
+            O.tipo_comprobante = ""
         End If
         If Fila("cuenta_id") IsNot DBNull.Value Then
             O.cuenta_id = Fila("cuenta_id")
@@ -371,7 +371,7 @@ Public Class convenio
         Dim Parameter As New MySql.Data.MySqlClient.MySqlParameter
         Dim tran As MySql.Data.MySqlClient.MySqlTransaction
         Using cmd As New MySql.Data.MySqlClient.MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             ' BeginTransaction needs an already open connection.
             If _tran Is Nothing Then
                 tran = _Conexion.BeginTransaction
@@ -441,13 +441,13 @@ Public Class convenio
 
     ''' <summary>
     ''' Same transaction rule as Delete. When no transaction is passed, the base insert or update
-    ''' runs before, and outside, the try block that rolls back the convenio insert.
+    ''' runs inside the try block that rolls back the convenio insert.
     ''' </summary>
     Public Function Insert(ByRef _Conexion As MySql.Data.MySqlClient.MySqlConnection, Optional ByRef _tran As MySql.Data.MySqlClient.MySqlTransaction = Nothing) As Integer
         Dim Parameter As New MySql.Data.MySqlClient.MySqlParameter
         Dim tran As MySql.Data.MySqlClient.MySqlTransaction
         Using cmd As New MySql.Data.MySqlClient.MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then
                 tran = _Conexion.BeginTransaction
             Else
@@ -455,17 +455,17 @@ Public Class convenio
             End If
             cmd.Transaction = tran
             cmd.Connection = _Conexion
-            ' Zero means the agreement has no entidad row yet. The base insert creates that row
-            ' first, and its id becomes the key of the convenio row, so this order must hold.
-            ' Otherwise the existing entidad row is updated.
-            If Me.entidad_id = 0 Then
-                Me.entidad_id = MyBase.Insert(_Conexion, _tran)
-                Me.id = Me.entidad_id
-            Else
-                MyBase.Update(_Conexion, _tran)
-            End If
-
             Try
+                ' Zero means the agreement has no entidad row yet. The base insert creates that row
+                ' first, and its id becomes the key of the convenio row, so this order must hold.
+                ' Otherwise the existing entidad row is updated.
+                If Me.entidad_id = 0 Then
+                    Me.entidad_id = MyBase.Insert(_Conexion, _tran)
+                    Me.id = Me.entidad_id
+                Else
+                    MyBase.Update(_Conexion, _tran)
+                End If
+
                 cmd.CommandText = "INSERT INTO convenio (entidad_id,nombre,alta_convenio,baja_convenio,comision,tipo_comprobante,cuenta_id,centro_costo_id) VALUES (?entidad_id,?nombre,?alta_convenio,?baja_convenio,?comision,?tipo_comprobante,?cuenta_id,?centro_costo_id)"
                 Parameter = cmd.Parameters.Add("?entidad_id", MySql.Data.MySqlClient.MySqlDbType.UInt32, 10)
                 Parameter.Value = Me.entidad_id
@@ -518,7 +518,7 @@ Public Class convenio
         Dim Parameter As New MySql.Data.MySqlClient.MySqlParameter
         Dim tran As MySql.Data.MySqlClient.MySqlTransaction
         Using cmd As New MySql.Data.MySqlClient.MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then
                 tran = _Conexion.BeginTransaction
             Else
@@ -526,13 +526,13 @@ Public Class convenio
             End If
             cmd.Transaction = tran
             cmd.Connection = _Conexion
-            MyBase.Update(_Conexion, _tran)
-            ' The convenio key is the entidad key, so id and entidad_id are kept equal before the
-            ' update binds entidad_id.
-            Me.id = Me.entidad_id
-            Me.entidad_id = Me.id
-
             Try
+                MyBase.Update(_Conexion, _tran)
+                ' The convenio key is the entidad key, so id and entidad_id are kept equal before the
+                ' update binds entidad_id.
+                Me.id = Me.entidad_id
+                Me.entidad_id = Me.id
+
                 cmd.CommandText = "UPDATE convenio SET nombre=?nombre,alta_convenio=?alta_convenio,baja_convenio=?baja_convenio,comision=?comision,tipo_comprobante=?tipo_comprobante,cuenta_id=?cuenta_id,centro_costo_id=?centro_costo_id WHERE entidad_id=?entidad_id"
                 Parameter = cmd.Parameters.Add("?entidad_id", MySql.Data.MySqlClient.MySqlDbType.UInt32, 10)
                 Parameter.Value = Me.entidad_id
@@ -580,7 +580,7 @@ Public Class convenio
         Dim Parameter As New MySql.Data.MySqlClient.MySqlParameter
         Dim tran As MySql.Data.MySqlClient.MySqlTransaction
         Using cmd As New MySql.Data.MySqlClient.MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then
                 tran = _Conexion.BeginTransaction
             Else
@@ -588,15 +588,15 @@ Public Class convenio
             End If
             cmd.Transaction = tran
             cmd.Connection = _Conexion
-            If Me.entidad_id = 0 Then
-                ' The entidad part goes through the IEntidad interface before the convenio
-                ' statement runs, so the key is known when the upsert binds it.
-                Me.entidad_id = CType(Me, IEntidad).Insert(_Conexion, _tran)
-            Else
-                CType(Me, IEntidad).Update(_Conexion, _tran)
-            End If
-
             Try
+                If Me.entidad_id = 0 Then
+                    ' The entidad part goes through the IEntidad interface before the convenio
+                    ' statement runs, so the key is known when the upsert binds it.
+                    Me.entidad_id = CType(Me, IEntidad).Insert(_Conexion, _tran)
+                Else
+                    CType(Me, IEntidad).Update(_Conexion, _tran)
+                End If
+
                 cmd.CommandText = "INSERT INTO convenio (entidad_id,nombre,alta_convenio,baja_convenio,comision,tipo_comprobante,cuenta_id,centro_costo_id) VALUES (?entidad_id,?nombre,?alta_convenio,?baja_convenio,?comision,?tipo_comprobante,?cuenta_id,?centro_costo_id)" & vbNewLine & _
                 " ON DUPLICATE KEY UPDATE nombre=?nombre,alta_convenio=?alta_convenio,baja_convenio=?baja_convenio,comision=?comision,tipo_comprobante=?tipo_comprobante,cuenta_id=?cuenta_id,centro_costo_id=?centro_costo_id"
                 Parameter = cmd.Parameters.Add("?entidad_id", MySql.Data.MySqlClient.MySqlDbType.UInt32, 10)

@@ -168,7 +168,7 @@ Public Class costo_material
         Dim Mypar As New MySqlParameter
         Dim vTran As MySqlTransaction
         Using mCmd As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State <> ConnectionState.Open Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -216,7 +216,7 @@ Public Class costo_material
         Dim Mypar As New MySqlParameter
         Dim vTran As MySqlTransaction
         Using mCmd As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State <> ConnectionState.Open Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -258,7 +258,7 @@ Public Class costo_material
         Dim Mypar As New MySqlParameter
         Dim vTran As MySqlTransaction
         Using mCmd As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State <> ConnectionState.Open Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -312,7 +312,7 @@ Public Class costo_material
         Dim Mypar As New MySqlParameter
         Dim vTran As MySqlTransaction
         Using mCmd As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State <> ConnectionState.Open Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then

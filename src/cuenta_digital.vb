@@ -295,7 +295,7 @@ Public Class cuenta_digital
                         " WHERE id=?id"
                 ' Matches by id only. If no row has this id, nothing changes and the method still
                 ' returns True.
-                Parameter = Comm.Parameters.Add("?id", MySqlDbType.UInt16, 3)
+                Parameter = Comm.Parameters.Add("?id", MySqlDbType.UInt32, 10)
                 Parameter.Value = id
                 Parameter = Comm.Parameters.Add("?fecha_alta", MySqlDbType.Date, 0)
                 If fecha_alta = CDate("1900-01-01 00:00:00") Then
@@ -354,7 +354,7 @@ Public Class cuenta_digital
                 ' table) updates that row instead.
                 Comm.CommandText = "INSERT INTO cuenta_digital (id,fecha_alta,usuario,numero_cuenta,cuenta_id,entidad_id,url) VALUES (?id,?fecha_alta,?usuario,?numero_cuenta,?cuenta_id,?entidad_id,?url)" & vbCrLf &
                         " ON DUPLICATE KEY UPDATE fecha_alta=?fecha_alta,usuario=?usuario,numero_cuenta=?numero_cuenta,cuenta_id=?cuenta_id,entidad_id=?entidad_id,url=?url"
-                Parameter = Comm.Parameters.Add("?id", MySqlDbType.UInt16, 3)
+                Parameter = Comm.Parameters.Add("?id", MySqlDbType.UInt32, 10)
                 If id = 0 Then
                     Parameter.Value = DBNull.Value
                 Else
@@ -420,7 +420,7 @@ Public Class cuenta_digital
             Try
                 Comm.CommandText = "DELETE FROM cuenta_digital WHERE id=?id"
                 ' Returns True whenever no exception is thrown, even if no row had this id.
-                Comm.Parameters.Add("?id", MySqlDbType.UInt16, 3).Value = id
+                Comm.Parameters.Add("?id", MySqlDbType.UInt32, 10).Value = id
                 Comm.ExecuteNonQuery()
                 If _tran Is Nothing Then Tran.Commit()
             Catch ex As Exception

@@ -204,7 +204,7 @@ Public Class cupo_historico
         Dim _Tx As MySqlTransaction
         Using Comm As New MySqlCommand
             Try
-                If _Conexion Is Nothing Then
+                If _Conexion.State <> ConnectionState.Open Then
                     _Conexion.Open()
                 End If
                 If _tran Is Nothing Then
@@ -253,7 +253,7 @@ Public Class cupo_historico
         Dim _Tx As MySqlTransaction
         Using Comm As New MySqlCommand
             Try
-                If _Conexion Is Nothing Then
+                If _Conexion.State <> ConnectionState.Open Then
                     _Conexion.Open()
                 End If
                 If _tran Is Nothing Then
@@ -296,7 +296,7 @@ Public Class cupo_historico
         Dim _Tx As MySqlTransaction
         Using Comm As New MySqlCommand
             Try
-                If _Conexion Is Nothing Then
+                If _Conexion.State <> ConnectionState.Open Then
                     _Conexion.Open()
                 End If
                 If _tran Is Nothing Then
@@ -345,7 +345,7 @@ Public Class cupo_historico
         Dim _Tx As MySqlTransaction
         Using Comm As New MySqlCommand
             Try
-                If _Conexion Is Nothing Then
+                If _Conexion.State <> ConnectionState.Open Then
                     _Conexion.Open()
                 End If
                 If _tran Is Nothing Then

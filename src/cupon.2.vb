@@ -329,8 +329,8 @@ Public Class cupon
                 If _tran Is Nothing Then _MyTran.Rollback()
                 Throw New Exception(ex.Message)
             End Try
-            Me.id = _Comando.LastInsertedId
-            Return _Comando.LastInsertedId
+            If id = Nothing Then Me.id = _Comando.LastInsertedId
+            Return Me.id
         End Using
     End Function
 

@@ -358,8 +358,8 @@ Public Class cupon
                 End If
                 Throw New Exception(Ex.Message)
             End Try
-            Me.id = cmd.LastInsertedId
-            Return cmd.LastInsertedId
+            If cmd.LastInsertedId <> 0 Then Me.id = cmd.LastInsertedId
+            Return Me.id
         End Using
     End Function
 

@@ -612,7 +612,7 @@ Public Class cupon_pago
 				' Both bounds are inclusive and compared on the date part only. A payment at any
 				' time on the hasta day is included.
 				.CommandText &= "AND DATE(c.fecha_pago) >= ?desde "
-				.Parameters.AddWithValue("?desde", desde)
+				.Parameters.AddWithValue("?desde", desde.Date)
 				.CommandText &= "AND DATE(c.fecha_pago) <= ?hasta "
 				.Parameters.AddWithValue("?hasta", hasta)
 				.Connection = _Conexion

@@ -334,7 +334,7 @@ Public Class cupon_pago
             ' Calling code that passes _tran owns its commit and rollback; without one this method
             ' opens, commits and rolls back its own transaction. The same rule holds for Update,
             ' InsertUpdate and Delete.
-            If _Conexion Is Nothing Then
+            If _Conexion.State <> ConnectionState.Open Then
                 _Conexion.Open()
             End If
             Dim tran As MySqlTransaction
@@ -393,7 +393,7 @@ Public Class cupon_pago
     Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
         Dim _rParam As New MySqlParameter
         Using Cmd As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State <> ConnectionState.Open Then
                 _Conexion.Open()
             End If
             Dim tran As MySqlTransaction
@@ -449,7 +449,7 @@ Public Class cupon_pago
     Function InsertUpdate(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Int32
         Dim _rParam As New MySqlParameter
         Using Cmd As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State <> ConnectionState.Open Then
                 _Conexion.Open()
             End If
             Dim tran As MySqlTransaction
@@ -519,7 +519,7 @@ Public Class cupon_pago
     Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
         Dim _rParam As New MySqlParameter
         Using Cmd As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State <> ConnectionState.Open Then
                 _Conexion.Open()
             End If
             Dim tran As MySqlTransaction
@@ -583,7 +583,7 @@ Public Class cupon_pago
                 ' DATE() drops the time part, and both bounds are inclusive. For example, desde =
                 ' hasta = 2 selects every payment dated on day 2.
                 .CommandText += "AND DATE(c.fecha_pago) >= ?desde "
-                .Parameters.AddWithValue("?desde", desde)
+                .Parameters.AddWithValue("?desde", desde.Date)
                 .CommandText += "AND DATE(c.fecha_pago) <= ?hasta "
                 .Parameters.AddWithValue("?hasta", hasta)
                 .Connection = _Conexion

@@ -155,7 +155,7 @@ Public Class encuesta
         Dim Pa As New MySql.Data.MySqlClient.MySqlParameter
         Dim Transaccion As MySql.Data.MySqlClient.MySqlTransaction
         Using Cmd As New MySql.Data.MySqlClient.MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then
                 Transaccion = _Conexion.BeginTransaction()
             Else
@@ -205,7 +205,7 @@ Public Class encuesta
         Dim Pa As New MySql.Data.MySqlClient.MySqlParameter
         Dim Transaccion As MySql.Data.MySqlClient.MySqlTransaction
         Using Cmd As New MySql.Data.MySqlClient.MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then
                 Transaccion = _Conexion.BeginTransaction()
             Else
@@ -248,7 +248,7 @@ Public Class encuesta
         Dim Pa As New MySql.Data.MySqlClient.MySqlParameter
         Dim Transaccion As MySql.Data.MySqlClient.MySqlTransaction
         Using Cmd As New MySql.Data.MySqlClient.MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then
                 Transaccion = _Conexion.BeginTransaction()
             Else
@@ -294,7 +294,7 @@ Public Class encuesta
         Dim Pa As New MySql.Data.MySqlClient.MySqlParameter
         Dim Transaccion As MySql.Data.MySqlClient.MySqlTransaction
         Using Cmd As New MySql.Data.MySqlClient.MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then
                 Transaccion = _Conexion.BeginTransaction()
             Else

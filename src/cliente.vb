@@ -163,13 +163,12 @@ Partial Public Class cliente
                 ' it is the user the client is assigned to.
                 Dim campos_aux = CAMPOS.Replace("c.usuario_id", "cu.usuario_id as usuario_id")
 
-                ' Each birthday is moved into fecha1's year before the range test. For example,
-                ' with fecha1 in year Y, a birth on 03-10 becomes "Y-03-10". A range that crosses
-                ' the end of the year therefore only matches the part that falls in fecha1's year.
+                ' Each birthday is moved into fecha1's year and into fecha2's year before the range
+                ' test. For example, with fecha1 in year Y, a birth on 03-10 becomes "Y-03-10".
                 .CommandText = "SELECT " & campos_aux & " FROM entidad e" & vbCrLf &
                                         " JOIN cliente c ON c.entidad_id=e.id" & vbCrLf &
                                         " JOIN cliente_usuario_sucursal cu ON cu.cliente_id=e.id AND cu.sucursal_id IN (" & ClsVariablesSesion.Instancia.Empresa.StringIdsSucursales & ")" & vbCrLf &
-                                        " WHERE CONCAT(?anoFecha1,DATE_FORMAT(e.fecha_nacimiento,'-%m-%d')) BETWEEN DATE(?fecha1) AND DATE(?fecha2) AND e.baja=0 AND ISNULL(c.baja_cliente)" & vbCrLf
+                                        " WHERE (CONCAT(?anoFecha1,DATE_FORMAT(e.fecha_nacimiento,'-%m-%d')) BETWEEN DATE(?fecha1) AND DATE(?fecha2) OR CONCAT(?anoFecha2,DATE_FORMAT(e.fecha_nacimiento,'-%m-%d')) BETWEEN DATE(?fecha1) AND DATE(?fecha2)) AND e.baja=0 AND ISNULL(c.baja_cliente)" & vbCrLf
 
                 If UsuarioID > 0 Then
                     .CommandText = .CommandText & " AND cu.usuario_id=?usuario_id" & vbCrLf
@@ -187,6 +186,7 @@ Partial Public Class cliente
                 ' Results are ordered by day of the year, not by birth year.
                 .CommandText &= " ORDER BY MONTH(e.fecha_nacimiento),DAY(e.fecha_nacimiento)" & vbCrLf
                 .Parameters.AddWithValue("?anoFecha1", fecha1.Year)
+                .Parameters.AddWithValue("?anoFecha2", fecha2.Year)
                 .Parameters.AddWithValue("?fecha1", fecha1)
                 .Parameters.AddWithValue("?fecha2", fecha2)
                 .Parameters.AddWithValue("?fecha_actualizacion", fechaActualizacion)
@@ -221,7 +221,7 @@ Partial Public Class cliente
                 .CommandText = "SELECT " & campos_aux & " FROM entidad e" & vbCrLf &
                                         " JOIN cliente c ON c.entidad_id=e.id" & vbCrLf &
                                         " LEFT JOIN cliente_usuario_sucursal cu ON cu.cliente_id=e.id " & vbCrLf &
-                                        " WHERE CONCAT(?anoFecha1,DATE_FORMAT(e.fecha_nacimiento,'-%m-%d')) BETWEEN DATE(?fecha1) AND DATE(?fecha2) AND e.baja=0 AND ISNULL(c.baja_cliente)" & vbCrLf
+                                        " WHERE (CONCAT(?anoFecha1,DATE_FORMAT(e.fecha_nacimiento,'-%m-%d')) BETWEEN DATE(?fecha1) AND DATE(?fecha2) OR CONCAT(?anoFecha2,DATE_FORMAT(e.fecha_nacimiento,'-%m-%d')) BETWEEN DATE(?fecha1) AND DATE(?fecha2)) AND e.baja=0 AND ISNULL(c.baja_cliente)" & vbCrLf
                 .CommandText &= " AND (cu.sucursal_id IN (" & strSucIds & ") OR c.sucursal_id IN (" & strSucIds & "))"
                 If UsuarioID > 0 Then
                     ' This test needs an assignment row, so with UsuarioID above zero the clients
@@ -238,6 +238,7 @@ Partial Public Class cliente
                 .CommandText &= " GROUP BY e.id" & vbCrLf
                 .CommandText &= " ORDER BY MONTH(e.fecha_nacimiento),DAY(e.fecha_nacimiento)" & vbCrLf
                 .Parameters.AddWithValue("?anoFecha1", fecha1.Year)
+                .Parameters.AddWithValue("?anoFecha2", fecha2.Year)
                 .Parameters.AddWithValue("?fecha1", fecha1)
                 .Parameters.AddWithValue("?fecha2", fecha2)
                 .Parameters.AddWithValue("?fecha_actualizacionDesde", fechaActualizacionDesde)
@@ -278,7 +279,7 @@ Partial Public Class cliente
                 .CommandText = "SELECT " & campos_aux & " FROM entidad e" & vbCrLf &
                                         " JOIN cliente c ON c.entidad_id=e.id" & vbCrLf &
                                         " JOIN cliente_usuario_sucursal cu ON cu.cliente_id=e.id AND cu.sucursal_id IN (" & ClsVariablesSesion.Instancia.Empresa.StringIdsSucursales & ")" & vbCrLf &
-                                        " WHERE CONCAT(?anoFecha1,DATE_FORMAT(c.fecha_casamiento,'-%m-%d')) BETWEEN DATE(?fecha1) AND DATE(?fecha2) AND e.baja=0 AND ISNULL(c.baja_cliente)" & vbCrLf
+                                        " WHERE (CONCAT(?anoFecha1,DATE_FORMAT(c.fecha_casamiento,'-%m-%d')) BETWEEN DATE(?fecha1) AND DATE(?fecha2) OR CONCAT(?anoFecha2,DATE_FORMAT(c.fecha_casamiento,'-%m-%d')) BETWEEN DATE(?fecha1) AND DATE(?fecha2)) AND e.baja=0 AND ISNULL(c.baja_cliente)" & vbCrLf
                 If UsuarioID > 0 Then
                     .CommandText = .CommandText & " AND cu.usuario_id=?usuario_id" & vbCrLf
                     .Parameters.AddWithValue("?usuario_id", UsuarioID)
@@ -289,6 +290,7 @@ Partial Public Class cliente
                 .CommandText &= " GROUP BY e.id" & vbCrLf
                 .CommandText &= " ORDER BY MONTH(c.fecha_casamiento),DAY(c.fecha_casamiento)" & vbCrLf
                 .Parameters.AddWithValue("?anoFecha1", fecha1.Year)
+                .Parameters.AddWithValue("?anoFecha2", fecha2.Year)
                 .Parameters.AddWithValue("?fecha1", fecha1)
                 .Parameters.AddWithValue("?fecha2", fecha2)
                 .Parameters.AddWithValue("?fecha_actualizacion", fechaActualizacion)
@@ -321,7 +323,7 @@ Partial Public Class cliente
                 .CommandText = "SELECT " & campos_aux & " FROM entidad e" & vbCrLf &
                                         " JOIN cliente c ON c.entidad_id=e.id" & vbCrLf &
                                         " LEFT JOIN cliente_usuario_sucursal cu ON cu.cliente_id=e.id " & vbCrLf &
-                                        " WHERE CONCAT(?anoFecha1,DATE_FORMAT(c.fecha_casamiento,'-%m-%d')) BETWEEN DATE(?fecha1) AND DATE(?fecha2) AND e.baja=0 AND ISNULL(c.baja_cliente)" & vbCrLf
+                                        " WHERE (CONCAT(?anoFecha1,DATE_FORMAT(c.fecha_casamiento,'-%m-%d')) BETWEEN DATE(?fecha1) AND DATE(?fecha2) OR CONCAT(?anoFecha2,DATE_FORMAT(c.fecha_casamiento,'-%m-%d')) BETWEEN DATE(?fecha1) AND DATE(?fecha2)) AND e.baja=0 AND ISNULL(c.baja_cliente)" & vbCrLf
                 .CommandText &= " AND (cu.sucursal_id IN (" & strSucIds & ") OR c.sucursal_id IN (" & strSucIds & "))"
                 If UsuarioID > 0 Then
                     .CommandText = .CommandText & " AND cu.usuario_id=?usuario_id" & vbCrLf
@@ -333,6 +335,7 @@ Partial Public Class cliente
                 .CommandText &= " GROUP BY e.id" & vbCrLf
                 .CommandText &= " ORDER BY MONTH(c.fecha_casamiento),DAY(c.fecha_casamiento)" & vbCrLf
                 .Parameters.AddWithValue("?anoFecha1", fecha1.Year)
+                .Parameters.AddWithValue("?anoFecha2", fecha2.Year)
                 .Parameters.AddWithValue("?fecha1", fecha1)
                 .Parameters.AddWithValue("?fecha2", fecha2)
                 .Parameters.AddWithValue("?fecha_actualizacionDesde", fechaActualizacionDesde)
@@ -363,18 +366,17 @@ Partial Public Class cliente
                 Dim dt As DataTable
                 Select Case str
                     Case "CUMPLEAÑOS"
-                        ' Dates are compared as "%m %d" text, where text order matches calendar
-                        ' order within one year. For example, a range from "12 20" to "01 10" has
-                        ' its start after its end, so BETWEEN matches nothing.
+                        ' Each date is moved into fecha1's year and into fecha2's year before the
+                        ' range test, so a range from 12-20 to 01-10 keeps both of its ends.
                         .CommandText = "SELECT e.id,c.legajo,c.fecha_alta,c.cupo,c.exdomicilio,c.domicilio_laboral,c.fecha_actualizacion," & vbCrLf &
                                         "c.fecha_casamiento,c.valora,c.entidad_id,c.sucursal_id," & vbCrLf &
                                         "c.profesion_id,c.ocupacion_id,c.estado_id,c.usuario_id,c.personalidad,c.baja_cliente,e.cuil,e.apellido,e.nombre,e.estado_civil," & vbCrLf &
                                         "e.sexo,e.domicilio,e.fecha_nacimiento,e.tipo_documento,e.nro_documento,e.mail,e.observacion,e.iva,e.foto,e.localidad_id,e.baja" & vbCrLf &
                                         " FROM entidad e JOIN cliente c ON c.entidad_id=e.id  where e.id not in" & vbCrLf &
                                         "(SELECT e.id FROM entidad e JOIN cliente c ON c.entidad_id=e.id join tarea t on e.id = t.entidad_id left join tarea_categoria tc on tc.id = t.tarea_categoria_id" & vbCrLf &
-                                        "where DATE_FORMAT(e.fecha_nacimiento, '%m %d') BETWEEN DATE_FORMAT(?fecha1, '%m %d') and DATE_FORMAT(?fecha2, '%m %d') " & vbCrLf &
-                                        "and tc.id = ?tarea_categoria_id and DATEDIFF(e.fecha_nacimiento,t.fecha_hora_tarea) <= 90)" & vbCrLf &
-                                        "and DATE_FORMAT(e.fecha_nacimiento, '%m %d') BETWEEN DATE_FORMAT(?fecha1, '%m %d') and DATE_FORMAT(?fecha2, '%m %d')" & vbCrLf &
+                                        "where (CONCAT(YEAR(?fecha1),DATE_FORMAT(e.fecha_nacimiento,'-%m-%d')) BETWEEN DATE(?fecha1) AND DATE(?fecha2) OR CONCAT(YEAR(?fecha2),DATE_FORMAT(e.fecha_nacimiento,'-%m-%d')) BETWEEN DATE(?fecha1) AND DATE(?fecha2)) " & vbCrLf &
+                                        "and tc.id = ?tarea_categoria_id and DATEDIFF(?fecha1,t.fecha_hora_tarea) <= 90)" & vbCrLf &
+                                        "and (CONCAT(YEAR(?fecha1),DATE_FORMAT(e.fecha_nacimiento,'-%m-%d')) BETWEEN DATE(?fecha1) AND DATE(?fecha2) OR CONCAT(YEAR(?fecha2),DATE_FORMAT(e.fecha_nacimiento,'-%m-%d')) BETWEEN DATE(?fecha1) AND DATE(?fecha2))" & vbCrLf &
                                         " AND e.baja = 0 AND ISNULL(c.baja_cliente) and not ISNULL(e.domicilio) AND not e.domicilio like '%mudo%'" & vbCrLf &
                                         "ORDER BY DATE_FORMAT(fecha_nacimiento, '%m %d'),e.apellido,e.nombre " & vbCrLf & "   "
 
@@ -385,9 +387,9 @@ Partial Public Class cliente
                                         "e.sexo,e.domicilio,e.fecha_nacimiento,e.tipo_documento,e.nro_documento,e.mail,e.observacion,e.iva,e.foto,e.localidad_id,e.baja" & vbCrLf &
                                         " FROM entidad e JOIN cliente c ON c.entidad_id=e.id  where e.id not in" & vbCrLf &
                                         "(SELECT e.id FROM entidad e JOIN cliente c ON c.entidad_id=e.id join tarea t on e.id = t.entidad_id left join tarea_categoria tc on tc.id = t.tarea_categoria_id" & vbCrLf &
-                                        "where DATE_FORMAT(c.fecha_casamiento, '%m %d') BETWEEN DATE_FORMAT(?fecha1, '%m %d') and DATE_FORMAT(?fecha2, '%m %d') " & vbCrLf &
-                                        "and tc.id = ?tarea_categoria_id and DATEDIFF(c.fecha_casamiento,t.fecha_hora_tarea) <= 90)" & vbCrLf &
-                                        "and DATE_FORMAT(c.fecha_casamiento, '%m %d') BETWEEN DATE_FORMAT(?fecha1, '%m %d') and DATE_FORMAT(?fecha2, '%m %d')" & vbCrLf &
+                                        "where (CONCAT(YEAR(?fecha1),DATE_FORMAT(c.fecha_casamiento,'-%m-%d')) BETWEEN DATE(?fecha1) AND DATE(?fecha2) OR CONCAT(YEAR(?fecha2),DATE_FORMAT(c.fecha_casamiento,'-%m-%d')) BETWEEN DATE(?fecha1) AND DATE(?fecha2)) " & vbCrLf &
+                                        "and tc.id = ?tarea_categoria_id and DATEDIFF(?fecha1,t.fecha_hora_tarea) <= 90)" & vbCrLf &
+                                        "and (CONCAT(YEAR(?fecha1),DATE_FORMAT(c.fecha_casamiento,'-%m-%d')) BETWEEN DATE(?fecha1) AND DATE(?fecha2) OR CONCAT(YEAR(?fecha2),DATE_FORMAT(c.fecha_casamiento,'-%m-%d')) BETWEEN DATE(?fecha1) AND DATE(?fecha2))" & vbCrLf &
                                         " AND e.baja = 0 AND ISNULL(c.baja_cliente) and not ISNULL(e.domicilio) AND not e.domicilio like '%mudo%'" & vbCrLf &
                                         "ORDER BY DATE_FORMAT(fecha_casamiento, '%m %d'),e.apellido,e.nombre " & vbCrLf & "   "
 
@@ -401,9 +403,9 @@ Partial Public Class cliente
                                         " FROM entidad e JOIN cliente c ON c.entidad_id=e.id  JOIN profesion p ON c.profesion_id = p.id" & vbCrLf &
                                         " WHERE e.id not in" & vbCrLf &
                                         " (SELECT e.id FROM entidad e JOIN cliente c ON c.entidad_id=e.id JOIN profesion p ON c.profesion_id = p.id  JOIN tarea t ON e.id = t.entidad_id LEFT JOIN tarea_categoria tc ON tc.id = t.tarea_categoria_id" & vbCrLf &
-                                        " WHERE DATE_FORMAT(p.fecha_celebracion, '%m %d') BETWEEN DATE_FORMAT(?fecha1, '%m %d') and DATE_FORMAT(?fecha2, '%m %d') " & vbCrLf &
-                                        " and tc.id = ?tarea_categoria_id AND DATEDIFF(p.fecha_celebracion,t.fecha_hora_tarea) <= 90)" & vbCrLf &
-                                        " and DATE_FORMAT(p.fecha_celebracion, '%m %d') BETWEEN DATE_FORMAT(?fecha1, '%m %d') and DATE_FORMAT(?fecha2, '%m %d') " & vbCrLf &
+                                        " WHERE (CONCAT(YEAR(?fecha1),DATE_FORMAT(p.fecha_celebracion,'-%m-%d')) BETWEEN DATE(?fecha1) AND DATE(?fecha2) OR CONCAT(YEAR(?fecha2),DATE_FORMAT(p.fecha_celebracion,'-%m-%d')) BETWEEN DATE(?fecha1) AND DATE(?fecha2)) " & vbCrLf &
+                                        " and tc.id = ?tarea_categoria_id AND DATEDIFF(?fecha1,t.fecha_hora_tarea) <= 90)" & vbCrLf &
+                                        " and (CONCAT(YEAR(?fecha1),DATE_FORMAT(p.fecha_celebracion,'-%m-%d')) BETWEEN DATE(?fecha1) AND DATE(?fecha2) OR CONCAT(YEAR(?fecha2),DATE_FORMAT(p.fecha_celebracion,'-%m-%d')) BETWEEN DATE(?fecha1) AND DATE(?fecha2)) " & vbCrLf &
                                         " AND e.baja = 0 AND ISNULL(c.baja_cliente) and not ISNULL(e.domicilio) AND not e.domicilio like '%mudo%'" & vbCrLf &
                                         " ORDER BY DATE_FORMAT(p.fecha_celebracion, '%m %d'),e.apellido,e.nombre " & vbCrLf & "   "
 

@@ -159,6 +159,9 @@ Public Class CustomersTests
         Assert.Equal(c.id, cliente.FillListByCompleanosTelemarketing(hoy, hoy, hoy, hoy, 0, sucursales, Sesion.Conn()).Single().id)
         Assert.Equal(c.id, cliente.FillListByAniversarioTelemarketing(hoy.AddHours(10), hoy.AddHours(12), hoy, hoy, 0, sucursales, Sesion.Conn()).Single().id)
         Assert.Empty(cliente.FillListByCompleanosTelemarketing(hoy.AddDays(1), hoy.AddDays(1), hoy, hoy, 0, sucursales, Sesion.Conn()))
+        Dim enero As New cliente With {.apellido = "Enero" & suc, .nombre = "Ada", .sucursal_id = suc, .fecha_nacimiento = New Date(1980, 1, 2)}
+        enero.Insert(Sesion.Conn())
+        Assert.Contains(cliente.FillListByCompleanosTelemarketing(New Date(2024, 12, 20), New Date(2025, 1, 10), hoy, hoy, 0, sucursales, Sesion.Conn()), Function(x) x.id = enero.id)
     End Sub
 
     <Fact>
@@ -203,9 +206,13 @@ Public Class CustomersTests
         mudado.Insert(cn)
         Dim t As New tarea With {.descripcion = "Saludar", .entidad_id = conTarea.id, .tarea_categoria_id = cat, .fecha_hora = Now, .fecha_hora_tarea = New Date(2024, 12, 31), .estado = "PENDIENTE"}
         t.Insert(cn)
+        Dim saludadoHaceAnios As New cliente With {.apellido = "Antiguo" & cat, .nombre = "Isa", .fecha_nacimiento = dia, .domicilio = "Salta 30"}
+        saludadoHaceAnios.Insert(cn)
+        Call New tarea With {.descripcion = "Saludar", .entidad_id = saludadoHaceAnios.id, .tarea_categoria_id = cat, .fecha_hora = Now, .fecha_hora_tarea = New Date(2020, 12, 31), .estado = "PENDIENTE"}.Insert(cn)
 
         Dim lst = cliente.FillListBySalutacionTareas(cn, New Date(2024, 12, 30), New Date(2024, 12, 31), cat, "CUMPLEAÑOS")
         Assert.Contains(lst, Function(x) x.id = sinTarea.id)
+        Assert.Contains(lst, Function(x) x.id = saludadoHaceAnios.id)
         Assert.DoesNotContain(lst, Function(x) x.id = conTarea.id)
         Assert.DoesNotContain(lst, Function(x) x.id = mudado.id)
     End Sub

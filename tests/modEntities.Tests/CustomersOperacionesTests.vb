@@ -279,6 +279,8 @@ Public Class CustomersOperacionesTests
         cc.Insert(cn)
         Assert.Equal(n, cc.concesionario_id)
         Assert.Contains(concesionario_cliente.FillList(cn), Function(x) x.concesionario_id = n AndAlso x.cliente_id = n + 1)
+        cc.Update(cn)
+        cc.InsertUpdate(cn)
         cc.Delete(cn)
         Assert.DoesNotContain(concesionario_cliente.FillList(cn), Function(x) x.concesionario_id = n)
 
@@ -308,6 +310,8 @@ Public Class CustomersOperacionesTests
         Dim ccfp As New cliente_categoria_forma_pago With {.cliente_categoria_id = n, .forma_pago_id = 2}
         ccfp.Insert(cn)
         Assert.Equal(2, cliente_categoria_forma_pago.FillListByCliente_categoria(n, cn).Single().forma_pago_id)
+        ccfp.Update(cn)
+        ccfp.InsertUpdate(cn)
         ccfp.Delete(cn)
         Assert.Empty(cliente_categoria_forma_pago.FillListByCliente_categoria(n, cn))
 

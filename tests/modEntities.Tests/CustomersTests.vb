@@ -239,6 +239,7 @@ Public Class CustomersTests
         Dim hob As New cliente_hobbie With {.entidad_id = c.id, .hobbie_id = 9}
         hob.Insert(cn)
         Assert.Equal(9, cliente_hobbie.FillListByCliente(c.id, cn).Single().hobbie_id)
+        hob.Update(cn)
 
         Dim intol As New cliente_intolerancias With {.entidad_id = c.id, .cliente_intolerancia_rubro_id = 11}
         intol.Insert(cn)

@@ -273,6 +273,12 @@ Public Class StockProductoTests
         Dim elProducto As New producto With {.id = p.id}
         Assert.True(elProducto.v_EsCombo)
         Assert.Contains(producto.FillListCombos("", "", ""), Function(x) x.id = p.id)
+        ' The inactive bundles asked for by product are only that product's.
+        Dim deBaja As New combo With {.producto_id = otro.id}
+        deBaja.Insert(cn)
+        Escalar("UPDATE producto SET baja=NOW() WHERE id=?p", "?p", otro.id)
+        Assert.Empty(combo.FillListByFiltros(False, comboProdId:=p.id))
+        deBaja.Delete(cn)
 
         ' UpdateTimeStampNow sets updated_at and nothing else.
         Dim antes = p.descripcion

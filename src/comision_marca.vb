@@ -273,7 +273,7 @@ Public Class comision_marca
                 .Transaction = Transaccion
                 .Connection = _Conexion
                 Try
-                    .CommandText = "UPDATE comision_marca SET" &
+                    .CommandText = "UPDATE comision_marca SET comision_id=?comision_id, marca_id=?marca_id" &
  " WHERE comision_id=?comision_id AND marca_id=?marca_id"
 
                     .Parameters.Add("?comision_id", MySqlDbType.UInt16, 3).Value = comision_id
@@ -314,7 +314,7 @@ Public Class comision_marca
                 Try
                     .CommandText = "INSERT INTO comision_marca (comision_id,marca_id) VALUES " & _
                         "(?comision_id,?marca_id)" & vbCrLf &
-                        " ON DUPLICATE KEY UPDATE"
+                        " ON DUPLICATE KEY UPDATE marca_id=VALUES(marca_id)"
 
                     .Parameters.Add("?comision_id", MySqlDbType.UInt16, 3).Value = comision_id
                     .Parameters.Add("?marca_id", MySqlDbType.UInt32, 10).Value = marca_id

@@ -293,7 +293,7 @@ Public Class comision_forma_pago
             Try
                 With Comando
                     .CommandText = "UPDATE comision_forma_pago " & _
-                         "SET " & _
+                         "SET comision_id=?comision_id, forma_pago_id=?forma_pago_id " & _
                          "WHERE comision_id=?comision_id AND forma_pago_id=?forma_pago_id"
                     With .Parameters
                         .Add("?comision_id", MySqlDbType.UInt16, 3).Value = comision_id
@@ -341,7 +341,7 @@ Public Class comision_forma_pago
                          "(comision_id,forma_pago_id) " & _
                          "VALUES " & _
                          "(?comision_id,?forma_pago_id)" & vbNewLine & _
-                         " ON DUPLICATE KEY UPDATE"
+                         " ON DUPLICATE KEY UPDATE comision_id=VALUES(comision_id)"
                     With .Parameters
                         .Add("?comision_id", MySqlDbType.UInt16, 3).Value = comision_id
                         .Add("?forma_pago_id", MySqlDbType.UInt32, 10).Value = forma_pago_id

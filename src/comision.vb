@@ -579,7 +579,7 @@ Public Class comision
             Try
                 'CABECERA
                 cmd.CommandText = "UPDATE comision SET porcentaje=?porcentaje WHERE id=?id"
-                cmd.Parameters.Add("?id", MySqlDbType.UInt16, 3).Value = id
+                cmd.Parameters.Add("?id", MySqlDbType.Int32, 3).Value = id
                 cmd.Parameters.Add("?porcentaje", MySqlDbType.Decimal, 10).Value = porcentaje
                 cmd.ExecuteNonQuery()
 

@@ -152,6 +152,9 @@ Public Class AccountingCuentasTests
         Dim cs As New comision_sucursal With {.comision_id = c.id, .sucursal_id = suc.id}
         Dim cf As New comision_forma_pago With {.comision_id = c.id, .forma_pago_id = 8}
         cm.Insert(cn) : cp.Insert(cn) : cr.Insert(cn) : cs.Insert(cn) : cf.Insert(cn)
+        ' Saving a link again keeps it once.
+        cm.Update(cn) : cp.Update(cn) : cr.Update(cn) : cs.Update(cn) : cf.Update(cn)
+        cm.InsertUpdate(cn) : cp.InsertUpdate(cn) : cr.InsertUpdate(cn) : cs.InsertUpdate(cn) : cf.InsertUpdate(cn)
         Dim cond As New comision_condicion With {.descripcion = "PRUEBA", .tipo = "VENTA", .sucursal_id = suc.id, .objetivo = 5000D}
         cond.Insert(cn)
         Dim ccc As New comision_comision_condicion With {.comision_condicion_id = cond.id, .comision_id = c.id, .orden = 1}

@@ -268,7 +268,7 @@ Public Class banco_operacion_cheque
             comm.Connection = _Conexion
             Try
 
-                comm.CommandText = "UPDATE banco_operacion_cheque SET WHERE banco_operacion_id=?banco_operacion_id"
+                comm.CommandText = "UPDATE banco_operacion_cheque SET cheque_id=?cheque_id WHERE banco_operacion_id=?banco_operacion_id AND cheque_id=?cheque_id"
                 comm.Parameters.Add("?banco_operacion_id", MySqlDbType.Int32, 10).Value = Me.banco_operacion_id
                 comm.Parameters.Add("?cheque_id", MySqlDbType.Int32, 10).Value = Me.cheque_id
                 comm.ExecuteNonQuery()

@@ -469,8 +469,8 @@ Public Class gift_card
             ' at least the amount, so a concurrent charge cannot take the balance below zero. If
             ' zero rows change (unknown id, inactive card or too little balance), the method
             ' returns False and leaves this object and the log untouched.
-            Cmd.CommandText = "UPDATE gift_card SET saldo = saldo - ?importe," & vbCrLf &
-                              " estado = CASE WHEN saldo - ?importe <= 0 THEN ?consumida ELSE estado END" & vbCrLf &
+            Cmd.CommandText = "UPDATE gift_card SET estado = CASE WHEN saldo - ?importe <= 0 THEN ?consumida ELSE estado END," & vbCrLf &
+                              " saldo = saldo - ?importe" & vbCrLf &
                               " WHERE id = ?id AND estado = ?activa AND saldo >= ?importe"
             Cmd.Parameters.AddWithValue("?importe", importe)
             Cmd.Parameters.AddWithValue("?consumida", ESTADO_CONSUMIDA)

@@ -376,7 +376,7 @@ Public Class cuenta_digital
             cm.Connection = _Conexion
             Try
                 cm.CommandText = "UPDATE cuenta_digital SET fecha_alta=?fecha_alta,usuario=?usuario,numero_cuenta=?numero_cuenta,cuenta_id=?cuenta_id,entidad_id=?entidad_id,url=?url WHERE id=?id"
-                ParamBD = cm.Parameters.Add("?id", MySqlDbType.UInt16, 3)
+                ParamBD = cm.Parameters.Add("?id", MySqlDbType.UInt32, 10)
                 ParamBD.Value = Me.id
 
                 ParamBD = cm.Parameters.Add("?fecha_alta", MySqlDbType.Date, 0)
@@ -432,7 +432,7 @@ Public Class cuenta_digital
             Try
                 cm.CommandText = "INSERT INTO cuenta_digital (id,fecha_alta,usuario,numero_cuenta,cuenta_id,entidad_id,url) VALUES (?id,?fecha_alta,?usuario,?numero_cuenta,?cuenta_id,?entidad_id,?url)" & vbCrLf & _
                 " ON DUPLICATE KEY UPDATE fecha_alta=?fecha_alta,usuario=?usuario,numero_cuenta=?numero_cuenta,cuenta_id=?cuenta_id,entidad_id=?entidad_id,url=?url"
-                ParamBD = cm.Parameters.Add("?id", MySqlDbType.UInt16, 3)
+                ParamBD = cm.Parameters.Add("?id", MySqlDbType.UInt32, 10)
                 ' Sending NULL for id 0 lets the server generate the id, so a new object is
                 ' inserted instead of matching row 0.
                 If Me.id = 0 Then
@@ -496,7 +496,7 @@ Public Class cuenta_digital
             cm.Connection = _Conexion
             Try
                 cm.CommandText = "DELETE FROM cuenta_digital WHERE id=?id"
-                ParamBD = cm.Parameters.Add("?id", MySqlDbType.UInt16, 3)
+                ParamBD = cm.Parameters.Add("?id", MySqlDbType.UInt32, 10)
                 ParamBD.Value = Me.id
                 cm.ExecuteNonQuery()
                 If _tran Is Nothing Then tran.Commit()

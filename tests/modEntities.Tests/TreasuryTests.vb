@@ -397,23 +397,29 @@ Public Class TreasuryTests
 
     ''' <summary>
     ''' The movements that hang from a cheque movement are listed by it (cheque_movimiento_id, which no
-    ''' class writes); the link of a cheque to a bank operation, saved twice with InsertUpdate, is one row.
+    ''' class writes); a date range that ends on a movement's day lists it; the link of a cheque to a
+    ''' bank operation, saved twice with InsertUpdate, is one row and can be updated.
     ''' </summary>
     <Fact>
     Public Sub UnMovimientoDeChequeListaLosQueCuelganDeElYUnChequeSeVinculaUnaVezALaOperacion()
         Dim cn = Sesion.Conn()
         Dim n = Azar.Next(100000, 999999)
-        Dim padre As New cheque_movimiento With {.cheque_id = n}
+        Dim padre As New cheque_movimiento With {.cheque_id = n, .sucursal_id = n}
         padre.Insert(cn)
         Dim hijo As New cheque_movimiento With {.cheque_id = n}
         hijo.Insert(cn)
         Escalar(cn, "UPDATE cheque_movimiento SET cheque_movimiento_id=?p0 WHERE id=?p1", padre.id, hijo.id)
         Assert.Equal(hijo.id, cheque_movimiento.FillListByChequeMovimiento(padre.id, cn).Single().id)
+        ClsVariablesSesion.Instancia.Empresa = New empresa With {.lstSucursal = New List(Of sucursal) From {New sucursal With {.id = n}}}
+        Dim delDia = cheque_movimiento.FillListByFilter(cn, padre.fechahora, padre.fechahora)
+        ClsVariablesSesion.Instancia.Empresa = Nothing
+        Assert.Equal(padre.id, delDia.Single().id)
 
         Dim par As New banco_operacion_cheque With {.banco_operacion_id = n, .cheque_id = n}
         par.InsertUpdate(cn)
         par.InsertUpdate(cn)
         Assert.Equal(n, banco_operacion_cheque.FillListByBanco_operacion(n, cn).Single().cheque_id)
+        Assert.True(par.Update(cn))
         par.Delete(cn) : hijo.Delete(cn) : padre.Delete(cn)
     End Sub
 
@@ -616,7 +622,8 @@ Public Class TreasuryTests
 
     ''' <summary>
     ''' A consumption over the balance, or of a card that is not active, changes nothing and leaves
-    ''' no movement; consuming the whole balance marks the card used up, and a reversal revives it.
+    ''' no movement; consuming the whole balance marks the card used up, and a reversal revives it;
+    ''' consuming more than half of the balance, but not all of it, leaves the card active.
     ''' </summary>
     <Fact>
     Public Sub UnConsumoMayorQueElSaldoSeRechazaYElSaldoCeroConsumeLaTarjeta()
@@ -637,6 +644,9 @@ Public Class TreasuryTests
         Assert.Equal(5D, leida.saldo)
         Assert.Equal(3, gift_card_movimiento.FillListByGiftCard(gc.id, cn).Count)
         Assert.Throws(Of Exception)(Function() gc.Consumir(0D, 1, 0, Fecha, cn))
+        Assert.True(leida.Consumir(3D, 1, 0, Fecha, cn))
+        leida.FillBygift_card(gc.id, cn)
+        Assert.Equal(gift_card.ESTADO_ACTIVA, leida.estado)
 
         For Each m In gift_card_movimiento.FillListByGiftCard(gc.id, cn) : m.Delete(cn) : Next
         gc.Delete(cn)

@@ -39,6 +39,10 @@ Public Class CustomersOperacionesTests
         Dim abiertos = caso.FillListByAbiertos(cn)
         Assert.Contains(abiertos, Function(x) x.id = abierto.id)
         Assert.DoesNotContain(abiertos, Function(x) x.id = resuelto.id)
+        Dim resueltos = caso.FillListByFilter(cn, Today, Today, 0, "Si")
+        Assert.Contains(resueltos, Function(x) x.id = resuelto.id)
+        Assert.DoesNotContain(resueltos, Function(x) x.id = abierto.id)
+        Assert.DoesNotContain(caso.FillListByFilter(cn, Today, Today, 0, "No"), Function(x) x.id = resuelto.id)
     End Sub
 
     <Fact>

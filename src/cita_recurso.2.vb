@@ -262,7 +262,7 @@ Public Class cita_recurso
             _Comando.Transaction = tran
             _Comando.Connection = _Conexion
             Try
-                _Comando.CommandText = "UPDATE cita_recurso SET WHERE cita_id=?cita_id"
+                _Comando.CommandText = "UPDATE cita_recurso SET recurso_id=?recurso_id WHERE cita_id=?cita_id AND recurso_id=?recurso_id"
                 _Parametro = _Comando.Parameters.Add("?cita_id", MySqlDbType.Int32, 11)
                 _Parametro.Value = cita_id
                 _Parametro = _Comando.Parameters.Add("?recurso_id", MySqlDbType.Int32, 11)
@@ -291,7 +291,7 @@ Public Class cita_recurso
             _Comando.Transaction = tran
             _Comando.Connection = _Conexion
             Try
-                _Comando.CommandText = "INSERT INTO cita_recurso (cita_id,recurso_id) VALUES (?cita_id,?recurso_id)" & vbCrLf & " ON DUPLICATE KEY UPDATE"
+                _Comando.CommandText = "INSERT INTO cita_recurso (cita_id,recurso_id) VALUES (?cita_id,?recurso_id)" & vbCrLf & " ON DUPLICATE KEY UPDATE recurso_id=?recurso_id"
                 _Parametro = _Comando.Parameters.Add("?cita_id", MySqlDbType.Int32, 11)
                 _Parametro.Value = cita_id
                 _Parametro = _Comando.Parameters.Add("?recurso_id", MySqlDbType.Int32, 11)

@@ -269,6 +269,8 @@ Public Class CustomersOperacionesTests
         Assert.Contains(cita_recurso.FillListByRecurso(r.id, cn), Function(x) x.cita_id = n)
         Dim cr2 As New cita_recurso With {.cita_id = n, .recurso_id = r2.id}
         cr2.Insert(cn)
+        Assert.True(cr2.Update(cn))
+        cr2.InsertUpdate(cn)
         cr.Delete(cn)
         Assert.Empty(cita_recurso.FillListByRecurso(r.id, cn))
         Assert.Equal(r2.id, cita_recurso.FillListByCita(n, cn).Single().recurso_id)

@@ -411,7 +411,8 @@ Public Class agenda_ruta_linea
   End Function
   Public ReadOnly Property vZonaNombre As String
     Get
-      ' This expects Zona to be non-Nothing, so zona_id must be 0 or present in lstZona.
+      ' A zona_id missing from lstZona gives an empty name.
+      If Me.Zona Is Nothing Then Return ""
       Return Me.Zona.nombre & "(" & Me.Zona.descripcion & ")"
     End Get
   End Property

@@ -419,7 +419,7 @@ Catch ex As Exception
 If _tran Is Nothing Then tran.Rollback()
 Throw New Exception(ex.Message)
 End Try
-id = CInt(cm.LastInsertedId)
+If cm.LastInsertedId > 0 Then id = CInt(cm.LastInsertedId)
 Return CInt(cm.LastInsertedId)
 End Using
 End Function

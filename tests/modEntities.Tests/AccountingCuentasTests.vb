@@ -88,8 +88,8 @@ Public Class AccountingCuentasTests
         Dim tipo As New ayuda_economica_tipo With {.descripcion = "PRUEBA", .cuenta_capital_id = CTA_A, .cuenta_interes_id = CTA_B, .cuenta_punitorio_id = CTA_PUNITORIO}
         tipo.Insert(cn)
         ClsEnumerados.Instancia.lstAyudaEconomicaTipo = Nothing
-        Dim ae1 = Linea(CTA_A, 100D, 0D, "PRUEBA-AE1", #3/10/2020#, 0, 1)
-        Grabar(ae1, Linea(CTA_A, 80D, 0D, "PRUEBA-AE2", #3/12/2020#, 0, 1), Linea(CTA_PUNITORIO, 5D, 0D, "PRUEBA-AE2", #3/20/2020#))
+        Dim ae1 = Linea(CTA_A, 100D, 0D, "PRUEBA-AE1", #3/10/2020#, 0, 1), ae2 = Linea(CTA_A, 80D, 0D, "PRUEBA-AE2", #3/12/2020#, 0, 1)
+        Grabar(ae1, ae2, Linea(CTA_PUNITORIO, 5D, 0D, "PRUEBA-AE2", #3/20/2020#))
 
         ' The instalment that has its penalty for the month is no longer pending.
         Dim pendientes = libro_diario.FillListPunitoriosPendientes(#3/31/2020#).FindAll(Function(l) l.comprobante.StartsWith("PRUEBA-"))
@@ -101,7 +101,13 @@ Public Class AccountingCuentasTests
         Dim renovada As New ayuda_renovacion_linea With {.ayuda_economica_id = ENTIDAD, .libro_diario_id = ae1.id, .importe = 100D}
         renovada.Insert(cn)
         Assert.Equal("PRUEBA-AE1", Assert.Single(ayuda_renovacion_linea.FillListByAyudaIds(New List(Of Integer) From {ENTIDAD}, cn)).vComprobante)
+        ' Updating or deleting one line of the renewal leaves its other lines alone.
+        Dim otra As New ayuda_renovacion_linea With {.ayuda_economica_id = ENTIDAD, .libro_diario_id = ae2.id, .importe = 80D}
+        otra.Insert(cn)
+        renovada.importe = 90D : renovada.Update(cn)
         renovada.Delete(cn)
+        Assert.Equal(80D, Assert.Single(ayuda_renovacion_linea.FillListByAyuda_renovacion(ENTIDAD, cn)).importe)
+        otra.Delete(cn)
 
         ' Cancellations of an aid are numbered one after the other.
         Ejecutar("DELETE FROM ayuda_cancela_ter WHERE ayuda_economica_id=?p0", ENTIDAD)
@@ -293,6 +299,8 @@ Public Class AccountingCuentasTests
         buLeido.FillBybienes_uso(bu.id, cn)
         Assert.Equal(200D, buLeido.amortizacion)
         Assert.Equal(#1/1/1900#, buLeido.fechabaja)
+        bu.InsertUpdate(cn)
+        Assert.Equal(buLeido.id, bu.id)
         bu.Delete(cn)
 
         Dim ec As New entidad_cuenta With {.descripcion = "PRUEBA", .banco = "Banco", .cbu = "2850590940090418135201", .entidad_id = ENTIDAD}

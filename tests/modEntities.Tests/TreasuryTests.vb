@@ -119,7 +119,17 @@ Public Class TreasuryTests
         Dim tpc As New tarjeta_promocion_comercio With {.tarjeta_comercio_id = n, .tarjeta_promocion_id = n}
         tpc.Insert(cn)
         Assert.Equal(n, tarjeta_promocion_comercio.FillListByTarjeta_promocion(n, cn).Single().tarjeta_comercio_id)
-        For Each borrar As Action In {Sub() teb.Delete(cn), Sub() tpc.Delete(cn)}
+        ' A coupon saved again unchanged keeps its id, and a payment is listed on its day whatever
+        ' the hour the range starts at.
+        Dim cu As New cupon With {.codigo = "C" & n, .fecha_alta = Today}
+        cu.Insert(cn)
+        Dim cuId = cu.id
+        cu.InsertUpdate(cn)
+        Assert.Equal(cuId, cu.id)
+        Dim cp As New cupon_pago With {.cupon_id = cu.id, .fecha_pago = Today, .fechahora = Now, .importe = 1D}
+        cp.Insert(cn)
+        Assert.Contains(cp.id, cp.FillListByFilter(cn, Today.AddHours(12), Today.AddHours(12), "PENDIENTES").Select(Function(x) x.id))
+        For Each borrar As Action In {Sub() teb.Delete(cn), Sub() tpc.Delete(cn), Sub() cp.Delete(cn), Sub() cu.Delete(cn)}
             borrar()
         Next
         Assert.Equal(0L, CLng(Escalar(cn, "SELECT (SELECT COUNT(*) FROM tarjeta_empresa_banco WHERE tarjeta_id=?p0) + (SELECT COUNT(*) FROM tarjeta_promocion_comercio WHERE tarjeta_comercio_id=?p0)", n)))

@@ -193,7 +193,7 @@ Partial Public Class libro_diario
                         ' bound is joined to it with AND.
                         .CommandText &= " AND vencimiento<=?hasta"
                     End If
-                    .Parameters.AddWithValue("?hasta", hasta.Date)
+                    .Parameters.AddWithValue("?hasta", modFunciones.FuncUtiles.FechaHoraHastaFin(hasta.Date))
                 End If
 
 

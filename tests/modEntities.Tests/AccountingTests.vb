@@ -260,6 +260,10 @@ Public Class AccountingTests
         Assert.Equal({#5/1/2020#, #5/20/2020 9:00:00 AM#}, mayo.Select(Function(l) l.vencimiento).ToArray())
         Dim saldo = Assert.Single(libro_diario.FillListCuentaProveedor(Conn(), New List(Of Integer) From {CTA_PROV_MADRE}, entidad_id:=ENTIDAD, agrupar:=True))
         Assert.Equal(200D, saldo.haber - saldo.debe)
+        ' Garsania's statement keeps the whole last day: the order of 20 May at 9:00 is in 20 May to 20 May.
+        parametro.SetValor("CUENTA MADRE PROVEEDOR", CStr(CTA_PROV_MADRE))
+        Dim dia = libro_diario.FillListCuentaProvGarsania(Conn(), #5/20/2020#, #5/20/2020#, ENTIDAD, anticipos:=True)
+        Assert.Equal(#5/20/2020 9:00:00 AM#, Assert.Single(dia).vencimiento)
     End Sub
 
     <Fact>

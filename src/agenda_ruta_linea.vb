@@ -211,7 +211,7 @@ Public Class agenda_ruta_linea
     Dim vParam As New MySqlParameter
     Dim Mytran As MySqlTransaction
     Using Comm As New MySqlCommand
-      If _Conexion Is Nothing Then
+      If _Conexion.State = ConnectionState.Closed Then
         _Conexion.Open()
       End If
 
@@ -273,7 +273,7 @@ Public Class agenda_ruta_linea
     Dim Mytran As MySqlTransaction
 
     Using Comm As New MySqlCommand
-      If _Conexion Is Nothing Then
+      If _Conexion.State = ConnectionState.Closed Then
         _Conexion.Open()
       End If
 
@@ -319,7 +319,7 @@ Public Class agenda_ruta_linea
     Dim vParam As New MySqlParameter
     Dim Mytran As MySqlTransaction
     Using Comm As New MySqlCommand
-      If _Conexion Is Nothing Then
+      If _Conexion.State = ConnectionState.Closed Then
         _Conexion.Open()
       End If
 
@@ -382,7 +382,7 @@ Public Class agenda_ruta_linea
     Dim vParam As New MySqlParameter
     Dim Mytran As MySqlTransaction
     Using Comm As New MySqlCommand
-      If _Conexion Is Nothing Then
+      If _Conexion.State = ConnectionState.Closed Then
         _Conexion.Open()
       End If
 

@@ -205,7 +205,7 @@ Public Class ayuda_cancela_ter
     Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
         Dim Param As New MySqlParameter
         Using cmd As New MySqlCommand()
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             Dim Tran As MySqlTransaction
             If _tran Is Nothing Then
                 Tran = _Conexion.BeginTransaction
@@ -265,7 +265,7 @@ Public Class ayuda_cancela_ter
     Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
         Dim Param As New MySqlParameter
         Using cmd As New MySqlCommand()
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             Dim Tran As MySqlTransaction
             If _tran Is Nothing Then
                 Tran = _Conexion.BeginTransaction
@@ -317,7 +317,7 @@ Public Class ayuda_cancela_ter
     Public Function InsertUpdate(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
         Dim Param As New MySqlParameter
         Using cmd As New MySqlCommand()
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             Dim Tran As MySqlTransaction
             If _tran Is Nothing Then
                 Tran = _Conexion.BeginTransaction
@@ -371,7 +371,7 @@ Public Class ayuda_cancela_ter
     Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
         Dim Param As New MySqlParameter
         Using cmd As New MySqlCommand()
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             Dim Tran As MySqlTransaction
             If _tran Is Nothing Then
                 Tran = _Conexion.BeginTransaction

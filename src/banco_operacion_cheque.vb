@@ -217,7 +217,7 @@ Public Class banco_operacion_cheque
         Dim msj As New MySqlParameter
         Using comm As New MySqlCommand()
             Dim myTrans As MySqlTransaction
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -255,7 +255,7 @@ Public Class banco_operacion_cheque
         Dim msj As New MySqlParameter
         Using comm As New MySqlCommand()
             Dim myTrans As MySqlTransaction
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -297,7 +297,7 @@ Public Class banco_operacion_cheque
         Dim msj As New MySqlParameter
         Using comm As New MySqlCommand()
             Dim myTrans As MySqlTransaction
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -339,7 +339,7 @@ Public Class banco_operacion_cheque
         Dim msj As New MySqlParameter
         Using comm As New MySqlCommand()
             Dim myTrans As MySqlTransaction
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then

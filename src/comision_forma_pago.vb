@@ -232,7 +232,7 @@ Public Class comision_forma_pago
         Dim param As New MySqlParameter
         Using Comando As New MySqlCommand
             Dim Tran As MySqlTransaction
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -279,7 +279,7 @@ Public Class comision_forma_pago
         Dim param As New MySqlParameter
         Using Comando As New MySqlCommand
             Dim Tran As MySqlTransaction
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -324,7 +324,7 @@ Public Class comision_forma_pago
         Dim param As New MySqlParameter
         Using Comando As New MySqlCommand
             Dim Tran As MySqlTransaction
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -372,7 +372,7 @@ Public Class comision_forma_pago
         Dim param As New MySqlParameter
         Using Comando As New MySqlCommand
             Dim Tran As MySqlTransaction
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then

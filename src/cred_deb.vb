@@ -437,7 +437,7 @@ Public Class cred_deb
         Dim pmt As New MySql.Data.MySqlClient.MySqlParameter
         Dim tran As MySql.Data.MySqlClient.MySqlTransaction
         Using cmd As New MySql.Data.MySqlClient.MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             ' With no transaction passed, this method opens its own and commits or rolls it back.
@@ -505,7 +505,7 @@ Public Class cred_deb
         Dim pmt As New MySql.Data.MySqlClient.MySqlParameter
         Dim tran As MySql.Data.MySqlClient.MySqlTransaction
         Using cmd As New MySql.Data.MySqlClient.MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -553,7 +553,7 @@ Public Class cred_deb
         Dim pmt As New MySql.Data.MySqlClient.MySqlParameter
         Dim tran As MySql.Data.MySqlClient.MySqlTransaction
         Using cmd As New MySql.Data.MySqlClient.MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -606,7 +606,7 @@ Public Class cred_deb
         Dim pmt As New MySql.Data.MySqlClient.MySqlParameter
         Dim tran As MySql.Data.MySqlClient.MySqlTransaction
         Using cmd As New MySql.Data.MySqlClient.MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then

@@ -218,7 +218,7 @@ Public Class cuenta_digital
         Dim Parameter As New MySqlParameter
         Dim Tran As MySqlTransaction
         Using Comm As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             ' A transaction is opened only when the caller passes none, and only then is it
             ' committed or rolled back here. With a caller's transaction, committing is the
             ' caller's job.
@@ -281,7 +281,7 @@ Public Class cuenta_digital
         Dim Parameter As New MySqlParameter
         Dim Tran As MySqlTransaction
         Using Comm As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 Tran = _Conexion.BeginTransaction()
             Else
@@ -340,7 +340,7 @@ Public Class cuenta_digital
         Dim Parameter As New MySqlParameter
         Dim Tran As MySqlTransaction
         Using Comm As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 Tran = _Conexion.BeginTransaction()
             Else
@@ -409,7 +409,7 @@ Public Class cuenta_digital
         Dim Parameter As New MySqlParameter
         Dim Tran As MySqlTransaction
         Using Comm As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 Tran = _Conexion.BeginTransaction()
             Else

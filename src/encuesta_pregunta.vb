@@ -152,7 +152,7 @@ Public Class encuesta_pregunta
         Dim _input_parameter As New MySqlParameter
         Using MyComm As New MySqlCommand
             Dim Tran As MySqlTransaction
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 Tran = _Conexion.BeginTransaction()
             Else
@@ -185,7 +185,7 @@ Public Class encuesta_pregunta
         Dim _input_parameter As New MySqlParameter
         Using MyComm As New MySqlCommand
             Dim Tran As MySqlTransaction
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 Tran = _Conexion.BeginTransaction()
             Else
@@ -214,7 +214,7 @@ Public Class encuesta_pregunta
         Dim _input_parameter As New MySqlParameter
         Using MyComm As New MySqlCommand
             Dim Tran As MySqlTransaction
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 Tran = _Conexion.BeginTransaction()
             Else
@@ -246,7 +246,7 @@ Public Class encuesta_pregunta
         Dim _input_parameter As New MySqlParameter
         Using MyComm As New MySqlCommand
             Dim Tran As MySqlTransaction
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 Tran = _Conexion.BeginTransaction()
             Else

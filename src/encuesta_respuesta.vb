@@ -298,7 +298,7 @@ Public Class encuesta_respuesta
 			Dim _localTrans As MySqlTransaction
 			' A caller-supplied transaction stays owned by the caller, who must commit or roll it
 			' back. Without one, this method opens its own transaction and commits it.
-			If _Conexion Is Nothing Then _Conexion.Open()
+			If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
 			If _tran Is Nothing Then
 				_localTrans = _Conexion.BeginTransaction
 			Else
@@ -345,7 +345,7 @@ Public Class encuesta_respuesta
 		Dim param As New MySqlParameter
 		Using cm As New MySqlCommand
 			Dim _localTrans As MySqlTransaction
-			If _Conexion Is Nothing Then _Conexion.Open()
+			If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
 			If _tran Is Nothing Then
 				_localTrans = _Conexion.BeginTransaction
 			Else
@@ -388,7 +388,7 @@ Public Class encuesta_respuesta
 		Dim param As New MySqlParameter
 		Using cm As New MySqlCommand
 			Dim _localTrans As MySqlTransaction
-			If _Conexion Is Nothing Then _Conexion.Open()
+			If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
 			If _tran Is Nothing Then
 				_localTrans = _Conexion.BeginTransaction
 			Else
@@ -433,7 +433,7 @@ Public Class encuesta_respuesta
 		Dim param As New MySqlParameter
 		Using cm As New MySqlCommand
 			Dim _localTrans As MySqlTransaction
-			If _Conexion Is Nothing Then _Conexion.Open()
+			If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
 			If _tran Is Nothing Then
 				_localTrans = _Conexion.BeginTransaction
 			Else

@@ -345,7 +345,7 @@ Public Class entidad_retencion_percepcion
         Using Comm As New MySqlCommand
             Dim Ps As MySqlParameter
 
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 ' A transaction is opened, committed and rolled back here only when the caller
                 ' passes none. Otherwise the caller's transaction is used and left open.
@@ -411,7 +411,7 @@ Public Class entidad_retencion_percepcion
         Dim Tr As MySqlTransaction
         Using Comm As New MySqlCommand
             Dim Ps As MySqlParameter
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 Tr = _Conexion.BeginTransaction
             Else
@@ -469,7 +469,7 @@ Public Class entidad_retencion_percepcion
         Dim Tr As MySqlTransaction
         Using Comm As New MySqlCommand
             Dim Ps As MySqlParameter
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 Tr = _Conexion.BeginTransaction
             Else
@@ -547,7 +547,7 @@ Public Class entidad_retencion_percepcion
         Dim Tr As MySqlTransaction
         Using Comm As New MySqlCommand
 
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 Tr = _Conexion.BeginTransaction
             Else

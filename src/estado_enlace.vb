@@ -145,7 +145,7 @@ Public Class estado_enlace
         Dim p As New MySqlParameter
         Using Comm As New MySqlCommand
             Dim T As MySqlTransaction
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             ' A transaction passed in belongs to the caller and is neither committed nor rolled
@@ -187,7 +187,7 @@ Public Class estado_enlace
         Dim p As New MySqlParameter
         Using Comm As New MySqlCommand
             Dim T As MySqlTransaction
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -220,7 +220,7 @@ Public Class estado_enlace
         Dim p As New MySqlParameter
         Using Comm As New MySqlCommand
             Dim T As MySqlTransaction
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -268,7 +268,7 @@ Public Class estado_enlace
         Dim P As New MySqlParameter
         Using comm As New MySqlCommand
             Dim T As MySqlTransaction
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _Tran Is Nothing Then

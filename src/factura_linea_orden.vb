@@ -275,7 +275,7 @@ Public Class factura_linea_orden
         Dim dbParam As MySqlParameter = New MySqlParameter
         Dim tran As MySqlTransaction
         Using command As MySqlCommand = New MySqlCommand()
-            If _Conexion Is Nothing Then 
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -330,7 +330,7 @@ Public Class factura_linea_orden
         Dim dbParam As MySqlParameter = New MySqlParameter
         Dim tran As MySqlTransaction
         Using command As MySqlCommand = New MySqlCommand()
-            If _Conexion Is Nothing Then 
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -382,7 +382,7 @@ Public Class factura_linea_orden
         Dim dbParam As MySqlParameter = New MySqlParameter
         Dim tran As MySqlTransaction
         Using command As MySqlCommand = New MySqlCommand()
-            If _Conexion Is Nothing Then 
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -441,7 +441,7 @@ Public Class factura_linea_orden
         Dim dbParam As MySqlParameter = New MySqlParameter
         Dim tran As MySqlTransaction
         Using command As MySqlCommand = New MySqlCommand()
-            If _Conexion Is Nothing Then 
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then

@@ -222,7 +222,7 @@ Public Class factura_linea_precio
         Dim rup As New MySqlParameter
         Dim tran As MySqlTransaction
         Using comm As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             ' Without a caller transaction, this method begins, commits and rolls back its own.
@@ -263,7 +263,7 @@ Public Class factura_linea_precio
         Dim rup As New MySqlParameter
         Dim tran As MySqlTransaction
         Using comm As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -299,7 +299,7 @@ Public Class factura_linea_precio
         Dim rup As New MySqlParameter
         Dim tran As MySqlTransaction
         Using comm As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -341,7 +341,7 @@ Public Class factura_linea_precio
         Dim rup As New MySqlParameter
         Dim tran As MySqlTransaction
         Using comm As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then

@@ -297,7 +297,7 @@ Public Class factura_linea_remito_linea
 
         Using com As New MySql.Data.MySqlClient.MySqlCommand
 
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             ' Without a caller's transaction, this method opens its own and commits or rolls it
             ' back here. With one, commit and rollback are left to the caller.
             If _tran Is Nothing Then
@@ -348,7 +348,7 @@ Public Class factura_linea_remito_linea
 
         Using com As New MySql.Data.MySqlClient.MySqlCommand
 
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 Tran = _Conexion.BeginTransaction()
             Else
@@ -397,7 +397,7 @@ Public Class factura_linea_remito_linea
 
         Using com As New MySql.Data.MySqlClient.MySqlCommand
 
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 Tran = _Conexion.BeginTransaction()
             Else
@@ -448,7 +448,7 @@ Public Class factura_linea_remito_linea
 
         Using com As New MySql.Data.MySqlClient.MySqlCommand
 
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 Tran = _Conexion.BeginTransaction()
             Else

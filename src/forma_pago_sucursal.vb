@@ -161,7 +161,7 @@ Public Class forma_pago_sucursal
 		Dim aParam As New MySql.Data.MySqlClient.MySqlParameter
 		Dim Tran As MySql.Data.MySqlClient.MySqlTransaction
 		Using cmd As New MySql.Data.MySqlClient.MySqlCommand
-			If _Conexion Is Nothing Then _Conexion.Open()
+			If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
 			If _tran Is Nothing Then
 				Tran = _Conexion.BeginTransaction()
 			Else
@@ -190,7 +190,7 @@ Public Class forma_pago_sucursal
 		Dim aParam As New MySql.Data.MySqlClient.MySqlParameter
 		Dim Tran As MySql.Data.MySqlClient.MySqlTransaction
 		Using cmd As New MySql.Data.MySqlClient.MySqlCommand
-			If _Conexion Is Nothing Then _Conexion.Open()
+			If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
 			If _tran Is Nothing Then
 				Tran = _Conexion.BeginTransaction()
 			Else
@@ -217,7 +217,7 @@ Public Class forma_pago_sucursal
 		Dim aParam As New MySql.Data.MySqlClient.MySqlParameter
 		Dim Tran As MySql.Data.MySqlClient.MySqlTransaction
 		Using cmd As New MySql.Data.MySqlClient.MySqlCommand
-			If _Conexion Is Nothing Then _Conexion.Open()
+			If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
 			If _tran Is Nothing Then
 				Tran = _Conexion.BeginTransaction()
 			Else
@@ -251,7 +251,7 @@ Public Class forma_pago_sucursal
 		Dim aParam As New MySql.Data.MySqlClient.MySqlParameter
 		Dim Tran As MySql.Data.MySqlClient.MySqlTransaction
 		Using cmd As New MySql.Data.MySqlClient.MySqlCommand
-			If _Conexion Is Nothing Then _Conexion.Open()
+			If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
 			If _tran Is Nothing Then
 				Tran = _Conexion.BeginTransaction()
 			Else

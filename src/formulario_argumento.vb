@@ -132,7 +132,7 @@ Public Class formulario_argumento
 		Dim aParam As New MySql.Data.MySqlClient.MySqlParameter
 		Dim Tran As MySql.Data.MySqlClient.MySqlTransaction
 		Using cmd As New MySql.Data.MySqlClient.MySqlCommand
-			If _Conexion Is Nothing Then _Conexion.Open()
+			If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
 			If _tran Is Nothing Then
 				Tran = _Conexion.BeginTransaction()
 			Else
@@ -165,7 +165,7 @@ Public Class formulario_argumento
 		Dim aParam As New MySql.Data.MySqlClient.MySqlParameter
 		Dim Tran As MySql.Data.MySqlClient.MySqlTransaction
 		Using cmd As New MySql.Data.MySqlClient.MySqlCommand
-			If _Conexion Is Nothing Then _Conexion.Open()
+			If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
 			If _tran Is Nothing Then
 				Tran = _Conexion.BeginTransaction()
 			Else
@@ -197,7 +197,7 @@ Public Class formulario_argumento
 		Dim aParam As New MySql.Data.MySqlClient.MySqlParameter
 		Dim Tran As MySql.Data.MySqlClient.MySqlTransaction
 		Using cmd As New MySql.Data.MySqlClient.MySqlCommand
-			If _Conexion Is Nothing Then _Conexion.Open()
+			If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
 			If _tran Is Nothing Then
 				Tran = _Conexion.BeginTransaction()
 			Else
@@ -243,7 +243,7 @@ Public Class formulario_argumento
 		Dim aParam As New MySql.Data.MySqlClient.MySqlParameter
 		Dim Tran As MySql.Data.MySqlClient.MySqlTransaction
 		Using cmd As New MySql.Data.MySqlClient.MySqlCommand
-			If _Conexion Is Nothing Then _Conexion.Open()
+			If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
 			If _tran Is Nothing Then
 				Tran = _Conexion.BeginTransaction()
 			Else

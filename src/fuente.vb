@@ -233,7 +233,7 @@ Public Class fuente
     Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
         Dim _Paramt As New MySqlParameter
         Using _Command As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             Dim _MySqlTran As MySqlTransaction
             If _tran Is Nothing Then _MySqlTran = _Conexion.BeginTransaction() Else _MySqlTran = _tran
             With _Command
@@ -271,7 +271,7 @@ Public Class fuente
     Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
         Dim _Paramt As New MySqlParameter
         Using _Command As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             Dim _MySqlTran As MySqlTransaction
             If _tran Is Nothing Then _MySqlTran = _Conexion.BeginTransaction() Else _MySqlTran = _tran
             With _Command
@@ -306,7 +306,7 @@ Public Class fuente
     Public Function InsertUpdate(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
         Dim _Paramt As New MySqlParameter
         Using _Command As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             Dim _MySqlTran As MySqlTransaction
             If _tran Is Nothing Then _MySqlTran = _Conexion.BeginTransaction() Else _MySqlTran = _tran
             With _Command
@@ -349,7 +349,7 @@ Public Class fuente
     Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
         Dim _Paramt As New MySqlParameter
         Using _Command As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             Dim _MySqlTran As MySqlTransaction
             If _tran Is Nothing Then _MySqlTran = _Conexion.BeginTransaction() Else _MySqlTran = _tran
             With _Command

@@ -690,7 +690,7 @@ WHERE gl.id=?id AND gl.gasto_id=?gasto_id"
         Dim _MySqlParameter As New MySqlParameter
         Dim Tran As MySqlTransaction
         Using cmd As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             ' With no caller transaction, this method opens, commits and rolls back its own. With
@@ -776,7 +776,7 @@ WHERE gl.id=?id AND gl.gasto_id=?gasto_id"
         Dim _MySqlParameter As New MySqlParameter
         Dim Tran As MySqlTransaction
         Using cmd As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -854,7 +854,7 @@ WHERE gl.id=?id AND gl.gasto_id=?gasto_id"
         Dim _MySqlParameter As New MySqlParameter
         Dim Tran As MySqlTransaction
         Using cmd As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -942,7 +942,7 @@ WHERE gl.id=?id AND gl.gasto_id=?gasto_id"
         Dim _MySqlParameter As New MySqlParameter
         Dim Tran As MySqlTransaction
         Using cmd As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then

@@ -200,7 +200,7 @@ Public Class gift_card_movimiento
         Dim tran As MySqlTransaction
 
         Using cmd As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then tran = _Conexion.BeginTransaction() Else tran = _tran
             cmd.Transaction = tran
             cmd.Connection = _Conexion
@@ -253,7 +253,7 @@ Public Class gift_card_movimiento
         Dim tran As MySqlTransaction
 
         Using cmd As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then tran = _Conexion.BeginTransaction() Else tran = _tran
             cmd.Transaction = tran
             cmd.Connection = _Conexion

@@ -207,7 +207,7 @@ Public Class material_utilidad
       Dim pump As New MySqlParameter
       Dim Tran As MySqlTransaction
       Using Cmd As New MySqlCommand
-         If _Conexion Is Nothing Then
+         If _Conexion.State = ConnectionState.Closed Then
             _Conexion.Open()
          End If
          ' A transaction passed in by the caller is never committed or rolled back here; the
@@ -250,7 +250,7 @@ Public Class material_utilidad
       Dim pump As New MySqlParameter
       Dim Tran As MySqlTransaction
       Using Cmd As New MySqlCommand
-         If _Conexion Is Nothing Then
+         If _Conexion.State = ConnectionState.Closed Then
             _Conexion.Open()
          End If
          If _tran Is Nothing Then
@@ -286,7 +286,7 @@ Public Class material_utilidad
       Dim pump As New MySqlParameter
       Dim Tran As MySqlTransaction
       Using Cmd As New MySqlCommand
-         If _Conexion Is Nothing Then
+         If _Conexion.State = ConnectionState.Closed Then
             _Conexion.Open()
          End If
          If _tran Is Nothing Then
@@ -340,7 +340,7 @@ Public Class material_utilidad
       Dim pump As New MySqlParameter
       Dim Tran As MySqlTransaction
       Using Cmd As New MySqlCommand
-         If _Conexion Is Nothing Then
+         If _Conexion.State = ConnectionState.Closed Then
             _Conexion.Open()
          End If
          If _tran Is Nothing Then

@@ -172,7 +172,7 @@ Public Class mesa_entrada_moneda
     Public Function Insert(ByRef _Conexion As MySql.Data.MySqlClient.MySqlConnection, Optional ByRef _tran As MySql.Data.MySqlClient.MySqlTransaction = Nothing) As Integer
         Dim _Parameter As New MySql.Data.MySqlClient.MySqlParameter
         Using _Command As New MySql.Data.MySqlClient.MySqlCommand()
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             Dim localTrans As MySql.Data.MySqlClient.MySqlTransaction
             ' Transaction ownership: when the caller passes _tran, this method never commits or
             ' rolls back and the caller decides the outcome. Without one, a local transaction is
@@ -202,7 +202,7 @@ Public Class mesa_entrada_moneda
     Public Function Update(ByRef _Conexion As MySql.Data.MySqlClient.MySqlConnection, Optional ByRef _tran As MySql.Data.MySqlClient.MySqlTransaction = Nothing) As Boolean
         Dim _Parameter As New MySql.Data.MySqlClient.MySqlParameter
         Using _Command As New MySql.Data.MySqlClient.MySqlCommand()
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             Dim localTrans As MySql.Data.MySqlClient.MySqlTransaction
             If _tran Is Nothing Then localTrans = _Conexion.BeginTransaction() Else localTrans = _tran
             _Command.Transaction = localTrans
@@ -227,7 +227,7 @@ Public Class mesa_entrada_moneda
     Public Function InsertUpdate(ByRef _Conexion As MySql.Data.MySqlClient.MySqlConnection, Optional ByRef _tran As MySql.Data.MySqlClient.MySqlTransaction = Nothing) As Integer
         Dim _Parameter As New MySql.Data.MySqlClient.MySqlParameter
         Using _Command As New MySql.Data.MySqlClient.MySqlCommand()
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             Dim localTrans As MySql.Data.MySqlClient.MySqlTransaction
             If _tran Is Nothing Then localTrans = _Conexion.BeginTransaction() Else localTrans = _tran
             _Command.Transaction = localTrans
@@ -263,7 +263,7 @@ Public Class mesa_entrada_moneda
     Public Function Delete(ByRef _Conexion As MySql.Data.MySqlClient.MySqlConnection, Optional ByRef _tran As MySql.Data.MySqlClient.MySqlTransaction = Nothing) As Boolean
         Dim _Parameter As New MySql.Data.MySqlClient.MySqlParameter
         Using _Command As New MySql.Data.MySqlClient.MySqlCommand()
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             Dim localTrans As MySql.Data.MySqlClient.MySqlTransaction
             If _tran Is Nothing Then localTrans = _Conexion.BeginTransaction() Else localTrans = _tran
             _Command.Transaction = localTrans

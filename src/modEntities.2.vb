@@ -202,7 +202,7 @@ Public Class tarjeta_banco_promocion
         Using _Command As New MySqlCommand
             Dim locTran As MySqlTransaction
             Try
-                If _Conexion Is Nothing Then _Conexion.Open()
+                If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
                 ' When no transaction is passed, this method opens its own and commits or rolls it
                 ' back. When the caller passes one, commit and rollback are left to the caller, so
                 ' several writes can share one unit of work.
@@ -238,7 +238,7 @@ Public Class tarjeta_banco_promocion
         Using _Command As New MySqlCommand
             Dim locTran As MySqlTransaction
             Try
-                If _Conexion Is Nothing Then _Conexion.Open()
+                If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
                 If _tran Is Nothing Then locTran = _Conexion.BeginTransaction() Else locTran = _tran
                 _Command.Transaction = locTran
                 _Command.Connection = _Conexion
@@ -264,7 +264,7 @@ Public Class tarjeta_banco_promocion
         Using _Command As New MySqlCommand
             Dim locTran As MySqlTransaction
             Try
-                If _Conexion Is Nothing Then _Conexion.Open()
+                If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
                 If _tran Is Nothing Then locTran = _Conexion.BeginTransaction() Else locTran = _tran
                 _Command.Transaction = locTran
                 _Command.Connection = _Conexion
@@ -297,7 +297,7 @@ Public Class tarjeta_banco_promocion
         Using _Command As New MySqlCommand
             Dim locTran As MySqlTransaction
             Try
-                If _Conexion Is Nothing Then _Conexion.Open()
+                If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
                 If _tran Is Nothing Then locTran = _Conexion.BeginTransaction() Else locTran = _tran
                 _Command.Transaction = locTran
                 _Command.Connection = _Conexion

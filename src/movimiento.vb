@@ -280,7 +280,7 @@ Public Class movimiento
         Dim Param As New MySqlParameter
         Dim mTran As MySqlTransaction
         Using CMD As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             ' With no transaction passed in, this method owns one and commits or rolls it back.
@@ -524,7 +524,7 @@ Public Class movimiento
         Dim Param As New MySqlParameter
         Dim mTran As MySqlTransaction
         Using CMD As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -1292,7 +1292,7 @@ Public Class movimiento
         Dim Param As New MySqlParameter
         Dim mTran As MySqlTransaction
         Using CMD As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -1380,7 +1380,7 @@ Public Class movimiento
         Dim Param As New MySqlParameter
         Dim mTran As MySqlTransaction
         Using CMD As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -1460,7 +1460,7 @@ Public Class movimiento
         Dim Param As New MySqlParameter
         Dim mTran As MySqlTransaction
         Using CMD As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then

@@ -258,7 +258,7 @@ Public Class nota_contenido
         Dim _Parameter As New MySqlParameter
         Dim _Transaccion As MySqlTransaction
         Using _Command As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -300,7 +300,7 @@ Public Class nota_contenido
         Dim _Parameter As New MySqlParameter
         Dim _Transaccion As MySqlTransaction
         Using _Command As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -336,7 +336,7 @@ Public Class nota_contenido
         Dim _Parameter As New MySqlParameter
         Dim _Transaccion As MySqlTransaction
         Using _Command As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -388,7 +388,7 @@ Public Class nota_contenido
         Dim _Parameter As New MySqlParameter
         Dim _Transaccion As MySqlTransaction
         Using _Command As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then

@@ -664,7 +664,7 @@ Public Shared Function FillListByFilter(ByRef _Conexion As MySql.Data.MySqlClien
 
         Dim _tran_local As MySql.Data.MySqlClient.MySqlTransaction
         Using MiComando As New MySql.Data.MySqlClient.MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             ' When a caller passes a transaction, the caller commits or rolls it back. Only a
@@ -770,7 +770,7 @@ Public Shared Function FillListByFilter(ByRef _Conexion As MySql.Data.MySqlClien
 
         Dim _tran_local As MySql.Data.MySqlClient.MySqlTransaction
         Using MiComando As New MySql.Data.MySqlClient.MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -863,7 +863,7 @@ Public Shared Function FillListByFilter(ByRef _Conexion As MySql.Data.MySqlClien
         Dim MiPara As New MySql.Data.MySqlClient.MySqlParameter
         Dim _tran_local As MySql.Data.MySqlClient.MySqlTransaction
         Using MiComando As New MySql.Data.MySqlClient.MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -963,7 +963,7 @@ Public Shared Function FillListByFilter(ByRef _Conexion As MySql.Data.MySqlClien
 
         Using MiComando As New MySql.Data.MySqlClient.MySqlCommand
 
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then

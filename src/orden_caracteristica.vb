@@ -444,7 +444,7 @@ Public Class orden_caracteristica
         Dim _Campo As New MySql.Data.MySqlClient.MySqlParameter
         Dim _tranLocal As MySql.Data.MySqlClient.MySqlTransaction
         Try
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
 
@@ -552,7 +552,7 @@ Public Class orden_caracteristica
         Dim _Campo As New MySql.Data.MySqlClient.MySqlParameter
         Dim _tranLocal As MySql.Data.MySqlClient.MySqlTransaction
         Try
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
 
@@ -644,7 +644,7 @@ Public Class orden_caracteristica
         Dim _Campo As New MySql.Data.MySqlClient.MySqlParameter
         Dim _tranLocal As MySql.Data.MySqlClient.MySqlTransaction
         Try
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
 
@@ -748,7 +748,7 @@ Public Class orden_caracteristica
         Dim _Campo As New MySql.Data.MySqlClient.MySqlParameter
         Dim _tranLocal As MySql.Data.MySqlClient.MySqlTransaction
         Using _Comando As New MySql.Data.MySqlClient.MySqlCommand()
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
 

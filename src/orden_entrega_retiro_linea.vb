@@ -299,7 +299,7 @@ Public Class orden_entrega_retiro_linea
         Dim Param As New MySql.Data.MySqlClient.MySqlParameter
         Dim Tran As MySql.Data.MySqlClient.MySqlTransaction
         Using cmd As New MySql.Data.MySqlClient.MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             ' When no transaction is passed in, this method opens and owns its own transaction,
             ' committing or rolling it back here. When one is passed in, the caller must commit or
             ' roll back.
@@ -344,7 +344,7 @@ Public Class orden_entrega_retiro_linea
         Dim Param As New MySql.Data.MySqlClient.MySqlParameter
         Dim Tran As MySql.Data.MySqlClient.MySqlTransaction
         Using cmd As New MySql.Data.MySqlClient.MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 Tran = _Conexion.BeginTransaction()
             Else
@@ -383,7 +383,7 @@ Public Class orden_entrega_retiro_linea
         Dim Param As New MySql.Data.MySqlClient.MySqlParameter
         Dim Tran As MySql.Data.MySqlClient.MySqlTransaction
         Using cmd As New MySql.Data.MySqlClient.MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 Tran = _Conexion.BeginTransaction()
             Else
@@ -428,7 +428,7 @@ Public Class orden_entrega_retiro_linea
         Dim Param As New MySql.Data.MySqlClient.MySqlParameter
         Dim Tran As MySql.Data.MySqlClient.MySqlTransaction
         Using cmd As New MySql.Data.MySqlClient.MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 Tran = _Conexion.BeginTransaction()
             Else

@@ -337,7 +337,7 @@ Public Class orden_fornitura
         Dim _Transaction As MySqlTransaction
 
         Using _Comando = New MySqlCommand()
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 _Transaction = _Conexion.BeginTransaction
             Else
@@ -380,7 +380,7 @@ Public Class orden_fornitura
         Dim _Transaction As MySqlTransaction
 
         Using _Comando = New MySqlCommand()
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 _Transaction = _Conexion.BeginTransaction
             Else
@@ -420,7 +420,7 @@ Public Class orden_fornitura
         Dim _Transaction As MySqlTransaction
 
         Using _Comando = New MySqlCommand()
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 _Transaction = _Conexion.BeginTransaction
             Else
@@ -464,7 +464,7 @@ Public Class orden_fornitura
         Dim _Parametro As New MySqlParameter
         Dim _Transaction As MySqlTransaction
         Using _Comando = New MySqlCommand()
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 _Transaction = _Conexion.BeginTransaction
             Else

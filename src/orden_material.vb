@@ -522,7 +522,7 @@ Public Class orden_material
         Dim myTrans As MySql.Data.MySqlClient.MySqlTransaction
         Using myCmd As New MySql.Data.MySqlClient.MySqlCommand
 
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
 
@@ -594,7 +594,7 @@ Public Class orden_material
         Dim myTrans As MySql.Data.MySqlClient.MySqlTransaction
         Using myCmd As New MySql.Data.MySqlClient.MySqlCommand
 
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
 
@@ -662,7 +662,7 @@ Public Class orden_material
         Dim myTrans As MySql.Data.MySqlClient.MySqlTransaction
         Using myCmd As New MySql.Data.MySqlClient.MySqlCommand
 
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
 
@@ -734,7 +734,7 @@ Public Class orden_material
         Dim myTrans As MySql.Data.MySqlClient.MySqlTransaction
         Using myCmd As New MySql.Data.MySqlClient.MySqlCommand
 
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
 

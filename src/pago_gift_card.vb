@@ -115,7 +115,7 @@ Public Class pago_gift_card
         Dim tran As MySqlTransaction
 
         Using cmd As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then tran = _Conexion.BeginTransaction() Else tran = _tran
             cmd.Transaction = tran
             cmd.Connection = _Conexion
@@ -144,7 +144,7 @@ Public Class pago_gift_card
         Dim tran As MySqlTransaction
 
         Using cmd As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then tran = _Conexion.BeginTransaction() Else tran = _tran
             cmd.Transaction = tran
             cmd.Connection = _Conexion

@@ -131,7 +131,7 @@ Public Class personal_categoria
         Dim _Comando As New MySqlCommand()
         Dim _param As New MySqlParameter
 
-        If _Conexion Is Nothing Then _Conexion.Open()
+        If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
 
         Dim _mytran As MySqlTransaction
         If _tran Is Nothing Then
@@ -171,7 +171,7 @@ Public Class personal_categoria
         Dim _Comando As New MySqlCommand()
         Dim _param As New MySqlParameter
 
-        If _Conexion Is Nothing Then _Conexion.Open()
+        If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
 
         Dim _mytran As MySqlTransaction
         If _tran Is Nothing Then

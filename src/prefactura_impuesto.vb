@@ -248,7 +248,7 @@ WHERE factura_id IN (" & strIds & ")"
         Dim tran As MySqlTransaction
         Dim com = New MySqlCommand
         Try
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -292,7 +292,7 @@ WHERE factura_id IN (" & strIds & ")"
         Dim tran As MySqlTransaction
         Dim com = New MySqlCommand
         Try
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -335,7 +335,7 @@ WHERE factura_id IN (" & strIds & ")"
         Dim tran As MySqlTransaction
         Dim com = New MySqlCommand
         Try
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -381,7 +381,7 @@ WHERE factura_id IN (" & strIds & ")"
         Dim tran As MySqlTransaction
         Dim com = New MySqlCommand
         Try
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then

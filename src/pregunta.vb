@@ -199,7 +199,7 @@ Public Class pregunta
         Dim _MysqlParameter As New MySqlParameter
 
         Using _Cmd As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             Dim _miTran As MySqlTransaction
             If _tran Is Nothing Then
                 _miTran = _Conexion.BeginTransaction
@@ -240,7 +240,7 @@ Public Class pregunta
         Dim _MysqlParameter As New MySqlParameter
 
         Using _Cmd As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             Dim _miTran As MySqlTransaction
             If _tran Is Nothing Then
                 _miTran = _Conexion.BeginTransaction
@@ -282,7 +282,7 @@ Public Class pregunta
         Dim _MysqlParameter As New MySqlParameter
 
         Using _Cmd As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             Dim _miTran As MySqlTransaction
             If _tran Is Nothing Then
                 _miTran = _Conexion.BeginTransaction
@@ -330,7 +330,7 @@ Public Class pregunta
     Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
         Dim _MysqlParameter As New MySqlParameter
         Using _Cmd As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             Dim _miTran As MySqlTransaction
             If _tran Is Nothing Then
                 _miTran = _Conexion.BeginTransaction

@@ -472,7 +472,7 @@ Public Class prestamo
         Dim prm As New MySqlParameter
         Dim tran As MySqlTransaction
         Using cmd As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -551,7 +551,7 @@ Public Class prestamo
         Dim prm As New MySqlParameter
         Dim tran As MySqlTransaction
         Using cmd As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -628,7 +628,7 @@ Public Class prestamo
         Dim prm As New MySqlParameter
         Dim tran As MySqlTransaction
         Using cmd As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -717,7 +717,7 @@ Public Class prestamo
         Dim prm As New MySqlParameter
         Dim tran As MySqlTransaction
         Using cmd As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then

@@ -288,7 +288,7 @@ WHERE p.producto_stk_alta_id IN (" & strIds & ") "
             Dim Param As New MySqlParameter
             Dim Tran As MySqlTransaction
             Using Comm As New MySqlCommand()
-                If _Conexion Is Nothing Then
+                If _Conexion.State = ConnectionState.Closed Then
                     _Conexion.Open()
                 End If
 
@@ -339,7 +339,7 @@ WHERE p.producto_stk_alta_id IN (" & strIds & ") "
             Dim Param As New MySqlParameter
             Dim Tran As MySqlTransaction
             Using Comm As New MySqlCommand()
-                If _Conexion Is Nothing Then
+                If _Conexion.State = ConnectionState.Closed Then
                     _Conexion.Open()
                 End If
 
@@ -391,7 +391,7 @@ WHERE p.producto_stk_alta_id IN (" & strIds & ") "
             Dim Param As New MySqlParameter
             Dim Tran As MySqlTransaction
             Using Comm As New MySqlCommand()
-                If _Conexion Is Nothing Then
+                If _Conexion.State = ConnectionState.Closed Then
                     _Conexion.Open()
                 End If
 
@@ -456,7 +456,7 @@ WHERE p.producto_stk_alta_id IN (" & strIds & ") "
             Dim Param As New MySqlParameter
             Dim Tran As MySqlTransaction
             Using Comm As New MySqlCommand()
-                If _Conexion Is Nothing Then
+                If _Conexion.State = ConnectionState.Closed Then
                     _Conexion.Open()
                 End If
 

@@ -180,7 +180,7 @@ Public Class profesion
         Dim oParam As New MySqlParameter
         Dim tran As MySqlTransaction
         Using oComm As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 tran = _Conexion.BeginTransaction
             Else
@@ -215,7 +215,7 @@ Public Class profesion
         Dim oParam As New MySqlParameter
         Dim tran As MySqlTransaction
         Using oComm As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 tran = _Conexion.BeginTransaction
             Else
@@ -256,7 +256,7 @@ Public Class profesion
         Dim oParam As New MySqlParameter
         Dim tran As MySqlTransaction
         Using oComm As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 tran = _Conexion.BeginTransaction
             Else
@@ -303,7 +303,7 @@ Public Class profesion
         Dim oParam As New MySqlParameter
         Dim tran As MySqlTransaction
         Using oComm As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 tran = _Conexion.BeginTransaction
             Else

@@ -284,7 +284,7 @@ Public Class proveedor_cuenta
     Public Function Insert(ByRef _Conexion As MySql.Data.MySqlClient.MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Int32
         Dim _Parametro As New MySqlParameter
         Using _Cmd As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             Dim _Tran_local As MySqlTransaction
             ' With no caller transaction this method opens, commits and rolls back its own. With a
             ' caller transaction it never commits or rolls back, and the caller owns the outcome.
@@ -325,7 +325,7 @@ Public Class proveedor_cuenta
     Public Function Update(ByRef _Conexion As MySql.Data.MySqlClient.MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
         Dim _Parametro As New MySqlParameter
         Using _Cmd As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             Dim _Tran_local As MySqlTransaction
             If _tran Is Nothing Then
                 _Tran_local = _Conexion.BeginTransaction()
@@ -362,7 +362,7 @@ Public Class proveedor_cuenta
     Public Function InsertUpdate(ByRef _Conexion As MySql.Data.MySqlClient.MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Int32
         Dim _Parametro As New MySqlParameter
         Using _Cmd As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             Dim _Tran_local As MySqlTransaction
             If _tran Is Nothing Then
                 _Tran_local = _Conexion.BeginTransaction()
@@ -421,7 +421,7 @@ Public Class proveedor_cuenta
     Public Function Delete(ByRef _Conexion As MySql.Data.MySqlClient.MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
         Dim _Parametro As New MySqlParameter
         Using _Cmd As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             Dim _Tran_local As MySqlTransaction
             If _tran Is Nothing Then
                 _Tran_local = _Conexion.BeginTransaction()

@@ -84,7 +84,7 @@ Public Class proveedor_proveedor_categoria
 		Dim comando As New MySqlCommand
 		Dim eTable As New MySqlParameter
 
-		If _Conexion Is Nothing Then _Conexion.Open()
+		If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
 		Dim tran As MySqlTransaction
 		' A transaction is started here only when the caller passes none. Commit and rollback
 		' happen only in that case, so a caller-owned transaction stays open for the caller.

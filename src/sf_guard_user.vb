@@ -280,7 +280,7 @@ Public Class sf_guard_user
         Dim Tran As MySqlTransaction
 
         Using cmd As MySqlCommand = New MySqlCommand()
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 Tran = _Conexion.BeginTransaction()
             Else
@@ -334,7 +334,7 @@ Public Class sf_guard_user
         Dim Tran As MySqlTransaction
 
         Using cmd As MySqlCommand = New MySqlCommand()
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 Tran = _Conexion.BeginTransaction()
             Else
@@ -389,7 +389,7 @@ Public Class sf_guard_user
         Dim Tran As MySqlTransaction
 
         Using cmd As MySqlCommand = New MySqlCommand()
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 Tran = _Conexion.BeginTransaction()
             Else
@@ -446,7 +446,7 @@ Public Class sf_guard_user
         Dim Tran As MySqlTransaction
 
         Using cmd As MySqlCommand = New MySqlCommand()
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 Tran = _Conexion.BeginTransaction()
             Else

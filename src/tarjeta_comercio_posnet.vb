@@ -204,7 +204,7 @@ Public Class tarjeta_comercio_posnet
         Dim parameters As New MySqlParameter
         Using cmd As New MySqlCommand
             Dim LastTransaction As MySqlTransaction
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             ' When no transaction is passed, this method owns one and commits or rolls it back
             ' itself. When one is passed, the caller must commit or roll back.
             If _tran Is Nothing Then
@@ -236,7 +236,7 @@ Public Class tarjeta_comercio_posnet
         Dim parameters As New MySqlParameter
         Using cmd As New MySqlCommand
             Dim LastTransaction As MySqlTransaction
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 LastTransaction = _Conexion.BeginTransaction
             Else
@@ -263,7 +263,7 @@ Public Class tarjeta_comercio_posnet
         Dim parameters As New MySqlParameter
         Using cmd As New MySqlCommand
             Dim LastTransaction As MySqlTransaction
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 LastTransaction = _Conexion.BeginTransaction
             Else
@@ -292,7 +292,7 @@ Public Class tarjeta_comercio_posnet
         Dim parameters As New MySqlParameter
         Using cmd As New MySqlCommand
             Dim LastTransaction As MySqlTransaction
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 LastTransaction = _Conexion.BeginTransaction
             Else

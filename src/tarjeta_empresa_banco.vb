@@ -247,7 +247,7 @@ Public Class tarjeta_empresa_banco
         Dim param As New MySqlParameter
         Dim tran As MySqlTransaction
         Using Cmd As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
 
             ' With no outer transaction this method opens, commits and rolls back its own. When
             ' _tran is passed, the caller owns the commit or rollback.
@@ -284,7 +284,7 @@ Public Class tarjeta_empresa_banco
         Dim param As New MySqlParameter
         Dim tran As MySqlTransaction
         Using Cmd As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
 
             If _tran Is Nothing Then
                 tran = _Conexion.BeginTransaction
@@ -315,7 +315,7 @@ Public Class tarjeta_empresa_banco
         Dim param As New MySqlParameter
         Dim tran As MySqlTransaction
         Using Cmd As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
 
             If _tran Is Nothing Then
                 tran = _Conexion.BeginTransaction
@@ -351,7 +351,7 @@ Public Class tarjeta_empresa_banco
         Dim param As New MySqlParameter
         Dim tran As MySqlTransaction
         Using Cmd As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
 
             If _tran Is Nothing Then
                 tran = _Conexion.BeginTransaction

@@ -833,7 +833,7 @@ Public Class tarjeta_liquidacion
         Dim tran As MySqlTransaction
 
         Using cmd As New MySqlCommand()
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             ' With no transaction passed in, this method opens, commits and rolls back its own.
             ' With a transaction passed in, commit and rollback are left to the caller.
             If _tran Is Nothing Then tran = _Conexion.BeginTransaction() Else tran = _tran
@@ -871,7 +871,7 @@ Public Class tarjeta_liquidacion
         Dim tran As MySqlTransaction
 
         Using cmd As New MySqlCommand()
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then tran = _Conexion.BeginTransaction() Else tran = _tran
             cmd.Transaction = tran
             cmd.Connection = _Conexion
@@ -907,7 +907,7 @@ Public Class tarjeta_liquidacion
         Dim tran As MySqlTransaction
 
         Using cmd As New MySqlCommand()
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then tran = _Conexion.BeginTransaction() Else tran = _tran
             cmd.Transaction = tran
             cmd.Connection = _Conexion
@@ -961,7 +961,7 @@ Public Class tarjeta_liquidacion
         Dim tran As MySqlTransaction
 
         Using cmd As New MySqlCommand()
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then tran = _Conexion.BeginTransaction() Else tran = _tran
             cmd.Transaction = tran
             cmd.Connection = _Conexion

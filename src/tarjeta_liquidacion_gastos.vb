@@ -250,7 +250,7 @@ Public Class tarjeta_liquidacion_gastos
         Dim _dbParameter As New MySqlParameter
         Dim tran As MySqlTransaction
         Using Com As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             ' With no transaction passed in, this method opens its own and commits or rolls it
@@ -291,7 +291,7 @@ Public Class tarjeta_liquidacion_gastos
         Dim _dbParameter As New MySqlParameter
         Dim tran As MySqlTransaction
         Using Com As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -329,7 +329,7 @@ Public Class tarjeta_liquidacion_gastos
         Dim _dbParameter As New MySqlParameter
         Dim tran As MySqlTransaction
         Using Com As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -380,7 +380,7 @@ Public Class tarjeta_liquidacion_gastos
         Dim _dbParameter As New MySqlParameter
         Dim tran As MySqlTransaction
         Using Com As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then

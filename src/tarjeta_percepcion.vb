@@ -246,7 +246,7 @@ Public Class tarjeta_percepcion
         Dim param As New MySqlParameter
         Dim _TransactionLocal As MySqlTransaction
         Using cmd As MySqlCommand = New MySqlCommand()
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 _TransactionLocal = _Conexion.BeginTransaction
             Else
@@ -301,7 +301,7 @@ Public Class tarjeta_percepcion
         Dim param As New MySqlParameter
         Dim _TransactionLocal As MySqlTransaction
         Using cmd As MySqlCommand = New MySqlCommand()
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 _TransactionLocal = _Conexion.BeginTransaction
             Else
@@ -348,7 +348,7 @@ Public Class tarjeta_percepcion
         Dim param As New MySqlParameter
         Dim _TransactionLocal As MySqlTransaction
         Using cmd As MySqlCommand = New MySqlCommand()
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 _TransactionLocal = _Conexion.BeginTransaction
             Else
@@ -409,7 +409,7 @@ Public Class tarjeta_percepcion
         Dim param As New MySqlParameter
         Dim _TransactionLocal As MySqlTransaction
         Using cmd As MySqlCommand = New MySqlCommand()
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 _TransactionLocal = _Conexion.BeginTransaction
             Else

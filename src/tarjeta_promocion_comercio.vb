@@ -189,7 +189,7 @@ Public Class tarjeta_promocion_comercio
     Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
         Dim _mypar As New MySqlParameter
         Using Sql As New MySqlCommand()
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             Dim transaccion As MySqlTransaction
             If _tran Is Nothing Then
                 transaccion = _Conexion.BeginTransaction()
@@ -229,7 +229,7 @@ Public Class tarjeta_promocion_comercio
     Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
         Dim _mypar As New MySqlParameter
         Using Sql As New MySqlCommand()
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             Dim transaccion As MySqlTransaction
             If _tran Is Nothing Then
                 transaccion = _Conexion.BeginTransaction()
@@ -265,7 +265,7 @@ Public Class tarjeta_promocion_comercio
     Public Function InsertUpdate(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
         Dim _mypar As New MySqlParameter
         Using Sql As New MySqlCommand()
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             Dim transaccion As MySqlTransaction
             If _tran Is Nothing Then
                 transaccion = _Conexion.BeginTransaction()
@@ -307,7 +307,7 @@ Public Class tarjeta_promocion_comercio
     Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
         Dim _mypar As New MySqlParameter
         Using Sql As New MySqlCommand()
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             Dim transaccion As MySqlTransaction
             If _tran Is Nothing Then
                 transaccion = _Conexion.BeginTransaction()

@@ -239,7 +239,7 @@ Public Class tarjeta_promocion_plan
 		Dim Com As New MySqlCommand
 		Using (Com)
 
-			If _Conexion Is Nothing Then
+			If _Conexion.State = ConnectionState.Closed Then
 				_Conexion.Open()
 			End If
 			Dim tran As MySqlTransaction
@@ -288,7 +288,7 @@ Public Class tarjeta_promocion_plan
 		Dim Com As New MySqlCommand
 		Using (Com)
 
-			If _Conexion Is Nothing Then
+			If _Conexion.State = ConnectionState.Closed Then
 				_Conexion.Open()
 			End If
 			Dim tran As MySqlTransaction
@@ -332,7 +332,7 @@ Public Class tarjeta_promocion_plan
 		Dim Com As New MySqlCommand
 		Using (Com)
 
-			If _Conexion Is Nothing Then
+			If _Conexion.State = ConnectionState.Closed Then
 				_Conexion.Open()
 			End If
 			Dim tran As MySqlTransaction
@@ -380,7 +380,7 @@ Public Class tarjeta_promocion_plan
 
 		Using (Com)
 
-			If _Conexion Is Nothing Then
+			If _Conexion.State = ConnectionState.Closed Then
 				_Conexion.Open()
 			End If
 			Dim tran As MySqlTransaction

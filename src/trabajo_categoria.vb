@@ -392,7 +392,7 @@ Public Class trabajo_categoria
         Dim _Parametro As New MySqlParameter
         Dim _tran2 As MySqlTransaction
         Using Comm As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             ' A caller that passes a transaction owns it and must commit or roll it back. Without
@@ -467,7 +467,7 @@ Public Class trabajo_categoria
         Dim _Parametro As New MySqlParameter
         Dim _tran2 As MySqlTransaction
         Using Comm As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             ' The same transaction ownership rule as in Insert applies here.
@@ -536,7 +536,7 @@ Public Class trabajo_categoria
         Dim _Parametro As New MySqlParameter
         Dim _tran2 As MySqlTransaction
         Using Comm As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             ' The same transaction ownership rule as in Insert applies here.
@@ -616,7 +616,7 @@ Public Class trabajo_categoria
         Dim _Parametro As New MySqlParameter
         Dim _tran2 As MySqlTransaction
         Using Comm As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             ' The same transaction ownership rule as in Insert applies here.

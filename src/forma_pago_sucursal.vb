@@ -199,7 +199,7 @@ Public Class forma_pago_sucursal
 			cmd.Transaction = Tran
 			cmd.Connection = _Conexion
 			Try
-				cmd.CommandText = "UPDATE forma_pago_sucursal SET WHERE forma_pago_id=?forma_pago_id AND sucursal_id=?sucursal_id"
+				cmd.CommandText = "UPDATE forma_pago_sucursal SET forma_pago_id=?forma_pago_id, sucursal_id=?sucursal_id WHERE forma_pago_id=?forma_pago_id AND sucursal_id=?sucursal_id"
 				cmd.Parameters.Add("?forma_pago_id", MySql.Data.MySqlClient.MySqlDbType.UInt32, 10).Value = forma_pago_id
 				cmd.Parameters.Add("?sucursal_id", MySql.Data.MySqlClient.MySqlDbType.UInt24, 5).Value = sucursal_id
 				cmd.ExecuteNonQuery()
@@ -227,7 +227,7 @@ Public Class forma_pago_sucursal
 			cmd.Connection = _Conexion
 			Try
 				cmd.CommandText = "INSERT INTO forma_pago_sucursal (forma_pago_id,sucursal_id) VALUES (?forma_pago_id,?sucursal_id)" + vbCrLf
-				cmd.CommandText += " ON DUPLICATE KEY UPDATE"
+				cmd.CommandText += " ON DUPLICATE KEY UPDATE sucursal_id=?sucursal_id"
 				cmd.Parameters.Add("?forma_pago_id", MySql.Data.MySqlClient.MySqlDbType.UInt32, 10).Value = forma_pago_id
 				cmd.Parameters.Add("?sucursal_id", MySql.Data.MySqlClient.MySqlDbType.UInt24, 5).Value = sucursal_id
 				cmd.ExecuteNonQuery()

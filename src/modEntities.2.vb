@@ -243,7 +243,7 @@ Public Class tarjeta_banco_promocion
                 _Command.Transaction = locTran
                 _Command.Connection = _Conexion
                 Try
-                    _Command.CommandText = "UPDATE tarjeta_banco_promocion SET WHERE tarjeta_banco_id=?tarjeta_banco_id"
+                    _Command.CommandText = "UPDATE tarjeta_banco_promocion SET tarjeta_banco_id=?tarjeta_banco_id WHERE tarjeta_banco_id=?tarjeta_banco_id"
 
                     _Command.Parameters.Add("?tarjeta_banco_id", MySqlDbType.UInt24, 5).Value = Me.tarjeta_banco_id
                     _Command.Parameters.Add("?tarjeta_promocion_id", MySqlDbType.UInt24, 5).Value = Me.tarjeta_promocion_id
@@ -270,7 +270,7 @@ Public Class tarjeta_banco_promocion
                 _Command.Connection = _Conexion
                 Try
                     _Command.CommandText = "INSERT INTO tarjeta_banco_promocion (tarjeta_banco_id,tarjeta_promocion_id) VALUES (?tarjeta_banco_id,?tarjeta_promocion_id)" & vbCrLf
-                    _Command.CommandText += " ON DUPLICATE KEY UPDATE"
+                    _Command.CommandText += " ON DUPLICATE KEY UPDATE tarjeta_promocion_id=?tarjeta_promocion_id"
 
                     _Command.Parameters.Add("?tarjeta_banco_id", MySqlDbType.UInt24, 5).Value = Me.tarjeta_banco_id
                     _Command.Parameters.Add("?tarjeta_promocion_id", MySqlDbType.UInt24, 5).Value = Me.tarjeta_promocion_id

@@ -167,7 +167,7 @@ Public Class tarea_tarea_finalizacion
             Cmd.Connection = _Conexion
 
             Try
-                Cmd.CommandText = "UPDATE tarea_tarea_finalizacion SET WHERE tarea_id=?tarea_id"
+                Cmd.CommandText = "UPDATE tarea_tarea_finalizacion SET tarea_id=?tarea_id WHERE tarea_id=?tarea_id"
                 Cmd.Parameters.Add("?tarea_id", MySql.Data.MySqlClient.MySqlDbType.UInt32, 10).Value = Me.tarea_id
                 Cmd.Parameters.Add("?tarea_finalizacion_id", MySql.Data.MySqlClient.MySqlDbType.UInt32, 5).Value = Me.tarea_finalizacion_id
                 Cmd.ExecuteNonQuery()
@@ -199,7 +199,7 @@ Public Class tarea_tarea_finalizacion
 
             Try
                 Cmd.CommandText = "INSERT INTO tarea_tarea_finalizacion (tarea_id,tarea_finalizacion_id) VALUES (?tarea_id,?tarea_finalizacion_id)
- ON DUPLICATE KEY UPDATE"
+ ON DUPLICATE KEY UPDATE tarea_finalizacion_id=?tarea_finalizacion_id"
                 Cmd.Parameters.Add("?tarea_id", MySql.Data.MySqlClient.MySqlDbType.UInt32, 10).Value = Me.tarea_id
                 Cmd.Parameters.Add("?tarea_finalizacion_id", MySql.Data.MySqlClient.MySqlDbType.UInt32, 5).Value = Me.tarea_finalizacion_id
                 Cmd.ExecuteNonQuery()

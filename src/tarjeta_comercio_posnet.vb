@@ -245,7 +245,7 @@ Public Class tarjeta_comercio_posnet
             cmd.Transaction = LastTransaction
             cmd.Connection = _Conexion
             Try
-                cmd.CommandText = "UPDATE tarjeta_comercio_posnet SET WHERE posnet_id=?posnet_id"
+                cmd.CommandText = "UPDATE tarjeta_comercio_posnet SET posnet_id=?posnet_id WHERE posnet_id=?posnet_id"
                 cmd.Parameters.Add("?posnet_id", MySqlDbType.UInt24, 5).Value = Me.posnet_id
                 cmd.Parameters.Add("?tarjeta_comercio_id", MySqlDbType.UInt24, 5).Value = Me.tarjeta_comercio_id
 
@@ -272,7 +272,7 @@ Public Class tarjeta_comercio_posnet
             cmd.Transaction = LastTransaction
             cmd.Connection = _Conexion
             Try
-                cmd.CommandText = "INSERT INTO tarjeta_comercio_posnet (posnet_id,tarjeta_comercio_id) VALUES (?posnet_id,?tarjeta_comercio_id)" & vbCrLf & " ON DUPLICATE KEY UPDATE"
+                cmd.CommandText = "INSERT INTO tarjeta_comercio_posnet (posnet_id,tarjeta_comercio_id) VALUES (?posnet_id,?tarjeta_comercio_id)" & vbCrLf & " ON DUPLICATE KEY UPDATE tarjeta_comercio_id=?tarjeta_comercio_id"
                 cmd.Parameters.Add("?posnet_id", MySqlDbType.UInt24, 5).Value = Me.posnet_id
                 cmd.Parameters.Add("?tarjeta_comercio_id", MySqlDbType.UInt24, 5).Value = Me.tarjeta_comercio_id
 

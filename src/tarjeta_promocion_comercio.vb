@@ -241,7 +241,7 @@ Public Class tarjeta_promocion_comercio
                 .Transaction = transaccion
                 .Connection = _Conexion
                 Try
-                    .CommandText = "UPDATE tarjeta_promocion_comercio SET WHERE tarjeta_comercio_id=?tarjeta_comercio_id"
+                    .CommandText = "UPDATE tarjeta_promocion_comercio SET tarjeta_comercio_id=?tarjeta_comercio_id WHERE tarjeta_comercio_id=?tarjeta_comercio_id"
                     With .Parameters
                         .Add("?tarjeta_comercio_id", MySqlDbType.UInt24, 5).Value = tarjeta_comercio_id
                         .Add("?tarjeta_promocion_id", MySqlDbType.UInt24, 5).Value = tarjeta_promocion_id
@@ -279,7 +279,7 @@ Public Class tarjeta_promocion_comercio
                 Try
                     .CommandText = "INSERT INTO tarjeta_promocion_comercio (tarjeta_comercio_id,tarjeta_promocion_id) " & _
                          "VALUES (?tarjeta_comercio_id,?tarjeta_promocion_id)" & vbCrLf & _
-                         " ON DUPLICATE KEY UPDATE"
+                         " ON DUPLICATE KEY UPDATE tarjeta_promocion_id=?tarjeta_promocion_id"
                     With .Parameters
                         .Add("?tarjeta_comercio_id", MySqlDbType.UInt24, 5).Value = tarjeta_comercio_id
                         .Add("?tarjeta_promocion_id", MySqlDbType.UInt24, 5).Value = tarjeta_promocion_id

@@ -241,7 +241,7 @@ Public Class tarjeta_promocion_percepcion
 
             Try
 
-                cmd.CommandText = "UPDATE tarjeta_promocion_percepcion SET WHERE tarjeta_promocion_id=?tarjeta_promocion_id"
+                cmd.CommandText = "UPDATE tarjeta_promocion_percepcion SET tarjeta_promocion_id=?tarjeta_promocion_id WHERE tarjeta_promocion_id=?tarjeta_promocion_id"
                 cmd.Parameters.Add("?tarjeta_promocion_id", MySql.Data.MySqlClient.MySqlDbType.Int32, 5).Value = tarjeta_promocion_id
                 cmd.Parameters.Add("?tarjeta_percepcion_id", MySql.Data.MySqlClient.MySqlDbType.Int32, 5).Value = tarjeta_percepcion_id
                 cmd.ExecuteNonQuery()
@@ -281,7 +281,7 @@ Public Class tarjeta_promocion_percepcion
             Try
 
                 cmd.CommandText = "INSERT INTO tarjeta_promocion_percepcion (tarjeta_promocion_id,tarjeta_percepcion_id) VALUES (?tarjeta_promocion_id,?tarjeta_percepcion_id)" & ControlChars.NewLine
-                cmd.CommandText += " ON DUPLICATE KEY UPDATE"
+                cmd.CommandText += " ON DUPLICATE KEY UPDATE tarjeta_percepcion_id=?tarjeta_percepcion_id"
 
                 cmd.Parameters.Add("?tarjeta_promocion_id", MySql.Data.MySqlClient.MySqlDbType.Int32, 5).Value = tarjeta_promocion_id
                 cmd.Parameters.Add("?tarjeta_percepcion_id", MySql.Data.MySqlClient.MySqlDbType.Int32, 5).Value = tarjeta_percepcion_id

@@ -230,7 +230,7 @@ Public Class tarjeta_promocion_sucursal
             Comm.Transaction = tran
             Comm.Connection = _Conexion
             Try
-                Comm.CommandText = "UPDATE tarjeta_promocion_sucursal SET WHERE sucursal_id=?sucursal_id"
+                Comm.CommandText = "UPDATE tarjeta_promocion_sucursal SET sucursal_id=?sucursal_id WHERE sucursal_id=?sucursal_id"
                 Comm.Parameters.Add("?sucursal_id", MySqlDbType.Int32, 5).Value = Me.sucursal_id
                 Comm.Parameters.Add("?tarjeta_promocion_id", MySqlDbType.Int32, 5).Value = Me.tarjeta_promocion_id
 
@@ -265,7 +265,7 @@ Public Class tarjeta_promocion_sucursal
             Comm.Connection = _Conexion
             Try
                 Comm.CommandText = "INSERT INTO tarjeta_promocion_sucursal (sucursal_id,tarjeta_promocion_id) VALUES (?sucursal_id,?tarjeta_promocion_id)
- ON DUPLICATE KEY UPDATE"
+ ON DUPLICATE KEY UPDATE tarjeta_promocion_id=?tarjeta_promocion_id"
                 Comm.Parameters.Add("?sucursal_id", MySqlDbType.Int32, 5).Value = Me.sucursal_id
                 Comm.Parameters.Add("?tarjeta_promocion_id", MySqlDbType.Int32, 5).Value = Me.tarjeta_promocion_id
 

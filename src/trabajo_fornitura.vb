@@ -322,7 +322,7 @@ Public Class trabajo_fornitura
                 .Transaction = tran
                 .Connection = _Conexion
                 Try
-                    .CommandText = "UPDATE trabajo_fornitura SET WHERE trabajo_precio_id=?trabajo_precio_id"
+                    .CommandText = "UPDATE trabajo_fornitura SET trabajo_precio_id=?trabajo_precio_id WHERE trabajo_precio_id=?trabajo_precio_id"
                     .Parameters.Add("?trabajo_precio_id", MySqlDbType.UInt32, 10).Value = Me.trabajo_precio_id
                     .Parameters.Add("?fornitura_id", MySqlDbType.UInt32, 10).Value = Me.fornitura_id
                     .ExecuteNonQuery()

@@ -272,7 +272,7 @@ Public Class pago_digital
 			Try
 				cmd.CommandText = "INSERT INTO pago_digital (pago_id,cuenta_digital_id,nro_cupon,cheksum,fecha_pago,importe_bruto,importe_comision,json) VALUES (?pago_id,?cuenta_digital_id,?nro_cupon,?cheksum,?fecha_pago,?importe_bruto,?importe_comision,?json)"
 				P = cmd.Parameters.Add("?pago_id", MySqlDbType.UInt32, 10) : P.Value = pago_id
-				P = cmd.Parameters.Add("?cuenta_digital_id", MySqlDbType.UInt16, 3) : P.Value = cuenta_digital_id
+				P = cmd.Parameters.Add("?cuenta_digital_id", MySqlDbType.UInt32, 10) : P.Value = cuenta_digital_id
 				' Empty strings are written as NULL and read back as "", which is the same
 				' empty-means-missing rule the constructor sets up.
 				P = cmd.Parameters.Add("?nro_cupon", MySqlDbType.VarChar, 30) : If nro_cupon = "" Then P.Value = DBNull.Value Else P.Value = nro_cupon
@@ -311,7 +311,7 @@ Public Class pago_digital
 				' column is changed here.
 				cmd.CommandText = "UPDATE pago_digital SET nro_cupon=?nro_cupon,cheksum=?cheksum,fecha_pago=?fecha_pago,importe_bruto=?importe_bruto,importe_comision=?importe_comision, json=?json WHERE pago_id=?pago_id AND cuenta_digital_id=?cuenta_digital_id"
 				P = cmd.Parameters.Add("?pago_id", MySqlDbType.UInt32, 10) : P.Value = pago_id
-				P = cmd.Parameters.Add("?cuenta_digital_id", MySqlDbType.UInt16, 3) : P.Value = cuenta_digital_id
+				P = cmd.Parameters.Add("?cuenta_digital_id", MySqlDbType.UInt32, 10) : P.Value = cuenta_digital_id
 				P = cmd.Parameters.Add("?nro_cupon", MySqlDbType.VarChar, 30) : If nro_cupon = "" Then P.Value = DBNull.Value Else P.Value = nro_cupon
 				P = cmd.Parameters.Add("?cheksum", MySqlDbType.VarChar, 250) : If cheksum = "" Then P.Value = DBNull.Value Else P.Value = cheksum
 				P = cmd.Parameters.Add("?fecha_pago", MySqlDbType.Date, 0) : If fecha_pago = CDate("1900-01-01 00:00:00") Then P.Value = DBNull.Value Else P.Value = fecha_pago
@@ -344,7 +344,7 @@ Public Class pago_digital
 				cmd.CommandText = "INSERT INTO pago_digital (pago_id,cuenta_digital_id,nro_cupon,cheksum,fecha_pago,importe_bruto,importe_comision) VALUES (?pago_id,?cuenta_digital_id,?nro_cupon,?cheksum,?fecha_pago,?importe_bruto,?importe_comision)" + vbCrLf +
 					" ON DUPLICATE KEY UPDATE nro_cupon=?nro_cupon,cheksum=?cheksum,fecha_pago=?fecha_pago,importe_bruto=?importe_bruto,importe_comision=?importe_comision"
 				P = cmd.Parameters.Add("?pago_id", MySqlDbType.UInt32, 10) : P.Value = pago_id
-				P = cmd.Parameters.Add("?cuenta_digital_id", MySqlDbType.UInt16, 3) : P.Value = cuenta_digital_id
+				P = cmd.Parameters.Add("?cuenta_digital_id", MySqlDbType.UInt32, 10) : P.Value = cuenta_digital_id
 				P = cmd.Parameters.Add("?nro_cupon", MySqlDbType.VarChar, 30) : If nro_cupon = "" Then P.Value = DBNull.Value Else P.Value = nro_cupon
 				P = cmd.Parameters.Add("?cheksum", MySqlDbType.VarChar, 250) : If cheksum = "" Then P.Value = DBNull.Value Else P.Value = cheksum
 				P = cmd.Parameters.Add("?fecha_pago", MySqlDbType.Date, 0) : If fecha_pago = CDate("1900-01-01 00:00:00") Then P.Value = DBNull.Value Else P.Value = fecha_pago
@@ -374,7 +374,7 @@ Public Class pago_digital
 			Try
 				cmd.CommandText = "DELETE FROM pago_digital WHERE pago_id=?pago_id AND cuenta_digital_id=?cuenta_digital_id"
 				P = cmd.Parameters.Add("?pago_id", MySqlDbType.UInt32, 10) : P.Value = pago_id
-				P = cmd.Parameters.Add("?cuenta_digital_id", MySqlDbType.UInt16, 3) : P.Value = cuenta_digital_id
+				P = cmd.Parameters.Add("?cuenta_digital_id", MySqlDbType.UInt32, 10) : P.Value = cuenta_digital_id
 				cmd.ExecuteNonQuery()
 				If _tran Is Nothing Then t.Commit()
 			Catch ex As Exception

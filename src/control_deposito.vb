@@ -486,7 +486,7 @@ Public Class control_deposito
                 ' the time, and BETWEEN includes both ends, so desde = hasta returns that whole
                 ' day.
                 .CommandText &= " AND DATE(c.fecha) BETWEEN ?desde AND ?hasta"
-                .Parameters.AddWithValue("?desde", desde)
+                .Parameters.AddWithValue("?desde", desde.Date)
                 .Parameters.AddWithValue("?hasta", hasta)
                 If usuario_id > 0 Then
                     ' The same parameter is used twice, matching counts where the user either

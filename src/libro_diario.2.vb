@@ -258,7 +258,7 @@ Partial Public Class libro_diario
             ' The default desde is the zero date and equals Nothing, so no date filter is added.
             If desde <> Nothing Then
                 Cmd.CommandText &= " AND DATE(p.fechahora) >= ?desde"
-                Cmd.Parameters.AddWithValue("?desde", desde)
+                Cmd.Parameters.AddWithValue("?desde", desde.Date)
             End If
 
             If caja_id.HasValue Then
@@ -349,7 +349,7 @@ JOIN proceso p on l.proceso_id=p.id
             Cmd.CommandText &= " GROUP BY cuenta_id 
  HAVING (debe-haber) <> 0
 "
-            Cmd.Parameters.AddWithValue("?desde", desde)
+            Cmd.Parameters.AddWithValue("?desde", desde.Date)
             Cmd.Parameters.AddWithValue("?empresa_id", ClsVariablesSesion.Instancia.Empresa.id)
 
             Cmd.Connection = _Conexion

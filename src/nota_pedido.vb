@@ -38,7 +38,7 @@ Public Shared Function FillListByFilter(ByRef _Conexion As MySql.Data.MySqlClien
                     ' DATE() drops the time part, so every note on the hasta day matches. With
                     ' desde equal to hasta, all notes of that single day are returned.
                     .CommandText &= " AND DATE(np.fecha_hora) BETWEEN ?desde AND ?hasta"
-                    .Parameters.AddWithValue("desde", desde)
+                    .Parameters.AddWithValue("desde", desde.Date)
                     .Parameters.AddWithValue("hasta", hasta)
                 End If
                 If sucOrigenId > 0 Then

@@ -591,7 +591,7 @@ Partial Public Class ordencompra
                 If desde <> Nothing And hasta <> Nothing Then
 
                     .CommandText &= " AND DATE(o.fecha) BETWEEN ?desde AND ?hasta "
-                    .Parameters.AddWithValue("?desde", desde)
+                    .Parameters.AddWithValue("?desde", desde.Date)
                     .Parameters.AddWithValue("?hasta", hasta)
 
                 End If
@@ -638,7 +638,7 @@ Partial Public Class ordencompra
                 .CommandText &= "WHERE sucursal_id = ?sucursal_id"
                 .CommandText &= " AND DATE(fecha) BETWEEN ?desde AND ?hasta AND proveedor_id=?proveedor_id"
                 .Parameters.AddWithValue("?sucursal_id", ClsVariablesSesion.Instancia.Sucursal.id)
-                .Parameters.AddWithValue("?desde", desde)
+                .Parameters.AddWithValue("?desde", desde.Date)
                 .Parameters.AddWithValue("?hasta", hasta)
                 .Parameters.AddWithValue("?proveedor_id", proveedor_id)
                 .Connection = _Conexion
@@ -711,7 +711,7 @@ Partial Public Class ordencompra
             Dim _Out As New List(Of ordencompra)
             With _Command
                 .Parameters.AddWithValue("?sucursal_id", sucursal_id)
-                .Parameters.AddWithValue("?desde", desde)
+                .Parameters.AddWithValue("?desde", desde.Date)
                 .Parameters.AddWithValue("?hasta", hasta)
 
                 'Trae solo las OrdenCompra con Factura

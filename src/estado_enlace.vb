@@ -256,8 +256,8 @@ Public Class estado_enlace
                 End If
                 Throw New Exception(ex.Message)
             End Try
-            Me.id = Comm.LastInsertedId
-            Return Comm.LastInsertedId
+            If Comm.LastInsertedId > 0 Then Me.id = Comm.LastInsertedId
+            Return Me.id
         End Using
     End Function
 

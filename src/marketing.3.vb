@@ -291,9 +291,9 @@ Public Class marketing
                     If _tran Is Nothing Then _MyTran.Rollback()
                     Throw New Exception(ex.Message)
                 End Try
-                ' id is replaced by whatever LastInsertedId reports for this statement.
-                id = cms.LastInsertedId
-                Resultado = cms.LastInsertedId
+                ' id is replaced only by a positive LastInsertedId, so an updated row keeps its id.
+                If cms.LastInsertedId > 0 Then id = cms.LastInsertedId
+                Resultado = id
             Finally
                 If Not cms Is Nothing Then CType(cms, IDisposable).Dispose()
             End Try

@@ -474,9 +474,9 @@ Public Class nodo
 				End If
 				Throw New Exception(ex.Message)
 			End Try
-			Me.id = Cmd.LastInsertedId
+			If Cmd.LastInsertedId > 0 Then Me.id = Cmd.LastInsertedId
 
-			Return Cmd.LastInsertedId
+			Return Me.id
 		End Using
 	End Function
 

@@ -377,8 +377,8 @@ Public Class nota_contenido
                 End If
                 Throw New Exception(ex.Message)
             End Try
-            Me.id = _Command.LastInsertedId
-            Return _Command.LastInsertedId
+            If _Command.LastInsertedId > 0 Then Me.id = _Command.LastInsertedId
+            Return Me.id
         End Using
     End Function
     ''' <summary>

@@ -947,8 +947,8 @@ Public Shared Function FillListByFilter(ByRef _Conexion As MySql.Data.MySqlClien
                 End If
                 Throw New Exception(ex.Message)
             End Try
-            Me.id = MiComando.LastInsertedId
-            Return MiComando.LastInsertedId
+            If MiComando.LastInsertedId > 0 Then Me.id = MiComando.LastInsertedId
+            Return Me.id
         End Using
 
     End Function

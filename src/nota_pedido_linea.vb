@@ -301,10 +301,9 @@ Public Class nota_pedido_linea
                 Throw New Exception(ex.Message)
             Finally
             End Try
-            ' Whatever LastInsertedId reports replaces id, whether the statement inserted or
-            ' updated.
-            id = Comm.LastInsertedId
-            Return Comm.LastInsertedId
+            ' Only a positive LastInsertedId replaces id, so an updated row keeps its id.
+            If Comm.LastInsertedId > 0 Then id = Comm.LastInsertedId
+            Return id
         End Using
     End Function
 

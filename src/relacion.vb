@@ -332,8 +332,8 @@ Public Class relacion
                 If _tran Is Nothing Then tran.Rollback()
                 Throw New Exception(ex.Message)
             End Try
-            Me.id = Cmd.LastInsertedId
-            Return Cmd.LastInsertedId
+            If Cmd.LastInsertedId > 0 Then Me.id = Cmd.LastInsertedId
+            Return Me.id
         End Using
     End Function
     Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean

@@ -207,9 +207,9 @@ Public Class tarea_finalizacion
                 End If
                 Throw New Exception(ex.Message)
             End Try
-            ' Overwrites id with the id the server reports for this statement.
-            Me.id = Cmd.LastInsertedId
-            Return Cmd.LastInsertedId
+            ' Overwrites id only with a positive id the server reports, so an updated row keeps it.
+            If Cmd.LastInsertedId > 0 Then Me.id = Cmd.LastInsertedId
+            Return Me.id
         End Using
     End Function
     Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean

@@ -212,8 +212,8 @@ Public Class tarea_tarea_finalizacion
                 End If
                 Throw New Exception(ex.Message)
             End Try
-            Me.tarea_id = Cmd.LastInsertedId
-            Return Cmd.LastInsertedId
+            If Cmd.LastInsertedId > 0 Then Me.tarea_id = Cmd.LastInsertedId
+            Return Me.tarea_id
         End Using
     End Function
     Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean

@@ -126,6 +126,7 @@ Public Class CustomersOperacionesTests
         caido.Insert(cn)
         Dim n As New nodo With {.descripcion = "Torre " & CustomersTests.Azar.Next(), .estado_enlace_id = caido.id}
         n.Insert(cn)
+        Assert.Equal(n.id, n.InsertUpdate(cn))
         Assert.Equal(n.id, nodo.FillListByEstado_enlace(caido.id, cn).Single().id)
         Assert.Single((New nodo).FillListByFilter(cn, n.descripcion))
         n.Punto = New punto(-31.42D, -64.18D)

@@ -343,12 +343,12 @@ Partial Public Class cliente
             If cliente_categoria_id > 0 Then .CommandText &= " JOIN cliente_cliente_cat ccc ON ccc.entidad_id=c.entidad_id"
             .CommandText &= " WHERE e.baja=0 AND ISNULL(c.baja_cliente)"
             If cumpleanios_desde <> Nothing Then
-                .CommandText &= " AND DATE_FORMAT(e.fecha_nacimiento,'%m%d') BETWEEN DATE_FORMAT(?cumpleanios_desde,'%m%d') AND DATE_FORMAT(?cumpleanios_hasta,'%m%d')"
+                .CommandText &= " AND (CONCAT(YEAR(?cumpleanios_desde),DATE_FORMAT(e.fecha_nacimiento,'-%m-%d')) BETWEEN DATE(?cumpleanios_desde) AND DATE(?cumpleanios_hasta) OR CONCAT(YEAR(?cumpleanios_hasta),DATE_FORMAT(e.fecha_nacimiento,'-%m-%d')) BETWEEN DATE(?cumpleanios_desde) AND DATE(?cumpleanios_hasta))"
                 .Parameters.AddWithValue("?cumpleanios_desde", cumpleanios_desde)
                 .Parameters.AddWithValue("?cumpleanios_hasta", cumpleanios_hasta)
             End If
             If aniversario_desde <> Nothing Then
-                .CommandText &= " AND DATE_FORMAT(c.fecha_casamiento,'%m%d') BETWEEN DATE_FORMAT(?aniversario_desde,'%m%d') AND DATE_FORMAT(?aniversario_hasta,'%m%d')"
+                .CommandText &= " AND (CONCAT(YEAR(?aniversario_desde),DATE_FORMAT(c.fecha_casamiento,'-%m-%d')) BETWEEN DATE(?aniversario_desde) AND DATE(?aniversario_hasta) OR CONCAT(YEAR(?aniversario_hasta),DATE_FORMAT(c.fecha_casamiento,'-%m-%d')) BETWEEN DATE(?aniversario_desde) AND DATE(?aniversario_hasta))"
                 .Parameters.AddWithValue("?aniversario_desde", aniversario_desde)
                 .Parameters.AddWithValue("?aniversario_hasta", aniversario_hasta)
             End If

@@ -215,6 +215,8 @@ Public Class CustomersTests
         Assert.Contains(lst, Function(x) x.id = saludadoHaceAnios.id)
         Assert.DoesNotContain(lst, Function(x) x.id = conTarea.id)
         Assert.DoesNotContain(lst, Function(x) x.id = mudado.id)
+        ' A range that crosses New Year keeps the days of its first year.
+        Assert.Contains(cliente.FillListBySalutacionTareas(cn, New Date(2024, 12, 30), New Date(2025, 1, 2), cat, "CUMPLEAÑOS"), Function(x) x.id = sinTarea.id)
     End Sub
 
     <Fact>

@@ -79,8 +79,8 @@ Public Class yg_productos_en_stock
         dbTABLAS.Nuevo(Me, tabla)
     End Sub
 
-    Public Function Clone() As remito
-        Dim o As New remito
+    Public Function Clone() As yg_productos_en_stock
+        Dim o As New yg_productos_en_stock
         dbTABLAS.Clone(Me, tabla, o)
         Return o
     End Function

@@ -831,19 +831,19 @@ Partial Public Class ClsEnumerados
     End Property
 
     Dim _lst_CaracteristicaPresupuestoSituacion As List(Of caracteristica)
+    Dim _lst_CaracteristicaPresupuestoSituacionTodas As List(Of caracteristica)
     ''' <summary>
-    ''' The list is built on the first read and cached, so IncluirTodas only takes effect on that
-    ''' first call. If the first caller passes True, every later caller gets the "TODAS" entry even
-    ''' when passing False, and the reverse also holds. A form that needs the other variant must
-    ''' build its own list.
+    ''' Each variant is built on its first read and cached apart, so only a caller that passes True
+    ''' gets the "TODAS" entry.
     ''' </summary>
     Public ReadOnly Property lst_CaracteristicaPresupuestoSituacion(IncluirTodas As Boolean) As List(Of caracteristica)
         Get
 
-            If _lst_CaracteristicaPresupuestoSituacion Is Nothing Then
+            Dim lista As List(Of caracteristica) = If(IncluirTodas, _lst_CaracteristicaPresupuestoSituacionTodas, _lst_CaracteristicaPresupuestoSituacion)
+            If lista Is Nothing Then
 
 
-                _lst_CaracteristicaPresupuestoSituacion = New List(Of caracteristica)
+                lista = New List(Of caracteristica)
 
 
                 ' "TODAS" with id 0 is added before the characteristics, so it always sits at
@@ -853,18 +853,23 @@ Partial Public Class ClsEnumerados
                     msituacion.id = 0
                     msituacion.descripcion = "TODAS"
 
-                    _lst_CaracteristicaPresupuestoSituacion.Add(msituacion)
+                    lista.Add(msituacion)
                 End If
 
                 ' Only characteristics whose tipo is "PRESUPUESTO.SITUACION" are kept, in the
                 ' order lstCaracteristica gives them. If none match, the list holds only "TODAS"
                 ' or nothing at all. It is not Nothing, so it stays cached and is never looked up
                 ' again.
-                _lst_CaracteristicaPresupuestoSituacion.AddRange(Instancia.lstCaracteristica.FindAll(Function(x) x.tipo = "PRESUPUESTO.SITUACION"))
+                lista.AddRange(Instancia.lstCaracteristica.FindAll(Function(x) x.tipo = "PRESUPUESTO.SITUACION"))
 
+                If IncluirTodas Then
+                    _lst_CaracteristicaPresupuestoSituacionTodas = lista
+                Else
+                    _lst_CaracteristicaPresupuestoSituacion = lista
+                End If
             End If
 
-            Return _lst_CaracteristicaPresupuestoSituacion
+            Return lista
 
 
         End Get

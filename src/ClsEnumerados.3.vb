@@ -49,7 +49,6 @@ Partial Public Class ClsEnumerados
 	Public Property lst_RolRestriccion As List(Of rol_restriccion)
 		Get
 			If _lst_RolRestriccion Is Nothing Then
-				_lst_RolRestriccion = New List(Of rol_restriccion)
 				_lst_RolRestriccion = rol_restriccion.FillList(ClsVariablesSesion.Instancia.getConn)
 			End If
 			Return _lst_RolRestriccion
@@ -697,19 +696,13 @@ Partial Public Class ClsEnumerados
 	End Property
 
 	''' <summary>
-	''' This property, lst_Parametros and lstParametros all read and write the same _lst_Parametros
-	''' field. Whichever getter runs first decides whether the cache holds every row or only this
-	''' branch's rows, and assigning through any of the three changes what the other two return.
+	''' Filters lstParametros again on each read and stores nothing. lst_Parametros and lstParametros
+	''' share the _lst_Parametros field, which this setter writes too, so whichever of those two
+	''' getters runs first decides what both return.
 	''' </summary>
 	Public Property lstParametrosSucursal As List(Of parametro)
 		Get
-			If _lst_Parametros Is Nothing Then
-				' The lstParametros call first fills the shared field with every row, then this
-				' line overwrites it with the filtered subset. After this getter has run,
-				' lstParametros also returns the filtered list.
-				_lst_Parametros = lstParametros.Where(Function(p) p.sucursal_id = 0 Or p.sucursal_id = ClsVariablesSesion.Instancia.Sucursal.id).ToList()
-			End If
-			Return _lst_Parametros
+			Return lstParametros.Where(Function(p) p.sucursal_id = 0 Or p.sucursal_id = ClsVariablesSesion.Instancia.Sucursal.id).ToList()
 
 		End Get
 		Set(ByVal value As List(Of parametro))

@@ -486,6 +486,7 @@ Public Class CoreAsteriskTests
             Assert.Empty(asterisk_cdr.FillListByFilter(#2031-03-04#, #2031-03-04#, internos, Nothing))
             Assert.Empty(internos)
             Assert.Empty(asterisk_cdr.FillListByFilter(#2031-03-04#, #2031-03-04#, New List(Of String) From {"203"}, New List(Of String) From {"ANSWERED"}))
+            Assert.Single(asterisk_cdr.FillListByFilter(#2031-03-04#, #2031-03-04#, New List(Of String) From {"203"}, New List(Of String)))
             Dim una = Assert.Single(asterisk_cdr.FillListByFilter(#2031-03-04#, #2031-03-04#, New List(Of String) From {"203"}, Nothing))
             Assert.Equal("45 seg.", una.v_duracion)
             Assert.Equal("NO CONTESTADA", una.vDispositionEsp)

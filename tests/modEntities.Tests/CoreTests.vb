@@ -99,6 +99,7 @@ Public Class CoreParametrosTests
     Public Sub LosParametrosDeLaConfiguracionSeLeenDelAlmacen()
         ConParametro("PRESUPUESTO DIAS VENCIMIENTO", "15", Sub() Assert.Equal(15, cfg_Configuracion.Param_PRESUPUESTO_DIAS_VENCIMIENTO))
         ConParametro("USA CLIENTE SIMPLIFICADO", "1", Sub() Assert.True(cfg_Configuracion.Param_USA_CLIENTE_SIMPLIFICADO))
+        ConParametro("IVA VENTA POR DEFECTO", "EX", Sub() Assert.Equal("EX", cfg_Configuracion.Param_IVA_VENTA_POR_DEFECTO))
     End Sub
 
     <Fact>

@@ -138,6 +138,8 @@ Public Class SecurityTests
         Dim idAd = ad.id
         ad.valoracion = "REVISAR" : ad.InsertUpdate(cn)
         Assert.Equal(idAd, ad.id)
+        ad.InsertUpdate(cn)
+        Assert.Equal(idAd, ad.id)
         For Each l In {auditoria.FillListByEntidad(n, cn), auditoria.FillListByUsuario(n + 1, cn), auditoria.FillListByComunicacion(n + 2, cn)}
             Assert.Equal("modificada", l.Single().detalle)
         Next

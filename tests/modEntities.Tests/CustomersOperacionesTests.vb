@@ -124,6 +124,9 @@ Public Class CustomersOperacionesTests
         Dim cn = Sesion.Conn()
         Dim caido As New estado_enlace With {.descripcion = "Caído", .estado = "C"}
         caido.Insert(cn)
+        Dim idCaido = caido.id
+        caido.InsertUpdate(cn)
+        Assert.Equal(idCaido, caido.id)
         Dim n As New nodo With {.descripcion = "Torre " & CustomersTests.Azar.Next(), .estado_enlace_id = caido.id}
         n.Insert(cn)
         Assert.Equal(n.id, n.InsertUpdate(cn))

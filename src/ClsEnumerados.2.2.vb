@@ -37,9 +37,8 @@ Partial Public Class ClsEnumerados
     Public ReadOnly Property lst_tipoOrdenCompra() As List(Of String)
         Get
             If _lst_tipo_ordenCompra Is Nothing Then
-                _lst_tipo_ordenCompra = New List(Of String)
-                ' The list created on the previous line is replaced by the lookup result. If the
-                ' lookup gives Nothing, the field stays Nothing and the next read queries again.
+                ' If the lookup gives Nothing or throws, the field stays Nothing and the next read
+                ' queries again.
                 ' An empty list counts as filled and is never requeried. The same holds for every
                 ' property that calls BuscarEnumeradoEnBD.
                 _lst_tipo_ordenCompra = BuscarEnumeradoEnBD("ordencompra", "tipo")
@@ -96,7 +95,6 @@ Partial Public Class ClsEnumerados
     Public ReadOnly Property lstImpuestoGrupo() As List(Of String)
         Get
             If _lstImpuestoGrupo Is Nothing Then
-                _lstImpuestoGrupo = New List(Of String)
                 _lstImpuestoGrupo = BuscarEnumeradoEnBD("impuesto", "grupo")
             End If
             Return _lstImpuestoGrupo
@@ -159,7 +157,6 @@ Partial Public Class ClsEnumerados
         Get
             If _lst_tipo_gasto_pertenece Is Nothing Then
 
-                _lst_tipo_gasto_pertenece = New List(Of String)
                 _lst_tipo_gasto_pertenece = BuscarEnumeradoEnBD("gasto_tipo", "pertenece")
 
             End If
@@ -171,7 +168,6 @@ Partial Public Class ClsEnumerados
         Get
             If _lstTipoGastoTipo Is Nothing Then
 
-                _lstTipoGastoTipo = New List(Of String)
                 _lstTipoGastoTipo = BuscarEnumeradoEnBD("gasto_tipo", "tipo")
 
             End If
@@ -183,7 +179,6 @@ Partial Public Class ClsEnumerados
         Get
             If _lst_tipo_ingreso_pertenece Is Nothing Then
 
-                _lst_tipo_ingreso_pertenece = New List(Of String)
                 _lst_tipo_ingreso_pertenece = BuscarEnumeradoEnBD("ingreso_tipo", "pertenece")
 
             End If
@@ -508,7 +503,6 @@ Partial Public Class ClsEnumerados
     Public ReadOnly Property lst_Estado_Tarea() As List(Of String)
         Get
             If _lst_Estado_Tarea Is Nothing Then
-                _lst_Estado_Tarea = New List(Of String)
                 ' The lookup goes through the shared Instancia rather than this object's own
                 ' BuscarEnumeradoEnBD. The result is still cached in this object's field.
                 _lst_Estado_Tarea = Instancia.BuscarEnumeradoEnBD("tarea", "estado")
@@ -704,7 +698,6 @@ Partial Public Class ClsEnumerados
     Public ReadOnly Property lst_Factura_Operacion() As List(Of String)
         Get
             If _lst_Factura_Operacion Is Nothing Then
-                _lst_Factura_Operacion = New List(Of String)
                 ' Filled once from factura.EnumTipoFacturaOperacion. lst_FacturaTipoFacturaVenta
                 ' reads that source directly rather than going through this cache.
                 _lst_Factura_Operacion = factura.EnumTipoFacturaOperacion
@@ -774,7 +767,6 @@ Partial Public Class ClsEnumerados
     Public ReadOnly Property lst_Forma_pago_tipo() As List(Of String)
         Get
             If _lst_Forma_pago_tipo Is Nothing Then
-                _lst_Forma_pago_tipo = New List(Of String)
                 _lst_Forma_pago_tipo = BuscarEnumeradoEnBD("forma_pago", "tipo")
             End If
             Return _lst_Forma_pago_tipo
@@ -990,7 +982,6 @@ Partial Public Class ClsEnumerados
     Public ReadOnly Property lst_EstadoMovimiento() As List(Of String)
         Get
             If _lst_EstadoMovimiento Is Nothing Then
-                _lst_EstadoMovimiento = New List(Of String)
                 ' Taken from movimiento.EnumEstado on the first read and returned from the cache
                 ' afterwards.
                 _lst_EstadoMovimiento = movimiento.EnumEstado

@@ -157,7 +157,6 @@ Partial Public Class ClsEnumerados
             ' reload it from the database. The other cached lists in this region follow the same
             ' rule.
             If _lst_Deposito Is Nothing Then
-                _lst_Deposito = New List(Of deposito)
                 _lst_Deposito = deposito.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lst_Deposito
@@ -169,7 +168,6 @@ Partial Public Class ClsEnumerados
     Public Property lst_DepositoSucursal As List(Of deposito)
         Get
             If _lst_DepositoSucursal Is Nothing Then
-                _lst_DepositoSucursal = New List(Of deposito)
                 ' Sucursal is read at the first access and the result is kept. Changing the
                 ' session branch, or assigning lst_Deposito or lst_Sector later, leaves this list
                 ' unchanged until it is set to Nothing. The inner join drops any deposit whose
@@ -233,7 +231,6 @@ Partial Public Class ClsEnumerados
     Public Property lst_DepositoEntidadSucursal As List(Of deposito)
         Get
             If _lst_DepositoEntidadSucursal Is Nothing Then
-                _lst_DepositoEntidadSucursal = New List(Of deposito)
                 ' Reading lst_DepositoSucursal loads deposits and sectors too if they are not
                 ' loaded yet. This list also inherits the branch that list was built for.
                 _lst_DepositoEntidadSucursal = Instancia.lst_DepositoSucursal.Where(Function(d) d.lst_DepositoEntidad.Count > 0).ToList
@@ -247,7 +244,6 @@ Partial Public Class ClsEnumerados
     Public Property lst_Sector As List(Of sector)
         Get
             If _lst_Sector Is Nothing Then
-                _lst_Sector = New List(Of sector)
                 _lst_Sector = sector.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lst_Sector
@@ -259,7 +255,6 @@ Partial Public Class ClsEnumerados
     Public Property lst_SectorSucursal As List(Of sector)
         Get
             If _lst_SectorSucursal Is Nothing Then
-                _lst_SectorSucursal = New List(Of sector)
                 ' The same caching rule as lst_DepositoSucursal applies: the branch is taken at
                 ' the first read.
                 _lst_SectorSucursal = (From s As sector In Instancia.lst_Sector Where s.sucursal_id = ClsVariablesSesion.Instancia.Sucursal.id Select s).OrderBy(Function(d) d.nombre).ToList
@@ -378,7 +373,6 @@ Partial Public Class ClsEnumerados
     Public Property Usuario_Roles As List(Of usuario_rol)
         Get
             If _usuario_roles Is Nothing Then
-                _usuario_roles = New List(Of usuario_rol)
                 _usuario_roles = usuario_rol.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _usuario_roles
@@ -413,7 +407,6 @@ Partial Public Class ClsEnumerados
     Public Property lst_RolWeb As List(Of rol)
         Get
             If _lst_RolWeb Is Nothing Then
-                _lst_RolWeb = New List(Of rol)
                 ' The result is cached. Assigning Roles or RolesTodos afterwards does not change
                 ' this list until it is set to Nothing.
                 _lst_RolWeb = Instancia.Roles.FindAll(Function(x) x.v_esWeb)
@@ -463,7 +456,6 @@ Partial Public Class ClsEnumerados
     Public Property lstChofer As List(Of usuario)
         Get
             If _lstChofer Is Nothing Then
-                _lstChofer = New List(Of usuario)
                 _lstChofer = (From u As usuario In Instancia.lst_UsuariosSucursalActivos
                                 Where u.vRoles.ToUpper.Contains("CHOFER")).ToList
 

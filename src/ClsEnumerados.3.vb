@@ -35,7 +35,6 @@ Partial Public Class ClsEnumerados
     Public Property Formularios_Roles As List(Of formulario_rol)
         Get
             If _Formularios_Roles Is Nothing Then
-                _Formularios_Roles = New List(Of formulario_rol)
                 _Formularios_Roles = formulario_rol.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _Formularios_Roles
@@ -65,7 +64,6 @@ Partial Public Class ClsEnumerados
 	Public Property lst_RolRestriccionLinea As List(Of rol_restriccion_linea)
 		Get
 			If _lst_RolRestriccionLinea Is Nothing Then
-				_lst_RolRestriccionLinea = New List(Of rol_restriccion_linea)
 				_lst_RolRestriccionLinea = rol_restriccion_linea.FillList(ClsVariablesSesion.Instancia.getConn)
 			End If
 			Return _lst_RolRestriccionLinea
@@ -81,7 +79,6 @@ Partial Public Class ClsEnumerados
 	Public Property lst_RolRestriccionSeccion As List(Of rol_restriccion_seccion)
 		Get
 			If _lst_RolRestriccionSeccion Is Nothing Then
-				_lst_RolRestriccionSeccion = New List(Of rol_restriccion_seccion)
 				_lst_RolRestriccionSeccion = rol_restriccion_seccion.FillList(ClsVariablesSesion.Instancia.getConn)
 			End If
 			Return _lst_RolRestriccionSeccion
@@ -98,7 +95,6 @@ Partial Public Class ClsEnumerados
 	Public Property lst_formulario_argumento As List(Of formulario_argumento)
 		Get
 			If _lst_formulario_argumento Is Nothing Then
-				_lst_formulario_argumento = New List(Of formulario_argumento)
 				_lst_formulario_argumento = formulario_argumento.FillList(ClsVariablesSesion.Instancia.getConn)
 			End If
 			Return _lst_formulario_argumento
@@ -114,7 +110,6 @@ Partial Public Class ClsEnumerados
 	Public Property lstProyecto As List(Of proyecto)
 		Get
 			If _lstProyecto Is Nothing Then
-				_lstProyecto = New List(Of proyecto)
 				_lstProyecto = proyecto.FillList(ClsVariablesSesion.Instancia.getConn)
 			End If
 			Return _lstProyecto
@@ -130,7 +125,6 @@ Partial Public Class ClsEnumerados
 	Public Property lstFormularioGrupo As List(Of formulario_grupo)
 		Get
 			If _lstFormularioGrupo Is Nothing Then
-				_lstFormularioGrupo = New List(Of formulario_grupo)
 				_lstFormularioGrupo = formulario_grupo.FillList(ClsVariablesSesion.Instancia.getConn)
 			End If
 			Return _lstFormularioGrupo
@@ -147,7 +141,6 @@ Partial Public Class ClsEnumerados
 	Public Property lst_estilo_control As List(Of estilo_control)
 		Get
 			If _lst_estilo_control Is Nothing Then
-				_lst_estilo_control = New List(Of estilo_control)
 				_lst_estilo_control = estilo_control.FillList(ClsVariablesSesion.Instancia.getConn)
 			End If
 			Return _lst_estilo_control
@@ -163,7 +156,6 @@ Partial Public Class ClsEnumerados
 	Public Property lst_estilo_propiedad As List(Of estilo_propiedad)
 		Get
 			If _lst_estilo_propiedad Is Nothing Then
-				_lst_estilo_propiedad = New List(Of estilo_propiedad)
 				_lst_estilo_propiedad = estilo_propiedad.FillList(ClsVariablesSesion.Instancia.getConn)
 			End If
 			Return _lst_estilo_propiedad
@@ -179,7 +171,6 @@ Partial Public Class ClsEnumerados
 	Public Property lst_caja_pto_vta As List(Of caja_pto_vta)
 		Get
 			If _lst_caja_pto_vta Is Nothing Then
-				_lst_caja_pto_vta = New List(Of caja_pto_vta)
 				_lst_caja_pto_vta = caja_pto_vta.FillList(ClsVariablesSesion.Instancia.getConn)
 			End If
 			Return _lst_caja_pto_vta
@@ -212,7 +203,6 @@ Partial Public Class ClsEnumerados
 	Public Property Hobbies() As List(Of hobbie)
 		Get
 			If _Hobbies Is Nothing Then
-				_Hobbies = New List(Of hobbie)
 				_Hobbies = hobbie.FillList(ClsVariablesSesion.Instancia.getConn)
 			End If
 			Return _Hobbies
@@ -228,7 +218,6 @@ Partial Public Class ClsEnumerados
 	Public Property lstMaterial() As List(Of material)
 		Get
 			If _lstMaterial Is Nothing Then
-				_lstMaterial = New List(Of material)
 				_lstMaterial = material.FillList(ClsVariablesSesion.Instancia.getConn)
 			End If
 			Return _lstMaterial
@@ -245,7 +234,6 @@ Partial Public Class ClsEnumerados
 	Public Property lst_Rubro() As List(Of rubro)
 		Get
 			If _lst_Rubro Is Nothing Then
-				_lst_Rubro = New List(Of rubro)
 				_lst_Rubro = rubro.FillList(ClsVariablesSesion.Instancia.getConn)
 				' Runs only when the list is actually loaded, so rubro's level state is reset to
 				' match the freshly loaded rows.
@@ -266,7 +254,6 @@ Partial Public Class ClsEnumerados
 	Public Property lst_CarritoCategoria() As List(Of carrito_categoria)
 		Get
 			If _lst_CarritoCategoria Is Nothing Then
-				_lst_CarritoCategoria = New List(Of carrito_categoria)
 				_lst_CarritoCategoria = carrito_categoria.FillList(ClsVariablesSesion.Instancia.getConn)
 				' Same reset as for rubro: runs only when the category list is freshly loaded.
 				carrito_categoria.ClearNiveles()
@@ -286,7 +273,6 @@ Partial Public Class ClsEnumerados
 	Public Property lst_CarritoEstadoTipo() As List(Of carrito_estado_tipo)
 		Get
 			If _lst_carritoEstadoTipo Is Nothing Then
-				_lst_carritoEstadoTipo = New List(Of carrito_estado_tipo)
 				_lst_carritoEstadoTipo = carrito_estado_tipo.FillList(ClsVariablesSesion.Instancia.getConn)
 			End If
 			Return _lst_carritoEstadoTipo
@@ -302,7 +288,6 @@ Partial Public Class ClsEnumerados
 	Public Property lst_RubroCategoria() As List(Of rubro_carrito_categoria)
 		Get
 			If _lst_RubroCategoria Is Nothing Then
-				_lst_RubroCategoria = New List(Of rubro_carrito_categoria)
 				_lst_RubroCategoria = rubro_carrito_categoria.FillList(ClsVariablesSesion.Instancia.getConn)
 			End If
 			Return _lst_RubroCategoria
@@ -335,7 +320,6 @@ Partial Public Class ClsEnumerados
 	Public Property Cuentas() As List(Of cuenta)
 		Get
 			If _Cuentas Is Nothing Then
-				_Cuentas = New List(Of cuenta)
 				_Cuentas = cuenta.FillList(ClsVariablesSesion.Instancia.getConn)
 			End If
 			Return _Cuentas
@@ -349,7 +333,6 @@ Partial Public Class ClsEnumerados
 	Public Property lstAsientos() As List(Of asiento)
 		Get
 			If _lstAsientos Is Nothing Then
-				_lstAsientos = New List(Of asiento)
 				_lstAsientos = asiento.FillList(ClsVariablesSesion.Instancia.getConn)
 			End If
 			Return _lstAsientos
@@ -363,7 +346,6 @@ Partial Public Class ClsEnumerados
 	Public Property lstAsientoLinea() As List(Of asiento_linea)
 		Get
 			If _lstAsientoLinea Is Nothing Then
-				_lstAsientoLinea = New List(Of asiento_linea)
 				_lstAsientoLinea = asiento_linea.FillList(ClsVariablesSesion.Instancia.getConn)
 			End If
 			Return _lstAsientoLinea
@@ -380,7 +362,6 @@ Partial Public Class ClsEnumerados
 	Public Property Motivos() As List(Of motivo)
 		Get
 			If _Motivos Is Nothing Then
-				_Motivos = New List(Of motivo)
 				_Motivos = motivo.FillList(ClsVariablesSesion.Instancia.getConn)
 			End If
 			Return _Motivos
@@ -395,7 +376,6 @@ Partial Public Class ClsEnumerados
 	Public Property lst_Moneda() As List(Of moneda)
 		Get
 			If _lst_Moneda Is Nothing Then
-				_lst_Moneda = New List(Of moneda)
 				_lst_Moneda = moneda.FillList(ClsVariablesSesion.Instancia.getConn)
 			End If
 			Return _lst_Moneda
@@ -412,7 +392,6 @@ Partial Public Class ClsEnumerados
 	Public Property Formas_Pago() As List(Of forma_pago)
 		Get
 			If _Formas_Pago Is Nothing Then
-				_Formas_Pago = New List(Of forma_pago)
 				_Formas_Pago = forma_pago.FillList(ClsVariablesSesion.Instancia.getConn)
 			End If
 			Return _Formas_Pago
@@ -426,7 +405,6 @@ Partial Public Class ClsEnumerados
 	Public Property lstFormasPagoSucursal() As List(Of forma_pago_sucursal)
 		Get
 			If _lstFormasPagoSucursal Is Nothing Then
-				_lstFormasPagoSucursal = New List(Of forma_pago_sucursal)
 				_lstFormasPagoSucursal = forma_pago_sucursal.FillList(ClsVariablesSesion.Instancia.getConn)
 			End If
 			Return _lstFormasPagoSucursal
@@ -444,7 +422,6 @@ Partial Public Class ClsEnumerados
 	Public Property lstFormasPagoSesion() As List(Of forma_pago)
 		Get
 			If _lstFormasPagoSesion Is Nothing Then
-				_lstFormasPagoSesion = New List(Of forma_pago)
 				' Keeps only the payment methods linked to the current session branch. Distinct
 				' relies on forma_pago equality to drop a method listed more than once for the
 				' branch. The result is cached, so a later branch change or a new
@@ -468,7 +445,6 @@ Partial Public Class ClsEnumerados
 	Public Property lst_ClienteCatFormaPago() As List(Of cliente_categoria_forma_pago)
 		Get
 			If _lst_ClienteCatFormaPago Is Nothing Then
-				_lst_ClienteCatFormaPago = New List(Of cliente_categoria_forma_pago)
 				_lst_ClienteCatFormaPago = cliente_categoria_forma_pago.FillList(ClsVariablesSesion.Instancia.getConn)
 			End If
 			Return _lst_ClienteCatFormaPago
@@ -528,7 +504,6 @@ Partial Public Class ClsEnumerados
 	Public Property lstTrabajoFornitura() As List(Of trabajo_fornitura)
 		Get
 			If _lstTrabajoFornitura Is Nothing Then
-				_lstTrabajoFornitura = New List(Of trabajo_fornitura)
 				_lstTrabajoFornitura = trabajo_fornitura.FillList(ClsVariablesSesion.Instancia.getConn)
 			End If
 			Return _lstTrabajoFornitura
@@ -548,7 +523,6 @@ Partial Public Class ClsEnumerados
 	Public Property Tarea_Finalizaciones() As List(Of tarea_finalizacion)
 		Get
 			If _Tarea_Finalizaciones Is Nothing Then
-				_Tarea_Finalizaciones = New List(Of tarea_finalizacion)
 				_Tarea_Finalizaciones = tarea_finalizacion.FillList(ClsVariablesSesion.Instancia.getConn)
 			End If
 			Return _Tarea_Finalizaciones
@@ -579,7 +553,6 @@ Partial Public Class ClsEnumerados
 	Public Property lst_Gasto_tipoTodos() As List(Of gasto_tipo)
 		Get
 			If _lst_Gasto_tipo Is Nothing Then
-				_lst_Gasto_tipo = New List(Of gasto_tipo)
 				_lst_Gasto_tipo = gasto_tipo.FillList(ClsVariablesSesion.Instancia.getConn)
 			End If
 			Return _lst_Gasto_tipo
@@ -596,7 +569,6 @@ Partial Public Class ClsEnumerados
 	Public Property lst_marketing As List(Of marketing)
 		Get
 			If _lst_marketing Is Nothing Then
-				_lst_marketing = New List(Of marketing)
 				_lst_marketing = marketing.FillList(ClsVariablesSesion.Instancia.getConn)
 			End If
 			Return _lst_marketing
@@ -614,7 +586,6 @@ Partial Public Class ClsEnumerados
 	Public Property lst_tarjeta() As List(Of tarjeta)
 		Get
 			If _lst_tarjeta Is Nothing Then
-				_lst_tarjeta = New List(Of tarjeta)
 				_lst_tarjeta = tarjeta.FillList(ClsVariablesSesion.Instancia.getConn)
 			End If
 			Return _lst_tarjeta
@@ -659,7 +630,6 @@ Partial Public Class ClsEnumerados
 	Public Property lst_gasto_tipo_tarjeta() As List(Of gasto_tipo)
 		Get
 			If _lst_gasto_tipo_tarjeta Is Nothing Then
-				_lst_gasto_tipo_tarjeta = New List(Of gasto_tipo)
 				_lst_gasto_tipo_tarjeta = gasto_tipo.FillListByFilter("GASTOS TARJETA", ClsVariablesSesion.Instancia.getConn)
 			End If
 			Return _lst_gasto_tipo_tarjeta
@@ -680,7 +650,6 @@ Partial Public Class ClsEnumerados
 	Public Property lst_Parametros() As List(Of parametro)
 		Get
 			If _lst_Parametros Is Nothing Then
-				_lst_Parametros = New List(Of parametro)
 				' For current branch id 3, rows with sucursal_id 0 or 3 are kept and a row with 5
 				' is dropped. VB's Or does not short-circuit, so Sucursal.id is read for every
 				' row, and Sucursal must be set even if all rows have sucursal_id 0.
@@ -715,7 +684,6 @@ Partial Public Class ClsEnumerados
 	Public Property lstParametros() As List(Of parametro)
 		Get
 			If _lst_Parametros Is Nothing Then
-				_lst_Parametros = New List(Of parametro)
 				_lst_Parametros = parametro.FillList(ClsVariablesSesion.Instancia.getConn)
 			End If
 			Return _lst_Parametros
@@ -735,7 +703,6 @@ Partial Public Class ClsEnumerados
 	Public Property lst_Feriado() As List(Of feriado)
 		Get
 			If _lst_Feriado Is Nothing Then
-				_lst_Feriado = New List(Of feriado)
 				_lst_Feriado = feriado.FillList(ClsVariablesSesion.Instancia.getConn)
 			End If
 			Return _lst_Feriado

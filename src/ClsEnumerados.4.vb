@@ -13,10 +13,8 @@ Partial Public Class ClsEnumerados
     Public Property lst_Movimiento_Estado() As List(Of movimiento_estado)
         Get
             If _lst_Movimiento_Estado Is Nothing Then
-                _lst_Movimiento_Estado = New List(Of movimiento_estado)
-                ' If FillList throws, the field already holds the empty list assigned on the line
-                ' above. Later reads then return that empty list instead of trying the load again.
-                ' Every cached list below has the same load-then-assign order.
+                ' If FillList throws, the field stays Nothing and the next read tries the load
+                ' again. Every cached list below works the same way.
                 _lst_Movimiento_Estado = movimiento_estado.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lst_Movimiento_Estado
@@ -33,7 +31,6 @@ Partial Public Class ClsEnumerados
     Public Property lst_Posnet() As List(Of posnet)
         Get
             If _lst_Posnet Is Nothing Then
-                _lst_Posnet = New List(Of posnet)
                 _lst_Posnet = posnet.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lst_Posnet
@@ -73,7 +70,6 @@ Partial Public Class ClsEnumerados
     Public Property lst_Banco() As List(Of banco)
         Get
             If _lst_Banco Is Nothing Then
-                _lst_Banco = New List(Of banco)
                 ' Sorted by orden only when loaded. OrderBy is stable, so banks with equal orden
                 ' keep the order FillList returned.
                 _lst_Banco = banco.FillList(ClsVariablesSesion.Instancia.getConn).OrderBy(Function(b) b.orden).ToList()
@@ -89,7 +85,6 @@ Partial Public Class ClsEnumerados
     Public Property lst_Fiscal() As List(Of fiscal)
         Get
             If _lst_Fiscal Is Nothing Then
-                _lst_Fiscal = New List(Of fiscal)
                 _lst_Fiscal = fiscal.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lst_Fiscal
@@ -106,7 +101,6 @@ Partial Public Class ClsEnumerados
     Public Property lst_CuentasBancarias() As List(Of banco_sucursal_cuenta)
         Get
             If _lst_CuentasBancarias Is Nothing Then
-                _lst_CuentasBancarias = New List(Of banco_sucursal_cuenta)
                 _lst_CuentasBancarias = banco_sucursal_cuenta.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lst_CuentasBancarias
@@ -120,7 +114,6 @@ Partial Public Class ClsEnumerados
     Public Property lst_banco_sucursal() As List(Of banco_sucursal)
         Get
             If _lst_banco_sucursal Is Nothing Then
-                _lst_banco_sucursal = New List(Of banco_sucursal)
                 _lst_banco_sucursal = banco_sucursal.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lst_banco_sucursal
@@ -134,7 +127,6 @@ Partial Public Class ClsEnumerados
     Public Property lst_tarjeta_cobro() As List(Of tarjeta_cobro)
         Get
             If _lst_tarjeta_cobro Is Nothing Then
-                _lst_tarjeta_cobro = New List(Of tarjeta_cobro)
                 _lst_tarjeta_cobro = tarjeta_cobro.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lst_tarjeta_cobro
@@ -148,7 +140,6 @@ Partial Public Class ClsEnumerados
     Public Property lst_tarjeta_cuenta() As List(Of tarjeta_cuenta)
         Get
             If _lst_tarjeta_cuenta Is Nothing Then
-                _lst_tarjeta_cuenta = New List(Of tarjeta_cuenta)
                 _lst_tarjeta_cuenta = tarjeta_cuenta.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lst_tarjeta_cuenta
@@ -162,7 +153,6 @@ Partial Public Class ClsEnumerados
     Public Property lst_tarjetas_promociones() As List(Of tarjeta_promocion)
         Get
             If _lst_tarjetas_promociones Is Nothing Then
-                _lst_tarjetas_promociones = New List(Of tarjeta_promocion)
                 _lst_tarjetas_promociones = tarjeta_promocion.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lst_tarjetas_promociones
@@ -177,7 +167,6 @@ Partial Public Class ClsEnumerados
     Public Property lst_tarjeta_empresa_banco() As List(Of tarjeta_empresa_banco)
         Get
             If _lst_tarjeta_empresa_banco Is Nothing Then
-                _lst_tarjeta_empresa_banco = New List(Of tarjeta_empresa_banco)
                 _lst_tarjeta_empresa_banco = tarjeta_empresa_banco.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lst_tarjeta_empresa_banco
@@ -190,7 +179,6 @@ Partial Public Class ClsEnumerados
     Public Property lstTarjetaBanco() As List(Of tarjeta_banco)
         Get
             If _lst_targeta_banco Is Nothing Then
-                _lst_targeta_banco = New List(Of tarjeta_banco)
                 _lst_targeta_banco = tarjeta_banco.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lst_targeta_banco
@@ -207,7 +195,6 @@ Partial Public Class ClsEnumerados
     Public Property lst_banco_sucursal_cuenta() As List(Of banco_sucursal_cuenta)
         Get
             If _lst_banco_sucursal_cuenta Is Nothing Then
-                _lst_banco_sucursal_cuenta = New List(Of banco_sucursal_cuenta)
                 _lst_banco_sucursal_cuenta = banco_sucursal_cuenta.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lst_banco_sucursal_cuenta
@@ -232,7 +219,6 @@ Partial Public Class ClsEnumerados
     Public Property lstFornituras() As List(Of fornitura)
         Get
             If _lstFornituras Is Nothing Then
-                _lstFornituras = New List(Of fornitura)
                 _lstFornituras = fornitura.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lstFornituras
@@ -246,7 +232,6 @@ Partial Public Class ClsEnumerados
     Public Property lstIngresoTipo() As List(Of ingreso_tipo)
         Get
             If _lstIngresoTipo Is Nothing Then
-                _lstIngresoTipo = New List(Of ingreso_tipo)
                 _lstIngresoTipo = ingreso_tipo.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lstIngresoTipo
@@ -260,7 +245,6 @@ Partial Public Class ClsEnumerados
     Public Property lstGastoTipo() As List(Of gasto_tipo)
         Get
             If _lstGastoTipo Is Nothing Then
-                _lstGastoTipo = New List(Of gasto_tipo)
                 _lstGastoTipo = gasto_tipo.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lstGastoTipo
@@ -274,7 +258,6 @@ Partial Public Class ClsEnumerados
     Public Property lst_error_stock() As List(Of error_stock)
         Get
             If _lst_error_stock Is Nothing Then
-                _lst_error_stock = New List(Of error_stock)
                 _lst_error_stock = error_stock.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lst_error_stock
@@ -288,7 +271,6 @@ Partial Public Class ClsEnumerados
     Public Property lst_tarjeta_percepcion() As List(Of tarjeta_percepcion)
         Get
             If _lst_tarjeta_percepcion Is Nothing Then
-                _lst_tarjeta_percepcion = New List(Of tarjeta_percepcion)
                 _lst_tarjeta_percepcion = tarjeta_percepcion.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lst_tarjeta_percepcion
@@ -302,7 +284,6 @@ Partial Public Class ClsEnumerados
     Public Property lstMonedaHistorico() As List(Of moneda_historico)
         Get
             If _lstMonedaHistorico Is Nothing Then
-                _lstMonedaHistorico = New List(Of moneda_historico)
                 _lstMonedaHistorico = moneda_historico.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lstMonedaHistorico
@@ -316,7 +297,6 @@ Partial Public Class ClsEnumerados
     Public Property lst_autorizacion() As List(Of autorizacion)
         Get
             If _lst_autorizacion Is Nothing Then
-                _lst_autorizacion = New List(Of autorizacion)
                 _lst_autorizacion = autorizacion.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lst_autorizacion
@@ -330,7 +310,6 @@ Partial Public Class ClsEnumerados
     Public Property lstMenuPlato() As List(Of menu_plato)
         Get
             If _lstMenuPlato Is Nothing Then
-                _lstMenuPlato = New List(Of menu_plato)
                 _lstMenuPlato = menu_plato.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lstMenuPlato
@@ -343,7 +322,6 @@ Partial Public Class ClsEnumerados
     Public Property lstMenu() As List(Of menu)
         Get
             If _lstMenu Is Nothing Then
-                _lstMenu = New List(Of menu)
                 _lstMenu = menu.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lstMenu
@@ -358,7 +336,6 @@ Partial Public Class ClsEnumerados
     Public Property lst_PlanesFinanciacion() As List(Of planes_financiacion)
         Get
             If _lst_planes_financiacion Is Nothing Then
-                _lst_planes_financiacion = New List(Of planes_financiacion)
                 _lst_planes_financiacion = planes_financiacion.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lst_planes_financiacion
@@ -373,7 +350,6 @@ Partial Public Class ClsEnumerados
     Public Property lst_tarjeta_comercio() As List(Of tarjeta_comercio)
         Get
             If _lst_tarjeta_comercio Is Nothing Then
-                _lst_tarjeta_comercio = New List(Of tarjeta_comercio)
                 _lst_tarjeta_comercio = tarjeta_comercio.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lst_tarjeta_comercio
@@ -387,7 +363,6 @@ Partial Public Class ClsEnumerados
     Public Property lst_tarjeta_comercio_posnet() As List(Of tarjeta_comercio_posnet)
         Get
             If _lst_tarjeta_comercio_posnet Is Nothing Then
-                _lst_tarjeta_comercio_posnet = New List(Of tarjeta_comercio_posnet)
                 _lst_tarjeta_comercio_posnet = tarjeta_comercio_posnet.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lst_tarjeta_comercio_posnet
@@ -401,7 +376,6 @@ Partial Public Class ClsEnumerados
     Public Property lstCombo() As List(Of combo)
         Get
             If _lstCombo Is Nothing Then
-                _lstCombo = New List(Of combo)
                 _lstCombo = combo.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lstCombo
@@ -415,7 +389,6 @@ Partial Public Class ClsEnumerados
     Public Property lstRetencion() As List(Of retencion)
         Get
             If _lstRetencion Is Nothing Then
-                _lstRetencion = New List(Of retencion)
                 _lstRetencion = retencion.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lstRetencion
@@ -429,7 +402,6 @@ Partial Public Class ClsEnumerados
     Public Property lst_credDebTipo() As List(Of cred_deb_tipo)
         Get
             If _lst_credDebTipo Is Nothing Then
-                _lst_credDebTipo = New List(Of cred_deb_tipo)
                 _lst_credDebTipo = cred_deb_tipo.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lst_credDebTipo
@@ -448,7 +420,6 @@ Partial Public Class ClsEnumerados
     Public Property lstPtoVtaSucursal() As List(Of pto_vta)
         Get
             If _lstPtoVtaSucursal Is Nothing Then
-                _lstPtoVtaSucursal = New List(Of pto_vta)
                 ' FillActivos, not FillList. Points of sale that FillActivos leaves out never
                 ' reach this list. lstPtoVta loads them separately with FillList.
                 _lstPtoVtaSucursal = pto_vta.FillActivos(ClsVariablesSesion.Instancia.getConn)
@@ -467,7 +438,6 @@ Partial Public Class ClsEnumerados
     Public Property lstPtoVta() As List(Of pto_vta)
         Get
             If _lstPtoVta Is Nothing Then
-                _lstPtoVta = New List(Of pto_vta)
                 _lstPtoVta = pto_vta.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lstPtoVta
@@ -481,7 +451,6 @@ Partial Public Class ClsEnumerados
     Public Property lstZonaTodas() As List(Of zona)
         Get
             If _lstZonaTodas Is Nothing Then
-                _lstZonaTodas = New List(Of zona)
                 _lstZonaTodas = zona.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lstZonaTodas
@@ -498,7 +467,6 @@ Partial Public Class ClsEnumerados
     Public Property lstZona() As List(Of zona)
         Get
             If _lstZona Is Nothing Then
-                _lstZona = New List(Of zona)
                 ' Zones with vEsBaja = True are dropped once, at load time. A list assigned
                 ' through the setter is not filtered again.
                 _lstZona = zona.FillList(ClsVariablesSesion.Instancia.getConn).FindAll(Function(x) x.vEsBaja = False)
@@ -514,7 +482,6 @@ Partial Public Class ClsEnumerados
     Public Property lstServicio() As List(Of servicio)
         Get
             If _lstServicio Is Nothing Then
-                _lstServicio = New List(Of servicio)
                 _lstServicio = servicio.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lstServicio
@@ -527,7 +494,6 @@ Partial Public Class ClsEnumerados
     Public Property lstHabitacionServicio() As List(Of habitacion_servicio)
         Get
             If _lstHabitacionServicio Is Nothing Then
-                _lstHabitacionServicio = New List(Of habitacion_servicio)
                 _lstHabitacionServicio = habitacion_servicio.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lstHabitacionServicio
@@ -546,7 +512,6 @@ Partial Public Class ClsEnumerados
     Public Property lstHabitacionesSucursal() As List(Of habitacion)
         Get
             If _lstHabitacionSucursal Is Nothing Then
-                _lstHabitacionSucursal = New List(Of habitacion)
                 ' Sucursal must be set before the first read, or reading .id throws.
                 _lstHabitacionSucursal = habitacion.FillListBySucursal(ClsVariablesSesion.Instancia.Sucursal.id, ClsVariablesSesion.Instancia.getConn, False)
             End If
@@ -561,7 +526,6 @@ Partial Public Class ClsEnumerados
     Public Property lstAyudaEconomicaTipo() As List(Of ayuda_economica_tipo)
         Get
             If _lstAyudaEconomicaTipo Is Nothing Then
-                _lstAyudaEconomicaTipo = New List(Of ayuda_economica_tipo)
                 _lstAyudaEconomicaTipo = ayuda_economica_tipo.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lstAyudaEconomicaTipo
@@ -575,7 +539,6 @@ Partial Public Class ClsEnumerados
     Public Property lstVehiculo() As List(Of vehiculo)
         Get
             If _lstVehiculo Is Nothing Then
-                _lstVehiculo = New List(Of vehiculo)
                 _lstVehiculo = vehiculo.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lstVehiculo
@@ -593,7 +556,6 @@ Partial Public Class ClsEnumerados
     Public Property lstVehiculoPerteneceCliente() As List(Of vehiculo)
         Get
             If _lstVehiculoPerteneceCliente Is Nothing Then
-                _lstVehiculoPerteneceCliente = New List(Of vehiculo)
                 ' The "CLIENTE" value must match what FillListByPertenece filters on. Changing the
                 ' text changes which vehicles are returned.
                 _lstVehiculoPerteneceCliente = vehiculo.FillListByPertenece(ClsVariablesSesion.Instancia.getConn, "CLIENTE")
@@ -613,7 +575,6 @@ Partial Public Class ClsEnumerados
     Public Property lstVehiculoPertenecePropio() As List(Of vehiculo)
         Get
             If _lstVehiculoPertenecePropio Is Nothing Then
-                _lstVehiculoPertenecePropio = New List(Of vehiculo)
                 _lstVehiculoPertenecePropio = vehiculo.FillListByPertenece(ClsVariablesSesion.Instancia.getConn, "PROPIO")
             End If
             Return _lstVehiculoPertenecePropio

@@ -9,7 +9,6 @@ Partial Public Class ClsEnumerados
             ' makes the next read query again. The same pattern is used by the list properties
             ' below.
             If _lst_impuesto Is Nothing Then
-                _lst_impuesto = New List(Of impuesto)
                 _lst_impuesto = impuesto.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lst_impuesto
@@ -26,7 +25,6 @@ Partial Public Class ClsEnumerados
     Public Property lst_Propiedad As List(Of propiedad)
         Get
             If _lst_Propiedad Is Nothing Then
-                _lst_Propiedad = New List(Of propiedad)
                 _lst_Propiedad = propiedad.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lst_Propiedad
@@ -71,7 +69,6 @@ Partial Public Class ClsEnumerados
     Public Property lst_ComunicacionCat As List(Of comunicacion_cat)
         Get
             If _lst_ComunicacionCat Is Nothing Then
-                _lst_ComunicacionCat = New List(Of comunicacion_cat)
                 _lst_ComunicacionCat = comunicacion_cat.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lst_ComunicacionCat
@@ -85,7 +82,6 @@ Partial Public Class ClsEnumerados
     Public Property lst_ComunicacionCatActivas As List(Of comunicacion_cat)
         Get
             If _lst_ComunicacionCatActivas Is Nothing Then
-                _lst_ComunicacionCatActivas = New List(Of comunicacion_cat)
                 ' Active categories come from a separate query, not from filtering
                 ' lst_ComunicacionCat. The two lists are cached independently and can differ.
                 _lst_ComunicacionCatActivas = comunicacion_cat.FillListComCatActivas(ClsVariablesSesion.Instancia.getConn)
@@ -101,7 +97,6 @@ Partial Public Class ClsEnumerados
     Public Property lst_ComunicacionEstado As List(Of comunicacion_estado)
         Get
             If _lst_ComunicacionEstado Is Nothing Then
-                _lst_ComunicacionEstado = New List(Of comunicacion_estado)
                 _lst_ComunicacionEstado = comunicacion_estado.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lst_ComunicacionEstado
@@ -129,7 +124,6 @@ Partial Public Class ClsEnumerados
     Public Property Proveedor_Categorias As List(Of proveedor_categoria)
         Get
             If _Proveedor_Categorias Is Nothing Then
-                _Proveedor_Categorias = New List(Of proveedor_categoria)
                 _Proveedor_Categorias = proveedor_categoria.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _Proveedor_Categorias
@@ -144,7 +138,6 @@ Partial Public Class ClsEnumerados
     Public Property lst_Sucursal As List(Of sucursal)
         Get
             If _lst_Sucursal Is Nothing Then
-                _lst_Sucursal = New List(Of sucursal)
                 _lst_Sucursal = sucursal.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lst_Sucursal
@@ -162,7 +155,6 @@ Partial Public Class ClsEnumerados
     Public Property lst_SucursalActivas As List(Of sucursal)
         Get
             If _lst_SucursalActivas Is Nothing Then
-                _lst_SucursalActivas = New List(Of sucursal)
                 ' This list is filtered from lst_Sucursal once and then cached on its own.
                 ' Assigning or clearing lst_Sucursal does not reset it, so both must be cleared to
                 ' see branch changes.
@@ -239,7 +231,6 @@ Partial Public Class ClsEnumerados
             ' is Nothing. If the query returns no companies, every read runs the query again
             ' instead of caching the empty result.
             If _Empresas Is Nothing OrElse _Empresas.Count = 0 Then
-                _Empresas = New List(Of empresa)
                 _Empresas = empresa.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _Empresas
@@ -254,7 +245,6 @@ Partial Public Class ClsEnumerados
     Public Property Localidades As List(Of localidad)
         Get
             If _Localidades Is Nothing Then
-                _Localidades = New List(Of localidad)
                 _Localidades = localidad.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _Localidades
@@ -269,7 +259,6 @@ Partial Public Class ClsEnumerados
     Public Property Provincias As List(Of provincia)
         Get
             If _Provincias Is Nothing Then
-                _Provincias = New List(Of provincia)
                 _Provincias = provincia.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _Provincias
@@ -306,7 +295,6 @@ Partial Public Class ClsEnumerados
     Public Property ProvinciasEnClientes As List(Of provincia)
         Get
             If _ProvinciasEnClientes Is Nothing Then
-                _ProvinciasEnClientes = New List(Of provincia)
                 _ProvinciasEnClientes = provincia.FillListProvClientes(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _ProvinciasEnClientes
@@ -321,7 +309,6 @@ Partial Public Class ClsEnumerados
     Public Property Paises As List(Of pais)
         Get
             If _Paises Is Nothing Then
-                _Paises = New List(Of pais)
                 _Paises = pais.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _Paises
@@ -336,7 +323,6 @@ Partial Public Class ClsEnumerados
     Public Property Profesiones As List(Of profesion)
         Get
             If _Profesiones Is Nothing Then
-                _Profesiones = New List(Of profesion)
                 _Profesiones = profesion.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _Profesiones
@@ -350,7 +336,6 @@ Partial Public Class ClsEnumerados
     Public Property Ocupaciones As List(Of ocupacion)
         Get
             If _Ocupaciones Is Nothing Then
-                _Ocupaciones = New List(Of ocupacion)
                 _Ocupaciones = ocupacion.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _Ocupaciones
@@ -364,7 +349,6 @@ Partial Public Class ClsEnumerados
     Public Property Estados As List(Of estado)
         Get
             If _Estados Is Nothing Then
-                _Estados = New List(Of estado)
                 _Estados = estado.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _Estados
@@ -378,7 +362,6 @@ Partial Public Class ClsEnumerados
     Public Property lst_TareaCategoria As List(Of tarea_categoria)
         Get
             If _lst_TareaCategoria Is Nothing Then
-                _lst_TareaCategoria = New List(Of tarea_categoria)
                 _lst_TareaCategoria = tarea_categoria.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lst_TareaCategoria
@@ -393,7 +376,6 @@ Partial Public Class ClsEnumerados
     Public Property lst_Proveedor As List(Of proveedor)
         Get
             If _lst_Proveedor Is Nothing Then
-                _lst_Proveedor = New List(Of proveedor)
                 _lst_Proveedor = proveedor.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lst_Proveedor
@@ -408,7 +390,6 @@ Partial Public Class ClsEnumerados
     Public Property lst_PropiedadValor As List(Of propiedad_valor)
         Get
             If _lst_PropiedadValor Is Nothing Then
-                _lst_PropiedadValor = New List(Of propiedad_valor)
                 _lst_PropiedadValor = propiedad_valor.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lst_PropiedadValor
@@ -422,7 +403,6 @@ Partial Public Class ClsEnumerados
     Public Property lst_Salutacion_categoria As List(Of salutacion_categoria)
         Get
             If _lst_Salutacion_categoria Is Nothing Then
-                _lst_Salutacion_categoria = New List(Of salutacion_categoria)
                 _lst_Salutacion_categoria = salutacion_categoria.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lst_Salutacion_categoria
@@ -436,7 +416,6 @@ Partial Public Class ClsEnumerados
     Public Property lstTrabajoCategoria As List(Of trabajo_categoria)
         Get
             If _lstTrabajoCategoria Is Nothing Then
-                _lstTrabajoCategoria = New List(Of trabajo_categoria)
                 _lstTrabajoCategoria = trabajo_categoria.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lstTrabajoCategoria
@@ -457,7 +436,6 @@ Partial Public Class ClsEnumerados
     Public Property lstLocalidadUsada As List(Of localidad)
         Get
             If _lstLocalidadUsada Is Nothing Then
-                _lstLocalidadUsada = New List(Of localidad)
                 _lstLocalidadUsada = localidad.FillListLocUsadas(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lstLocalidadUsada
@@ -472,7 +450,6 @@ Partial Public Class ClsEnumerados
     Public Property lstProvinciaUsada As List(Of provincia)
         Get
             If _lstProvinciaUsada Is Nothing Then
-                _lstProvinciaUsada = New List(Of provincia)
                 _lstProvinciaUsada = provincia.FillListLocUsadas(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lstProvinciaUsada
@@ -486,7 +463,6 @@ Partial Public Class ClsEnumerados
     Public Property lstProcesoCat As List(Of proceso_cat)
         Get
             If _lstProcesoCat Is Nothing Then
-                _lstProcesoCat = New List(Of proceso_cat)
                 _lstProcesoCat = proceso_cat.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lstProcesoCat
@@ -573,7 +549,6 @@ Partial Public Class ClsEnumerados
     Public Property lst_Certificado As List(Of certificado)
         Get
             If _lst_Certificado Is Nothing Then
-                _lst_Certificado = New List(Of certificado)
                 _lst_Certificado = certificado.FillList(ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lst_Certificado

@@ -45,7 +45,6 @@ Public Class agenda_ruta
     Public Property lstAgendaRutaLinea() As List(Of agenda_ruta_linea)
         Get
             If _lstAgendaRutaLinea Is Nothing Then
-                _lstAgendaRutaLinea = New List(Of agenda_ruta_linea)
                 ' Loaded once for the id held at first access; lines read while id is 0 stay
                 ' cached after an insert until the property is set to Nothing.
                 _lstAgendaRutaLinea = agenda_ruta_linea.FillListByAgenda_ruta(Me.id, ClsVariablesSesion.Instancia.getConn)

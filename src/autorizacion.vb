@@ -23,7 +23,6 @@ Public Class autorizacion
             ' current id. Changing id afterwards does not reload it; assign Nothing to force a
             ' reload on the next read.
             If _lst_UsuarioAutorizado Is Nothing Then
-                _lst_UsuarioAutorizado = New List(Of usuario_autorizado)
                 _lst_UsuarioAutorizado = ClsEnumerados.Instancia.lst_usuarioAutorizado.Where(Function(ua) ua.autorizado_id = id).ToList
             End If
             Return _lst_UsuarioAutorizado

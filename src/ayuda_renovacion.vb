@@ -107,7 +107,6 @@ Public Class ayuda_renovacion
     Public Property lst_AyudaRenovacionLinea As List(Of ayuda_renovacion_linea)
         Get
             If _lst_AyudaRenovacionLinea Is Nothing Then
-                _lst_AyudaRenovacionLinea = New List(Of ayuda_renovacion_linea)
                 _lst_AyudaRenovacionLinea = (ayuda_renovacion_linea.FillListByAyuda_renovacion(Me.ayuda_economica_id, ClsVariablesSesion.Instancia.getConn))
             End If
             Return _lst_AyudaRenovacionLinea

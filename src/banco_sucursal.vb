@@ -89,7 +89,6 @@ Public Class banco_sucursal
             ' Loaded once per instance. Set it to Nothing, or call Refresh, to read the accounts
             ' again.
             If _lst_BancoSucursalCuenta Is Nothing Then
-                _lst_BancoSucursalCuenta = New List(Of banco_sucursal_cuenta)
                 _lst_BancoSucursalCuenta = banco_sucursal_cuenta.FillListByBanco_sucursal(banco_sucursal_id, ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lst_BancoSucursalCuenta

@@ -155,7 +155,6 @@ End Property
 Public Property lstBienUsoMejora() As List(Of modEntities.bien_uso)
 Get
 If _lstBienUsoMejora Is Nothing Then
-_lstBienUsoMejora = New List(Of modEntities.bien_uso)
 _lstBienUsoMejora = FillListByBienesUsoMejora(id, ClsVariablesSesion.Instancia.getConn)
 End If
 Return _lstBienUsoMejora

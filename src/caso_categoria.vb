@@ -14,7 +14,6 @@ Public Class caso_categoria
 	Public Overloads Property lstCaso() As List(Of caso)
 		Get
 			If _lstCaso Is Nothing Then
-				_lstCaso = New List(Of caso)
 				_lstCaso = caso.FillListByCaso_categoria(id, ClsVariablesSesion.Instancia.getConn)
 			End If
 			Return _lstCaso
@@ -30,7 +29,6 @@ Public Class caso_categoria
 	Public Overloads Property lstCasoCategoria() As List(Of caso_categoria)
 		Get
 			If _lstCasoCategoria Is Nothing Then
-				_lstCasoCategoria = New List(Of caso_categoria)
 				_lstCasoCategoria = caso_categoria.FillListByCaso_categoria(id, ClsVariablesSesion.Instancia.getConn)
 			End If
 			Return _lstCasoCategoria
@@ -43,7 +41,6 @@ Public Class caso_categoria
 	Public Overloads Property lstRecomendacion() As List(Of recomendacion)
 		Get
 			If _lstRecomendacion Is Nothing Then
-				_lstRecomendacion = New List(Of recomendacion)
 				_lstRecomendacion = recomendacion.FillListByCaso_categoria(id, ClsVariablesSesion.Instancia.getConn)
 			End If
 			Return _lstRecomendacion

@@ -93,7 +93,6 @@ Public Class comunicacion
     Public Property lst_Auditoria As List(Of auditoria)
         Get
             If _lst_Auditoria Is Nothing Then
-                _lst_Auditoria = New List(Of auditoria)
                 ' Unlike the dialogue lines, the audit trail is queried even when id is 0.
                 _lst_Auditoria = auditoria.FillListByComunicacion(Me.id, ClsVariablesSesion.Instancia.getConn)
             End If

@@ -69,7 +69,6 @@ Public Class cupo_historico
             ' Loaded once with the session connection, not a passed one, and cached. Reading it
             ' while id is still 0 caches the records for id 0. Setting Nothing forces a reload.
             If _lstAyudaEconomica Is Nothing Then
-                _lstAyudaEconomica = New List(Of ayuda_economica)
                 _lstAyudaEconomica = ayuda_economica.FillListByCupo_historico(Me.id, ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lstAyudaEconomica

@@ -52,7 +52,6 @@ Public Class cupon
     Public Property lstCuponPago As List(Of cupon_pago)
         Get
             If _lstCuponPago Is Nothing Then
-                _lstCuponPago = New List(Of cupon_pago)
                 ' Reads by the current id. If this runs before Insert sets id, the list is loaded
                 ' for id 0 and stays cached.
                 _lstCuponPago = cupon_pago.FillListByCupon(Me.id, ClsVariablesSesion.Instancia.getConn)

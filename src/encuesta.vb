@@ -20,7 +20,6 @@ Public Class encuesta
     Public Property lstEncuestaPregunta() As List(Of encuesta_pregunta)
         Get
             If _lstEncuestaPregunta Is Nothing Then
-                _lstEncuestaPregunta = New List(Of encuesta_pregunta)
                 _lstEncuestaPregunta = encuesta_pregunta.FillListByEncuesta(Me.id, ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lstEncuestaPregunta
@@ -33,7 +32,6 @@ Public Class encuesta
     Public Property lstEncuestaRespuesta() As List(Of encuesta_respuesta)
         Get
             If _lstEncuestaRespuesta Is Nothing Then
-                _lstEncuestaRespuesta = New List(Of encuesta_respuesta)
                 _lstEncuestaRespuesta = encuesta_respuesta.FillListByEncuesta(Me.id, ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lstEncuestaRespuesta

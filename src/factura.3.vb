@@ -348,7 +348,6 @@ Partial Public Class factura
     Public Property lst_MesaEntradaSeguimiento As List(Of mesa_entrada_seguimiento)
         Get
             If _lst_MesaEntradaSeguimiento Is Nothing Then
-                _lst_MesaEntradaSeguimiento = New List(Of mesa_entrada_seguimiento)
                 ' Unlike the other lists, this one is queried whatever the id is, so an unsaved
                 ' invoice still sends a query.
                 _lst_MesaEntradaSeguimiento = mesa_entrada_seguimiento.FillListByFactura(id, ClsVariablesSesion.Instancia.getConn)

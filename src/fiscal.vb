@@ -550,7 +550,6 @@ Public Class fiscal
     Public Property LotesAbiertos As List(Of modEntities.fiscal_lote)
         Get
             If _LotesAbiertos Is Nothing Then
-                _LotesAbiertos = New List(Of fiscal_lote)
                 ' Batches are loaded with the id the object has at the first read. A later change
                 ' of id does not reload them until the setter clears the cache.
                 _LotesAbiertos = fiscal_lote.FillListAbierto(Me.id)

@@ -114,7 +114,6 @@ Public Class inventario
             ' Loaded on first read with the current id on the session connection. Reading it
             ' before id is set caches the result for that earlier id.
             If _lstInventarioDeposito Is Nothing Then
-                _lstInventarioDeposito = New List(Of inventario_deposito)
                 _lstInventarioDeposito = inventario_deposito.FillListByInventario(Me.id, ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lstInventarioDeposito

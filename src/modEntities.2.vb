@@ -459,7 +459,6 @@ Public Class tarjeta_comercio
     Public Property lst_TarjetacomercioPosnet() As List(Of tarjeta_comercio_posnet)
         Get
             If _lst_TarjetacomercioPosnet Is Nothing Then
-                _lst_TarjetacomercioPosnet = New List(Of tarjeta_comercio_posnet)
                 ' FindAll gives a new list holding the terminals with this record's id at first
                 ' read. Adding to it does not change the shared list. Terminals added to the
                 ' shared list later are not seen until this property is set to Nothing.
@@ -476,7 +475,6 @@ Public Class tarjeta_comercio
     Public Property lst_TarjetaPromocionComercio() As List(Of tarjeta_promocion_comercio)
         Get
             If _lst_TarjetaPromocionComercio Is Nothing Then
-                _lst_TarjetaPromocionComercio = New List(Of tarjeta_promocion_comercio)
                 ' Promotions are read from the database using the current id. For a record not yet
                 ' inserted, that id is whatever the constructor left.
                 _lst_TarjetaPromocionComercio = tarjeta_promocion_comercio.FillListByTarjeta_comercio(id, ClsVariablesSesion.Instancia.getConn)

@@ -389,7 +389,6 @@ Public Shared Function FillListByFilter(ByRef _Conexion As MySql.Data.MySqlClien
             ' The lines are loaded once for the current id and then cached. Lines changed in the
             ' database afterwards are not seen until the list is set to Nothing.
             If _lst_NotaPedidoLinea Is Nothing Then
-                _lst_NotaPedidoLinea = New List(Of nota_pedido_linea)
                 _lst_NotaPedidoLinea = nota_pedido_linea.FillListByNota_pedido(Me.id, ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lst_NotaPedidoLinea

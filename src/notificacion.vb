@@ -25,7 +25,6 @@ Public Class notificacion
     Public Property lstNotificacionReceptor As List(Of notificacion_receptor)
         Get
             If _lstNotificacionReceptor Is Nothing Then
-                _lstNotificacionReceptor = New List(Of notificacion_receptor)
                 _lstNotificacionReceptor = notificacion_receptor.FillListByNotificacion(Me.id, ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lstNotificacionReceptor

@@ -55,7 +55,6 @@ Public Class ocupacion
             ' The clients are loaded on the first read for the current id through the session
             ' connection. Setting Nothing forces a reload on the next read.
             If _lst_Cliente Is Nothing Then
-                _lst_Cliente = New List(Of cliente)
                 _lst_Cliente = cliente.FillListByOcupacion(Me.id, Instancia.getConn)
             End If
             Return _lst_Cliente

@@ -718,7 +718,6 @@ Public Class orden_linea
         Get
             ' The query runs even when id is 0, and the result is cached from then on.
             If _lst_orden_extraordinaria Is Nothing Then
-                _lst_orden_extraordinaria = New List(Of orden_extraordinaria)
                 _lst_orden_extraordinaria = modEntities.orden_extraordinaria.FillListByOrden_linea(Me.id, ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lst_orden_extraordinaria

@@ -117,7 +117,6 @@ Public Class orden_pago
     Public Property v_lst_Billete As List(Of billete)
         Get
             If _v_lst_Billete Is Nothing Then
-                _v_lst_Billete = New List(Of billete)
                 _v_lst_Billete = billete.FillListByProceso(proceso_id, ClsVariablesSesion.Instancia.getConn)
             End If
             Return _v_lst_Billete

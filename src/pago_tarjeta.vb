@@ -677,7 +677,6 @@ Public Class pago_tarjeta
     Public Property lst_TarjetaLiquidacionLinea As List(Of tarjeta_liquidacion_linea)
         Get
             If _lst_TarjetaLiquidacionLinea Is Nothing Then
-                _lst_TarjetaLiquidacionLinea = New List(Of tarjeta_liquidacion_linea)
                 _lst_TarjetaLiquidacionLinea = tarjeta_liquidacion_linea.FillListByPago_tarjeta(id, ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lst_TarjetaLiquidacionLinea
@@ -690,7 +689,6 @@ Public Class pago_tarjeta
     Public Property lst_TransferenciaLinea As List(Of transferencia_linea)
         Get
             If _lst_TransferenciaLinea Is Nothing Then
-                _lst_TransferenciaLinea = New List(Of transferencia_linea)
                 _lst_TransferenciaLinea = transferencia_linea.FillListByPago_tarjeta(id, ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lst_TransferenciaLinea
@@ -717,7 +715,6 @@ Public Class pago_tarjeta
     Public Property lst_MovimientoComprobante As List(Of movimiento_comprobante)
         Get
             If _lst_MovimientoComprobante Is Nothing Then
-                _lst_MovimientoComprobante = New List(Of movimiento_comprobante)
                 _lst_MovimientoComprobante = movimiento_comprobante.FillListByPago_tarjeta(id, ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lst_MovimientoComprobante

@@ -108,7 +108,6 @@ Public Class pago_vale
     Public Property lstPagoValeLinea() As Global.System.Collections.Generic.List(Of Global.modEntities.pago_vale_linea)
         Get
             If _lstPagoValeLinea Is Nothing Then
-                _lstPagoValeLinea = New List(Of pago_vale_linea)
                 ' This loads even when id is 0, unlike lstMovimientoComprobante, which stays empty
                 ' until the voucher has an id.
                 _lstPagoValeLinea = pago_vale_linea.FillListByPago_vale(id, ClsVariablesSesion.Instancia.getConn)
@@ -142,7 +141,6 @@ Public Class pago_vale
     Public Property lstTransferenciaLinea() As Global.System.Collections.Generic.List(Of Global.modEntities.transferencia_linea)
         Get
             If _lstTransferenciaLinea Is Nothing Then
-                _lstTransferenciaLinea = New List(Of transferencia_linea)
                 _lstTransferenciaLinea = transferencia_linea.FillListByPago_vale(id, ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lstTransferenciaLinea

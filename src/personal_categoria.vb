@@ -52,7 +52,6 @@ Public Class personal_categoria
             ' Staff are loaded once, on first read, using the id at that moment and the session
             ' connection; setting Nothing makes the next read load again.
             If _Personales Is Nothing Then
-                _Personales = New List(Of personal)
                 _Personales = personal.FillListByPersonal_categoria(Me.id, ClsVariablesSesion.Instancia.getConn)
             End If
             Return _Personales

@@ -100,7 +100,6 @@ Public Class prepago_vale
             ' The lines are fetched once, using the id current at first access. A list loaded
             ' while id was 0 stays cached after Insert assigns a real id.
             If _lstPrepagoValeLinea Is Nothing Then
-                _lstPrepagoValeLinea = New List(Of prepago_vale_linea)
                 _lstPrepagoValeLinea = prepago_vale_linea.FillListByPrepago_vale(id, ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lstPrepagoValeLinea

@@ -217,7 +217,6 @@ Public Class prestamo
     Public Property lst_PrestamoLinea() As List(Of prestamo_linea)
         Get
             If Me._lst_PrestamoLinea Is Nothing Then
-                Me._lst_PrestamoLinea = New List(Of prestamo_linea)
                 Me._lst_PrestamoLinea = prestamo_linea.FillListByPrestamo(Me.id, ClsVariablesSesion.Instancia.getConn)
             End If
             Return Me._lst_PrestamoLinea

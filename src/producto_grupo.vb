@@ -22,7 +22,6 @@ Public Class producto_grupo
             ' Loaded once, on first read, through the session connection. Setting the property to
             ' Nothing makes the next read query again.
             If _lstLineaProductoGrupo Is Nothing Then
-                _lstLineaProductoGrupo = New List(Of producto_grupo_linea)
                 _lstLineaProductoGrupo = producto_grupo_linea.FillListByProductoGrupoID(Me.id, ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lstLineaProductoGrupo

@@ -406,7 +406,6 @@ WHERE me.efecto = 'INGRESO' AND m.propio AND p.id  IN (" & ListadoProducto & ") 
     Public Property lst_RemitoLinea() As List(Of remito_linea)
         Get
             If _lst_RemitoLinea Is Nothing Then
-                _lst_RemitoLinea = New List(Of remito_linea)
                 _lst_RemitoLinea = remito_linea.FillListByProducto_stk(id, ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lst_RemitoLinea

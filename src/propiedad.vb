@@ -429,7 +429,6 @@ Public Class propiedad
         Get
             ' Loads on first access even when id is 0, which queries the database with id 0.
             If _lst_PropiedadProducto_stk Is Nothing Then
-                _lst_PropiedadProducto_stk = New List(Of propiedad_producto_stk)
                 _lst_PropiedadProducto_stk = propiedad_producto_stk.FillListByPropiedad(Me.id, ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lst_PropiedadProducto_stk
@@ -443,7 +442,6 @@ Public Class propiedad
         Get
             ' Same lazy load as lst_PropiedadProducto_stk, also run when id is 0.
             If _lst_PropiedadProducto Is Nothing Then
-                _lst_PropiedadProducto = New List(Of propiedad_producto)
                 _lst_PropiedadProducto = propiedad_producto.FillListByPropiedad(Me.id, ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lst_PropiedadProducto

@@ -779,7 +779,6 @@ Public Class proveedor
     Public Property lst_ProveedorProveedorCategoria As List(Of proveedor_proveedor_categoria)
         Get
             If _lst_ProveedorProveedorCategoria Is Nothing Then
-                _lst_ProveedorProveedorCategoria = New List(Of proveedor_proveedor_categoria)
                 ' Loaded on first read with the current id. A later change of id does not reload
                 ' it.
                 _lst_ProveedorProveedorCategoria = proveedor_proveedor_categoria.FillListByProveedor(id, ClsVariablesSesion.Instancia.getConn)
@@ -814,7 +813,6 @@ Public Class proveedor
     Public Property lst_Cliente_Sucursal As List(Of cliente_sucursal)
         Get
             If _lst_Cliente_Sucursal Is Nothing Then
-                _lst_Cliente_Sucursal = New List(Of cliente_sucursal)
                 _lst_Cliente_Sucursal = cliente_sucursal.FillListByProveedor(id, ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lst_Cliente_Sucursal

@@ -226,7 +226,6 @@ Public Class reserva
             ' Loaded by id on first read and cached after that. An unsaved booking queries with id
             ' 0.
             If _lstReservaLinea Is Nothing Then
-                _lstReservaLinea = New List(Of reserva_linea)
                 Me._lstReservaLinea = reserva_linea.FillListByReserva(id, ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lstReservaLinea

@@ -886,7 +886,6 @@ WHERE t.estado <> ?ExcluirEstado"
             ' Queried with Me.id on first read, including id 0 for an unsaved task, and cached
             ' afterwards. Assign the list to replace it.
             If _lst_TareaTareaFinalizacion Is Nothing Then
-                _lst_TareaTareaFinalizacion = New List(Of tarea_tarea_finalizacion)
                 _lst_TareaTareaFinalizacion = tarea_tarea_finalizacion.FillListByTarea(Me.id, ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lst_TareaTareaFinalizacion

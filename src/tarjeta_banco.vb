@@ -54,7 +54,6 @@ Public Class tarjeta_banco
             ' Promotions are loaded by Me.id on first read and then cached, so rows saved later
             ' are not seen until the property is set again.
             If _lst_TarjetaBancoPromocion Is Nothing Then
-                _lst_TarjetaBancoPromocion = New List(Of tarjeta_banco_promocion)
                 _lst_TarjetaBancoPromocion = tarjeta_banco_promocion.FillListByTarjeta_banco(Me.id, ClsVariablesSesion.Instancia.getConn())
             End If
             Return _lst_TarjetaBancoPromocion

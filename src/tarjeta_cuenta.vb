@@ -848,7 +848,6 @@ Public Class tarjeta_cuenta
     Public Property lst_TarjetaRestriccion() As List(Of tarjeta_restriccion)
         Get
             If _lst_TarjetaRestriccion Is Nothing Then
-                _lst_TarjetaRestriccion = New List(Of tarjeta_restriccion)
                 ' Queries the database on first read with the current id over the session
                 ' connection. An unsaved rule (id 0) caches the result for id 0, and that cached
                 ' list is not refreshed when Insert later assigns the real Id.

@@ -568,7 +568,6 @@ Public Class tarjeta_liquidacion
     Public Property lst_TarjetaLiquidacionLinea As List(Of tarjeta_liquidacion_linea)
         Get
             If _lst_TarjetaLiquidacionLinea Is Nothing Then
-                _lst_TarjetaLiquidacionLinea = New List(Of tarjeta_liquidacion_linea)
                 _lst_TarjetaLiquidacionLinea = tarjeta_liquidacion_linea.FillListByTarjeta_liquidacion(Me.id, ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lst_TarjetaLiquidacionLinea
@@ -581,7 +580,6 @@ Public Class tarjeta_liquidacion
     Public Property lst_TarjetaLiquidacionGastos As List(Of tarjeta_liquidacion_gastos)
         Get
             If _lst_TarjetaLiquidacionGastos Is Nothing Then
-                _lst_TarjetaLiquidacionGastos = New List(Of tarjeta_liquidacion_gastos)
                 _lst_TarjetaLiquidacionGastos = tarjeta_liquidacion_gastos.FillListByTarjeta_liquidacion(Me.id, ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lst_TarjetaLiquidacionGastos
@@ -594,7 +592,6 @@ Public Class tarjeta_liquidacion
     Public Property lst_TarjetaLiquidacionGastosExtra As List(Of tarjeta_liquidacion_gastos_extra)
         Get
             If _lst_TarjetaLiquidacionGastosExtra Is Nothing Then
-                _lst_TarjetaLiquidacionGastosExtra = New List(Of tarjeta_liquidacion_gastos_extra)
                 _lst_TarjetaLiquidacionGastosExtra = tarjeta_liquidacion_gastos_extra.FillListByTarjeta_liquidacion(Me.id, ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lst_TarjetaLiquidacionGastosExtra
@@ -607,7 +604,6 @@ Public Class tarjeta_liquidacion
     Public Property lst_TarjetaLiquidacionAcreditacion As List(Of tarjeta_liquidacion_acreditacion)
         Get
             If _lst_TarjetaLiquidacionAcreditacion Is Nothing Then
-                _lst_TarjetaLiquidacionAcreditacion = New List(Of tarjeta_liquidacion_acreditacion)
                 _lst_TarjetaLiquidacionAcreditacion = tarjeta_liquidacion_acreditacion.FillListByTarjeta_liquidacion(Me.id, ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lst_TarjetaLiquidacionAcreditacion

@@ -73,7 +73,6 @@ Public Class tarjeta_percepcion
     Public Property lst_TarjetaLiquidacionGastos As List(Of tarjeta_liquidacion_gastos)
         Get
             If _lst_TarjetaLiquidacionGastos Is Nothing Then
-                _lst_TarjetaLiquidacionGastos = New List(Of tarjeta_liquidacion_gastos)
                 ' Unlike lst_TarjetaCuenta, this queries even when id is 0.
                 _lst_TarjetaLiquidacionGastos = tarjeta_liquidacion_gastos.FillListByTarjeta_percepcion(Me.id, ClsVariablesSesion.Instancia.getConn)
             End If
@@ -87,7 +86,6 @@ Public Class tarjeta_percepcion
     Public Property lst_TarjetaCuponGastos As List(Of tarjeta_cupon_gastos)
         Get
             If _lst_TarjetaCuponGastos Is Nothing Then
-                _lst_TarjetaCuponGastos = New List(Of tarjeta_cupon_gastos)
                 ' This also queries when id is 0.
                 _lst_TarjetaCuponGastos = tarjeta_cupon_gastos.FillListByTarjeta_Percepcion(Me.id, ClsVariablesSesion.Instancia.getConn)
             End If
@@ -101,7 +99,6 @@ Public Class tarjeta_percepcion
     Public Property lst_TarjetaPromocionPercepcion As List(Of tarjeta_promocion_percepcion)
         Get
             If _lst_TarjetaPromocionPercepcion Is Nothing Then
-                _lst_TarjetaPromocionPercepcion = New List(Of tarjeta_promocion_percepcion)
                 ' This also queries when id is 0.
                 _lst_TarjetaPromocionPercepcion = tarjeta_promocion_percepcion.FillListByTarjeta_percepcion(Me.id, ClsVariablesSesion.Instancia.getConn)
             End If

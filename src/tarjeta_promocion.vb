@@ -51,7 +51,6 @@ Public Class tarjeta_promocion
         Get
             ' Unlike lstFormaPagoCombinacion, this query runs even when id is still 0.
             If _lst_TarjetaBancoPromocion Is Nothing Then
-                _lst_TarjetaBancoPromocion = New List(Of tarjeta_banco_promocion)
                 _lst_TarjetaBancoPromocion = tarjeta_banco_promocion.FillListByTarjeta_promocion(Me.id,
                                                                                                  ClsVariablesSesion.Instancia.getConn)
             End If
@@ -67,7 +66,6 @@ Public Class tarjeta_promocion
     Property lst_TarjetaPromocionPlan As List(Of tarjeta_promocion_plan)
         Get
             If _lst_TarjetaPromocionPlan Is Nothing Then
-                _lst_TarjetaPromocionPlan = New List(Of tarjeta_promocion_plan)
                 _lst_TarjetaPromocionPlan = tarjeta_promocion_plan.FillListByTarjeta_promocion(Me.id, ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lst_TarjetaPromocionPlan
@@ -81,7 +79,6 @@ Public Class tarjeta_promocion
     Property lst_TarjetaPromocionComercio As List(Of tarjeta_promocion_comercio)
         Get
             If _lst_TarjetaPromocionComercio Is Nothing Then
-                _lst_TarjetaPromocionComercio = New List(Of tarjeta_promocion_comercio)
                 _lst_TarjetaPromocionComercio = tarjeta_promocion_comercio.FillListByTarjeta_promocion(Me.id, ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lst_TarjetaPromocionComercio
@@ -95,7 +92,6 @@ Public Class tarjeta_promocion
     Property lst_TarjetaPromocionPercepcion As List(Of tarjeta_promocion_percepcion)
         Get
             If _lst_TarjetaPromocionPercepcion Is Nothing Then
-                _lst_TarjetaPromocionPercepcion = New List(Of tarjeta_promocion_percepcion)
                 _lst_TarjetaPromocionPercepcion = tarjeta_promocion_percepcion.FillListByTarjeta_promocion(Me.id, ClsVariablesSesion.Instancia.getConn)
             End If
             Return _lst_TarjetaPromocionPercepcion

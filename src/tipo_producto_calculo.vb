@@ -33,7 +33,6 @@ Public Class tipo_producto_calculo
     Public Property lstProductoCalculo As List(Of producto_calculo)
         Get
             If _lstProductoCalculo Is Nothing Then
-                _lstProductoCalculo = New List(Of producto_calculo)
                 ' Loads only on first read, from the session connection rather than one passed in,
                 ' so id must already be set. Assigning Nothing makes the next read query again.
                 _lstProductoCalculo = producto_calculo.FillListByTipo_producto_calculo(Me.id, ClsVariablesSesion.Instancia.getConn)

@@ -206,7 +206,6 @@ Public Class trabajo_categoria
             ' with id 0 the match is against categories whose parent id is 0, which are the root
             ' categories.
             If _lst_TrabajoCategoria Is Nothing Then
-                _lst_TrabajoCategoria = New List(Of trabajo_categoria)
                 _lst_TrabajoCategoria = (From tc In ClsEnumerados.Instancia.lstTrabajoCategoria
                                          Where tc.trabajo_categoria_id = Me.id).ToList
             End If

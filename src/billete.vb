@@ -395,12 +395,10 @@ Public Class billete
     End Function
 
     ''' <summary>
-    ''' Replaces the cached list of available notes with a fresh query on the session connection.
+    ''' Replaces the cached list of available notes with a fresh query on the connection passed in.
     ''' </summary>
     Public Sub CargarBilletes(conexion As MySqlConnection)
-        With ClsVariablesSesion.Instancia
-            _lstBillete = FillListDisponibles(.getConn)
-        End With
+        _lstBillete = FillListDisponibles(conexion)
     End Sub
 
     ''' <summary>

@@ -543,14 +543,14 @@ Public Class auditoria
                     .Parameters.AddWithValue("usuario_id", usuario_id)
                 ElseIf desde <> Nothing And usuario_id = Nothing Then
                     ' Only month and day are compared, so the year is ignored: a range from 10
-                    ' March to 20 March matches those days in every year. BETWEEN compares the
-                    ' formatted text, so a range that wraps past the new year, such as '12 20'
-                    ' to '01 05', matches no rows.
-                    .CommandText &= " WHERE DATE_FORMAT(a.fecha_hora, '%m %d') BETWEEN DATE_FORMAT(?desde, '%m %d') AND DATE_FORMAT(?hasta, '%m %d') "
+                    ' March to 20 March matches those days in every year. Each row's day is moved
+                    ' into desde's year and into hasta's year, so a range that wraps past the new
+                    ' year, such as 12-20 to 01-05, keeps both of its ends.
+                    .CommandText &= " WHERE (CONCAT(YEAR(?desde),DATE_FORMAT(a.fecha_hora,'-%m-%d')) BETWEEN DATE(?desde) AND DATE(?hasta) OR CONCAT(YEAR(?hasta),DATE_FORMAT(a.fecha_hora,'-%m-%d')) BETWEEN DATE(?desde) AND DATE(?hasta)) "
                     .Parameters.AddWithValue("?desde", desde.Date)
                     .Parameters.AddWithValue("?hasta", hasta.Date)
                 ElseIf desde <> Nothing And usuario_id <> Nothing Then
-                    .CommandText &= " WHERE usuario_id = ?usuario_id AND DATE_FORMAT(a.fecha_hora, '%m %d') BETWEEN DATE_FORMAT(?desde, '%m %d') AND DATE_FORMAT(?hasta, '%m %d') "
+                    .CommandText &= " WHERE usuario_id = ?usuario_id AND (CONCAT(YEAR(?desde),DATE_FORMAT(a.fecha_hora,'-%m-%d')) BETWEEN DATE(?desde) AND DATE(?hasta) OR CONCAT(YEAR(?hasta),DATE_FORMAT(a.fecha_hora,'-%m-%d')) BETWEEN DATE(?desde) AND DATE(?hasta)) "
                     .Parameters.AddWithValue("?desde", desde.Date)
                     .Parameters.AddWithValue("?hasta", hasta.Date)
                     .Parameters.AddWithValue("usuario_id", usuario_id)

@@ -299,6 +299,7 @@ Public Class SecurityTests
             Assert.Equal("ab", Detalles(auditoria.FillListByFilter(cn, usuario_id:=n)))
             Assert.Equal("ac", Detalles(auditoria.FillListByFilter(cn, desde, hasta)))
             Assert.Equal("a", Detalles(auditoria.FillListByFilter(cn, desde, hasta, n)))
+            Assert.Equal("ac", Detalles(auditoria.FillListByFilter(cn, New Date(2020, 12, 20), New Date(2021, 3, 16))))
             Assert.True(auditoria.FillListByFilter(cn).Count <= 1000)
         Finally
             For Each f In filas : f.Delete(cn) : Next

@@ -593,10 +593,10 @@ Public Class comunicacion
                 ' A Date left at Nothing equals Date.MinValue. hasta is used only when desde is
                 ' set.
                 If desde <> Nothing Then
-                    ' Compares month and day as text, ignoring the year. Example: 03 01 to 03 31
-                    ' matches 15 March of any year. A range with desde after hasta, such as 12 20
-                    ' to 01 10, matches nothing.
-                    .CommandText += " AND DATE_FORMAT(cl.fechahora, '%m %d') BETWEEN DATE_FORMAT(?desde, '%m %d') AND DATE_FORMAT(?hasta, '%m %d')"
+                    ' Compares month and day, ignoring the year. Example: 03-01 to 03-31 matches
+                    ' 15 March of any year. Each day is moved into desde's year and into hasta's
+                    ' year, so a range such as 12-20 to 01-10 keeps both of its ends.
+                    .CommandText += " AND (CONCAT(YEAR(?desde),DATE_FORMAT(cl.fechahora,'-%m-%d')) BETWEEN DATE(?desde) AND DATE(?hasta) OR CONCAT(YEAR(?hasta),DATE_FORMAT(cl.fechahora,'-%m-%d')) BETWEEN DATE(?desde) AND DATE(?hasta))"
                     .Parameters.AddWithValue("?desde", desde.Date)
                     .Parameters.AddWithValue("?hasta", hasta.Date)
                 End If

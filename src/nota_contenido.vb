@@ -116,10 +116,10 @@ Public Class nota_contenido
                 ' Both dates must be given; a single date is ignored. For Date, "<> Nothing" means
                 ' not equal to the default 0001-01-01.
                 If fecha_desde <> Nothing And fecha_hasta <> Nothing Then
-                    ' Only month and day are compared, as "MM DD" text, so notes from every year
-                    ' match. The start must sort at or before the end in that text form for any
-                    ' row to match.
-                    .CommandText &= " AND DATE_FORMAT(fechahora, '%m %d') BETWEEN DATE_FORMAT(?desde, '%m %d') AND DATE_FORMAT(?hasta, '%m %d') "
+                    ' Only month and day are compared, so notes from every year match. Each day is
+                    ' moved into the start's year and into the end's year, so a range that crosses
+                    ' the new year keeps both of its ends.
+                    .CommandText &= " AND (CONCAT(YEAR(?desde),DATE_FORMAT(fechahora,'-%m-%d')) BETWEEN DATE(?desde) AND DATE(?hasta) OR CONCAT(YEAR(?hasta),DATE_FORMAT(fechahora,'-%m-%d')) BETWEEN DATE(?desde) AND DATE(?hasta)) "
                     .Parameters.AddWithValue("?desde", fecha_desde.Date)
                     .Parameters.AddWithValue("?hasta", fecha_hasta.Date)
                 End If

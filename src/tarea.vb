@@ -282,9 +282,9 @@ WHERE t.estado <> ?ExcluirEstado"
                     End If
                 Next
                 ' Compares month and day only, so the year is ignored and 15 March matches in
-                ' every year. A range crossing the year end, for example desde 20 December and
-                ' hasta 10 January, gives "12 20" to "01 10", which matches nothing.
-                .CommandText += " AND DATE_FORMAT(t.fecha_hora_tarea, '%m %d') BETWEEN DATE_FORMAT(?desde, '%m %d') and DATE_FORMAT(?hasta, '%m %d') 
+                ' every year. Each day is moved into desde's year and into hasta's year, so a
+                ' range crossing the year end, for example 20 December to 10 January, keeps both.
+                .CommandText += " AND (CONCAT(YEAR(?desde),DATE_FORMAT(t.fecha_hora_tarea,'-%m-%d')) BETWEEN DATE(?desde) AND DATE(?hasta) OR CONCAT(YEAR(?hasta),DATE_FORMAT(t.fecha_hora_tarea,'-%m-%d')) BETWEEN DATE(?desde) AND DATE(?hasta)) 
 "
                 .Parameters.AddWithValue("?ExcluirEstado", ExcluirEstado)
                 .Parameters.AddWithValue("?desde", desde.Date)

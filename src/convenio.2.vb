@@ -356,12 +356,7 @@ Public Class convenio
                 Else
                     CType(Me, IEntidad).Update(_Conexion, _tran)
                 End If
-            Catch ex As Exception
-                If _tran Is Nothing Then CnTrans.Rollback()
-                Throw
-            End Try
 
-            Try
                 With _UpdCmd
 
                     .CommandText = "INSERT INTO convenio (entidad_id,nombre,alta_convenio,baja_convenio,comision,tipo_comprobante,cuenta_id,centro_costo_id) VALUES (" &

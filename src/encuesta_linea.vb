@@ -112,7 +112,8 @@ Public Class encuesta_linea
         Using Comm As New MySqlCommand
             Comm.CommandText = "SELECT " & CAMPOS & " FROM encuesta_linea e WHERE encuesta_id=?encuesta_id AND nro_pregunta=?nro_pregunta"
             Comm.Connection = _Conexion
-            Comm.Parameters.AddWithValue("id", Id)
+            Comm.Parameters.AddWithValue("?encuesta_id", Me.encuesta_id)
+            Comm.Parameters.AddWithValue("?nro_pregunta", Me.nro_pregunta)
             Dim Adp As New MySqlDataAdapter(Comm)
             Dim Dt As New DataTable
             Adp.Fill(Dt)
@@ -125,7 +126,7 @@ Public Class encuesta_linea
         Dim Param As New MySqlParameter
         Using Comm As New MySqlCommand
             Dim tran As MySqlTransaction
-            If _Conexion Is Nothing Then
+            If _Conexion.State <> ConnectionState.Open Then
                 _Conexion.Open()
             End If
             ' With no transaction passed in, this method owns one and commits or rolls it back
@@ -165,7 +166,7 @@ Public Class encuesta_linea
         Dim Param As New MySqlParameter
         Using Comm As New MySqlCommand
             Dim tran As MySqlTransaction
-            If _Conexion Is Nothing Then
+            If _Conexion.State <> ConnectionState.Open Then
                 _Conexion.Open()
             End If
             If (_tran Is Nothing) Then
@@ -199,7 +200,7 @@ Public Class encuesta_linea
         Dim Param As New MySqlParameter
         Using Comm As New MySqlCommand
             Dim tran As MySqlTransaction
-            If _Conexion Is Nothing Then
+            If _Conexion.State <> ConnectionState.Open Then
                 _Conexion.Open()
             End If
             If (_tran Is Nothing) Then
@@ -237,7 +238,7 @@ Public Class encuesta_linea
         Dim Param As New MySqlParameter
         Using Comm As New MySqlCommand
             Dim tran As MySqlTransaction
-            If _Conexion Is Nothing Then
+            If _Conexion.State <> ConnectionState.Open Then
                 _Conexion.Open()
             End If
             If (_tran Is Nothing) Then

@@ -334,7 +334,7 @@ Public Class encuesta_respuesta
 		Dim Parameter As New MySqlParameter()
 		Dim Tran As MySqlTransaction
 		Using Comm As New MySqlCommand
-			If _Conexion Is Nothing Then
+			If _Conexion.State = ConnectionState.Closed Then
 				_Conexion.Open()
 			End If
 			' Without a caller transaction, the method starts its own and commits or rolls it
@@ -397,7 +397,7 @@ Public Class encuesta_respuesta
 		Dim Parameter As New MySqlParameter()
 		Dim Tran As MySqlTransaction
 		Using Comm As New MySqlCommand
-			If _Conexion Is Nothing Then
+			If _Conexion.State = ConnectionState.Closed Then
 				_Conexion.Open()
 			End If
 			If _tran Is Nothing Then
@@ -459,7 +459,7 @@ Public Class encuesta_respuesta
 		Dim Parameter As New MySqlParameter()
 		Dim Tran As MySqlTransaction
 		Using Comm As New MySqlCommand
-			If _Conexion Is Nothing Then
+			If _Conexion.State = ConnectionState.Closed Then
 				_Conexion.Open()
 			End If
 			If _tran Is Nothing Then
@@ -532,7 +532,7 @@ Public Class encuesta_respuesta
 		Dim Parameter As New MySqlParameter()
 		Dim Tran As MySqlTransaction
 		Using Comm As New MySqlCommand
-			If _Conexion Is Nothing Then
+			If _Conexion.State = ConnectionState.Closed Then
 				_Conexion.Open()
 			End If
 			If _tran Is Nothing Then

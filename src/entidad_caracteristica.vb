@@ -350,7 +350,7 @@ Public Class entidad_caracteristica
         Dim PRM As New MySqlParameter
         Dim Tran As MySqlTransaction
         Using CMD As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State <> ConnectionState.Open Then
                 Call _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -407,14 +407,14 @@ Public Class entidad_caracteristica
         End Using
     End Function
     ''' <summary>
-    ''' Unlike Insert, this writes the object's inicio as stored, so a default-constructed object
-    ''' would set it to 1900-01-01.
+    ''' Unlike Insert, this writes the object's inicio, so a default-constructed object would set
+    ''' it to NULL.
     ''' </summary>
     Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
         Dim PRM As New MySqlParameter
         Dim Tran As MySqlTransaction
         Using CMD As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State <> ConnectionState.Open Then
                 Call _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -433,7 +433,11 @@ Public Class entidad_caracteristica
                 PRM = CMD.Parameters.Add("?caracteristica_id", MySqlDbType.UInt24, 5)
                 PRM.Value = caracteristica_id
                 PRM = CMD.Parameters.Add("?inicio", MySqlDbType.DateTime, 0)
-                PRM.Value = inicio
+                If inicio = CDate("1900-01-01 00:00:00") Then
+                    PRM.Value = DBNull.Value
+                Else
+                    PRM.Value = inicio
+                End If
                 PRM = CMD.Parameters.Add("?fin", MySqlDbType.DateTime, 0)
                 If fin = CDate("1900-01-01 00:00:00") Then
                     PRM.Value = DBNull.Value
@@ -470,7 +474,7 @@ Public Class entidad_caracteristica
         Dim PRM As New MySqlParameter
         Dim Tran As MySqlTransaction
         Using CMD As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State <> ConnectionState.Open Then
                 Call _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -505,7 +509,7 @@ Public Class entidad_caracteristica
         Dim PRM As New MySqlParameter
         Dim Tran As MySqlTransaction
         Using CMD As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State <> ConnectionState.Open Then
                 Call _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -528,7 +532,11 @@ Public Class entidad_caracteristica
                 PRM = CMD.Parameters.Add("?caracteristica_id", MySqlDbType.UInt24, 5)
                 PRM.Value = caracteristica_id
                 PRM = CMD.Parameters.Add("?inicio", MySqlDbType.DateTime, 0)
-                PRM.Value = inicio
+                If inicio = CDate("1900-01-01 00:00:00") Then
+                    PRM.Value = DBNull.Value
+                Else
+                    PRM.Value = inicio
+                End If
                 PRM = CMD.Parameters.Add("?fin", MySqlDbType.DateTime, 0)
                 If fin = CDate("1900-01-01 00:00:00") Then
                     PRM.Value = DBNull.Value

@@ -388,7 +388,7 @@ Public Class entidad_cuenta
 			If Me.cbu.Length = 22 Then
 				Dim _cbuGalicia As String = Me.cbu.Substring(0, 3)
 				Dim _sucursal As String = Me.cbu.Substring(3, 4)
-				Dim _verificador As String = Me.cbu.Substring(4, 1)
+				Dim _verificador As String = Me.cbu.Substring(7, 1)
 				Dim _tipoCuenta As String = Me.cbu.Substring(8, 1)
 				Dim _monedaCuenta As String = Me.cbu.Substring(9, 1)
 				Dim _nroCta As String = Me.cbu.Substring(10, 7)

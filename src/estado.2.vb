@@ -134,7 +134,7 @@ Public Class estado
     Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
         Dim Cmd As MySqlCommand = New MySqlCommand
         Dim Param As MySqlParameter = New MySqlParameter
-        If _Conexion Is Nothing Then _Conexion.Open()
+        If _Conexion.State = System.Data.ConnectionState.Closed Then _Conexion.Open()
         Dim _myTrans As MySqlTransaction
         ' With no transaction passed in, the method opens and commits its own. A passed
         ' transaction is neither committed nor rolled back here; that stays with the caller.
@@ -172,7 +172,7 @@ Public Class estado
     Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
         Dim Cmd As MySqlCommand = New MySqlCommand
         Dim Param As MySqlParameter = New MySqlParameter
-        If _Conexion Is Nothing Then _Conexion.Open()
+        If _Conexion.State = System.Data.ConnectionState.Closed Then _Conexion.Open()
         Dim _myTrans As MySqlTransaction
         If (_tran Is Nothing) Then
             _myTrans = _Conexion.BeginTransaction

@@ -153,7 +153,7 @@ Partial Public Class factura
                                     " And fl.promocion_linea_id In (" & posibles_id & ")"
                     .Parameters.AddWithValue("?desde", desde.Date)
                     .Parameters.AddWithValue("?hasta", hasta.Date)
-                    If lstVendedorIds IsNot Nothing Then
+                    If lstVendedorIds IsNot Nothing AndAlso lstVendedorIds.Count > 0 Then
                         Dim vendedores As String = String.Join(",", lstVendedorIds)
                         .CommandText += " And f.usuario_id In (" & vendedores & ")"
                     End If
@@ -505,11 +505,16 @@ Partial Public Class factura
                     Next
                     ids = ids.Remove(ids.Length - 1)
 
-                    ' The ids are matched against f.id, and the rows are grouped by f.entidad_id.
+                    ' The ids are matched against f.entidad_id, the correlated subquery keeps the most
+                    ' recent non-cancelled invoice of each entity, and the rows are grouped by f.entidad_id.
                     .CommandText = "SELECT " & CAMPOS & vbCrLf &
                                     "FROM factura f " + vbCrLf +
                                     "WHERE f.anulado IS NULL AND " + vbCrLf +
-                                    "            f.id IN (" & ids & ")" + vbCrLf +
+                                    "            f.entidad_id IN (" & ids & ")" + vbCrLf +
+                                    "       AND f.id = (SELECT f1.id FROM factura f1 " + vbCrLf +
+                                    "                   WHERE f1.entidad_id = f.entidad_id AND f1.anulado IS NULL " + vbCrLf +
+                                    "                   ORDER BY f1.fecha DESC " + vbCrLf +
+                                    "                   LIMIT 1)" + vbCrLf +
                                     "GROUP BY f.entidad_id " + vbCrLf +
                                     "HAVING MAX(f.fecha) " + vbCrLf
                     .Connection = _Conexion

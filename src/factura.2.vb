@@ -285,11 +285,11 @@ FROM factura f
                     ' days, inclusive.
                     .Parameters.AddWithValue("?desde", desde.Date)
                     .Parameters.AddWithValue("?hasta", hasta.Date)
-                    ' Only Nothing skips the seller filter; ids are inlined as integers.
-                    If lstVendedorIds IsNot Nothing Then
+                    ' Nothing or an empty list skips the seller filter; ids are inlined as integers.
+                    If lstVendedorIds IsNot Nothing AndAlso lstVendedorIds.Count > 0 Then
                         .CommandText &= " And f.usuario_id In (" & String.Join(",", lstVendedorIds) & ")"
                     End If
-                    If lstSucIds IsNot Nothing Then
+                    If lstSucIds IsNot Nothing AndAlso lstSucIds.Count > 0 Then
                         .CommandText &= " And f.sucursal_id In (" & String.Join(",", lstSucIds) & ")"
                     End If
                     ' Compared with equality, so NULL conciliado rows never match either value.

@@ -127,7 +127,7 @@ Partial Public Class factura
                 _Sucursal = New sucursal
                 ' The sucursal comes from the session-cached list, not from the database. Branches
                 ' added after the cache was filled are not seen here.
-                If _sucursal_id > 0 Then _Sucursal = ClsEnumerados.Instancia.lst_Sucursal.Where(Function(s) s.id = sucursal_id).First
+                If _sucursal_id > 0 Then _Sucursal = If(ClsEnumerados.Instancia.lst_Sucursal.FirstOrDefault(Function(s) s.id = sucursal_id), _Sucursal)
             End If
             Return _Sucursal
         End Get

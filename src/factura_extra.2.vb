@@ -325,7 +325,7 @@ Public Class factura_extra
                     Throw New Exception(ex.Message)
                 End Try
 
-                Me.factura_id = CInt(.LastInsertedId)
+                If .LastInsertedId > 0 Then Me.factura_id = CInt(.LastInsertedId)
 
                 Return CInt(.LastInsertedId)
             End With
@@ -352,7 +352,7 @@ Public Class factura_extra
 
             With cmd
                 Try
-                    .CommandText = "UPDATE factura_extra SET importe=?importe WHERE factura_id=?factura_id"
+                    .CommandText = "UPDATE factura_extra SET importe=?importe WHERE factura_id=?factura_id AND moneda_id=?moneda_id"
 
                     P = .Parameters.Add("?factura_id", MySqlDbType.UInt32, 10)
                     P.Value = Me.factura_id
@@ -451,7 +451,7 @@ Public Class factura_extra
 
             With cmd
                 Try
-                    .CommandText = "DELETE FROM factura_extra WHERE factura_id=?factura_id"
+                    .CommandText = "DELETE FROM factura_extra WHERE factura_id=?factura_id AND moneda_id=?moneda_id"
 
                     P = .Parameters.Add("?factura_id", MySqlDbType.UInt32, 10)
                     P.Value = Me.factura_id

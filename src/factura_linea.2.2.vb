@@ -8,11 +8,11 @@ Partial Public Class factura_linea
                 ' are quoted at today's rate. Each price line is kept or dropped by its own
                 ' invoice's conciliado flag. IIf evaluates both branches, so the line amount is
                 ' always quoted and Factura always loads.
-                Return IIf(Factura.conciliado = conciliado, Moneda.Cotizar(cantidad * precio), 0) + lst_Factura_Linea_Precio.FindAll(Function(x) x.Factura.conciliado = conciliado).Sum(Function(x) x.Moneda.Cotizar(x.importe)) - Moneda.Cotizar(bonificacion)
+                Return IIf(Factura.conciliado = conciliado, Moneda.Cotizar(cantidad * precio) - Moneda.Cotizar(bonificacion), 0) + lst_Factura_Linea_Precio.FindAll(Function(x) x.Factura.conciliado = conciliado).Sum(Function(x) x.Moneda.Cotizar(x.importe))
             Else 'Cotizado a la fecha
                 ' This is the same sum quoted at fechahora. Each price line uses its own
                 ' currency's rate for that date.
-                Return IIf(Factura.conciliado = conciliado, Moneda.CotizarAFecha(cantidad * precio, fechahora), 0) + lst_Factura_Linea_Precio.FindAll(Function(x) x.Factura.conciliado = conciliado).Sum(Function(x) x.Moneda.CotizarAFecha(x.importe, fechahora)) - Moneda.CotizarAFecha(bonificacion, fechahora)
+                Return IIf(Factura.conciliado = conciliado, Moneda.CotizarAFecha(cantidad * precio, fechahora) - Moneda.CotizarAFecha(bonificacion, fechahora), 0) + lst_Factura_Linea_Precio.FindAll(Function(x) x.Factura.conciliado = conciliado).Sum(Function(x) x.Moneda.CotizarAFecha(x.importe, fechahora))
             End If
         End Get
     End Property

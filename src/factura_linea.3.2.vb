@@ -640,7 +640,7 @@ Partial Public Class factura_linea
         End Set
     End Property
 
-    Public Shared ReadOnly Property vNombreAdicPrecioFijoNuevo As String = "precio_calc_nuevo"
+    Public Shared ReadOnly Property vNombreAdicPrecioFijoNuevo As String = "precio_fijo_nuevo"
     Public Property vAdicPrecioFijoNuevo() As Decimal
         Get
             Dim res As String = getAdicional(vNombreAdicPrecioFijoNuevo)

@@ -115,7 +115,7 @@ Partial Public Class factura_linea
                 Dim montoIva As Decimal = Moneda.CotizarAFecha(cantidad * precio * iva / (100 + iva + suntuario), fechahora)
                 ' In the dated branch, each price line is converted with its own Moneda at the
                 ' given date.
-                Dim llp As Decimal = Sum(lst_Factura_Linea_Precio.FindAll(Function(x As factura_linea_precio) (x.EstadoFila <> "D") And x.conciliado = True), Function(x As factura_linea_precio) x.Moneda.CotizarAFecha(x.importe * x.iva / (100 + iva + suntuario), fechahora))
+                Dim llp As Decimal = Sum(lst_Factura_Linea_Precio.FindAll(Function(x As factura_linea_precio) (x.EstadoFila <> "D") And x.conciliado = True), Function(x As factura_linea_precio) x.Moneda.CotizarAFecha(x.importe * iva / (100 + iva + suntuario), fechahora))
                 Return montoIva + llp
             End If
 
@@ -147,7 +147,7 @@ Partial Public Class factura_linea
                 Return montoSuntuario + Sum(lst_Factura_Linea_Precio.FindAll(Function(x As factura_linea_precio) (x.EstadoFila <> "D") And x.conciliado = True), Function(x As factura_linea_precio) x.Moneda.Cotizar((x.importe * suntuario) / (100 + iva + suntuario)))
             Else
                 Dim montoSuntuario As Decimal = Moneda.CotizarAFecha(cantidad * precio * suntuario / (100 + iva + suntuario), fechahora)
-                Return montoSuntuario + Sum(lst_Factura_Linea_Precio.FindAll(Function(x As factura_linea_precio) (x.EstadoFila <> "D") And x.conciliado = True), Function(x As factura_linea_precio) x.Moneda.CotizarAFecha(x.importe * x.suntuario / (100 + iva + suntuario), fechahora))
+                Return montoSuntuario + Sum(lst_Factura_Linea_Precio.FindAll(Function(x As factura_linea_precio) (x.EstadoFila <> "D") And x.conciliado = True), Function(x As factura_linea_precio) x.Moneda.CotizarAFecha(x.importe * suntuario / (100 + iva + suntuario), fechahora))
 
             End If
 

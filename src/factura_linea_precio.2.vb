@@ -274,9 +274,9 @@ Public Class factura_linea_precio
                     ' original exception type.
                     Throw New Exception(ex.Message)
                 End Try
-                ' factura_linea_id is replaced by the id the server reports for this insert.
-                Me.factura_linea_id = CInt(.LastInsertedId)
-                Return CInt(.LastInsertedId)
+                ' factura_linea_id is kept unless the server reports a positive id for this insert.
+                If .LastInsertedId > 0 Then Me.factura_linea_id = CInt(.LastInsertedId)
+                Return Me.factura_linea_id
             End With
         End Using
     End Function

@@ -268,7 +268,7 @@ Public Class factura_linea_remito_linea
         Dim p As New MySqlParameter
         Dim Tran As MySqlTransaction
         Using cmd As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State <> ConnectionState.Open Then
                 _Conexion.Open()
             End If
             ' With no transaction passed in, this method opens its own and commits or rolls it
@@ -313,7 +313,7 @@ Public Class factura_linea_remito_linea
         Dim p As New MySqlParameter
         Dim Tran As MySqlTransaction
         Using cmd As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State <> ConnectionState.Open Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -354,7 +354,7 @@ Public Class factura_linea_remito_linea
         Dim p As New MySqlParameter
         Dim Tran As MySqlTransaction
         Using cmd As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State <> ConnectionState.Open Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -398,7 +398,7 @@ Public Class factura_linea_remito_linea
         Dim p As New MySqlParameter
         Dim Tran As MySqlTransaction
         Using cmd As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State <> ConnectionState.Open Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then

@@ -316,7 +316,7 @@ Public Class factura_pendiente
                 Throw New Exception(MyExc.Message)
             End Try
 
-            factura_linea_id = CInt(cmd.LastInsertedId)
+            If cmd.LastInsertedId > 0 Then factura_linea_id = CInt(cmd.LastInsertedId)
 
             Return CInt(cmd.LastInsertedId)
         End Using

@@ -10,26 +10,19 @@ Public Class feriado
     Private _lstFeriadoLinea As List(Of feriado_linea)
 
     ''' <summary>
-    ''' Moves FechaInicio forward by Dias, adding a day for each weekend day or bank holiday met
-    ''' on the way. With Dias of 1 or less the loop does not run and the result is FechaInicio
-    ''' plus two days.
+    ''' Moves FechaInicio forward by Dias business days: weekend days and bank holidays met on the
+    ''' way are not counted, so the result is the Dias-th business day after FechaInicio. With Dias
+    ''' of 0 or less the result is FechaInicio.
     ''' </summary>
     Public Shared Function IncrementarDiasHabiles(ByVal FechaInicio As Date, ByVal Dias As Integer) As Date
-        Dim diasWE As Integer = 1
-        Dim dias2 As Integer = 1
+        Dim diasWE As Integer = 0
+        Dim dias2 As Integer = 0
         While diasWE < Dias
+            dias2 += 1
             'if not fecha hábil then no incrementamos, o sea, pasan los días sin incrementar el contador
-            If isDiaHabil(FechaInicio.AddDays(diasWE)) = False Then dias2 += 1
-            diasWE = diasWE + 1
-            If diasWE >= Dias Then
-                ' Once the count is reached, keep stepping while the landing date is a weekend
-                ' or bank holiday, so for Dias of 2 or more the result is a business day.
-                While isDiaHabil(FechaInicio.AddDays(diasWE + dias2)) = False
-                    diasWE = diasWE + 1
-                End While
-            End If
+            If isDiaHabil(FechaInicio.AddDays(dias2)) Then diasWE += 1
         End While
-        Return FechaInicio.AddDays(diasWE + dias2)
+        Return FechaInicio.AddDays(dias2)
     End Function
 
     Public Shared Function isDiaHabil(ByVal Fecha As Date) As Boolean

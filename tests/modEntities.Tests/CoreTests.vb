@@ -624,8 +624,10 @@ Public Class CoreListadosTests
             Assert.True(feriado.isDiaHabil(#2031-03-05#))
             Assert.False(feriado.isDiaHabil(#2031-03-08#))
             Dim conFeriado = feriado.IncrementarDiasHabiles(lunes, 3)
-            Assert.Equal(#2031-03-07#, sinFeriado)
-            Assert.Equal(#2031-03-10#, conFeriado)
+            Assert.Equal(#2031-03-06#, sinFeriado)
+            Assert.Equal(#2031-03-07#, conFeriado)
+            ' From a Thursday, three business days cross the weekend: Friday, Monday, Tuesday.
+            Assert.Equal(#2031-03-11#, feriado.IncrementarDiasHabiles(#2031-03-06#, 3))
 
             Dim f As New feriado
             f.FillByferiado(CInt(Ejecutar("SELECT id FROM feriado WHERE nombre='PRUEBA CORE BANCARIO'")), ClsVariablesSesion.Instancia.getConn)

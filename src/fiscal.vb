@@ -39,7 +39,16 @@ Public Class fiscal
     ''' <summary>
     ''' Punto de venta
     ''' </summary>
+    Private _pto_vta_id As Integer
     Public Property pto_vta_id() As Integer
+        Get
+            Return _pto_vta_id
+        End Get
+        Set(ByVal value As Integer)
+            If value <> _pto_vta_id Then _Pto_vta = Nothing
+            _pto_vta_id = value
+        End Set
+    End Property
 
     Public Property EstadoFila() As Char
 
@@ -50,8 +59,8 @@ Public Class fiscal
         Get
             ' The point of sale is resolved once from the shared ClsEnumerados list and cached. If
             ' no entry matches pto_vta_id, an empty pto_vta is cached instead of Nothing, so
-            ' dependent properties still get an object. Changing pto_vta_id after the first read
-            ' does not refresh this cache.
+            ' dependent properties still get an object. Changing pto_vta_id clears this cache, so
+            ' the next read resolves it again.
             If _Pto_vta Is Nothing Then
                 _Pto_vta = New pto_vta
                 If _pto_vta_id > 0 Then
@@ -532,8 +541,7 @@ Public Class fiscal
 
     ReadOnly Property v_Sucursal() As String
         Get
-            ' Goes through Sucursal and therefore through Pto_vta. It reflects the cached point of
-            ' sale, not pto_vta_id at the time of the read.
+            ' Goes through Sucursal and therefore through Pto_vta, which follows pto_vta_id.
             v_Sucursal = Sucursal.nombre
         End Get
     End Property

@@ -171,7 +171,7 @@ Public Class fiscal_lote_linea
         Dim cmd As New MySql.Data.MySqlClient.MySqlCommand
         Dim Parametro As New MySql.Data.MySqlClient.MySqlParameter
         Try
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             ' A transaction passed by the caller stays theirs: this method never commits or rolls
             ' it back. Without one, a local transaction is begun here and committed or rolled back
             ' before returning.
@@ -209,7 +209,7 @@ Public Class fiscal_lote_linea
         Dim cmd As New MySql.Data.MySqlClient.MySqlCommand
         Dim Parametro As New MySql.Data.MySqlClient.MySqlParameter
         Try
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then Trans = _Conexion.BeginTransaction() Else Trans = _tran
             cmd.Transaction = Trans
             cmd.Connection = _Conexion
@@ -240,7 +240,7 @@ Public Class fiscal_lote_linea
         Dim cmd As New MySql.Data.MySqlClient.MySqlCommand
         Dim Parametro As New MySql.Data.MySqlClient.MySqlParameter
         Try
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then Trans = _Conexion.BeginTransaction() Else Trans = _tran
             cmd.Transaction = Trans
             cmd.Connection = _Conexion
@@ -281,7 +281,7 @@ Public Class fiscal_lote_linea
         Dim cmd As New MySql.Data.MySqlClient.MySqlCommand
         Dim Parametro As New MySql.Data.MySqlClient.MySqlParameter
         Try
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then Trans = _Conexion.BeginTransaction() Else Trans = _tran
             cmd.Transaction = Trans
             cmd.Connection = _Conexion

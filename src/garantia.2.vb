@@ -210,7 +210,7 @@ Public Class garantia
         Dim oTrans As MySqlTransaction
         Dim command As New MySqlCommand
         Try
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then oTrans = _Conexion.BeginTransaction Else oTrans = _tran
             command.Transaction = oTrans
             command.Connection = _Conexion
@@ -261,7 +261,7 @@ Public Class garantia
         Dim oTrans As MySqlTransaction
         Dim command As New MySqlCommand
         Try
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then oTrans = _Conexion.BeginTransaction Else oTrans = _tran
             command.Transaction = oTrans
             command.Connection = _Conexion
@@ -310,7 +310,7 @@ Public Class garantia
         Dim oTrans As MySqlTransaction
         Dim command As New MySqlCommand
         Try
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then oTrans = _Conexion.BeginTransaction Else oTrans = _tran
             command.Transaction = oTrans
             command.Connection = _Conexion
@@ -361,7 +361,7 @@ Public Class garantia
         Dim oTrans As MySqlTransaction
         Dim command As New MySqlCommand
         Try
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then oTrans = _Conexion.BeginTransaction Else oTrans = _tran
             command.Transaction = oTrans
             command.Connection = _Conexion

@@ -251,7 +251,7 @@ Public Class gift_card_movimiento
 
         Using oCmd As New MySqlCommand
             Try
-                If _Conexion Is Nothing Then _Conexion.Open()
+                If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
                 ' With no caller transaction, this method opens its own and commits or rolls
                 ' it back itself. With a caller transaction, the insert joins it and the
                 ' caller decides both commit and rollback.
@@ -322,7 +322,7 @@ Public Class gift_card_movimiento
 
         Using oCmd As New MySqlCommand
             Try
-                If _Conexion Is Nothing Then _Conexion.Open()
+                If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
                 If _tran Is Nothing Then
                     Tran = _Conexion.BeginTransaction
                 Else

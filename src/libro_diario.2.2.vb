@@ -178,9 +178,9 @@ Partial Public Class libro_diario
                     ' account.
                     If asentarTodo And Lin.cuenta_id > 0 OrElse Lin.debe <> 0 Or Lin.haber <> 0 Then
                         If hacerInsertUpdate Then
-                            Lin.InsertUpdate(ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn)
+                            Lin.InsertUpdate(_Conn, _Trn)
                         Else
-                            Lin.Insert(ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn)
+                            Lin.Insert(_Conn, _Trn)
                         End If
                     End If
 

@@ -168,15 +168,15 @@ Partial Public Class libro_diario
                 ' Zero lines are written only when asentarTodo is set and they have an account.
                 If asentarTodo And ld.cuenta_id > 0 OrElse (ld.debe <> 0 Or ld.haber <> 0) Then
                     If hacerInsertUpdate Then
-                        ' Writes go through the session connection and transaction.
-                        ld.InsertUpdate(ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn)
+                        ' Writes go through the connection and transaction passed in.
+                        ld.InsertUpdate(_Conn, _Trn)
                     Else
                         ' AsentarEnLote is per thread. When set, lines are collected and inserted
                         ' together after the loop instead of one by one.
                         If AsentarEnLote Then
                             ldNegativos.Add(ld)
                         Else
-                            ld.Insert(ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn)
+                            ld.Insert(_Conn, _Trn)
                         End If
                     End If
                 End If
@@ -200,10 +200,10 @@ Partial Public Class libro_diario
                 ' When every line shares one positive proceso_id, a multi-row insert scoped to
                 ' that process is used. Otherwise each line gets its own insert in the batch.
                 If todaLaFechaMismoProceso > 0 AndAlso ldNegativos.All(Function(ld) (ld.proceso_id = todaLaFechaMismoProceso)) Then
-                    ids = dbTABLAS.InsertarMultiFila(ldNegativos, tabla, dbTABLAS.EncabezadoInsert(tabla), Function(l As libro_diario, suf As String, cmd As MySqlCommand) dbTABLAS.ArmarValoresInsert(l, tabla, suf, cmd), ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn, "proceso_id=" & todaLaFechaMismoProceso, 100)
+                    ids = dbTABLAS.InsertarMultiFila(ldNegativos, tabla, dbTABLAS.EncabezadoInsert(tabla), Function(l As libro_diario, suf As String, cmd As MySqlCommand) dbTABLAS.ArmarValoresInsert(l, tabla, suf, cmd), _Conn, _Trn, "proceso_id=" & todaLaFechaMismoProceso, 100)
                 Else
                     Dim bulkInsert = True
-                    ids = dbTABLAS.EjecutarEnLote(ldNegativos, Function(l As libro_diario, suf As String, cmd As MySqlCommand) dbTABLAS.ArmarInsert(l, tabla, suf, cmd), bulkInsert, ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn, 100)
+                    ids = dbTABLAS.EjecutarEnLote(ldNegativos, Function(l As libro_diario, suf As String, cmd As MySqlCommand) dbTABLAS.ArmarInsert(l, tabla, suf, cmd), bulkInsert, _Conn, _Trn, 100)
                 End If
                 'Actualizo los ID 
                 For i = 0 To ldNegativos.Count - 1

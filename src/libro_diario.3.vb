@@ -393,8 +393,8 @@ Partial Public Class libro_diario
                 ' journal line in banco_conciliacion.
                 If controlarConcilBanc Then
                     'Factura pagada con un bco pres de fecha no cumplida
-                    .CommandText &= " LEFT JOIN banco_gasto bg ON bg.proceso_id=l.proceso_id" & vbCrLf &
-                        " WHERE (ISNULL(bg.id) OR l.proceso_id IN (select proceso_id FROM libro_diario l1 JOIN banco_conciliacion bc ON bc.libro_diario_id=l1.id WHERE l1.proceso_id=l.proceso_id))"
+                    .CommandText &= vbCrLf &
+                        " WHERE (NOT EXISTS (SELECT 1 FROM banco_gasto bg WHERE bg.proceso_id=l.proceso_id) OR l.proceso_id IN (select proceso_id FROM libro_diario l1 JOIN banco_conciliacion bc ON bc.libro_diario_id=l1.id WHERE l1.proceso_id=l.proceso_id))"
                 Else
                     ' 1=1 lets every following clause start with AND, whichever branch was taken.
                     .CommandText &= " WHERE 1=1"

@@ -164,7 +164,7 @@ Partial Public Class libro_diario
                 .Parameters.AddWithValue("?cuenta_id", cuenta_madre_prov)
                 ' In advance mode, the ledger rows of accounts tied to supplier ANTICIPO payment
                 ' forms are included alongside the children of the parent supplier account.
-                If anticipos Then .CommandText &= " Or l.cuenta_id In (Select cuenta_id FROM forma_pago WHERE tipo='ANTICIPO' AND aplicable LIKE 'PROVEEDOR')"
+                If anticipos Then .CommandText &= " Or l.cuenta_id In (Select cuenta_id FROM forma_pago WHERE tipo='ANTICIPO' AND aplicable LIKE '%PROVEEDOR%')"
                 .CommandText &= ")"
                 If entidad_id <> 0 Then .CommandText &= " AND l.entidad_id = ?entidad_id" : .Parameters.AddWithValue("?entidad_id", entidad_id)
                 If sucursal_id <> 0 Then

@@ -221,7 +221,7 @@ Partial Public Class libro_diario
                 End If
                 ' This uses the current culture's short date format. It only labels the synthetic
                 ' balance row and fills its vencimiento text.
-                Dim hastaStr = hasta.ToShortDateString
+                Dim hastaStr = If(hasta = Nothing, Date.MaxValue, hasta).ToShortDateString
 
                 If agruparParaSaldo Then
                     ' The whole filtered query becomes a derived table named l1. It collapses to

@@ -375,7 +375,7 @@ Partial Public Class libro_diario
                 .CommandText &= "GROUP BY l.entidad_id,l.comprobante,l.cuota,l.vencimiento" & vbCrLf
                 ' Rounding to two decimals means residues below 0.005 do not count as open. Both
                 ' signs are kept.
-                .CommandText &= "HAVING ROUND(SUM(debe-haber),2)<>0 " & vbCrLf
+                .CommandText &= "HAVING ROUND(SUM(spCotizar(l.moneda_id,l.debe))-SUM(spCotizar(l.moneda_id,l.haber)),2)<>0 " & vbCrLf
 
                 Dim _Dt As New DataTable
                 Dim _Da As New MySqlDataAdapter(_Comando)
@@ -427,7 +427,7 @@ Partial Public Class libro_diario
                 .CommandText &= "GROUP BY l.entidad_id,l.comprobante,l.cuota,l.vencimiento" & vbCrLf
                 ' Only groups whose rounded balance is positive are kept, meaning a debit of at
                 ' least 0.005.
-                .CommandText &= "HAVING ROUND(SUM(debe-haber),2)>0 " & vbCrLf
+                .CommandText &= "HAVING ROUND(SUM(spCotizar(l.moneda_id,l.debe))-SUM(spCotizar(l.moneda_id,l.haber)),2)>0 " & vbCrLf
 
                 Dim _Dt As New DataTable
                 Dim _Da As New MySqlDataAdapter(_Comando)

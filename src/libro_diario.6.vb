@@ -238,16 +238,17 @@ Partial Public Class libro_diario
             ' date range compares formatted year-month-day text, so the time of day is ignored and
             ' both ends are inclusive.
             Cmd.CommandText = "SELECT l.id as id,p.fechahora, IFNULL(CONCAT('Factura N° ',f.nro_factura),0) as comprobante, cuota,
- (SELECT (COUNT(DISTINCT cuota))
- FROM libro_diario l
- JOIN cuenta c ON l.cuenta_id = c.id
- JOIN proceso p ON p.id=l.proceso_id
- JOIN sucursal s ON s.id=l.sucursal_id
+ (SELECT (COUNT(DISTINCT l2.cuota))
+ FROM libro_diario l2
+ JOIN cuenta c ON l2.cuenta_id = c.id
+ JOIN proceso p ON p.id=l2.proceso_id
+ JOIN sucursal s ON s.id=l2.sucursal_id
  JOIN empresa e ON s.empresa_id = e.id
  LEFT JOIN factura f ON f.proceso_id=p.id
- WHERE l.entidad_id = ?entidad_id
+ WHERE l2.entidad_id = ?entidad_id
+ AND l2.proceso_id = l.proceso_id
  AND c.madre_id = " & cuenta_clientes_id & "
- GROUP BY l.proceso_id) as cuotas,
+ GROUP BY l2.proceso_id) as cuotas,
  sum(debe-haber) as saldo,l.vencimiento,s.id as sucursal_id
  FROM libro_diario l
  JOIN cuenta c ON l.cuenta_id = c.id
@@ -257,16 +258,15 @@ Partial Public Class libro_diario
  LEFT JOIN factura f ON f.proceso_id=p.id
  WHERE l.entidad_id = ?entidad_id 
  AND c.madre_id = " & cuenta_clientes_id & "
- AND DATE_FORMAT(l.vencimiento,  '%y %m %d') BETWEEN DATE_FORMAT(?desde, '%y %m %d') and DATE_FORMAT(?hasta, '%y %m %d')
- GROUP BY l.proceso_id, cuota, sucursal_id"
+ AND DATE_FORMAT(l.vencimiento,  '%Y %m %d') BETWEEN DATE_FORMAT(?desde, '%Y %m %d') and DATE_FORMAT(?hasta, '%Y %m %d')"
+            If list_id_not_in <> "" Then Cmd.CommandText &= " AND l.id NOT IN (" & list_id_not_in & ")"
+            Cmd.CommandText &= vbCrLf & " GROUP BY l.proceso_id, cuota, sucursal_id"
             If AgruparPorCuenta Then Cmd.CommandText &= ", cuenta_id"
 
             Cmd.CommandText &= vbCrLf
             ' When saldado is True, groups with a zero balance are excluded. When it is False,
             ' settled installments are listed too.
             If saldado Then Cmd.CommandText &= " HAVING sum(l.debe-l.haber) <> 0" & vbCrLf
-
-            If list_id_not_in <> "" Then Cmd.CommandText &= " AND l.id NOT IN (" & list_id_not_in & ")"
 
             Cmd.Parameters.AddWithValue("?entidad_id", entidad_id)
             Cmd.Parameters.AddWithValue("?desde", desde)

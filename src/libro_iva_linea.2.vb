@@ -256,7 +256,7 @@ Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySq
     Dim SQLtransacction As MySqlTransaction
     Dim Comm As New MySqlCommand
         Try
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then
                 SQLtransacction = _Conexion.BeginTransaction
             Else
@@ -298,7 +298,7 @@ Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySq
     Dim SQLtransacction As MySqlTransaction
     Dim Comm As New MySqlCommand
         Try
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then
                 SQLtransacction = _Conexion.BeginTransaction
             Else
@@ -339,7 +339,7 @@ Function InsertUpdate(ByRef _Conexion As MySqlConnection, Optional ByRef _tran A
     Dim SQLtransacction As MySqlTransaction
     Dim Comm As New MySqlCommand
         Try
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then
                 SQLtransacction = _Conexion.BeginTransaction
             Else
@@ -385,7 +385,7 @@ Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySq
     Dim SQLtransacction As MySqlTransaction
     Dim Comm As New MySqlCommand
         Try
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then
                 SQLtransacction = _Conexion.BeginTransaction
             Else

@@ -284,14 +284,19 @@ Partial Public Class listado_parametro
     End Property
 
     ''' <summary>
-    ''' The suffix is the number of live conditions. For a base "X", successive new conditions get
+    ''' The suffix starts at the number of live conditions and skips any suffix a live condition
+    ''' already uses. For a base "X", successive new conditions get
     ''' "X", "X1", "X2". Deleted conditions are not counted.
     ''' </summary>
     Public Function NuevoIdentificadorCondicion() As String
         Dim idt As String = listado_condicion.getIdentificador(nombre)
         Dim lst = lstListadoCondicion.FindAll(Function(x) x.EstadoFila <> "D").ToList
         If lst.Count > 0 Then
-            Return idt & lst.Count
+            Dim n As Integer = lst.Count
+            While lst.Exists(Function(x) x.identificador = idt & n)
+                n += 1
+            End While
+            Return idt & n
         End If
 
         Return idt

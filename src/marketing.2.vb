@@ -161,7 +161,7 @@ Partial Public Class marketing
 		Dim Pr As New MySqlParameter
 		Dim tran As MySqlTransaction
 		Using Comando As New MySqlCommand
-			If _Conexion Is Nothing Then 
+			If _Conexion.State <> ConnectionState.Open Then 
 				_Conexion.Open()
 			End If
 			If _tran Is Nothing Then 
@@ -213,7 +213,7 @@ Partial Public Class marketing
 		Dim Pr As New MySqlParameter
 		Dim tran As MySqlTransaction
 		Using Comando As New MySqlCommand
-			If _Conexion Is Nothing Then 
+			If _Conexion.State <> ConnectionState.Open Then 
 				_Conexion.Open()
 			End If
 			If _tran Is Nothing Then 
@@ -261,7 +261,7 @@ Partial Public Class marketing
 	Dim Pr As New MySqlParameter
 	Dim tran As MySqlTransaction
 	Using Comando As New MySqlCommand
-		If _Conexion Is Nothing Then 
+		If _Conexion.State <> ConnectionState.Open Then 
 			_Conexion.Open()
 		End If
 		If _tran Is Nothing Then 
@@ -299,8 +299,8 @@ Partial Public Class marketing
 				End If
 				Throw New Exception(ex.Message)
 			End Try
-			id = .LastInsertedId
-			InsertUpdate = .LastInsertedId
+			If id = 0 Then id = .LastInsertedId
+			InsertUpdate = id
 
 		End With
 	End Using
@@ -315,7 +315,7 @@ Partial Public Class marketing
 		Dim Pr As New MySqlParameter
 		Dim tran As MySqlTransaction
 		Using Comando As New MySqlCommand
-			If _Conexion Is Nothing Then 
+			If _Conexion.State <> ConnectionState.Open Then 
 				_Conexion.Open()
 			End If
 			If _tran Is Nothing Then 

@@ -440,7 +440,7 @@ Public Class movimiento
                     End If
 
                 End If
-                If estado.Length > 0 Then .CommandText &= "  AND deposito_id = ?deposito_id " : .Parameters.AddWithValue("?deposito_id", deposito_id)
+                If estado.Length > 0 Then .CommandText &= "  AND m.estado = ?estado " : .Parameters.AddWithValue("?estado", estado)
                 ' Each entry goes through CLng before being placed in the SQL. A non-numeric entry
                 ' throws InvalidCastException instead of reaching the query.
                 If todosLosDepositosDeLaSuc.Length > 0 Then .CommandText &= "  AND deposito_id IN (" & String.Join(",", todosLosDepositosDeLaSuc.Split(","c).Select(Function(x) CLng(x.Trim))) & ")"
@@ -599,7 +599,7 @@ Public Class movimiento
  LEFT JOIN sector s ON d.sector_id = s.id
  LEFT JOIN sucursal su ON s.sucursal_id = su.id
  WHERE DATE(m.fechahora) BETWEEN DATE(?desde) and DATE(?hasta) AND me.efecto='INGRESO' AND ultME.efecto<>'EGRESO'"
-                .CommandText &= " AND ultM.remito_id=0 and ultM.factura_id=0"
+                .CommandText &= " AND IFNULL(ultM.remito_id,0)=0 and IFNULL(ultM.factura_id,0)=0"
 
                 If sucursal_id > 0 Then .CommandText &= " AND su.id = ?sucursal_id " : .Parameters.AddWithValue("?sucursal_id", sucursal_id)
                 If deposito_id > 0 Then .CommandText &= " AND d.id = ?deposito_id " : .Parameters.AddWithValue("?deposito_id", deposito_id)

@@ -272,8 +272,7 @@ Public Class movimiento_comprobante
         Get
             If _CajaOperacion Is Nothing Then
                 _CajaOperacion = New caja_operacion
-                ' Loaded from the database on first read. InsertUpdate reads this property, so
-                ' saving a new row can trigger this query.
+                ' Loaded from the database on first read.
                 If caja_operacion_id > 0 Then _CajaOperacion.FillBycaja_operacion(caja_operacion_id, ClsVariablesSesion.Instancia.getConn)
             End If
             Return _CajaOperacion
@@ -562,7 +561,7 @@ Public Class movimiento_comprobante
     Public Function Update(ByRef _Conexion As MySql.Data.MySqlClient.MySqlConnection, Optional ByRef _tran As MySql.Data.MySqlClient.MySqlTransaction = Nothing) As Boolean
         ' Same cash-session default as Insert, applied before writing.
         If Me.caja_operacion_id = 0 AndAlso ClsVariablesSesion.Instancia.CajaOperacion.id > 0 Then If Not ClsVariablesSesion.Instancia.CajaOperacion.vCerrada Then Me.caja_operacion_id = ClsVariablesSesion.Instancia.CajaOperacion.id
-        Return dbTABLAS.Update(Me, tablaBase, _Conexion, _tran)
+        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
     End Function
 
     ''' <summary>
@@ -571,11 +570,9 @@ Public Class movimiento_comprobante
     ''' </summary>
     Public Function InsertUpdate(ByRef _Conexion As MySql.Data.MySqlClient.MySqlConnection, Optional ByRef _tran As MySql.Data.MySqlClient.MySqlTransaction = Nothing) As Integer
         Dim ret As Integer
-        ' Applies only to a row not yet saved (id zero). The checks read the CajaOperacion
-        ' property, which may query the database by caja_operacion_id, while the value assigned
-        ' always comes from the session. Unlike Insert, this replaces a caja_operacion_id that is
-        ' already set.
-        If Me.id = 0 Then If CajaOperacion.id > 0 Then If Not CajaOperacion.vCerrada Then Me.caja_operacion_id = ClsVariablesSesion.Instancia.CajaOperacion.id
+        ' Applies only to a row not yet saved (id zero). The checks and the value assigned both
+        ' come from the session. Like Insert, a caja_operacion_id that is already set is kept.
+        If Me.id = 0 AndAlso Me.caja_operacion_id = 0 Then If ClsVariablesSesion.Instancia.CajaOperacion.id > 0 Then If Not ClsVariablesSesion.Instancia.CajaOperacion.vCerrada Then Me.caja_operacion_id = ClsVariablesSesion.Instancia.CajaOperacion.id
         ' Key lookup order: this table's primary key columns first, then tablaBase's. If neither
         ' has any, the method throws.
         If misColumnas(esPrimary:=True).Count > 0 Then

@@ -269,7 +269,7 @@ Public Class nodo
         Dim objCmdParameter As New MySqlParameter
         Dim tran As MySqlTransaction
         Using objCmd As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then
                 tran = _Conexion.BeginTransaction()
             Else
@@ -320,7 +320,7 @@ Public Class nodo
         Dim objCmdParameter As New MySqlParameter
         Dim tran As MySqlTransaction
         Using objCmd As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then
                 tran = _Conexion.BeginTransaction()
             Else
@@ -367,7 +367,7 @@ Public Class nodo
         Dim objCmdParameter As New MySqlParameter
         Dim tran As MySqlTransaction
         Using objCmd As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then
                 tran = _Conexion.BeginTransaction()
             Else
@@ -405,9 +405,9 @@ Public Class nodo
                 Throw New Exception(ex.Message)
 
             End Try
-            id = objCmd.LastInsertedId
+            If objCmd.LastInsertedId > 0 Then id = objCmd.LastInsertedId
 
-            Return objCmd.LastInsertedId
+            Return id
         End Using
 
 
@@ -420,7 +420,7 @@ Public Class nodo
         Dim objCmdParameter As New MySqlParameter
         Dim tran As MySqlTransaction
         Using objCmd As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then
                 tran = _Conexion.BeginTransaction()
             Else

@@ -419,7 +419,7 @@ Public Class nota_contenido
         'Creamos el comando
         Using _Comando As New MySqlCommand
             'Comprobamos el estado de la conexión
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 'ESTABLECEMOS CONEXION
                 Call _Conexion.Open()
             End If
@@ -493,7 +493,7 @@ Public Class nota_contenido
         'Creamos el comando
         Using _Comando As New MySqlCommand
             'Comprobamos el estado de la conexión
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 'ESTABLECEMOS CONEXION
                 Call _Conexion.Open()
             End If
@@ -558,7 +558,7 @@ Public Class nota_contenido
         'Creamos el comando
         Using _Comando As New MySqlCommand
             'Comprobamos el estado de la conexión
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 'ESTABLECEMOS CONEXION
                 Call _Conexion.Open()
             End If
@@ -619,12 +619,12 @@ Public Class nota_contenido
                 End Try
 
 
-                Me.id = CType(.LastInsertedId, Integer)
+                If Me.id = 0 Then Me.id = CType(.LastInsertedId, Integer)
 
             End With
 
             'Retornamos el valor
-            Return CType(_Comando.LastInsertedId, Integer)
+            Return Me.id
         End Using
     End Function
 
@@ -635,7 +635,7 @@ Public Class nota_contenido
         'Creamos el comando
         Using _Comando As New MySqlCommand
             'Comprobamos el estado de la conexión
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 'ESTABLECEMOS CONEXION
                 Call _Conexion.Open()
             End If

@@ -274,7 +274,7 @@ Public Class nota_pedido
     End Property
     Public ReadOnly Property v_FechaCompromiso() As String
         Get
-            If fecha_compromiso <> Date.MinValue Then
+            If fecha_compromiso <> Date.MinValue AndAlso fecha_compromiso <> New Date(1900, 1, 1) Then
                 ' CStr formats the date using the current culture.
                 Return CStr(fecha_compromiso.Date)
             Else
@@ -912,8 +912,10 @@ Public Class nota_pedido
 
                 Throw New Exception(ex.Message)
             End Try
-            id = MyCmd.LastInsertedId
-            Return MyCmd.LastInsertedId
+            If MyCmd.LastInsertedId > 0 Then
+                id = MyCmd.LastInsertedId
+            End If
+            Return id
         End Using
 
     End Function

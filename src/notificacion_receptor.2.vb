@@ -361,9 +361,12 @@ Public Class notificacion_receptor
                     vParam.Value = rol_id
                 End If
                 vParam = Comando.Parameters.Add("?usuario_id", MySqlDbType.UInt32, 10)
-                ' Unlike Insert, usuario_id is written as given here, so 0 is stored as 0 rather
-                ' than NULL. The same holds in InsertUpdate.
-                vParam.Value = usuario_id
+                ' As in Insert, a usuario_id of 0 is stored as NULL. The same holds in InsertUpdate.
+                If (usuario_id = 0) Then
+                    vParam.Value = DBNull.Value
+                Else
+                    vParam.Value = usuario_id
+                End If
                 Comando.ExecuteNonQuery()
                 If (_tran Is Nothing) Then
                     ltran.Commit()
@@ -416,7 +419,11 @@ Public Class notificacion_receptor
                     vParam.Value = rol_id
                 End If
                 vParam = Comando.Parameters.Add("?usuario_id", MySqlDbType.UInt32, 10)
-                vParam.Value = usuario_id
+                If (usuario_id = 0) Then
+                    vParam.Value = DBNull.Value
+                Else
+                    vParam.Value = usuario_id
+                End If
                 Comando.ExecuteNonQuery()
                 If (_tran Is Nothing) Then
                     ltran.Commit()

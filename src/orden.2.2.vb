@@ -70,9 +70,25 @@ Partial Public Class orden
                 lstOrdenesRelacionadas.Add(Opro.OrdenRelacionada)
                 ' Each related order is added before its own related orders, so the result is
                 ' depth-first. Duplicates are kept.
-                lstOrdenesRelacionadas.AddRange(orden.lstOrdenesRelacionadas(Opro.OrdenRelacionada))
+                lstOrdenesRelacionadas.AddRange(lstOrdenesRelacionadasRuta(Opro.OrdenRelacionada, New List(Of Object) From {Ord.id}))
             Next
         End If
+    End Function
+
+    ''' <summary>
+    ''' Related orders of Ord, skipping any order already on the current path.
+    ''' </summary>
+    Private Shared Function lstOrdenesRelacionadasRuta(Ord As orden, Ruta As List(Of Object)) As List(Of orden)
+        Dim Resultado As New List(Of orden)
+        Ruta.Add(Ord.id)
+        For Each Opro In Ord.lst_OrdenProducto_stk.FindAll(Function(x) IsNumeric(x.getAdicional(orden_producto_stk.vNombreAdicOrdenRelacionada)))
+            If Not Ruta.Contains(Opro.OrdenRelacionada.id) Then
+                Resultado.Add(Opro.OrdenRelacionada)
+                Resultado.AddRange(lstOrdenesRelacionadasRuta(Opro.OrdenRelacionada, Ruta))
+            End If
+        Next
+        Ruta.RemoveAt(Ruta.Count - 1)
+        Return Resultado
     End Function
 
 

@@ -173,7 +173,7 @@ Partial Public Class orden
                 End If
                 If cargarClienteVeh Then
                     Dim objCliente = lstCliente.Find(Function(x) x.id = itemOrden.cliente_id)
-                    Dim lstT = lstTelefono.FindAll(Function(x) x.entidad_id = itemOrden.cliente_id)
+                    Dim lstT = If(objCliente IsNot Nothing, lstTelefono.FindAll(Function(x) x.entidad_id = objCliente.entidad_id), New List(Of telefono))
                     If objCliente IsNot Nothing Then
                         itemOrden.Cliente = objCliente
                     Else

@@ -230,7 +230,7 @@ Partial Public Class orden
                 ' The branch comes from the session, not from a parameter. Orders that already
                 ' appear in a payment line for this supplier are left out, so each order is
                 ' offered for payment once.
-                .CommandText += "WHERE ol.proveedor_id = ?proveedor_id and ol.sucursal_id=?sucursal_id AND o.id NOT IN (SELECT orden_id FROM orden_pago_linea opl join orden_pago op on op.id=opl.orden_id where proveedor_id=?proveedor_id)"
+                .CommandText += "WHERE ol.proveedor_id = ?proveedor_id and ol.sucursal_id=?sucursal_id AND o.id NOT IN (SELECT orden_id FROM orden_pago_linea opl join orden_pago op on op.id=opl.orden_pago_id where proveedor_id=?proveedor_id)"
                 ' The date filter applies only when both desde and hasta are set. DATE() drops the
                 ' time, so both end days count in full; for example 1 to 3 March keeps an order at
                 ' 3 March 18:00.

@@ -168,7 +168,7 @@ Partial Public Class orden
     End Property
     ReadOnly Property vUltimoEnvio() As DateTime
         Get
-            If Me.v_Taller.id > 0 Then
+            If Me.v_Taller IsNot Nothing AndAlso Me.v_Taller.id > 0 Then
                 ' With no send to this workshop the property returns Nothing, which is
                 ' DateTime.MinValue.
                 Dim UltimoEnvio As orden_linea = Me.v_lstOrdenLineaEnvios.FindLast(Function(x) x.proveedor_id = Me.v_Taller.id)

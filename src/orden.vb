@@ -204,7 +204,7 @@ Partial Public Class orden
     ''' </summary>
     Public ReadOnly Property vUltimoEnvio As Date
         Get
-            If v_Taller.id > 0 Then
+            If v_Taller IsNot Nothing AndAlso v_Taller.id > 0 Then
                 Dim linea = v_lstOrdenLineaEnvios.FindLast(Function(x) x.proveedor_id = v_Taller.id)
                 If linea IsNot Nothing Then
                     Return linea.fechahora

@@ -299,7 +299,7 @@ Public Class orden_caracteristica
     Dim _Parameter As New MySqlParameter
     Dim _tran_local As MySql.Data.MySqlClient.MySqlTransaction
     Using _Command As New MySql.Data.MySqlClient.MySqlCommand
-      If _Conexion Is Nothing Then
+      If _Conexion.State = ConnectionState.Closed Then
         _Conexion.Open()
       End If
       ' With no transaction from the caller this method opens, commits and rolls back its own; a
@@ -386,7 +386,7 @@ Public Class orden_caracteristica
     Dim _Parameter As New MySqlParameter
     Dim _tran_local As MySql.Data.MySqlClient.MySqlTransaction
     Using _Command As New MySql.Data.MySqlClient.MySqlCommand
-      If _Conexion Is Nothing Then
+      If _Conexion.State = ConnectionState.Closed Then
         _Conexion.Open()
       End If
       If _tran Is Nothing Then
@@ -452,7 +452,7 @@ Public Class orden_caracteristica
     Dim _Parameter As New MySqlParameter
     Dim _tran_local As MySql.Data.MySqlClient.MySqlTransaction
     Using _Command As New MySql.Data.MySqlClient.MySqlCommand
-      If _Conexion Is Nothing Then
+      If _Conexion.State = ConnectionState.Closed Then
         _Conexion.Open()
       End If
       If _tran Is Nothing Then
@@ -539,7 +539,7 @@ Public Class orden_caracteristica
     Dim _Parameter As New MySqlParameter
     Dim _tran_local As MySql.Data.MySqlClient.MySqlTransaction
     Using _Command As New MySql.Data.MySqlClient.MySqlCommand
-      If _Conexion Is Nothing Then
+      If _Conexion.State = ConnectionState.Closed Then
         _Conexion.Open()
       End If
       If _tran Is Nothing Then

@@ -328,8 +328,8 @@ Public Class orden_costo_material
                 If _tran Is Nothing Then Tran.Rollback()
                 Throw New Exception(ex.Message)
             End Try
-            orden_id = comm.LastInsertedId
-            Return comm.LastInsertedId
+            If comm.LastInsertedId <> 0 Then orden_id = comm.LastInsertedId
+            Return orden_id
         End Using
     End Function
 
@@ -346,10 +346,9 @@ Public Class orden_costo_material
             comm.Transaction = Tran
             comm.Connection = _Conexion
             Try
-                ' The WHERE clause filters on orden_id alone, so every material-cost row of this
-                ' order is deleted, whatever costo_material_id holds; the ?costo_material_id
-                ' parameter is bound but never referenced.
-                comm.CommandText = "DELETE FROM orden_costo_material WHERE orden_id=?orden_id"
+                ' The WHERE clause filters on the pair orden_id and costo_material_id, so only
+                ' this material-cost row of the order is deleted.
+                comm.CommandText = "DELETE FROM orden_costo_material WHERE orden_id=?orden_id AND costo_material_id=?costo_material_id"
                 param = comm.Parameters.Add("?orden_id", MySql.Data.MySqlClient.MySqlDbType.UInt32, 10) : param.Value = orden_id
                 param = comm.Parameters.Add("?costo_material_id", MySql.Data.MySqlClient.MySqlDbType.UInt32, 10) : param.Value = costo_material_id
                 comm.ExecuteNonQuery()

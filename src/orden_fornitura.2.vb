@@ -255,7 +255,7 @@ Shared Function FillListByOrden(ByVal orden_id AS Integer, ByRef _Conexion As My
         Dim tran As MySqlTransaction
         Using cmd As New MySqlCommand()
             Try
-				If _Conexion Is Nothing Then
+				If _Conexion.State = ConnectionState.Closed Then
 					_Conexion.Open()
 				End If
 				' Without a caller transaction this method opens, commits and rolls back its own;
@@ -319,7 +319,7 @@ Shared Function FillListByOrden(ByVal orden_id AS Integer, ByRef _Conexion As My
         Dim tran As MySqlTransaction
         Using cmd As New MySqlCommand()
             Try
-				If _Conexion Is Nothing Then
+				If _Conexion.State = ConnectionState.Closed Then
 					_Conexion.Open()
 				End If
 				If _tran Is Nothing Then
@@ -377,7 +377,7 @@ Shared Function FillListByOrden(ByVal orden_id AS Integer, ByRef _Conexion As My
         Dim tran As MySqlTransaction
         Using cmd As New MySqlCommand()
             Try
-				If _Conexion Is Nothing Then
+				If _Conexion.State = ConnectionState.Closed Then
 					_Conexion.Open()
 				End If
 				If _tran Is Nothing Then
@@ -448,7 +448,7 @@ Shared Function FillListByOrden(ByVal orden_id AS Integer, ByRef _Conexion As My
         Dim tran As MySqlTransaction
         Using cmd As New MySqlCommand()
             Try
-				If _Conexion Is Nothing Then
+				If _Conexion.State = ConnectionState.Closed Then
 					_Conexion.Open()
 				End If
 				If _tran Is Nothing Then

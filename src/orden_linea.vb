@@ -371,9 +371,9 @@ Public Class orden_linea
                     .CommandText += " AND (o.sucursal_id IN (" + ClsVariablesSesion.Instancia.Empresa.StringIdsSucursales + ")" _
                         + " OR o.sucursal_origen_id IN (" + ClsVariablesSesion.Instancia.Empresa.StringIdsSucursales + "))"
                 End If
-                ' Nothing means no state filter. Each state is bound separately as ?estado0,
-                ' ?estado1 and so on.
-                If lstEstados IsNot Nothing Then
+                ' Nothing or an empty list means no state filter. Each state is bound separately as
+                ' ?estado0, ?estado1 and so on.
+                If lstEstados IsNot Nothing AndAlso lstEstados.Count > 0 Then
                     .CommandText += " AND o.estado IN (" + String.Join(",", lstEstados.Select(Function(x, i) "?estado" & i)) + ")"
                     For i = 0 To lstEstados.Count - 1
                         .Parameters.AddWithValue("?estado" & i, lstEstados(i))

@@ -511,7 +511,7 @@ Public Class orden_material
         If Fila("pertenece") IsNot DBNull.Value Then
             O.pertenece = CStr(Fila("pertenece"))
         Else
-            O.pertenece = CStr(False)
+            O.pertenece = ""
         End If
         If Fila("orden_id") IsNot DBNull.Value Then
             O.orden_id = CInt(Fila("orden_id"))

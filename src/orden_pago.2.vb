@@ -556,6 +556,7 @@ Public Class orden_pago
                 If Not lstRetencionIds Is Nothing AndAlso lstRetencionIds.Count > 0 Then
                     Dim ids As String = String.Join(",", lstRetencionIds)
                     .CommandText &= " AND opr.retencion_id IN (" & ids & ")"
+                    .CommandText &= vbCrLf & " GROUP BY o.id"
                 End If
                 ' Newest first, and orders with the same timestamp are sorted by number
                 ' descending.
@@ -643,7 +644,7 @@ Public Class orden_pago
                     ' One branch reaches orders through payment rows and the other through
                     ' retention rows. UNION and GROUP BY id leave one row per order.
                     .CommandText = "SELECT " & CAMPOS & vbCrLf &
-                                    " FROM (SELECT " & CAMPOS & vbCrLf &
+                                    " FROM ((SELECT " & CAMPOS & vbCrLf &
                                     " FROM pago_prov_proceso p " & vbCrLf &
                                     " JOIN pago_prov pp ON pp.id=p.pago_prov_id" & vbCrLf &
                                     " JOIN orden_pago o ON o.id=p.orden_pago_id" & vbCrLf &
@@ -654,7 +655,7 @@ Public Class orden_pago
                                     " JOIN orden_pago_retencion opr ON opr.orden_pago_id=p.orden_pago_id AND opr.retencion_id=p.retencion_id" & vbCrLf &
                                     " JOIN orden_pago o ON o.id=opr.orden_pago_id" & vbCrLf &
                                     "WHERE p.id IN (" & ids & ")" & vbCrLf &
-                                    ") GROUP BY id"
+                                    ")) " & prefijo & " GROUP BY id"
                     .Connection = _Conexion
                     Dim _Adapter As New MySqlDataAdapter(_Comando)
                     Dim Dt As New DataTable()

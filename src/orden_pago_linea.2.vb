@@ -73,7 +73,7 @@ Public Class orden_pago_linea
                         getAdicional("pago_prov_id"))
         ld.cuenta_id = vCuentaId
         ld.cuota = vCuota
-        ld.cuotas = vCuota
+        ld.cuotas = vCuotas
         ld.vencimiento = vVencimiento
         ld.moneda_id = vMonedaId
         ld.conciliado = vConciliado

@@ -73,7 +73,7 @@ Public Class orden_pago_linea
         Ap.setAdicional(libro_diario.vNombreAdicPagoProvID, getAdicional("pago_prov_id"))
         Ap.cuenta_id = vCuentaId
         Ap.cuota = vCuota
-        Ap.cuotas = vCuota
+        Ap.cuotas = vCuotas
         Ap.vencimiento = vVencimiento
         Ap.moneda_id = vMonedaId
         Ap.conciliado = vConciliado

@@ -385,12 +385,12 @@ Public Class orden_pickeo
 
     ReadOnly Property vUsuario As String
         Get
-            Return Usuario.ApeyNom
+            Return If(Usuario Is Nothing, "", Usuario.ApeyNom)
         End Get
     End Property
     ReadOnly Property vUsuarioResponsable As String
         Get
-            Return UsuarioResponsable.ApeyNom
+            Return If(UsuarioResponsable Is Nothing, "", UsuarioResponsable.ApeyNom)
         End Get
     End Property
 
@@ -487,6 +487,7 @@ Public Class orden_pickeo
 
                 'hay filtro de estado
                 Dim strEstados As String = ""
+                If lstEstado Is Nothing Then lstEstado = New List(Of String)
                 ' FINALIZADA overrides every other selected state, so the filter becomes only
                 ' estado='FINALIZADA'. An empty lstEstado adds no state condition.
                 If lstEstado.Contains(ESTADO_FINALIZADA) Then 'siempre y cuando este seleccionado FINALIZADA, seleccionaremos solo con este estado. el resto no aplica

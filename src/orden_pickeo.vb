@@ -386,7 +386,7 @@ Public Class orden_pickeo
 
     ReadOnly Property vUsuario As String
         Get
-            Return Usuario.ApeyNom
+            Return If(Usuario?.ApeyNom, "")
         End Get
     End Property
 
@@ -481,6 +481,7 @@ Public Class orden_pickeo
                 End If
 
                 Dim estadosFiltro As String = ""
+                If lstEstado Is Nothing Then lstEstado = New List(Of String)
                 ' When FINALIZADA is requested, the other requested states are ignored and only
                 ' finalized orders match.
                 If (lstEstado.Contains(orden_pickeo.ESTADO_FINALIZADA)) Then

@@ -1060,7 +1060,7 @@ Public Class ordencompra
         ' Iterar sobre todas las propiedades de la instancia
         For Each prop As Reflection.PropertyInfo In Me.GetType().GetProperties()
             ' Verificar si la propiedad es escribible y tiene un método set público
-            If prop.CanWrite AndAlso prop.GetSetMethod().IsPublic Then
+            If prop.CanWrite AndAlso prop.GetSetMethod().IsPublic AndAlso prop.Name <> "nomb_sucursal" AndAlso prop.Name <> "nro_comprobante" Then
                 ' Establecer el valor de la propiedad a Nothing
                 prop.SetValue(Me, Nothing)
             End If
@@ -1084,13 +1084,12 @@ Public Class ordencompra
                 If ClsVariablesSesion.Instancia.Usuario.StringIdsRoles.Trim.Length > 0 Then ' Norvazo 29-03-2023 #14164 Asi filtro es más adecuado, porque si es SOLO ADMIN no hay restricciones por categoría
                     ' When the user has roles, orders are excluded if their supplier's category is
                     ' restricted for any of those roles. Suppliers with no category stay visible
-                    ' through the LEFT JOIN and the ISNULL test. The role ids are placed straight
-                    ' into the SQL text.
+                    ' because the NOT EXISTS finds no restricted category. The role ids are placed
+                    ' straight into the SQL text.
                     .CommandText &= " " & vbCrLf &
                                     "                               JOIN proveedor p ON p.id = o.proveedor_id " & vbCrLf &
-                                    "                               LEFT JOIN proveedor_proveedor_categoria ppc ON ppc.proveedor_id=p.id" & vbCrLf &
-                                    " WHERE (ISNULL(ppc.proveedor_categoria_id) OR   ppc.proveedor_categoria_id NOT IN (SELECT rrl.proveedor_categoria_id FROM rol_restriccion rr JOIN rol_restriccion_linea rrl on rrl.rol_restriccion_id=rr.id WHERE rr.rol_id IN (" &
-                        ClsVariablesSesion.Instancia.Usuario.StringIdsRoles & ") AND NOT ISNULL(rrl.proveedor_categoria_id))) " & vbCrLf
+                                    " WHERE NOT EXISTS (SELECT 1 FROM proveedor_proveedor_categoria ppc JOIN rol_restriccion_linea rrl ON rrl.proveedor_categoria_id=ppc.proveedor_categoria_id JOIN rol_restriccion rr ON rr.id=rrl.rol_restriccion_id WHERE ppc.proveedor_id=p.id AND rr.rol_id IN (" &
+                        ClsVariablesSesion.Instancia.Usuario.StringIdsRoles & ")) " & vbCrLf
                 Else
                     ' The always-true WHERE lets the optional filters below be added with AND in
                     ' both branches.

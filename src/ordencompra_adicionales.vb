@@ -577,8 +577,8 @@ Partial Public Class ordencompra
                 If ClsVariablesSesion.Instancia.Usuario.StringIdsRoles.Trim.Length > 0 Then
                     .CommandText &= " 
                                JOIN proveedor p ON p.id = o.proveedor_id 
-                               LEFT JOIN proveedor_proveedor_categoria ppc ON ppc.proveedor_id=p.id
- WHERE (ISNULL(ppc.proveedor_categoria_id) OR   ppc.proveedor_categoria_id NOT IN (SELECT rrl.proveedor_categoria_id FROM rol_restriccion rr JOIN rol_restriccion_linea rrl on rrl.rol_restriccion_id=rr.id WHERE FIND_IN_SET(rr.rol_id, ?idsRoles) AND NOT ISNULL(rrl.proveedor_categoria_id))) " & ControlChars.NewLine
+                               WHERE NOT EXISTS (SELECT 1 FROM proveedor_proveedor_categoria ppc WHERE ppc.proveedor_id=p.id
+ AND ppc.proveedor_categoria_id IN (SELECT rrl.proveedor_categoria_id FROM rol_restriccion rr JOIN rol_restriccion_linea rrl on rrl.rol_restriccion_id=rr.id WHERE FIND_IN_SET(rr.rol_id, ?idsRoles) AND NOT ISNULL(rrl.proveedor_categoria_id))) " & ControlChars.NewLine
                     .Parameters.AddWithValue("?idsRoles", ClsVariablesSesion.Instancia.Usuario.StringIdsRoles.Replace(" ", ""))
                 Else
                     .CommandText &= " WHERE 1=1"

@@ -522,9 +522,8 @@ Public Class ordencompra_linea
     Public ReadOnly Property vNroFacturas As String
         Get
             Dim g As String = ""
-            ' This test also counts links to cancelled invoices, while the listing below skips
-            ' them.
-            If lst_ordencompra_linea_comprobante_linea.FindAll(Function(x) x.factura_linea_id > 0).Count > 0 Then
+            ' This test skips links to cancelled invoices, as the listing below does.
+            If lst_ordencompra_linea_comprobante_linea.FindAll(Function(x) x.factura_linea_id > 0 AndAlso x.Factura_linea.Factura.anulado = 0).Count > 0 Then
                 For Each c As String In (From oclcl In lst_ordencompra_linea_comprobante_linea.FindAll(Function(x)
                                                                                                            Return x.factura_linea_id > 0 AndAlso x.Factura_linea.Factura.anulado = 0
                                                                                                        End Function).ToList()

@@ -313,7 +313,7 @@ Public Class pago_digital
         Dim param As New MySqlParameter
         Dim MiTransaccion As MySqlTransaction
         Using MiComando As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
 
             ' With no transaction passed in, the method opens and commits its own. With one passed
             ' in, committing or rolling back is left to the caller.
@@ -393,7 +393,7 @@ Public Class pago_digital
                     param = .Parameters.Add("?fecha_pago", MySqlDbType.Date, 0) : If fecha_pago = "1900-01-01 00:00:00" Then param.Value = DBNull.Value Else param.Value = fecha_pago
                     param = .Parameters.Add("?importe_bruto", MySqlDbType.Decimal, 12) : If importe_bruto = 0 Then param.Value = DBNull.Value Else param.Value = importe_bruto
                     param = .Parameters.Add("?importe_comision", MySqlDbType.Decimal, 12) : If importe_comision = 0 Then param.Value = DBNull.Value Else param.Value = importe_comision
-                    param = .Parameters.Add("?json", MySqlDbType.VarChar, 600) : If json = "" Then param.Value = DBNull.Value Else param.Value = json
+                    param = .Parameters.Add("?json", MySqlDbType.VarChar, 6000) : If json = "" Then param.Value = DBNull.Value Else param.Value = json
 
                     .ExecuteNonQuery()
                     If _tran Is Nothing Then MiTransaccion.Commit()

@@ -317,7 +317,7 @@ Public Class pago_digital
 				P = cmd.Parameters.Add("?fecha_pago", MySqlDbType.Date, 0) : If fecha_pago = CDate("1900-01-01 00:00:00") Then P.Value = DBNull.Value Else P.Value = fecha_pago
 				P = cmd.Parameters.Add("?importe_bruto", MySqlDbType.Decimal, 12) : If importe_bruto = 0 Then P.Value = DBNull.Value Else P.Value = importe_bruto
 				P = cmd.Parameters.Add("?importe_comision", MySqlDbType.Decimal, 12) : If importe_comision = 0 Then P.Value = DBNull.Value Else P.Value = importe_comision
-				P = cmd.Parameters.Add("?json", MySqlDbType.VarChar, 600) : If json = "" Then P.Value = DBNull.Value Else P.Value = json
+				P = cmd.Parameters.Add("?json", MySqlDbType.VarChar, 6000) : If json = "" Then P.Value = DBNull.Value Else P.Value = json
 				cmd.ExecuteNonQuery()
 				If _tran Is Nothing Then t.Commit()
 			Catch ex As Exception

@@ -135,7 +135,7 @@ Public Class pago_gift_card
 
         Using oCmd As New MySqlCommand
             Try
-                If _Conexion Is Nothing Then _Conexion.Open()
+                If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
                 ' With no caller transaction, this method opens its own and ends it itself. A
                 ' caller's transaction is only joined.
                 If _tran Is Nothing Then
@@ -180,7 +180,7 @@ Public Class pago_gift_card
 
         Using oCmd As New MySqlCommand
             Try
-                If _Conexion Is Nothing Then _Conexion.Open()
+                If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
                 If _tran Is Nothing Then
                     Tran = _Conexion.BeginTransaction
                 Else

@@ -44,29 +44,20 @@ Public Class feriado
     End Property
 
     ''' <summary>
-    ''' Moves FechaInicio forward by Dias business days. Non-business days are checked only at
-    ''' offsets 1 to Dias-1. Each one adds one to Feriados, which starts at 1. The inner loop then
-    ''' pushes the result on until it lands on a business day. For Dias of 1 or less the loop is
-    ''' skipped, and the result is FechaInicio plus two days with no check.
+    ''' Moves FechaInicio forward by Dias business days: weekend days and bank holidays met on the
+    ''' way are not counted, so the result is the Dias-th business day after FechaInicio. With Dias
+    ''' of 0 or less the result is FechaInicio.
     ''' </summary>
     Public Shared Function IncrementarDiasHabiles(FechaInicio As Date, Dias As Integer) As DateTime
-        Dim i As Integer = 1
-        Dim Feriados As Integer = 1
-        Do While i < Dias
-            If Not isDiaHabil(FechaInicio.AddDays(i)) Then
-                Feriados += 1
-            End If
+        Dim i As Integer = 0
+        Dim Habiles As Integer = 0
+        Do While Habiles < Dias
             i += 1
-            If i >= Dias Then
-                Do Until isDiaHabil(FechaInicio.AddDays(i + Feriados))
-                    i += 1
-                Loop
+            If isDiaHabil(FechaInicio.AddDays(i)) Then
+                Habiles += 1
             End If
         Loop
-        ' Example: start on a Thursday with Dias 3 and no holidays. Offset 1 (Friday) is a
-        ' business day. Offset 2 (Saturday) is not, so Feriados becomes 2 and i becomes 3.
-        ' Thursday plus 5 is Tuesday, a business day, so Tuesday is returned.
-        Return FechaInicio.AddDays(i + Feriados)
+        Return FechaInicio.AddDays(i)
     End Function
 
     ''' <summary>

@@ -641,6 +641,18 @@ Public Class CoreListadosTests
             ClsEnumerados.Instancia.lst_Feriado = Nothing
         End Try
     End Sub
+
+    <Fact>
+    Public Sub UnaCondicionNuevaNoRepiteElIdentificadorDeOtraViva()
+        Sesion.Conn()
+        Dim idt = listado_condicion.getIdentificador("zona")
+        Dim lp As New listado_parametro With {.nombre = "zona"}
+        lp.lstListadoCondicion = New List(Of listado_condicion) From {
+            New listado_condicion With {.identificador = idt, .EstadoFila = "D"c},
+            New listado_condicion With {.identificador = idt & "1"},
+            New listado_condicion With {.identificador = idt & "2"}}
+        Assert.Equal(idt & "3", lp.NuevoIdentificadorCondicion())
+    End Sub
 End Class
 
 Public Class CoreTablasTests

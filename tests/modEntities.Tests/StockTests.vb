@@ -333,6 +333,12 @@ Public Class StockUnidadesTests
         Assert.Equal(0, movimiento.CantDisponibleByFechasSucursal(cn, t0.AddDays(1), t0.AddDays(2), LaSucursal.id, p.id))
         Dim tercera As New producto_stk With {.id = u3.id}
         Assert.Equal(Depo2.id, tercera.vUltimoMovimiento.deposito_id)
+
+        ' The egress of u2 is listed by its state (the state's name) and depot. u1 moved on to
+        ' Depo2 is a relocation egress from Depo1, where it came from.
+        Assert.Equal(u2.id, movimiento.FillListByParameters(deposito_id:=Depo1.id, estado:="BAJA " & Sello, producto_id:=p.id).Single.producto_stk_id)
+        Mover(u1, Depo2, Ingreso, t0.AddHours(2))
+        Assert.Equal(Depo1.id, movimiento.FillEgresosPorReubicacion(cn, t0, t0, producto_id:=p.id).Single.deposito_id)
     End Sub
 
     <Fact>

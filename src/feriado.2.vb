@@ -245,7 +245,7 @@ Public Class feriado
     ''' <returns>Retorna el valor de la llave primaria del nuevo registro</returns>
     Public Function Insert(ByRef _Conexion As MySql.Data.MySqlClient.MySqlConnection, Optional ByRef _tran As MySql.Data.MySqlClient.MySqlTransaction = Nothing) As Integer
         Using Cmd As New MySql.Data.MySqlClient.MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             Dim _myTrans As MySql.Data.MySqlClient.MySqlTransaction
             ' An own transaction is opened and committed only when _tran is Nothing. A caller's
             ' transaction is left open for the caller to finish.
@@ -287,7 +287,7 @@ Public Class feriado
     ''' </summary>
     Public Function Update(ByRef _Conexion As MySql.Data.MySqlClient.MySqlConnection, Optional ByRef _tran As MySql.Data.MySqlClient.MySqlTransaction = Nothing) As Boolean
         Using Cmd As New MySql.Data.MySqlClient.MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             Dim _myTrans As MySql.Data.MySqlClient.MySqlTransaction
             If (_tran Is Nothing) Then
                 _myTrans = _Conexion.BeginTransaction
@@ -333,7 +333,7 @@ Public Class feriado
     ''' <returns>Retorna el valor de la llave primaria del nuevo registro</returns>
     Public Function InsertUpdate(ByRef _Conexion As MySql.Data.MySqlClient.MySqlConnection, Optional ByRef _tran As MySql.Data.MySqlClient.MySqlTransaction = Nothing) As Integer
         Using Cmd As New MySql.Data.MySqlClient.MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             Dim _myTrans As MySql.Data.MySqlClient.MySqlTransaction
             If (_tran Is Nothing) Then
                 _myTrans = _Conexion.BeginTransaction
@@ -382,7 +382,7 @@ Public Class feriado
     ''' </summary>
     Public Function Delete(ByRef _Conexion As MySql.Data.MySqlClient.MySqlConnection, Optional ByRef _tran As MySql.Data.MySqlClient.MySqlTransaction = Nothing) As Boolean
         Using Cmd As New MySql.Data.MySqlClient.MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             Dim _myTrans As MySql.Data.MySqlClient.MySqlTransaction
             If (_tran Is Nothing) Then
                 _myTrans = _Conexion.BeginTransaction

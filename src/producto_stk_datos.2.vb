@@ -217,7 +217,7 @@ Public Class producto_stk_datos
         Dim objCmdParameter As New MySqlParameter
         Dim tran As MySqlTransaction
         Using objCmd As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 tran = _Conexion.BeginTransaction()
             Else

@@ -180,7 +180,7 @@ Public Class sucursal_grupo
     Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
         Dim _Err As New MySqlParameter
         Using Cmd As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             Dim tran As MySqlTransaction
             If _tran Is Nothing Then
                 tran = _Conexion.BeginTransaction()
@@ -208,7 +208,7 @@ Public Class sucursal_grupo
     Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
         Dim _Err As New MySqlParameter
         Using Cmd As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             Dim tran As MySqlTransaction
             If _tran Is Nothing Then
                 tran = _Conexion.BeginTransaction()
@@ -241,7 +241,7 @@ Public Class sucursal_grupo
     Public Function InsertUpdate(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
         Dim _Err As New MySqlParameter
         Using Cmd As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             Dim tran As MySqlTransaction
             If _tran Is Nothing Then
                 tran = _Conexion.BeginTransaction()
@@ -275,7 +275,7 @@ Public Class sucursal_grupo
     Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
         Dim _Err As New MySqlParameter
         Using Cmd As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             Dim tran As MySqlTransaction
             If _tran Is Nothing Then
                 tran = _Conexion.BeginTransaction()

@@ -238,7 +238,7 @@ Public Class trabajo_fornitura
         Dim _Parameter As New MySqlParameter
         Dim Tran As MySqlTransaction
         Using cmd As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
 
@@ -277,7 +277,7 @@ Public Class trabajo_fornitura
 
         Dim Tran As MySqlTransaction
         Using cmd As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
 
@@ -310,7 +310,7 @@ Public Class trabajo_fornitura
 
         Dim Tran As MySqlTransaction
         Using cmd As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
 
@@ -348,7 +348,7 @@ Public Class trabajo_fornitura
         Dim _Parameter As New MySqlParameter
         Dim Tran As MySqlTransaction
         Using cmd As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
 

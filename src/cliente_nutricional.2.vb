@@ -381,13 +381,13 @@ Public Class cliente_nutricional
     ''' Transaction rule shared by Insert, Update, InsertUpdate and Delete. With no _tran, the
     ''' method begins its own transaction on _Conexion and commits it or rolls it back. With a
     ''' _tran, only the command runs in it, and commit or rollback stays with the caller. Either
-    ''' way the connection must already be open.
+    ''' way a closed connection is opened first.
     ''' </summary>
     Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
         Dim _Cmd As MySqlCommand = New MySqlCommand(), _Param As MySqlParameter = New MySqlParameter()
 
         Try
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
 
@@ -462,7 +462,7 @@ Public Class cliente_nutricional
     Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
         Dim _Cmd As MySqlCommand = New MySqlCommand(), _Param As MySqlParameter = New MySqlParameter()
         Try
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
 
@@ -530,7 +530,7 @@ Public Class cliente_nutricional
         Dim _Cmd As MySqlCommand = New MySqlCommand(), _Param As MySqlParameter = New MySqlParameter()
 
         Try
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
 
@@ -601,7 +601,7 @@ Public Class cliente_nutricional
     Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
         Dim _Cmd As MySqlCommand = New MySqlCommand(), _Param As MySqlParameter = New MySqlParameter()
         Try
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
 

@@ -82,15 +82,15 @@ Public Class hobbie
 
     ''' <summary>
     ''' Without _tran, this method begins its own transaction and commits or rolls it back. With
-    ''' _tran, the caller owns the commit. The connection must already be open, because
-    ''' BeginTransaction needs it. Returns the new auto-increment id.
+    ''' _tran, the caller owns the commit. A closed connection is opened first. Returns the new
+    ''' auto-increment id.
     ''' </summary>
     Public Shared Function Insert(ByRef _Conexion As MySqlConnection, nombre As String, fecha_celebracion As DateTime, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
         Dim oParam As New MySqlParameter
         Dim oTrans As MySqlTransaction
         Dim command As New MySqlCommand
         Try
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then oTrans = _Conexion.BeginTransaction Else oTrans = _tran
             command.Transaction = oTrans
             command.Connection = _Conexion
@@ -128,7 +128,7 @@ Public Class hobbie
         Dim oTrans As MySqlTransaction
         Dim command As New MySqlCommand
         Try
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then oTrans = _Conexion.BeginTransaction Else oTrans = _tran
             command.Transaction = oTrans
             command.Connection = _Conexion
@@ -166,7 +166,7 @@ Public Class hobbie
         Dim oTrans As MySqlTransaction
         Dim command As New MySqlCommand
         Try
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then oTrans = _Conexion.BeginTransaction Else oTrans = _tran
             command.Transaction = oTrans
             command.Connection = _Conexion

@@ -152,7 +152,7 @@ End Sub
   Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
   Dim Param As New MySqlParameter
   Using Cmd As New MySqlCommand
-    If _Conexion Is Nothing Then _Conexion.Open()
+    If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
     Dim tran As MySqlTransaction
     If _tran Is Nothing Then tran = _Conexion.BeginTransaction() Else tran = _tran
     Cmd.Transaction = tran
@@ -177,7 +177,7 @@ End Sub
   Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
   Dim Param As New MySqlParameter
   Using Cmd As New MySqlCommand
-    If _Conexion Is Nothing Then _Conexion.Open()
+    If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
     Dim tran As MySqlTransaction
     If _tran Is Nothing Then tran = _Conexion.BeginTransaction() Else tran = _tran
     Cmd.Transaction = tran
@@ -202,7 +202,7 @@ End Sub
   Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
   Dim Param As New MySqlParameter
   Using Cmd As New MySqlCommand
-    If _Conexion Is Nothing Then _Conexion.Open()
+    If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
     Dim tran As MySqlTransaction
     If _tran Is Nothing Then tran = _Conexion.BeginTransaction() Else tran = _tran
     Cmd.Transaction = tran
@@ -232,7 +232,7 @@ End Sub
   Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
   Dim Param As New MySqlParameter
   Using Cmd As New MySqlCommand
-    If _Conexion Is Nothing Then _Conexion.Open()
+    If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
     Dim tran As MySqlTransaction
     If _tran Is Nothing Then tran = _Conexion.BeginTransaction() Else tran = _tran
     Cmd.Transaction = tran

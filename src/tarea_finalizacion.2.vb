@@ -231,8 +231,8 @@ End Sub
      If _tran Is Nothing Then tran.Rollback()
      Throw New Exception(ex.Message)
     End Try
-    id = CInt(Cmd.LastInsertedId)
-    Return CInt(Cmd.LastInsertedId)
+    If Cmd.LastInsertedId > 0 Then id = CInt(Cmd.LastInsertedId)
+    Return id
   End Using
  End Function
 

@@ -219,8 +219,8 @@ End Sub
      If _tran Is Nothing Then tran.Rollback()
      Throw New Exception(ex.Message)
     End Try
-    tarea_id = CInt(Cmd.LastInsertedId)
-    Return CInt(Cmd.LastInsertedId)
+    If Cmd.LastInsertedId > 0 Then tarea_id = CInt(Cmd.LastInsertedId)
+    Return tarea_id
   End Using
  End Function
 

@@ -2,8 +2,7 @@ Imports MySql.Data.MySqlClient
 
 ''' <summary>
 ''' One row of notificacion_receptor. A zero in rol_id or usuario_id means "none": those columns are
-''' saved as NULL (Insert, and rol_id in Update and InsertUpdate), and NULL columns load back as
-''' zero.
+''' saved as NULL by Insert, Update and InsertUpdate, and NULL columns load back as zero.
 ''' </summary>
 Public Class notificacion_receptor
     Private _id As Integer
@@ -406,7 +405,11 @@ Public Class notificacion_receptor
                 End If
                 'usuario_id
                 param = comm.Parameters.Add("?usuario_id", MySqlDbType.Int32, 10)
-                param.Value = usuario_id
+                If usuario_id = 0 Then
+                    param.Value = DBNull.Value
+                Else
+                    param.Value = usuario_id
+                End If
                 comm.ExecuteNonQuery()
                 If _tran Is Nothing Then
                     tran.Commit()
@@ -468,7 +471,11 @@ Public Class notificacion_receptor
                 End If
                 'usuario_id
                 param = comm.Parameters.Add("?usuario_id", MySqlDbType.Int32, 10)
-                param.Value = usuario_id
+                If usuario_id = 0 Then
+                    param.Value = DBNull.Value
+                Else
+                    param.Value = usuario_id
+                End If
                 comm.ExecuteNonQuery()
                 If _tran Is Nothing Then
                     tran.Commit()

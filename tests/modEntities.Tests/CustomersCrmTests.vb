@@ -55,6 +55,8 @@ Public Class CustomersCrmTests
         alRol.Insert(cn)
         Dim r2 As New notificacion_receptor With {.notificacion_id = alRol.id, .rol_id = rol}
         r2.Insert(cn)
+        r2.Update(cn)
+        Assert.Equal(1, CInt(Escalar("SELECT usuario_id IS NULL FROM notificacion_receptor WHERE id=?p0", r2.id)))
         Dim recibidas = notificacion.FillListByCondicionReceptor()
         Assert.Contains(recibidas, Function(x) x.id = alRol.id)
         Assert.DoesNotContain(recibidas, Function(x) x.id = n.id)

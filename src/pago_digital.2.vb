@@ -370,7 +370,7 @@ Public Class pago_digital
         Dim param As New MySqlParameter
         Dim MiTransaccion As MySqlTransaction
         Using MiComando As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
 
             If _tran Is Nothing Then
                 MiTransaccion = _Conexion.BeginTransaction
@@ -414,7 +414,7 @@ Public Class pago_digital
         Dim param As New MySqlParameter
         Dim MiTransaccion As MySqlTransaction
         Using MiComando As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
 
             If _tran Is Nothing Then
                 MiTransaccion = _Conexion.BeginTransaction
@@ -461,7 +461,7 @@ Public Class pago_digital
         Dim param As New MySqlParameter
         Dim MiTransaccion As MySqlTransaction
         Using MiComando As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
 
             If _tran Is Nothing Then
                 MiTransaccion = _Conexion.BeginTransaction

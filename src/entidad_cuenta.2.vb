@@ -463,16 +463,14 @@ Public Class entidad_cuenta
             If cbu.Length = 22 Then
                 Dim _banco As String = cbu.Substring(0, 3)
                 Dim _sucursal As String = cbu.Substring(3, 4)
-                ' Index 4 is also the second character of _sucursal, so that digit appears twice
-                ' in the result.
-                Dim _digitoSucursal As String = cbu.Substring(4, 1)
+                Dim _verificador As String = cbu.Substring(7, 1)
                 Dim _tipoCuenta As String = cbu.Substring(8, 1)
                 Dim _monedaCuenta As String = cbu.Substring(9, 1)
                 Dim _folioCuenta As String = cbu.Substring(10, 7)
                 Dim _tipoMoneda As String = cbu.Substring(18, 1)
                 Dim _verificador_de_cuenta As String = cbu.Substring(19, 1)
                 Dim _blancos As String = cbu.Substring(20, 1)
-                Return "0" & _banco & _sucursal & _digitoSucursal & "000" & _tipoCuenta & _monedaCuenta & "00" & _folioCuenta & _tipoMoneda & _verificador_de_cuenta & _blancos
+                Return "0" & _banco & _sucursal & _verificador & "000" & _tipoCuenta & _monedaCuenta & "00" & _folioCuenta & _tipoMoneda & _verificador_de_cuenta & _blancos
             End If
             Return ""
         End Get

@@ -16,6 +16,7 @@ Public Class AccountingCuentasTests
         Assert.Equal("9041813520", c.v_cbuCuentaNro)
         Assert.Equal("40090418135201", c.v_cbuBloque2)
         Assert.Equal("1", c.v_cbuVerificadorBloque2)
+        Assert.Equal("02850590900040000904181520", c.v_cbuGalicia)
         ' Any other length gives no parts at all.
         c.cbu = "285059094009041813520"
         Assert.Equal("", c.v_cbuBanco)
@@ -314,6 +315,12 @@ Public Class AccountingCuentasTests
         car.Insert(cn)
         car.usuario_fin_id = 1 : car.Update(cn)
         Assert.Equal(1, Assert.Single(entidad_caracteristica.FillListByEntidad(ENTIDAD, cn)).usuario_fin_id)
+        ' A start date left empty is saved as NULL, not as 1900-01-01.
+        car.inicio = #1/1/1900# : car.Update(cn)
+        Using cmd As New MySqlCommand("SELECT COUNT(*) FROM entidad_caracteristica WHERE id=?id AND inicio IS NULL", cn)
+            cmd.Parameters.AddWithValue("?id", car.id)
+            Assert.Equal(1L, CLng(cmd.ExecuteScalar()))
+        End Using
         car.Delete(cn)
         Assert.Empty(entidad_caracteristica.FillListByEntidad(ENTIDAD, cn))
 

@@ -307,8 +307,7 @@ Public Class entidad_retencion_percepcion
                 cmUpd.Transaction = tran
                 cmUpd.Connection = _Conexion
                 Try
-                    ' Unlike Insert, this writes alta from the property. An object that was never
-                    ' loaded would store 1900-01-01 there.
+                    ' Unlike Insert, this writes alta from the property, an unset one as NULL.
                     cmUpd.CommandText = "UPDATE entidad_retencion_percepcion SET retencion_id=?retencion_id,entidad_id=?entidad_id,alta=?alta,baja=?baja,percepcion_id=?percepcion_id WHERE id=?id"
                     prm = cmUpd.Parameters.Add("?id", MySql.Data.MySqlClient.MySqlDbType.UInt32, 10)
                     prm.Value = id
@@ -317,7 +316,11 @@ Public Class entidad_retencion_percepcion
                     prm = cmUpd.Parameters.Add("?entidad_id", MySql.Data.MySqlClient.MySqlDbType.UInt32, 10)
                     prm.Value = entidad_id
                     prm = cmUpd.Parameters.Add("?alta", MySql.Data.MySqlClient.MySqlDbType.DateTime, 0)
-                    prm.Value = alta
+                    If alta = CDate("1900-01-01 00:00:00") Then
+                        prm.Value = DBNull.Value
+                    Else
+                        prm.Value = alta
+                    End If
                     prm = cmUpd.Parameters.Add("?baja", MySql.Data.MySqlClient.MySqlDbType.DateTime, 0)
                     If baja = CDate("1900-01-01 00:00:00") Then
                         prm.Value = DBNull.Value
@@ -364,7 +367,11 @@ Public Class entidad_retencion_percepcion
                     prm = cmIdUp.Parameters.Add("?entidad_id", MySql.Data.MySqlClient.MySqlDbType.UInt32, 10)
                     prm.Value = entidad_id
                     prm = cmIdUp.Parameters.Add("?alta", MySql.Data.MySqlClient.MySqlDbType.DateTime, 0)
-                    prm.Value = alta
+                    If alta = CDate("1900-01-01 00:00:00") Then
+                        prm.Value = DBNull.Value
+                    Else
+                        prm.Value = alta
+                    End If
                     prm = cmIdUp.Parameters.Add("?baja", MySql.Data.MySqlClient.MySqlDbType.DateTime, 0)
                     If baja = CDate("1900-01-01 00:00:00") Then
                         prm.Value = DBNull.Value

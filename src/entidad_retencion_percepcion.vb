@@ -145,8 +145,8 @@ Public Class entidad_retencion_percepcion
         id = 0
         retencion_id = 0
         entidad_id = 0
-        ' 1900-01-01 marks an empty date. Insert, Update and InsertUpdate send baja as NULL when
-        ' it holds this value.
+        ' 1900-01-01 marks an empty date. Insert, Update and InsertUpdate send baja, and Update and
+        ' InsertUpdate send alta, as NULL when it holds this value.
         alta = "1900-01-01 00:00:00"
         baja = "1900-01-01 00:00:00"
         percepcion_id = 0
@@ -421,8 +421,7 @@ Public Class entidad_retencion_percepcion
             Comm.Connection = _Conexion
 
             Try
-                ' Unlike Insert, alta is written from the property. An empty-marker alta is not
-                ' turned into NULL.
+                ' Unlike Insert, alta is written from the property, the empty marker as NULL.
                 Comm.CommandText = "UPDATE entidad_retencion_percepcion SET " _
                         & "retencion_id=?retencion_id," _
                     & "entidad_id=?entidad_id," _
@@ -441,7 +440,11 @@ Public Class entidad_retencion_percepcion
                 Ps.Value = entidad_id
 
                 Ps = Comm.Parameters.Add("?alta", MySqlDbType.DateTime, 0)
-                Ps.Value = alta
+                If alta = "1900-01-01 00:00:00" Then
+                    Ps.Value = DBNull.Value
+                Else
+                    Ps.Value = alta
+                End If
 
                 Ps = Comm.Parameters.Add("?baja", MySqlDbType.DateTime, 0)
                 If baja = "1900-01-01 00:00:00" Then
@@ -517,7 +520,11 @@ Public Class entidad_retencion_percepcion
                 Ps.Value = entidad_id
 
                 Ps = Comm.Parameters.Add("?alta", MySqlDbType.DateTime, 0)
-                Ps.Value = alta
+                If alta = "1900-01-01 00:00:00" Then
+                    Ps.Value = DBNull.Value
+                Else
+                    Ps.Value = alta
+                End If
 
                 Ps = Comm.Parameters.Add("?baja", MySqlDbType.DateTime, 0)
                 If baja = "1900-01-01 00:00:00" Then

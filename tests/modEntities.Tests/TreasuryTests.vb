@@ -693,6 +693,9 @@ Public Class TreasuryTests
                          New entidad_retencion_percepcion With {.entidad_id = prov.entidad_id, .retencion_id = rets(3), .baja = Fecha}}
         For Each a In asignadas : a.Insert(cn) : Next
         Assert.Equal(rets(0), leido.RetencionesAsignadas().Single().id)
+        ' an update of a link whose alta was never loaded keeps alta empty (NULL)
+        asignadas(2).Update(cn)
+        Assert.Equal(DBNull.Value, Escalar(cn, "SELECT alta FROM entidad_retencion_percepcion WHERE id=?p0", asignadas(2).id))
 
         ' expenses: one header with lines at two branches; grouped, one line per branch
         Dim g = Fila(cn, "gasto", "fecha,tipo,comprobante,descripcion,proveedor_id", Fecha, "FACTURA", "0003-00000125", "Luz", prov.id)

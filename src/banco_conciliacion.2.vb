@@ -243,7 +243,7 @@ Public Class banco_conciliacion
         Dim param As New MySqlParameter
         Dim mTran As MySqlTransaction
         Using cmd As New MySqlCommand()
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 mTran = _Conexion.BeginTransaction
             Else
@@ -298,7 +298,7 @@ Public Class banco_conciliacion
         Dim param As New MySqlParameter
         Dim mTran As MySqlTransaction
         Using cmd As New MySqlCommand()
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 mTran = _Conexion.BeginTransaction
             Else
@@ -345,7 +345,7 @@ Public Class banco_conciliacion
         Dim param As New MySqlParameter
         Dim mTran As MySqlTransaction
         Using cmd As New MySqlCommand()
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 mTran = _Conexion.BeginTransaction
             Else
@@ -401,7 +401,7 @@ Public Class banco_conciliacion
         Dim param As New MySqlParameter
         Dim mTran As MySqlTransaction
         Using cmd As New MySqlCommand()
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 mTran = _Conexion.BeginTransaction
             Else

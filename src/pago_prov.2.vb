@@ -876,7 +876,7 @@ Public Class pago_prov
         Dim param As New MySqlParameter
         Dim tran As MySqlTransaction
         Using cmd As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             ' The caller owns any transaction it passes in, and only the caller commits or rolls
             ' it back. Without one, this method begins, commits or rolls back its own, so the
             ' connection must already be open.
@@ -931,7 +931,7 @@ Public Class pago_prov
         Dim param As New MySqlParameter
         Dim tran As MySqlTransaction
         Using cmd As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then tran = _Conexion.BeginTransaction() Else tran = _tran
             cmd.Transaction = tran
             cmd.Connection = _Conexion
@@ -977,7 +977,7 @@ Public Class pago_prov
         Dim param As New MySqlParameter
         Dim tran As MySqlTransaction
         Using cmd As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then tran = _Conexion.BeginTransaction() Else tran = _tran
             cmd.Transaction = tran
             cmd.Connection = _Conexion
@@ -1033,7 +1033,7 @@ Public Class pago_prov
         Dim param As New MySqlParameter
         Dim tran As MySqlTransaction
         Using cmd As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then tran = _Conexion.BeginTransaction() Else tran = _tran
             cmd.Transaction = tran
             cmd.Connection = _Conexion

@@ -215,7 +215,7 @@ Public Class pago_vale
         Dim DtParam As New MySqlParameter
         Dim DtTran As MySqlTransaction
         Using Cmd As New MySqlCommand
-            If IsNothing(_Conexion) Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             ' A transaction is opened here only when the caller passed none. Commit and rollback
             ' below happen only in that case, and a caller's transaction is left for the caller to
             ' finish.
@@ -249,7 +249,7 @@ Public Class pago_vale
         Dim DtParam As New MySqlParameter
         Dim DtTran As MySqlTransaction
         Using Cmd As New MySqlCommand
-            If IsNothing(_Conexion) Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If IsNothing(_tran) Then DtTran = _Conexion.BeginTransaction Else DtTran = _tran
             Cmd.Transaction = DtTran
             Cmd.Connection = _Conexion
@@ -278,7 +278,7 @@ Public Class pago_vale
         Dim DtParam As New MySqlParameter
         Dim DtTran As MySqlTransaction
         Using Cmd As New MySqlCommand
-            If IsNothing(_Conexion) Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If IsNothing(_tran) Then DtTran = _Conexion.BeginTransaction Else DtTran = _tran
             Cmd.Transaction = DtTran
             Cmd.Connection = _Conexion
@@ -313,7 +313,7 @@ Public Class pago_vale
         Dim DtParam As New MySqlParameter
         Dim DtTran As MySqlTransaction
         Using Cmd As New MySqlCommand
-            If IsNothing(_Conexion) Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If IsNothing(_tran) Then DtTran = _Conexion.BeginTransaction Else DtTran = _tran
             Cmd.Transaction = DtTran
             Cmd.Connection = _Conexion

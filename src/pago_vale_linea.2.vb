@@ -248,7 +248,7 @@ Public Class pago_vale_linea
         Dim MyParam As New MySql.Data.MySqlClient.MySqlParameter
         Dim Tran As MySql.Data.MySqlClient.MySqlTransaction
         Using MyCommand As New MySql.Data.MySqlClient.MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             ' With no _tran, this method begins, commits and rolls back its own transaction. When
@@ -308,7 +308,7 @@ Public Class pago_vale_linea
         Dim MyParam As New MySql.Data.MySqlClient.MySqlParameter
         Dim Tran As MySql.Data.MySqlClient.MySqlTransaction
         Using MyCommand As New MySql.Data.MySqlClient.MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -365,7 +365,7 @@ Public Class pago_vale_linea
         Dim MyParam As New MySql.Data.MySqlClient.MySqlParameter
         Dim Tran As MySql.Data.MySqlClient.MySqlTransaction        
         Using MyCommand As New MySql.Data.MySqlClient.MySqlCommand            
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -431,7 +431,7 @@ Public Class pago_vale_linea
         Dim MyParam As New MySql.Data.MySqlClient.MySqlParameter
 		Dim Tran as MySql.Data.MySqlClient.MySqlTransaction
         Using MyCommand As New MySql.Data.MySqlClient.MySqlCommand
-			If _Conexion Is Nothing Then
+			If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
 			End If
             If _tran Is Nothing Then

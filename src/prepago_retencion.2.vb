@@ -258,7 +258,7 @@ Public Class prepago_retencion
         Dim Parameter As New MySqlParameter
         Dim _tranLoc As MySqlTransaction
         Using cmd As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             ' When no transaction is passed in, this method opens, commits and rolls back its own.
             ' When the caller passes one, it never commits or rolls back, so the caller owns that
             ' outcome. The same rule holds in Update, InsertUpdate and Delete.
@@ -303,7 +303,7 @@ Public Class prepago_retencion
         Dim Parameter As New MySqlParameter
         Dim _tranLoc As MySqlTransaction
         Using cmd As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 _tranLoc = _Conexion.BeginTransaction
             Else
@@ -343,7 +343,7 @@ Public Class prepago_retencion
         Dim Parameter As New MySqlParameter
         Dim _tranLoc As MySqlTransaction
         Using cmd As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 _tranLoc = _Conexion.BeginTransaction
             Else
@@ -386,7 +386,7 @@ Public Class prepago_retencion
         Dim Parameter As New MySqlParameter
         Dim _tranLoc As MySqlTransaction
         Using cmd As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 _tranLoc = _Conexion.BeginTransaction
             Else

@@ -180,7 +180,7 @@ Public Class tarjeta_banco_promocion
         Dim param As New MySql.Data.MySqlClient.MySqlParameter
         Dim tran As MySql.Data.MySqlClient.MySqlTransaction
         Using cmd As New MySql.Data.MySqlClient.MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             ' With no caller transaction, the method begins, commits and rolls back its own. When
             ' one is passed in, commit and rollback are left to the caller.
             If _tran Is Nothing Then
@@ -216,7 +216,7 @@ Public Class tarjeta_banco_promocion
         Dim param As New MySql.Data.MySqlClient.MySqlParameter
         Dim tran As MySql.Data.MySqlClient.MySqlTransaction
         Using cmd As New MySql.Data.MySqlClient.MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 tran = _Conexion.BeginTransaction()
             Else
@@ -245,7 +245,7 @@ Public Class tarjeta_banco_promocion
         Dim param As New MySql.Data.MySqlClient.MySqlParameter
         Dim tran As MySql.Data.MySqlClient.MySqlTransaction
         Using cmd As New MySql.Data.MySqlClient.MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 tran = _Conexion.BeginTransaction()
             Else
@@ -281,7 +281,7 @@ Public Class tarjeta_banco_promocion
         Dim param As New MySql.Data.MySqlClient.MySqlParameter
         Dim tran As MySql.Data.MySqlClient.MySqlTransaction
         Using cmd As New MySql.Data.MySqlClient.MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then
                 tran = _Conexion.BeginTransaction()
             Else

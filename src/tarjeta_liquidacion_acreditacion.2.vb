@@ -216,7 +216,7 @@ Public Class tarjeta_liquidacion_acreditacion
         Dim _MyTran As MySqlTransaction
         Using _Cmd As New MySqlCommand
             Try
-                If _Conexion Is Nothing Then _Conexion.Open()
+                If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
                 If _tran Is Nothing Then
                     _MyTran = _Conexion.BeginTransaction
                 Else
@@ -258,7 +258,7 @@ Public Class tarjeta_liquidacion_acreditacion
         Dim _MyTran As MySqlTransaction
         Using _Cmd As New MySqlCommand
             Try
-                If _Conexion Is Nothing Then _Conexion.Open()
+                If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
                 If _tran Is Nothing Then
                     _MyTran = _Conexion.BeginTransaction
                 Else
@@ -294,7 +294,7 @@ Public Class tarjeta_liquidacion_acreditacion
         Dim _MyTran As MySqlTransaction
         Using _Cmd As New MySqlCommand
             Try
-                If _Conexion Is Nothing Then _Conexion.Open()
+                If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
                 If _tran Is Nothing Then
                     _MyTran = _Conexion.BeginTransaction
                 Else
@@ -341,7 +341,7 @@ Public Class tarjeta_liquidacion_acreditacion
         Dim _MyTran As MySqlTransaction
         Using _Cmd As New MySqlCommand
             Try
-                If _Conexion Is Nothing Then _Conexion.Open()
+                If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
                 If _tran Is Nothing Then
                     _MyTran = _Conexion.BeginTransaction
                 Else

@@ -354,7 +354,7 @@ Public Class tarjeta_liquidacion_gastos_extra
         Dim tran As MySqlTransaction
         Dim Cmd As New MySqlCommand
         Try
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             ' A transaction is opened here only when the caller passes none. Only that owned
             ' transaction is committed or rolled back below. A caller-supplied one is left for the
             ' caller to finish. BeginTransaction needs an open connection.
@@ -414,7 +414,7 @@ Public Class tarjeta_liquidacion_gastos_extra
         Dim tran As MySqlTransaction
         Dim Cmd As New MySqlCommand
         Try
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then tran = _Conexion.BeginTransaction() Else tran = _tran
             Cmd.Transaction = tran
             Cmd.Connection = _Conexion
@@ -465,7 +465,7 @@ Public Class tarjeta_liquidacion_gastos_extra
         Dim tran As MySqlTransaction
         Dim Cmd As New MySqlCommand
         Try
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then tran = _Conexion.BeginTransaction() Else tran = _tran
             Cmd.Transaction = tran
             Cmd.Connection = _Conexion
@@ -521,7 +521,7 @@ Public Class tarjeta_liquidacion_gastos_extra
         Dim tran As MySqlTransaction
         Dim Cmd As New MySqlCommand
         Try
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then tran = _Conexion.BeginTransaction() Else tran = _tran
             Cmd.Transaction = tran
             Cmd.Connection = _Conexion

@@ -242,7 +242,7 @@ Partial Public Class tarjeta_liquidacion_linea
         Dim T As MySqlTransaction
         Dim Cmd As New MySqlCommand
         Try
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             ' Connector/NET allows one transaction per connection. With no transaction passed in,
             ' BeginTransaction fails if the connection already has one open.
             If _tran Is Nothing Then T = _Conexion.BeginTransaction() Else T = _tran
@@ -279,7 +279,7 @@ Partial Public Class tarjeta_liquidacion_linea
         Dim T As MySqlTransaction
         Dim Cmd As New MySqlCommand
         Try
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then T = _Conexion.BeginTransaction() Else T = _tran
             Cmd.Transaction = T
             Cmd.Connection = _Conexion
@@ -310,7 +310,7 @@ Partial Public Class tarjeta_liquidacion_linea
         Dim T As MySqlTransaction
         Dim Cmd As New MySqlCommand
         Try
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then T = _Conexion.BeginTransaction() Else T = _tran
 
             Cmd.Transaction = T
@@ -346,7 +346,7 @@ Partial Public Class tarjeta_liquidacion_linea
         Dim T As MySqlTransaction
         Dim Cmd As New MySqlCommand
         Try
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then T = _Conexion.BeginTransaction() Else T = _tran
             Cmd.Transaction = T
             Cmd.Connection = _Conexion

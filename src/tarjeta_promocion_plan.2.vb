@@ -221,7 +221,7 @@ Public Class tarjeta_promocion_plan
         Dim myTrans As MySql.Data.MySqlClient.MySqlTransaction
         Dim _Command = New MySql.Data.MySqlClient.MySqlCommand()
         Try
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then myTrans = _Conexion.BeginTransaction() Else myTrans = _tran
             _Command.Transaction = myTrans
             _Command.Connection = _Conexion
@@ -270,7 +270,7 @@ Public Class tarjeta_promocion_plan
         Dim myTrans As MySql.Data.MySqlClient.MySqlTransaction
         Dim _Command = New MySql.Data.MySqlClient.MySqlCommand()
         Try
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then myTrans = _Conexion.BeginTransaction() Else myTrans = _tran
             _Command.Transaction = myTrans
             _Command.Connection = _Conexion
@@ -315,7 +315,7 @@ Public Class tarjeta_promocion_plan
         Dim myTrans As MySql.Data.MySqlClient.MySqlTransaction
         Dim _Command = New MySql.Data.MySqlClient.MySqlCommand()
         Try
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then myTrans = _Conexion.BeginTransaction() Else myTrans = _tran
             _Command.Transaction = myTrans
             _Command.Connection = _Conexion
@@ -367,7 +367,7 @@ Public Class tarjeta_promocion_plan
         Dim myTrans As MySql.Data.MySqlClient.MySqlTransaction
         Dim _Command = New MySql.Data.MySqlClient.MySqlCommand()
         Try
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then myTrans = _Conexion.BeginTransaction() Else myTrans = _tran
             _Command.Transaction = myTrans
             _Command.Connection = _Conexion

@@ -285,8 +285,8 @@ Partial Public Class libro_diario
                 If controlarConcilBanc Then
                     ' Keeps lines whose process has no banco_gasto. It also keeps lines whose
                     ' process has a line linked in banco_conciliacion.
-                    .CommandText += " LEFT JOIN banco_gasto bg ON bg.proceso_id=l.proceso_id" & vbCrLf &
-                    " WHERE (ISNULL(bg.id) OR l.proceso_id IN (select proceso_id FROM libro_diario l1 JOIN banco_conciliacion bc ON bc.libro_diario_id=l1.id WHERE l1.proceso_id=l.proceso_id))"
+                    .CommandText += vbCrLf &
+                    " WHERE (NOT EXISTS (SELECT 1 FROM banco_gasto bg WHERE bg.proceso_id=l.proceso_id) OR l.proceso_id IN (select proceso_id FROM libro_diario l1 JOIN banco_conciliacion bc ON bc.libro_diario_id=l1.id WHERE l1.proceso_id=l.proceso_id))"
                 Else
                     .CommandText += " WHERE 1=1"
                 End If

@@ -744,7 +744,7 @@ Partial Public Class libro_diario
 				.CommandText &= "GROUP BY l.entidad_id,l.comprobante,l.cuota,l.vencimiento" & vbCrLf
 				' Balances are rounded to 2 decimals before the test; positive and negative
 				' balances are both returned.
-				.CommandText &= "HAVING ROUND(SUM(debe-haber),2)<>0 " & vbCrLf
+				.CommandText &= "HAVING ROUND(SUM(spCotizar(l.moneda_id,l.debe))-SUM(spCotizar(l.moneda_id,l.haber)),2)<>0 " & vbCrLf
 
 				Dim da As New MySqlDataAdapter(cmd)
 				Dim dt As New DataTable
@@ -790,7 +790,7 @@ Partial Public Class libro_diario
 				.CommandText &= "GROUP BY l.entidad_id,l.comprobante,l.cuota,l.vencimiento" & vbCrLf
 				' Unlike the opening-balance query, only groups with a positive rounded balance
 				' are returned.
-				.CommandText &= "HAVING ROUND(SUM(debe-haber),2)>0 " & vbCrLf
+				.CommandText &= "HAVING ROUND(SUM(spCotizar(l.moneda_id,l.debe))-SUM(spCotizar(l.moneda_id,l.haber)),2)>0 " & vbCrLf
 
 				Dim da As New MySqlDataAdapter(cmd)
 				Dim dt As New DataTable

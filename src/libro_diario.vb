@@ -273,7 +273,7 @@ Partial Public Class libro_diario
  LEFT JOIN factura f ON f.proceso_id=p.id
  WHERE l.entidad_id = ?entidad_id 
  AND c.madre_id = " & idCuenta & "
- AND DATE_FORMAT(l.vencimiento,  '%y %m %d') BETWEEN DATE_FORMAT(?desde, '%y %m %d') and DATE_FORMAT(?hasta, '%y %m %d')"
+ AND DATE_FORMAT(l.vencimiento,  '%Y %m %d') BETWEEN DATE_FORMAT(?desde, '%Y %m %d') and DATE_FORMAT(?hasta, '%Y %m %d')"
                 ' The lines left out are left out of the sums, before the grouping.
                 If list_id_not_in <> "" Then
                     ' Each entry is parsed as Long, so " 4, 7,,9" becomes "4,7,9" and any

@@ -129,6 +129,16 @@ Public Class AccountingTests
         Assert.True(lst(0).id > 0 AndAlso lst(1).id > 0)
         Assert.Equal(100D, leidas.Sum(Function(l) l.debe))
         Assert.Equal(0D, libro_diario.DiferenciaDebeHaber(leidas))
+
+        ' The lines go in the caller's connection and transaction: its rollback leaves none.
+        Using otra = Conn().Clone()
+            otra.Open()
+            Dim trn = otra.BeginTransaction()
+            libro_diario.AsientoContable(New List(Of libro_diario) From {
+                Linea(CTA_A, 10D, 0D, "PRUEBA-TRN", Today), Linea(CTA_B, 0D, 10D, "PRUEBA-TRN", Today)}, otra, trn)
+            trn.Rollback()
+        End Using
+        Assert.Empty(Leer("PRUEBA-TRN"))
     End Sub
 
     <Fact>
@@ -231,6 +241,8 @@ Public Class AccountingTests
         Assert.Equal({2, 2, 100}, {factura.cuota, factura.cuotas, CInt(factura.saldo)})
         Dim sinFactura = estado.Single(Function(x) x.comprobante = "0")
         Assert.Equal({1, 1, 50}, {sinFactura.cuota, sinFactura.cuotas, CInt(sinFactura.saldo)})
+        ' A range from the 1900s into the 2000s holds the same rows.
+        Assert.Equal(2, libro_diario.FillListByEstadoCuenta(Conn(), ENTIDAD, #12/1/1999#, #5/31/2020#).Count)
         ' Settled instalments are listed too when asked, and the lines left out are out of the sums.
         Dim todo = libro_diario.FillListByEstadoCuenta(Conn(), ENTIDAD, #4/1/2020#, #5/31/2020#, False, pago.id & "," & otra.id)
         Assert.Equal({100D, 100D}, todo.Select(Function(x) x.saldo).ToArray())
@@ -264,6 +276,12 @@ Public Class AccountingTests
         parametro.SetValor("CUENTA MADRE PROVEEDOR", CStr(CTA_PROV_MADRE))
         Dim dia = libro_diario.FillListCuentaProvGarsania(Conn(), #5/20/2020#, #5/20/2020#, ENTIDAD, anticipos:=True)
         Assert.Equal(#5/20/2020 9:00:00 AM#, Assert.Single(dia).vencimiento)
+        ' An advance form applicable to customers and suppliers brings its account's lines.
+        FormasDePago(New forma_pago With {.tipo = "ANTICIPO", .aplicable = "CLIENTE,PROVEEDOR", .cuenta_id = CTA_B, .moneda_id = 1})
+        Procesos(99000023, #5/21/2020 9:00:00 AM#)
+        Grabar(Linea(CTA_B, 40D, 0D, "PRUEBA-ANT", #5/21/2020#, 99000023))
+        Dim anticipo = libro_diario.FillListCuentaProvGarsania(Conn(), #5/21/2020#, #5/21/2020#, ENTIDAD, anticipos:=True)
+        Assert.Equal("PRUEBA-ANT", Assert.Single(anticipo).comprobante)
     End Sub
 
     <Fact>
@@ -287,6 +305,23 @@ Public Class AccountingTests
         Assert.Equal("PRUEBA-FC2", pendiente.comprobante)
         Assert.Equal(80D, pendiente.haber)
         Assert.Equal(99000031, pendiente.proceso_id)
+    End Sub
+
+    <Fact>
+    Public Sub SaldosCtaCtePorVendedor_CuotaPagadaEnOtraMonedaQuedaSaldada()
+        PrepararCuentas()
+        FormasDePago(New forma_pago With {.tipo = "CTA CTE", .aplicable = "CLIENTE", .cuenta_id = CTA_A, .moneda_id = 1})
+        Ejecutar("INSERT INTO moneda (id, moneda_base_id) VALUES (99000041, 1) ON DUPLICATE KEY UPDATE moneda_base_id=1")
+        Ejecutar("DELETE FROM moneda_historico WHERE moneda_id=99000041")
+        Ejecutar("INSERT INTO moneda_historico (moneda_id, fechahora, cotizacion) VALUES (99000041, ?p0, 2)", #1/1/2020#)
+        Procesos(99000061, #4/1/2020#)
+        Dim pago = Linea(CTA_A, 0D, 50D, "PRUEBA-VEND", #4/10/2020#, 99000061, 1)
+        pago.moneda_id = 99000041
+        Grabar(Linea(CTA_A, 100D, 0D, "PRUEBA-VEND", #4/10/2020#, 99000061, 1), pago, Linea(CTA_A, 100D, 0D, "PRUEBA-VEND", #5/10/2020#, 99000061, 2))
+
+        ' 50 of a currency worth 2 settle the first instalment; only the second is still open.
+        Dim abiertas = libro_diario.FillSaldosCtaCtexVendedor(#6/1/2020#).FindAll(Function(l) l.comprobante = "PRUEBA-VEND")
+        Assert.Equal(2, Assert.Single(abiertas).cuota)
     End Sub
 
     <Fact>
@@ -366,6 +401,14 @@ Public Class AccountingTests
         ' The VAT book of June holds the line, whatever the days asked within the month.
         Assert.Equal(enLibro.id, Assert.Single(libro_iva_linea.FillListByFilter(Conn(), #6/15/2020#, #6/15/2020#, True)).libro_diario_id)
         Assert.Empty(libro_iva_linea.FillListByFilter(Conn(), #7/1/2020#, #7/31/2020#))
+
+        ' A reconciled process with two bank expenses keeps its line once.
+        Dim conGastos = Linea(CTA_IVA, 5D, 0D, "PRUEBA-IVA3", #6/7/2020#, 99000051)
+        Grabar(conGastos)
+        Ejecutar("DELETE FROM banco_gasto WHERE proceso_id=99000051")
+        Ejecutar("INSERT INTO banco_gasto (proceso_id) VALUES (99000051),(99000051)")
+        Ejecutar("INSERT INTO banco_conciliacion (libro_diario_id) VALUES (?p0)", conGastos.id)
+        Assert.Single(libro_diario.FillListIvaCompra(Conn(), #6/1/2020#, #6/30/2020#, controlarConcilBanc:=True).FindAll(Function(l) l.comprobante = "PRUEBA-IVA3"))
     End Sub
 
     <Fact>

@@ -157,7 +157,7 @@ Partial Public Class factura
                         Dim vendedores As String = String.Join(",", lstVendedorIds)
                         .CommandText += " And f.usuario_id In (" & vendedores & ")"
                     End If
-                    If lstSucIds IsNot Nothing Then
+                    If lstSucIds IsNot Nothing AndAlso lstSucIds.Count > 0 Then
                         Dim sucursales As String = String.Join(",", lstSucIds)
                         .CommandText += " And f.sucursal_id In (" & sucursales & ")"
                     End If

@@ -294,9 +294,8 @@ Public Class factura_extra
 
             cmm.Connection = _Conexion
             Try
-                ' Only importe is written. The row is found by factura_id alone, so moneda_id in
-                ' the object is not changed in the table.
-                cmm.CommandText = "UPDATE factura_extra SET importe=?importe WHERE factura_id=?factura_id"
+                ' Only importe is written, on the row of this factura_id and moneda_id.
+                cmm.CommandText = "UPDATE factura_extra SET importe=?importe WHERE factura_id=?factura_id AND moneda_id=?moneda_id"
 
                 cmm.Parameters.Add("?factura_id", MySqlDbType.UInt32, 10).Value = factura_id
                 cmm.Parameters.Add("?moneda_id", MySqlDbType.UInt24, 5).Value = moneda_id
@@ -378,8 +377,7 @@ Public Class factura_extra
             cmm.Transaction = t
             cmm.Connection = _Conexion
             Try
-                ' Removes every row for this factura_id, whatever its moneda_id.
-                cmm.CommandText = "DELETE FROM factura_extra WHERE factura_id=?factura_id"
+                cmm.CommandText = "DELETE FROM factura_extra WHERE factura_id=?factura_id AND moneda_id=?moneda_id"
 
                 cmm.Parameters.Add("?factura_id", MySqlDbType.UInt32, 10).Value = factura_id
                 cmm.Parameters.Add("?moneda_id", MySqlDbType.UInt24, 5).Value = moneda_id

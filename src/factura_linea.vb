@@ -408,21 +408,19 @@ Partial Public Class factura_linea
     End Property
 
     ''' <summary>
-    ''' The main amount counts only when the invoice's settled flag equals conciliado, while extra
-    ''' prices are picked by their own flag. The discount is subtracted in any case, and interest is
-    ''' left out.
+    ''' The main amount, less the discount, counts only when the invoice's settled flag equals
+    ''' conciliado, while extra prices are picked by their own flag. Interest is left out.
     ''' </summary>
     Public ReadOnly Property v_SubtotalCotizadoAFecha(ByVal conciliado As Boolean, ByVal fechahora As Date) As Decimal
         Get
             If fechahora = Nothing Then
-                Dim vCotizarFactura = IIf(Factura.conciliado = conciliado, Moneda.Cotizar(cantidad * precio), 0)
+                Dim vCotizarFactura = IIf(Factura.conciliado = conciliado, Moneda.Cotizar(cantidad * precio) - Moneda.Cotizar(bonificacion), 0)
                 Dim vSumaCotiazrFacturaLinPrec = lst_Factura_Linea_Precio.FindAll(Function(x) x.conciliado = conciliado).Sum(Function(x) x.Moneda.Cotizar(x.importe))
-                Return (vCotizarFactura + vSumaCotiazrFacturaLinPrec) - Moneda.Cotizar(bonificacion)
+                Return (vCotizarFactura + vSumaCotiazrFacturaLinPrec)
 
             End If
-            Return (IIf(Factura.conciliado = conciliado, Moneda.CotizarAFecha(cantidad * precio, fechahora), 0) +
-                lst_Factura_Linea_Precio.FindAll(Function(x) x.conciliado = conciliado).Sum(Function(x) x.Moneda.CotizarAFecha(x.importe, fechahora))) -
-                    Moneda.CotizarAFecha(bonificacion, fechahora)
+            Return (IIf(Factura.conciliado = conciliado, Moneda.CotizarAFecha(cantidad * precio, fechahora) - Moneda.CotizarAFecha(bonificacion, fechahora), 0) +
+                lst_Factura_Linea_Precio.FindAll(Function(x) x.conciliado = conciliado).Sum(Function(x) x.Moneda.CotizarAFecha(x.importe, fechahora)))
         End Get
     End Property
 End Class

@@ -104,6 +104,7 @@ Public Class fiscal
 			Return _pto_vta_id
 		End Get
 		Set(ByVal value As Integer)
+			If value <> _pto_vta_id Then _Pto_vta = Nothing
 			_pto_vta_id = value
 		End Set
 	End Property
@@ -122,8 +123,8 @@ Public Class fiscal
 	Private _Pto_vta As pto_vta
 	Public Property Pto_vta() As pto_vta
         Get
-            ' The lookup runs once. After the first read, changing pto_vta_id does not refresh
-            ' this object, so set Pto_vta as well or leave it Nothing before the first read.
+            ' The lookup runs once per pto_vta_id: changing pto_vta_id clears this object, so the
+            ' next read resolves it again.
             If _Pto_vta Is Nothing Then
                 _Pto_vta = New pto_vta
                 ' With pto_vta_id 0, or no match in the shared lstPtoVta, an empty pto_vta is
@@ -142,7 +143,7 @@ Public Class fiscal
 
     Private _Sucursal As sucursal
     ''' <summary>
-    ''' Goes through Pto_vta, so it depends on the same one-time resolution from pto_vta_id.
+    ''' Goes through Pto_vta, so it follows pto_vta_id the same way.
     ''' </summary>
     Public ReadOnly Property Sucursal() As sucursal
         Get
@@ -565,8 +566,7 @@ Public Class fiscal
     End Property
 
     ''' <summary>
-    ''' Reads through Sucursal and Pto_vta, so it reflects the point of sale resolved on first
-    ''' access.
+    ''' Reads through Sucursal and Pto_vta, so it reflects the point of sale of pto_vta_id.
     ''' </summary>
     Public ReadOnly Property v_Sucursal() As String
         Get

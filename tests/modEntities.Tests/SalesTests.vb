@@ -93,6 +93,8 @@ Public Class SalesTests
         Dim leida = Leer(f)
         Dim l = leida.lst_FacturaLinea
         Assert.Equal({229.9D, 110D, 130D}, l.Select(Function(x) x.v_Subtotal))
+        ' Counted for the other settled flag, the discounted line adds nothing, not minus its discount.
+        Assert.Equal(0D, l(0).v_Subtotal(False))
         Assert.Equal({39.9D, 10D, 21D}, l.Select(Function(x) x.vMontoTotalIvaPeso))
         Assert.Equal(9D, l(2).v_montoSuntuarioPeso)
         ' In its own currency the dollar line is 11; a line in another currency counts nothing there.
@@ -137,6 +139,12 @@ Public Class SalesTests
         Next
         Dim extra As New factura_extra With {.factura_id = f.id, .moneda_id = DOLAR, .importe = 5}
         extra.Insert(Sesion.Conn())
+        ' Saving and deleting the invoice's extra in another currency leaves the dollar one as it is.
+        Dim enPesos As New factura_extra With {.factura_id = f.id, .moneda_id = PESOS, .importe = 7}
+        enPesos.Insert(Sesion.Conn())
+        enPesos.importe = 8
+        enPesos.Update(Sesion.Conn())
+        enPesos.Delete(Sesion.Conn())
 
         Dim leida = Leer(f)
         Dim linea = leida.lst_FacturaLinea.Single
@@ -216,6 +224,27 @@ Public Class SalesTests
         leida2.FillByorden(o.id, Sesion.Conn())
         Assert.Equal(fl.id, leida2.lst_FacturaLinea.Single.id)
         Assert.Equal(f.v_PrefijoTipoNro & " " & vbCrLf, leida2.v_NroFacturasCliente)
+    End Sub
+
+    <Fact>
+    Public Sub Factura_UltimaDeCadaEntidadYPorLineaDePromocion()
+        Dim entidad = Numero()
+        Dim vieja = NuevaFactura(True)
+        vieja.entidad_id = entidad
+        vieja.fecha = Date.Today.AddDays(-1)
+        vieja.Update(Sesion.Conn())
+        Dim ultima = NuevaFactura(True)
+        ultima.entidad_id = entidad
+        ultima.Update(Sesion.Conn())
+        Assert.Equal(ultima.id, factura.FillListUltimaFacturaByEntidadIds(New List(Of Integer) From {entidad}, Sesion.Conn()).Single.id)
+
+        ' Empty seller and branch lists filter nothing.
+        Dim l As New factura_linea With {.factura_id = ultima.id, .moneda_id = PESOS, .cantidad = 1, .precio = 1, .promocion_linea_id = entidad}
+        l.Insert(Sesion.Conn())
+        Dim porPromocion = factura.FillListByPromocionLineas(Sesion.Conn(), Date.Today, Date.Today, New List(Of Integer) From {entidad}, New List(Of Integer), New List(Of Integer))
+        Assert.Contains(ultima.id, porPromocion.Select(Function(x) x.id))
+        ' A branch missing from the session's list gives an empty branch.
+        Assert.Equal(0, (New factura With {.sucursal_id = entidad}).Sucursal.id)
     End Sub
 #End Region
 
@@ -689,6 +718,14 @@ Public Class SalesTests
         Assert.Equal(abierto.id, fiscal_lote.FillListAbierto(impresora.id).Single.id)
         Assert.Equal(43, fiscal_lote.ReturnLastNro(pv, impresora.id))
         Assert.Equal(1, fiscal_lote.ReturnLastNro(pv + 1, impresora.id))
+        ' Moved to another point of sale, the printer is saved with that point's branch.
+        Dim suc = Numero()
+        Ejecutar("INSERT INTO pto_vta (id, nro, sucursal_id) VALUES (?p0, ?p0, ?p0)", suc)
+        ClsEnumerados.Instancia.lstPtoVta = Nothing
+        impresora.pto_vta_id = suc
+        impresora.Update(Sesion.Conn())
+        Ejecutar("DELETE FROM pto_vta WHERE id=?p0", suc)
+        Assert.Equal(impresora.id, fiscal.FillListBySucursal(suc, Sesion.Conn()).Single.id)
 
         Dim a = NuevaFactura(True, tipo:="A")
         NuevaLinea(a, PESOS, 1, 100, 21)

@@ -392,7 +392,7 @@ Public Class orden_pickeo
 
     ReadOnly Property vUsuarioResponsable As String
         Get
-            Return UsuarioResponsable.ApeyNom
+            Return If(UsuarioResponsable?.ApeyNom, "")
         End Get
     End Property
 

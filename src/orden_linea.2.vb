@@ -62,7 +62,7 @@ Partial Public Class orden_linea
     ''' <summary>
     ''' Lines whose date falls in the range, with both ends inclusive. A sucursal_id of 0 means
     ''' every branch of the session company. A proveedor_id of 0 or less skips the supplier filter.
-    ''' Pass Nothing, not an empty list, to skip the state filter.
+    ''' Nothing or an empty list skips the state filter.
     ''' </summary>
     Public Shared Function FillListByFilter(ByRef _Conexion As MySql.Data.MySqlClient.MySqlConnection, desde As Date,
                                             hasta As Date, Optional sucursal_id As Integer = 0, Optional lstEstados As List(Of String) = Nothing,
@@ -88,7 +88,7 @@ Partial Public Class orden_linea
                     .CommandText += " AND (o.sucursal_id IN (" & ClsVariablesSesion.Instancia.Empresa.StringIdsSucursales & ") OR o.sucursal_origen_id IN (" & ClsVariablesSesion.Instancia.Empresa.StringIdsSucursales & "))"
                 End If
 
-                If Not lstEstados Is Nothing Then
+                If Not lstEstados Is Nothing AndAlso lstEstados.Count > 0 Then
                     Dim nombresEstados As New List(Of String)
                     ' Each state gets its own numbered placeholder and parameter. Two states
                     ' produce "IN (?estado0,?estado1)".

@@ -678,8 +678,7 @@ WHERE empresa_id=?empresa_id AND proveedor_id = ?proveedor_id AND id NOT IN (SEL
                 'Esto me obliga a que se usen joins en la nueva solución del detalle
                 If lstRetencionIds IsNot Nothing AndAlso lstRetencionIds.Count > 0 Then
                     ' This inner join is added only when filtering by withholdings. An order with
-                    ' several matching withholdings then appears once per match, because the query
-                    ' has no GROUP BY.
+                    ' several matching withholdings appears once, through the GROUP BY below.
                     .CommandText &= String.Format(" JOIN orden_pago_retencion opr ON opr.orden_pago_id = {0}.id{1}", prefijo, vbCrLf)
                 End If
                 .CommandText &= " WHERE 1=1"
@@ -715,6 +714,7 @@ WHERE empresa_id=?empresa_id AND proveedor_id = ?proveedor_id AND id NOT IN (SEL
                 If lstRetencionIds IsNot Nothing AndAlso lstRetencionIds.Count > 0 Then
                     Dim retencionIds As String = String.Join(",", lstRetencionIds)
                     .CommandText &= " AND opr.retencion_id IN (" & retencionIds & ")"
+                    .CommandText &= " GROUP BY o.id"
                 End If
 
                 .CommandText &= "

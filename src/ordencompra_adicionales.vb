@@ -549,13 +549,14 @@ Partial Public Class ordencompra
     ''' Every public writable property is set to Nothing: ids become 0, dates take their default,
     ''' and cached related objects and lines are dropped and resolved again on next access. The id
     ''' is saved first because it is cleared too. If the row no longer exists, the object stays
-    ''' blank.
+    ''' blank. nomb_sucursal and nro_comprobante are skipped: their setters write into Sucursal and
+    ''' Factura, which would cache empty objects before the reload.
     ''' </summary>
     Public Sub Refresh()
         Dim l_id As Integer = id
         Dim myProperties = Me.GetType.GetProperties
         For Each Myprop In myProperties
-            If Myprop.CanWrite AndAlso Myprop.GetSetMethod().IsPublic Then
+            If Myprop.CanWrite AndAlso Myprop.GetSetMethod().IsPublic AndAlso Myprop.Name <> "nomb_sucursal" AndAlso Myprop.Name <> "nro_comprobante" Then
                 Myprop.SetValue(Me, Nothing, Nothing)
             End If
         Next

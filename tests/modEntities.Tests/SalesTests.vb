@@ -448,6 +448,41 @@ Public Class SalesTests
     End Sub
 
     <Fact>
+    Public Sub Orden_DeUnTaller_SinLasYaIncluidasEnUnaOrdenDePago()
+        Dim suc = SucursalDeSesion()
+        Try
+            Dim taller = Numero()
+            Dim pagada As New orden With {.nro_orden = "1-" & Sello(), .sucursal_id = suc.id, .fecha_hora = Date.Now}
+            pagada.Insert(Sesion.Conn())
+            Dim impaga As New orden With {.nro_orden = "1-" & Sello(), .sucursal_id = suc.id, .fecha_hora = Date.Now}
+            impaga.Insert(Sesion.Conn())
+            For Each o In {pagada, impaga}
+                Dim envio As New orden_linea With {.orden_id = o.id, .proveedor_id = taller, .sucursal_id = suc.id, .estado = orden_linea.ENVIADA, .fechahora = Date.Now}
+                envio.Insert(Sesion.Conn())
+            Next
+            Dim op As New orden_pago With {.proveedor_id = taller, .empresa_id = suc.empresa_id, .fechahora = Date.Now}
+            op.Insert(Sesion.Conn())
+            Ejecutar("INSERT INTO orden_pago_linea (orden_pago_id, orden_id, importe) VALUES (?p0, ?p1, 100)", op.id, pagada.id)
+            Assert.Equal({impaga.id}, orden.FillListByProveedor(Sesion.Conn(), taller).Select(Function(x) x.id))
+            ' With no state chosen, the lines of every state are listed.
+            Assert.Equal(2, orden_linea.FillListByFilter(Sesion.Conn(), Date.Today, Date.Today, suc.id, New List(Of String), taller).Count)
+        Finally
+            ClsVariablesSesion.Instancia.Sucursal = Nothing
+            ClsVariablesSesion.Instancia.Empresa = Nothing
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Orden_RelacionadasQueSeNombranEntreSi_SeListanUnaVez()
+        Dim a As New orden With {.nro_orden = "1-" & Sello(), .sucursal_id = 1}
+        a.Insert(Sesion.Conn())
+        Dim b As New orden With {.nro_orden = "1-" & Sello(), .sucursal_id = 1}
+        b.Insert(Sesion.Conn())
+        Ejecutar("INSERT INTO orden_producto_stk (orden_id, adicionales) VALUES (?p0, CONCAT('orden_relacionada=', ?p1)), (?p1, CONCAT('orden_relacionada=', ?p0))", a.id, b.id)
+        Assert.Equal({b.id}, orden.lstOrdenesRelacionadas(a).Select(Function(x) x.id))
+    End Sub
+
+    <Fact>
     Public Sub OrdenLinea_ConExtraordinarias_CuestaSusTrabajosYMaterialesDeTaller()
         Dim o As New orden With {.nro_orden = "1-" & Sello(), .sucursal_id = 1}
         o.Insert(Sesion.Conn())
@@ -498,6 +533,9 @@ Public Class SalesTests
         op.Insert(Sesion.Conn())
         Insertar("INSERT INTO orden_pickeo_entrega (orden_pickeo_id, orden_entrega_id) VALUES (?p0, ?p1)", op.id, oe)
         Assert.True(orden_pickeo.ReturnLastNro() > CInt(op.nro_orden.Split("-"c)(1)))
+        ' Listed without a state filter, the order with a line is found.
+        Insertar("INSERT INTO orden_pickeo_linea (orden_pickeo_id) VALUES (?p0)", op.id)
+        Assert.Contains(orden_pickeo.FillListByPropiasBySucursal(Date.Today, Date.Today, Sucursal:=New sucursal With {.id = 1}), Function(x) x.id = op.id)
 
         Dim leer = Function()
                        Dim x As New orden_pickeo
@@ -592,6 +630,15 @@ Public Class SalesTests
             Assert.Equal({850D, 20D}, filas.Select(Function(x) CDec(x.v_DisponibleC)))
             Assert.Equal({1150D, 20D}, filas.Select(Function(x) CDec(x.v_DisponibleR)))
             Assert.Equal(ret, CType(filas(1).objeto, orden_pago_retencion).id)
+
+            ' Filtered by two of its withholdings, the order comes once.
+            Insertar("INSERT INTO orden_pago_retencion (fecha, nro_retencion, importe_retenido, orden_pago_id, retencion_id) VALUES (NOW(), ?p0, 5, ?p1, 8)", Sello(), op.id)
+            Assert.Single(orden_pago.FillListByFilter(Sesion.Conn(), lstRetencionIds:=New List(Of Integer) From {7, 8}), Function(x) x.id = op.id)
+            ' A line's journal entry takes its number of instalments, not the instalment it is.
+            Dim enCuotas As New orden_pago_linea
+            enCuotas.setAdicional("cuota", "2")
+            enCuotas.setAdicional("cuotas", "6")
+            Assert.Equal(6, enCuotas.crearLibroDiario().cuotas)
         Finally
             ClsVariablesSesion.Instancia.Sucursal = Nothing
             ClsVariablesSesion.Instancia.Empresa = Nothing
@@ -642,9 +689,47 @@ Public Class SalesTests
             Assert.Equal("Rem.: " & vivo.num_remito, leida.vNroRemitos)
             Assert.Equal("Fact.: " & f.nro_factura, leida.vNroFacturas)
             Assert.Equal(1034.6D, leida.v_total)
+
+            ' A line whose only invoice is voided shows the order's own invoice.
+            oc.factura_id = f.id
+            oc.Factura = f
+            oc.Update(Sesion.Conn())
+            Dim soloAnulada As New ordencompra_linea With {.ordencompra_id = oc.id, .producto_id = 7, .descripcion = "X", .cantidad = 1, .importe = 1}
+            soloAnulada.Insert(Sesion.Conn())
+            Ejecutar("INSERT INTO ordencompra_linea_comprobante_linea (ordencompra_linea_id, factura_linea_id, cantidad) VALUES (?p0, ?p1, 1)", soloAnulada.id, flAnulada.id)
+            Assert.Equal("Fact.: " & f.nro_factura, soloAnulada.vNroFacturas)
+            ' Read again, the order resolves its branch and its invoice.
+            ClsEnumerados.Instancia.lst_Sucursal = Nothing
+            leida.Refresh()
+            Assert.Equal(suc.id, leida.Sucursal.id)
+            Assert.Equal(f.id, leida.Factura.id)
         Finally
             ClsVariablesSesion.Instancia.Sucursal = Nothing
             ClsVariablesSesion.Instancia.Empresa = Nothing
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub OrdenCompra_UsuarioConRoles_NoVeLasDeProveedoresConUnaCategoriaRestringida()
+        Dim usuario = ClsVariablesSesion.Instancia.Usuario
+        Dim suc = Insertar("INSERT INTO sucursal (nombre) VALUES ('Prueba')")
+        Dim rol = Insertar("INSERT INTO rol (nombre) VALUES ('Compras prueba')")
+        Dim categoria = Numero()
+        Dim restringido = Insertar("INSERT INTO proveedor (razon_social) VALUES ('Prueba')")
+        Dim libre = Insertar("INSERT INTO proveedor (razon_social) VALUES ('Prueba')")
+        ' The first category is restricted for the role, the other two are not.
+        Ejecutar("INSERT INTO proveedor_proveedor_categoria (proveedor_id, proveedor_categoria_id) VALUES (?p0, ?p2), (?p0, ?p2 + 1), (?p1, ?p2 + 1), (?p1, ?p2 + 2)", restringido, libre, categoria)
+        Dim restriccion = Insertar("INSERT INTO rol_restriccion (rol_id) VALUES (?p0)", rol)
+        Ejecutar("INSERT INTO rol_restriccion_linea (rol_restriccion_id, proveedor_categoria_id) VALUES (?p0, ?p1)", restriccion, categoria)
+        For Each p In {restringido, libre}
+            Dim oc As New ordencompra With {.nro_orden = "0001-" & Sello(), .sucursal_id = suc, .fecha = Date.Today, .proveedor_id = p}
+            oc.Insert(Sesion.Conn())
+        Next
+        Try
+            ClsVariablesSesion.Instancia.Usuario = New usuario With {.lst_UsuarioRol = New List(Of usuario_rol) From {New usuario_rol With {.rol_id = rol}}}
+            Assert.Equal({libre}, ordencompra.FillListOrdenesCompraxSucursal(Sesion.Conn(), suc).Select(Function(x) x.proveedor_id))
+        Finally
+            ClsVariablesSesion.Instancia.Usuario = usuario
         End Try
     End Sub
 

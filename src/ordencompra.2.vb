@@ -856,7 +856,7 @@ Public Class ordencompra
             ' number is listed once.
             Dim _lst = (From ocl In lst_OrdencompraLinea
                         From oclcl In ocl.lst_ordencompra_linea_comprobante_linea
-                        Where oclcl.factura_linea_id > 0 AndAlso Not oclcl.Factura_linea.Factura.anulado
+                        Where oclcl.factura_linea_id > 0 AndAlso oclcl.Factura_linea.Factura.anulado = 0
                         Group By nro = oclcl.Factura_linea.Factura.nro_factura Into b = Group
                         Select nro).ToList
 #Disable Warning BC42016 ' Se obtuvo una conversión implícita de "Long" a "Microsoft.VisualBasic.Collection".

@@ -693,7 +693,7 @@ Public Class ordencompra_linea
             ' The presence test counts only links to invoices that are not annulled. The loop
             ' below lists only invoices that are not annulled.
             If lst_ordencompra_linea_comprobante_linea.FindAll(Function(x) x.factura_linea_id > 0 AndAlso x.Factura_linea.Factura.anulado = 0).Count > 0 Then
-                For Each fact In lst_ordencompra_linea_comprobante_linea.FindAll(Function(x) x.factura_linea_id > 0 AndAlso Not x.Factura_linea.Factura.anulado).ToList.GroupBy(Function(oclcl) oclcl.Factura_linea.Factura.nro_factura, Function(nro_factura, b) New With {.nro_factura = nro_factura, .b = b}).Select(Function(b) b.nro_factura).ToList
+                For Each fact In lst_ordencompra_linea_comprobante_linea.FindAll(Function(x) x.factura_linea_id > 0 AndAlso x.Factura_linea.Factura.anulado = 0).ToList.GroupBy(Function(oclcl) oclcl.Factura_linea.Factura.nro_factura, Function(nro_factura, b) New With {.nro_factura = nro_factura, .b = b}).Select(Function(b) b.nro_factura).ToList
                     nroFacturas &= fact & " / "
                 Next
                 nroFacturas = "Fact.: " & nroFacturas.Trim().TrimEnd("/")

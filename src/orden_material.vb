@@ -453,7 +453,7 @@ Public Class orden_material
         If Fila("pertenece") IsNot DBNull.Value Then
             O.pertenece = Fila("pertenece")
         Else
-            O.pertenece = False
+            O.pertenece = ""
         End If
 
         If Fila("orden_id") IsNot DBNull.Value Then

@@ -118,8 +118,8 @@ Public Class orden_material
         Get
             ' Ratio of the charged amount to list cost. For example, importe 150, cantidad 2 and
             ' v_Precio 50 give 1.5, and CalcularPrecio(50, 2, 1.5) returns 150 again. A zero list
-            ' price yields 0.
-            Return If(Material.v_Precio <> 0, importe / (cantidad * Material.v_Precio), 0)
+            ' price or a zero quantity yields 0.
+            Return If(Material.v_Precio <> 0 AndAlso cantidad <> 0, importe / (cantidad * Material.v_Precio), 0)
         End Get
     End Property
 

@@ -150,9 +150,8 @@ Public Class orden_material
     Public ReadOnly Property vCoeficiente() As Decimal
         Get
             ' Ratio of the charged amount to list cost, e.g. importe 110, cantidad 2, precio 50
-            ' gives 1.1. Only a zero price is guarded, so cantidad must be nonzero whenever the
-            ' price is not, or the Decimal division throws.
-            If Material.v_Precio <> 0 Then
+            ' gives 1.1. A zero price or a zero quantity yields 0.
+            If Material.v_Precio <> 0 AndAlso cantidad <> 0 Then
                 Return importe / (cantidad * Material.v_Precio)
             Else
                 Return 0

@@ -317,9 +317,8 @@ Public Class orden_costo_material
             Comando.Transaction = tran
             Comando.Connection = _Conexion
             Try
-                ' Removes every row of this order, whatever its costo_material_id, so deleting one
-                ' cost also deletes the other material costs of the same order.
-                Comando.CommandText = "DELETE FROM orden_costo_material WHERE orden_id=?orden_id"
+                ' Removes only the row of this order and this costo_material_id.
+                Comando.CommandText = "DELETE FROM orden_costo_material WHERE orden_id=?orden_id AND costo_material_id=?costo_material_id"
                 Comando.Parameters.Add("?orden_id", MySqlDbType.Int32, 10).Value = orden_id
                 Comando.Parameters.Add("?costo_material_id", MySqlDbType.Int32, 10).Value = costo_material_id
 

@@ -386,7 +386,7 @@ Public Class orden_entrega_retiro_linea
         Dim prm As New MySqlParameter()
         Dim tran As MySqlTransaction
         Using comm As New MySqlCommand()
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then
                 tran = _Conexion.BeginTransaction()
             Else
@@ -436,7 +436,7 @@ Public Class orden_entrega_retiro_linea
         Dim prm As New MySqlParameter()
         Dim tran As MySqlTransaction
         Using comm As New MySqlCommand()
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then
                 tran = _Conexion.BeginTransaction()
             Else
@@ -487,7 +487,7 @@ Public Class orden_entrega_retiro_linea
         Dim prm As New MySqlParameter()
         Dim tran As MySqlTransaction
         Using comm As New MySqlCommand()
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State <> ConnectionState.Open Then _Conexion.Open()
             If _tran Is Nothing Then
                 tran = _Conexion.BeginTransaction()
             Else

@@ -369,8 +369,8 @@ Public Class nota_pedido_linea
         If _tran Is Nothing Then Tran.Rollback()
         Throw New Exception(ex.Message)
       End Try
-      Me.id = CInt(Cmd.LastInsertedId)
-      Return CInt(Cmd.LastInsertedId)
+      If Cmd.LastInsertedId > 0 Then Me.id = CInt(Cmd.LastInsertedId)
+      Return Me.id
     End Using
   End Function
 

@@ -163,4 +163,17 @@ Public Class SalesTablasTests
         d.FillByforma_pago_sucursal(0, cn)
         Assert.Equal(2, d.sucursal_id)
     End Sub
+
+    <Fact>
+    Public Sub OrdenCostoMaterial_BorrarUnCosto_DejaLosOtrosDeLaOrden()
+        Dim cn = Sesion.Conn()
+        Dim n = Azar.Next(100000, 999999)
+        For Each k In {1, 2}
+            Dim ocm As New orden_costo_material With {.orden_id = n, .costo_material_id = k}
+            ocm.Insert(cn)
+        Next
+        Dim borrar As New orden_costo_material With {.orden_id = n, .costo_material_id = 1}
+        borrar.Delete(cn)
+        Assert.Equal(2, orden_costo_material.FillListByOrden(n, cn).Single.costo_material_id)
+    End Sub
 End Class

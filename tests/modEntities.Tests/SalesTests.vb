@@ -526,6 +526,17 @@ Public Class SalesTests
     End Sub
 
     <Fact>
+    Public Sub OrdenMaterial_SinCantidadNiPertenencia_CoeficienteCeroYPertenenciaVacia()
+        Dim mat = Insertar("INSERT INTO material (mej, moneda_id) VALUES ('Prueba', ?p0)", DOLAR)
+        ClsEnumerados.Instancia.lstMaterial = Nothing
+        Dim id = Insertar("INSERT INTO orden_material (material_id, cantidad, importe) VALUES (?p0, 0, 50)", mat)
+        Dim om As New orden_material
+        om.FillByorden_material(id, Sesion.Conn())
+        Assert.Equal("", om.pertenece)
+        Assert.Equal(0D, om.vCoeficiente)
+    End Sub
+
+    <Fact>
     Public Sub Pickeo_SuEstadoSigueLoPendienteDeSusOrdenesDeEntrega()
         Dim oe = Insertar("INSERT INTO orden_entrega (nro_orden, tipo) VALUES (?p0, 'ENTREGA')", Sello())
         Dim oel = Insertar("INSERT INTO orden_entrega_linea (orden_entrega_id, producto_id, cantidad, descripcion) VALUES (?p0, 7, 5, 'X')", oe)

@@ -457,7 +457,7 @@ Public Class bien_uso
 		Dim _MySqlTransaction As MySqlTransaction
 
 		Using _MySqlCommand As New MySqlCommand
-			If (_Conexion Is Nothing) Then
+			If _Conexion.State = ConnectionState.Closed Then
 				_Conexion.Open()
 			End If
 			If (_tran Is Nothing) Then
@@ -532,7 +532,7 @@ Public Class bien_uso
 		Dim _MySqlTransaction As MySqlTransaction
 
 		Using _MySqlCommand As New MySqlCommand
-			If (_Conexion Is Nothing) Then
+			If _Conexion.State = ConnectionState.Closed Then
 				_Conexion.Open()
 			End If
 			If (_tran Is Nothing) Then
@@ -600,7 +600,7 @@ Public Class bien_uso
 		Dim _MySqlParameter As New MySqlParameter
 		Dim _MySqlTransaction As MySqlTransaction
 		Using _MySqlCommand As New MySqlCommand
-			If (_Conexion Is Nothing) Then
+			If _Conexion.State = ConnectionState.Closed Then
 				_Conexion.Open()
 			End If
 			If (_tran Is Nothing) Then
@@ -674,7 +674,7 @@ Public Class bien_uso
 		Dim _MySqlTransaction As MySqlTransaction
 
 		Using _MySqlCommand As New MySqlCommand
-			If (_Conexion Is Nothing) Then
+			If _Conexion.State = ConnectionState.Closed Then
 				_Conexion.Open()
 			End If
 			If (_tran Is Nothing) Then

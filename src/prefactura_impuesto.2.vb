@@ -275,7 +275,7 @@ WHERE factura_id IN (" & FilterIds & ")"
         Dim _Param = New MySqlParameter()
         Dim _InternalTran As MySqlTransaction
         Using _Command As MySqlCommand = New MySqlCommand()
-            If (_Conexion Is Nothing) Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If (_tran Is Nothing) Then
@@ -325,7 +325,7 @@ WHERE factura_id IN (" & FilterIds & ")"
         Dim _Param = New MySqlParameter()
         Dim _InternalTran As MySqlTransaction
         Using _Command As MySqlCommand = New MySqlCommand()
-            If (_Conexion Is Nothing) Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If (_tran Is Nothing) Then
@@ -368,7 +368,7 @@ WHERE factura_id IN (" & FilterIds & ")"
         Dim _Param = New MySqlParameter()
         Dim _InternalTran As MySqlTransaction
         Using _Command As MySqlCommand = New MySqlCommand()
-            If (_Conexion Is Nothing) Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If (_tran Is Nothing) Then
@@ -418,7 +418,7 @@ WHERE factura_id IN (" & FilterIds & ")"
         Dim _Param = New MySqlParameter()
         Dim _InternalTran As MySqlTransaction
         Using _Command As MySqlCommand = New MySqlCommand()
-            If (_Conexion Is Nothing) Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If (_tran Is Nothing) Then

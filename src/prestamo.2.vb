@@ -377,7 +377,7 @@ Public Class prestamo
 
         Using cmd As New MySqlCommand
 
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             ' When the caller passes a transaction, the command joins it and the caller must
             ' commit or roll back. Otherwise the method opens its own transaction and ends it
             ' here.
@@ -447,7 +447,7 @@ Public Class prestamo
 
         Using cmd As New MySqlCommand
 
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then Tran = _Conexion.BeginTransaction Else Tran = _tran
             cmd.Transaction = Tran
             cmd.Connection = _Conexion
@@ -508,7 +508,7 @@ Public Class prestamo
 
         Using cmd As New MySqlCommand
 
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then Tran = _Conexion.BeginTransaction Else Tran = _tran
             cmd.Transaction = Tran
             cmd.Connection = _Conexion
@@ -578,7 +578,7 @@ Public Class prestamo
 
         Using cmd As New MySqlCommand
 
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             If _tran Is Nothing Then Tran = _Conexion.BeginTransaction Else Tran = _tran
             cmd.Transaction = Tran
             cmd.Connection = _Conexion

@@ -247,7 +247,7 @@ Public Class pto_vta_fiscal
         Dim Param As New MySqlParameter
         Dim tran As MySqlTransaction
         Using Comm As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -321,7 +321,7 @@ Public Class pto_vta_fiscal
         Dim Param As New MySqlParameter
         Dim tran As MySqlTransaction
         Using Comm As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -383,7 +383,7 @@ Public Class pto_vta_fiscal
         Dim Param As New MySqlParameter
         Dim tran As MySqlTransaction
         Using Comm As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then
@@ -451,7 +451,7 @@ Public Class pto_vta_fiscal
         Dim Param As New MySqlParameter
         Dim tran As MySqlTransaction
         Using Comm As New MySqlCommand
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
             If _tran Is Nothing Then

@@ -140,7 +140,7 @@ Public Class sf_guard_group_permission
         Dim miTransaccion As MySql.Data.MySqlClient.MySqlTransaction
 
         Using _MySqlCommand = New MySql.Data.MySqlClient.MySqlCommand()
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
 
@@ -188,7 +188,7 @@ Public Class sf_guard_group_permission
         Dim miTransaccion As MySql.Data.MySqlClient.MySqlTransaction
 
         Using _MySqlCommand = New MySql.Data.MySqlClient.MySqlCommand()
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
 
@@ -234,7 +234,7 @@ Public Class sf_guard_group_permission
         Dim miTransaccion As MySql.Data.MySqlClient.MySqlTransaction
 
         Using _MySqlCommand = New MySql.Data.MySqlClient.MySqlCommand()
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
 
@@ -287,7 +287,7 @@ Public Class sf_guard_group_permission
         Dim miTransaccion As MySql.Data.MySqlClient.MySqlTransaction
 
         Using _MySqlCommand = New MySql.Data.MySqlClient.MySqlCommand()
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
 

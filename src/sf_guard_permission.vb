@@ -143,7 +143,7 @@ Public Class sf_guard_permission
         Dim miTransaccion As MySql.Data.MySqlClient.MySqlTransaction
 
         Using _MySqlCommand = New MySql.Data.MySqlClient.MySqlCommand()
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
 
@@ -218,7 +218,7 @@ Public Class sf_guard_permission
         Dim miTransaccion As MySql.Data.MySqlClient.MySqlTransaction
 
         Using _MySqlCommand = New MySql.Data.MySqlClient.MySqlCommand()
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
 
@@ -288,7 +288,7 @@ Public Class sf_guard_permission
         Dim miTransaccion As MySql.Data.MySqlClient.MySqlTransaction
 
         Using _MySqlCommand = New MySql.Data.MySqlClient.MySqlCommand()
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
 
@@ -369,7 +369,7 @@ Public Class sf_guard_permission
         Dim miTransaccion As MySql.Data.MySqlClient.MySqlTransaction
 
         Using _MySqlCommand = New MySql.Data.MySqlClient.MySqlCommand()
-            If _Conexion Is Nothing Then
+            If _Conexion.State = ConnectionState.Closed Then
                 _Conexion.Open()
             End If
 

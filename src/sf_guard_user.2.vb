@@ -347,7 +347,7 @@ Public Class sf_guard_user
         Dim _localTran As MySqlTransaction
         Using Cmd As New MySqlCommand
             With Cmd
-                If _Conexion Is Nothing Then _Conexion.Open()
+                If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
                 If _tran Is Nothing Then
                     _localTran = _Conexion.BeginTransaction
                 Else
@@ -442,7 +442,7 @@ Public Class sf_guard_user
         Dim _localTran As MySqlTransaction
         Using Cmd As New MySqlCommand
             With Cmd
-                If _Conexion Is Nothing Then _Conexion.Open()
+                If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
                 If _tran Is Nothing Then
                     _localTran = _Conexion.BeginTransaction
                 Else
@@ -538,7 +538,7 @@ Public Class sf_guard_user
         Dim _localTran As MySqlTransaction
         Using Cmd As New MySqlCommand
             With Cmd
-                If _Conexion Is Nothing Then _Conexion.Open()
+                If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
                 If _tran Is Nothing Then
                     _localTran = _Conexion.BeginTransaction
                 Else
@@ -640,7 +640,7 @@ Public Class sf_guard_user
         Dim _localTran As MySqlTransaction
         Using Cmd As New MySqlCommand
             With Cmd
-                If _Conexion Is Nothing Then _Conexion.Open()
+                If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
                 If _tran Is Nothing Then
                     _localTran = _Conexion.BeginTransaction
                 Else

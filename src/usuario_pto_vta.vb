@@ -223,7 +223,7 @@ Public Class usuario_pto_vta
     Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
         Dim _Err As New MySqlParameter
         Using Cmd As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             Dim tran As MySqlTransaction
             If _tran Is Nothing Then
                 tran = _Conexion.BeginTransaction()
@@ -249,7 +249,7 @@ Public Class usuario_pto_vta
     Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
         Dim _Err As New MySqlParameter
         Using Cmd As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             Dim tran As MySqlTransaction
             If _tran Is Nothing Then
                 tran = _Conexion.BeginTransaction()
@@ -282,7 +282,7 @@ Public Class usuario_pto_vta
     Public Function InsertUpdate(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
         Dim _Err As New MySqlParameter
         Using Cmd As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             Dim tran As MySqlTransaction
             If _tran Is Nothing Then
                 tran = _Conexion.BeginTransaction()
@@ -313,7 +313,7 @@ Public Class usuario_pto_vta
     Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
         Dim _Err As New MySqlParameter
         Using Cmd As New MySqlCommand
-            If _Conexion Is Nothing Then _Conexion.Open()
+            If _Conexion.State = ConnectionState.Closed Then _Conexion.Open()
             Dim tran As MySqlTransaction
             If _tran Is Nothing Then
                 tran = _Conexion.BeginTransaction()

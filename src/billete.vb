@@ -72,8 +72,8 @@ Public Class billete
             If _Moneda Is Nothing Then
                 _Moneda = New moneda()
                 If _moneda_id > 0 Then
-                    ' First throws when no currency in the enumerated list has this id.
-                    _Moneda = ClsEnumerados.Instancia.lst_Moneda.Where(Function(m) m.id = moneda_id).First()
+                    ' An id missing from the enumerated list leaves the empty moneda.
+                    _Moneda = If(ClsEnumerados.Instancia.lst_Moneda.FirstOrDefault(Function(m) m.id = moneda_id), _Moneda)
                 End If
             End If
             Return _Moneda

@@ -64,13 +64,12 @@ Public Class comision_devengada
     Private _Usuario As usuario
     Public Property Usuario As usuario
         Get
-            ' Users come from the in-memory list in ClsEnumerados, not the database. First throws
-            ' InvalidOperationException when no user in that list has this id. Ids of 0 or less
-            ' give an empty usuario.
+            ' Users come from the in-memory list in ClsEnumerados, not the database. An id missing
+            ' from that list, or an id of 0 or less, gives an empty usuario.
             If _Usuario Is Nothing Then
                 _Usuario = New usuario
                 If usuario_id > 0 Then
-                    _Usuario = ClsEnumerados.Instancia.lst_Usuario.Where(Function(u) u.id = _usuario_id).First
+                    _Usuario = If(ClsEnumerados.Instancia.lst_Usuario.FirstOrDefault(Function(u) u.id = _usuario_id), _Usuario)
                 End If
             End If
             Return _Usuario
@@ -83,12 +82,12 @@ Public Class comision_devengada
     Private _comision As comision
     Public Property Comision As comision
         Get
-            ' Same rule as Usuario: an id missing from lstComision makes First throw, and an id of
-            ' 0 or less gives an empty comision.
+            ' Same rule as Usuario: an id missing from lstComision, or an id of 0 or less,
+            ' gives an empty comision.
             If _comision Is Nothing Then
                 _comision = New comision
                 If comision_id > 0 Then
-                    _comision = ClsEnumerados.Instancia.lstComision.Where(Function(c) c.id = _comision_id).First
+                    _comision = If(ClsEnumerados.Instancia.lstComision.FirstOrDefault(Function(c) c.id = _comision_id), _comision)
                 End If
             End If
             Return _comision

@@ -21,10 +21,8 @@ Public Class costo_material
             If _Material Is Nothing Then
                 _Material = New material
                 If _material_id > 0 Then
-                    ' First throws when lstMaterial has no entry with this id, so the id must
-                    ' exist in that list before Material, v_costo or the description properties
-                    ' are read.
-                    _Material = ClsEnumerados.Instancia.lstMaterial.Where(Function(m) m.id = material_id).First
+                    ' An id missing from lstMaterial leaves the empty material.
+                    _Material = If(ClsEnumerados.Instancia.lstMaterial.FirstOrDefault(Function(m) m.id = material_id), _Material)
                 End If
             End If
             Return _Material

@@ -63,9 +63,8 @@ Public Class estilo_propiedad
                 ' With no parent id this stays an empty estilo_control with id 0, and that
                 ' empty object is what gets kept.
                 If (_estilo_control_id > 0 AndAlso Me.estilo_control_id > 0) Then
-                    ' The cache must hold a style with this id; First throws
-                    ' InvalidOperationException when it does not.
-                    _Estilo_control = ClsEnumerados.Instancia.lst_estilo_control.Where(Function(ec) ec.id = Me.estilo_control_id).First
+                    ' An id missing from the cache leaves the empty estilo_control.
+                    _Estilo_control = If(ClsEnumerados.Instancia.lst_estilo_control.FirstOrDefault(Function(ec) ec.id = Me.estilo_control_id), _Estilo_control)
                 End If
             End If
             Return _Estilo_control

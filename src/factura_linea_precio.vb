@@ -31,10 +31,10 @@ Public Class factura_linea_precio
             If _Moneda Is Nothing Then
                 _Moneda = New moneda
                 If _moneda_id > 0 Then
-                    ' First throws if lst_Moneda has no currency with this id. The result is
+                    ' An id missing from lst_Moneda leaves the empty moneda. The result is
                     ' cached, so changing moneda_id later does not refresh Moneda until it is set
                     ' again.
-                    _Moneda = ClsEnumerados.Instancia.lst_Moneda.Where(Function(m) m.id = _moneda_id).First
+                    _Moneda = If(ClsEnumerados.Instancia.lst_Moneda.FirstOrDefault(Function(m) m.id = _moneda_id), _Moneda)
                 End If
             End If
             Return _Moneda

@@ -75,15 +75,15 @@ Partial Public Class material
 	End Property
 	''' <summary>
 	''' Resolved once and cached, so a later change to moneda_id does not refresh it. With
-	''' moneda_id 0 or less an empty moneda is cached; First throws if no currency in lst_Moneda
-	''' has that id.
+	''' moneda_id 0 or less or an id missing from lst_Moneda an empty
+	''' moneda is cached.
 	''' </summary>
 	Public Property Moneda() As moneda 
 		Get
 			If _moneda Is Nothing Then
 				_moneda = New moneda 
 				If moneda_id > 0 Then
-					_moneda = ClsEnumerados.Instancia.lst_Moneda.Where(Function(m) m.id = moneda_id).First()
+					_moneda = If(ClsEnumerados.Instancia.lst_Moneda.FirstOrDefault(Function(m) m.id = moneda_id), _moneda)
 				End If
 			End If
 			Return _moneda

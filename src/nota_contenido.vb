@@ -17,11 +17,11 @@ Public Class nota_contenido
         End Set
         Get
             ' The branch is looked up once and cached. Later changes to sucursal_origen_id do not
-            ' refresh it; assign Nothing to force a new lookup. First throws if no loaded branch
-            ' has this id.
+            ' refresh it; assign Nothing to force a new lookup. An id no loaded branch has
+            ' gives an empty sucursal.
             If _Sucursal_Origen Is Nothing Then
                 _Sucursal_Origen = New sucursal
-                _Sucursal_Origen = ClsEnumerados.Instancia.lst_Sucursal.Where(Function(s) s.id = sucursal_origen_id).ToList().First
+                _Sucursal_Origen = If(ClsEnumerados.Instancia.lst_Sucursal.FirstOrDefault(Function(s) s.id = sucursal_origen_id), _Sucursal_Origen)
             End If
             Return _Sucursal_Origen
         End Get
@@ -32,10 +32,10 @@ Public Class nota_contenido
         End Set
         Get
             ' Same caching as the sending branch: it is kept after sucursal_destino_id changes,
-            ' and First throws when the id is not in the list.
+            ' and an id not in the list gives an empty sucursal.
             If _Sucursal_Destino Is Nothing Then
                 _Sucursal_Destino = New sucursal
-                _Sucursal_Destino = ClsEnumerados.Instancia.lst_Sucursal.Where(Function(s) s.id = sucursal_destino_id).ToList().First
+                _Sucursal_Destino = If(ClsEnumerados.Instancia.lst_Sucursal.FirstOrDefault(Function(s) s.id = sucursal_destino_id), _Sucursal_Destino)
             End If
             Return _Sucursal_Destino
         End Get

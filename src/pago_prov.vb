@@ -655,10 +655,10 @@ WHERE proveedor_id=?proveedor_id AND fecha BETWEEN ?fecha1 AND ?fecha2"
         Get
             If _Forma_pago Is Nothing Then
                 _Forma_pago = New forma_pago
-                ' First throws if the cached Formas_Pago list has no entry with this id. With
-                ' forma_pago_id zero an empty forma_pago is kept, and its nombre is what
+                ' With forma_pago_id zero, or an id the cached Formas_Pago list has not, an empty
+                ' forma_pago is kept, and its nombre is what
                 ' v_Detalle starts from.
-                If Me.forma_pago_id > 0 Then _Forma_pago = ClsEnumerados.Instancia.Formas_Pago.Where(Function(f) f.id = Me.forma_pago_id).First
+                If Me.forma_pago_id > 0 Then _Forma_pago = If(ClsEnumerados.Instancia.Formas_Pago.FirstOrDefault(Function(f) f.id = Me.forma_pago_id), _Forma_pago)
             End If
             Return _Forma_pago
         End Get

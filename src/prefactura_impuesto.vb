@@ -106,15 +106,15 @@ WHERE factura_id IN (" & strIds & ")"
         End Set
     End Property
     ''' <summary>
-    ''' Resolved from the cached tax list, not the database. First throws InvalidOperationException
-    ''' when no cached tax has this id. With impuesto_id 0 it returns an empty impuesto.
+    ''' Resolved from the cached tax list, not the database. With impuesto_id 0, or an
+    ''' id no cached tax has, it returns an empty impuesto.
     ''' </summary>
     Public Property Impuesto() As impuesto
         Get
             If _Impuesto Is Nothing Then
                 _Impuesto = New impuesto
                 If Me._impuesto_id > 0 Then
-                    _Impuesto = ClsEnumerados.Instancia.lst_impuesto.Where(Function(i) i.id = Me.impuesto_id).First()
+                    _Impuesto = If(ClsEnumerados.Instancia.lst_impuesto.FirstOrDefault(Function(i) i.id = Me.impuesto_id), _Impuesto)
                 End If
             End If
             Return _Impuesto

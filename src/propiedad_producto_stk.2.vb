@@ -81,9 +81,9 @@ Partial Public Class propiedad_producto_stk
         Get
             If _Propiedad Is Nothing Then
                 _Propiedad = New propiedad()
-                ' When propiedad_id is zero or less, this returns an empty propiedad. Otherwise
-                ' the id must exist in lst_Propiedad or First throws, and the result stays cached.
-                If propiedad_id > 0 Then _Propiedad = ClsEnumerados.Instancia.lst_Propiedad.Where(Function(p) p.id = propiedad_id).First
+                ' When propiedad_id is zero or less, this returns an empty propiedad. So does an
+                ' id missing from lst_Propiedad, and the result stays cached.
+                If propiedad_id > 0 Then _Propiedad = If(ClsEnumerados.Instancia.lst_Propiedad.FirstOrDefault(Function(p) p.id = propiedad_id), _Propiedad)
 
             End If
             Return _Propiedad

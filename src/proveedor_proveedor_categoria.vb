@@ -184,9 +184,9 @@ Public Class proveedor_proveedor_categoria
 				_Proveedor_categoria = New proveedor_categoria
 				If _proveedor_categoria_id > 0 Then
 					' Cached on first read and not refreshed when proveedor_categoria_id changes
-					' later. An id of 0 or less keeps an empty category. An id missing from the
-					' cached list makes First throw.
-					_Proveedor_categoria = ClsEnumerados.Instancia.Proveedor_Categorias.Where(Function(p) p.id = proveedor_categoria_id).First
+					' later. An id of 0 or less, or one missing from the cached list,
+					' keeps an empty category.
+					_Proveedor_categoria = If(ClsEnumerados.Instancia.Proveedor_Categorias.FirstOrDefault(Function(p) p.id = proveedor_categoria_id), _Proveedor_categoria)
 				End If
 			End If
 			Return _Proveedor_categoria

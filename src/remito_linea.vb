@@ -1871,9 +1871,9 @@ Public Class remito_linea
             If _Deposito_Origen Is Nothing Then
                 _Deposito_Origen = New deposito
                 If _deposito_origen_id > 0 Then
-                    ' The id must exist in ClsEnumerados.Instancia.lst_Deposito; First throws
-                    ' InvalidOperationException otherwise. An id of 0 gives an empty deposito.
-                    _Deposito_Origen = ClsEnumerados.Instancia.lst_Deposito.Where(Function(d) d.id = _deposito_origen_id).First
+                    ' An id of 0, or one missing from ClsEnumerados.Instancia.lst_Deposito, gives an
+                    ' empty deposito.
+                    _Deposito_Origen = If(ClsEnumerados.Instancia.lst_Deposito.FirstOrDefault(Function(d) d.id = _deposito_origen_id), _Deposito_Origen)
                 End If
 
             End If
@@ -1891,7 +1891,7 @@ Public Class remito_linea
             If _Deposito_Destino Is Nothing Then
                 _Deposito_Destino = New deposito
                 If _deposito_destino_id > 0 Then
-                    _Deposito_Destino = ClsEnumerados.Instancia.lst_Deposito.Where(Function(d) d.id = _deposito_destino_id).First
+                    _Deposito_Destino = If(ClsEnumerados.Instancia.lst_Deposito.FirstOrDefault(Function(d) d.id = _deposito_destino_id), _Deposito_Destino)
                 End If
 
             End If

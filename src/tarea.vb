@@ -829,10 +829,10 @@ WHERE t.estado <> ?ExcluirEstado"
         Get
             If _Tarea_categoria Is Nothing Then
                 _Tarea_categoria = New tarea_categoria
-                ' With id 0 this returns an empty category. A positive id missing from the cached
-                ' category list makes First throw. The result is cached from then on.
+                ' With id 0 this returns an empty category. So does a positive id missing from the
+                ' cached category list. The result is cached from then on.
                 If _tarea_categoria_id > 0 Then
-                    _Tarea_categoria = ClsEnumerados.Instancia.lst_TareaCategoria.Where(Function(tc) tc.id = tarea_categoria_id).First
+                    _Tarea_categoria = If(ClsEnumerados.Instancia.lst_TareaCategoria.FirstOrDefault(Function(tc) tc.id = tarea_categoria_id), _Tarea_categoria)
                 End If
             End If
 
@@ -848,10 +848,10 @@ WHERE t.estado <> ?ExcluirEstado"
         Get
             If _Usuario_registro Is Nothing Then
                 _Usuario_registro = New usuario
-                ' The registro id must exist in the cached user list, otherwise First throws
-                ' InvalidOperationException; an id of 0 is not handled separately. The result is
+                ' A registro id missing from the cached user list, 0 included, gives an empty
+                ' usuario. The result is
                 ' cached, so later changes to usuario_id_registro do not reload it.
-                _Usuario_registro = ClsEnumerados.Instancia.lst_Usuario.Where(Function(u) u.id = usuario_id_registro).First
+                _Usuario_registro = If(ClsEnumerados.Instancia.lst_Usuario.FirstOrDefault(Function(u) u.id = usuario_id_registro), _Usuario_registro)
             End If
 
             Return _Usuario_registro
@@ -865,9 +865,9 @@ WHERE t.estado <> ?ExcluirEstado"
         Get
             If _Usuario_responsable Is Nothing Then
                 _Usuario_responsable = New usuario
-                ' Same rule as the registro user: the id must be present in the cached user list,
-                ' or First throws, and the value is kept after the first read.
-                _Usuario_responsable = ClsEnumerados.Instancia.lst_Usuario.Where(Function(u) u.id = usuario_id_responsable).First
+                ' Same rule as the registro user: an id missing from the cached user list gives
+                ' an empty usuario, and the value is kept after the first read.
+                _Usuario_responsable = If(ClsEnumerados.Instancia.lst_Usuario.FirstOrDefault(Function(u) u.id = usuario_id_responsable), _Usuario_responsable)
             End If
 
             Return _Usuario_responsable

@@ -59,10 +59,10 @@ Public Class tarjeta_liquidacion_acreditacion
             If _Ingreso_tipo Is Nothing Then
                 _Ingreso_tipo = New ingreso_tipo
                 If Me._ingreso_tipo_id > 0 Then
-                    ' First throws if lstIngresoTipo has no entry with this id. The result is
+                    ' An id missing from lstIngresoTipo leaves the empty ingreso_tipo. The result is
                     ' cached, so changing ingreso_tipo_id later does not refresh this object. An
                     ' id of zero or less yields an empty ingreso_tipo instead of a lookup.
-                    _Ingreso_tipo = ClsEnumerados.Instancia.lstIngresoTipo.Where(Function(it) it.id = Me.ingreso_tipo_id).First
+                    _Ingreso_tipo = If(ClsEnumerados.Instancia.lstIngresoTipo.FirstOrDefault(Function(it) it.id = Me.ingreso_tipo_id), _Ingreso_tipo)
                 End If
             End If
             Return _Ingreso_tipo

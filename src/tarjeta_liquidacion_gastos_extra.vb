@@ -25,10 +25,10 @@ Public Class tarjeta_liquidacion_gastos_extra
             ' does not refresh it; set Gasto_tipo to Nothing to reload.
             If _Gasto_tipo Is Nothing Then
                 _Gasto_tipo = New gasto_tipo
-                ' With id 0 an empty gasto_tipo is returned. With an id missing from
-                ' lst_Gasto_tipoTodos, First throws InvalidOperationException.
+                ' With id 0 an empty gasto_tipo is returned. So is it with an id
+                ' missing from lst_Gasto_tipoTodos.
                 If _gasto_tipo_id > 0 Then
-                    _Gasto_tipo = ClsEnumerados.Instancia.lst_Gasto_tipoTodos.Where(Function(gt) gt.id = gasto_tipo_id).First
+                    _Gasto_tipo = If(ClsEnumerados.Instancia.lst_Gasto_tipoTodos.FirstOrDefault(Function(gt) gt.id = gasto_tipo_id), _Gasto_tipo)
                 End If
             End If
             Return _Gasto_tipo
@@ -60,11 +60,11 @@ Public Class tarjeta_liquidacion_gastos_extra
     Private _impuesto As impuesto
     Public Property Impuesto() As impuesto
         Get
-            ' There is no id > 0 guard here, so First throws InvalidOperationException whenever
-            ' lst_impuesto has no entry with impuesto_id, including id 0.
+            ' With no entry in lst_impuesto for impuesto_id, 0 included, an empty impuesto is
+            ' returned.
             If _impuesto Is Nothing Then
                 _impuesto = New impuesto
-                _impuesto = ClsEnumerados.Instancia.lst_impuesto.Where(Function(i) i.id = impuesto_id).First
+                _impuesto = If(ClsEnumerados.Instancia.lst_impuesto.FirstOrDefault(Function(i) i.id = impuesto_id), _impuesto)
             End If
             Return _impuesto
         End Get

@@ -172,13 +172,13 @@ Partial Public Class transferencia
 
     Public Property SucursalOrigen As sucursal
         Get
-            ' Taken from the cached branch list, not the database. First throws when the id is not
-            ' in that list. Changing sucursal_origen later does not replace a branch already
+            ' Taken from the cached branch list, not the database. An id not in that list gives an
+            ' empty sucursal. Changing sucursal_origen later does not replace a branch already
             ' cached.
             If _SucursalOrigen Is Nothing Then
                 _SucursalOrigen = New sucursal
                 If _sucursal_origen > 0 Then
-                    _SucursalOrigen = ClsEnumerados.Instancia.lst_Sucursal.Where(Function(s) s.id = sucursal_origen).First
+                    _SucursalOrigen = If(ClsEnumerados.Instancia.lst_Sucursal.FirstOrDefault(Function(s) s.id = sucursal_origen), _SucursalOrigen)
                 End If
             End If
             Return _SucursalOrigen
@@ -194,7 +194,7 @@ Partial Public Class transferencia
             If _SucursalDestino Is Nothing Then
                 _SucursalDestino = New sucursal
                 If _sucursal_destino > 0 Then
-                    _SucursalDestino = ClsEnumerados.Instancia.lst_Sucursal.Where(Function(s) s.id = sucursal_destino).First
+                    _SucursalDestino = If(ClsEnumerados.Instancia.lst_Sucursal.FirstOrDefault(Function(s) s.id = sucursal_destino), _SucursalDestino)
                 End If
             End If
             Return _SucursalDestino
@@ -226,11 +226,11 @@ Partial Public Class transferencia
 
     Public Property UsuarioRegistro As usuario
         Get
-            ' Users come from the cached list, and First throws when the id is absent.
+            ' Users come from the cached list, and an absent id gives an empty usuario.
             If _UsuarioRegistro Is Nothing Then
                 _UsuarioRegistro = New usuario
                 If _usuario_registro > 0 Then
-                    _UsuarioRegistro = ClsEnumerados.Instancia.lst_Usuario.Where(Function(u) u.id = usuario_registro).First
+                    _UsuarioRegistro = If(ClsEnumerados.Instancia.lst_Usuario.FirstOrDefault(Function(u) u.id = usuario_registro), _UsuarioRegistro)
                 End If
             End If
             Return _UsuarioRegistro
@@ -247,7 +247,7 @@ Partial Public Class transferencia
             If _UsuarioRecibio Is Nothing Then
                 _UsuarioRecibio = New usuario
                 If _usuario_recibio > 0 Then
-                    _UsuarioRecibio = ClsEnumerados.Instancia.lst_Usuario.Where(Function(u) u.id = usuario_recibio).First
+                    _UsuarioRecibio = If(ClsEnumerados.Instancia.lst_Usuario.FirstOrDefault(Function(u) u.id = usuario_recibio), _UsuarioRecibio)
                 End If
             End If
             Return _UsuarioRecibio

@@ -182,7 +182,7 @@ Partial Public Class libro_diario
  LEFT JOIN recibo ra ON ra.anulado=l.proceso_id
  WHERE (c.moneda_id=l.moneda_id OR m.moneda_base_id=c.moneda_id) AND l.entidad_id=?cliente_id
 "
-                If lstCuentaIds IsNot Nothing Then
+                If lstCuentaIds IsNot Nothing AndAlso lstCuentaIds.Count > 0 Then
                     .CommandText &= " AND c.id IN (" & ListaToString(lstCuentaIds) & ")
 "
                 Else
@@ -198,7 +198,7 @@ Partial Public Class libro_diario
                 .CommandText &= " AND l.reg_real=?reg_real"
                 .Parameters.AddWithValue("?reg_real", RegReal)
 
-                If lstSucursalesIds IsNot Nothing Then
+                If lstSucursalesIds IsNot Nothing AndAlso lstSucursalesIds.Count > 0 Then
                     Dim StrSucursalesIds As String = ListaToString(lstSucursalesIds)
                     .CommandText += " AND l.sucursal_id IN (" & StrSucursalesIds & ")"
                 Else

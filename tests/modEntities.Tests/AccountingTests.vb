@@ -250,6 +250,8 @@ Public Class AccountingTests
         ' By date of operation the invoice's lines take its id and date, the others the process's.
         Dim lineas = libro_diario.FillEstCtaCliFechaOperacion(ENTIDAD, #4/1/2020#, #5/31/2020#, lstCuentaIds:=New List(Of Integer) From {CTA_A})
         Assert.Equal(4, lineas.Count)
+        ' An empty branch list filters as no list: the company's branches.
+        Assert.Equal(4, libro_diario.FillEstCtaCliFechaOperacion(ENTIDAD, #4/1/2020#, #5/31/2020#, lstSucursalesIds:=New List(Of Integer), lstCuentaIds:=New List(Of Integer) From {CTA_A}).Count)
         Assert.Equal(3, lineas.Where(Function(l) l.vencimiento = #4/1/2020# AndAlso l.proceso_id = 99000011).Count)
         Assert.Equal(99000012, lineas.Last.id)
         Dim saldo = Assert.Single(libro_diario.FillEstCtaCliFechaOperacion(ENTIDAD, #4/1/2020#, #5/31/2020#, agruparParaSaldo:=True, lstCuentaIds:=New List(Of Integer) From {CTA_A}))

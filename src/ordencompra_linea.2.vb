@@ -664,7 +664,7 @@ Public Class ordencompra_linea
             ' annulled, count as invoiced. An invoice link without a delivery note does not
             ' lower this figure. The result has no lower bound and goes negative when linked
             ' quantities exceed cantidad.
-            Dim cantidadFacturas As Decimal = lst_ordencompra_linea_comprobante_linea.Where(Function(x As ordencompra_linea_comprobante_linea) x.factura_linea_id <> 0 AndAlso Not x.Factura_linea.Factura.anulado AndAlso (x.remito_linea_id <> 0 AndAlso Not x.Remito_linea.Remito.anulado)).Sum(Function(x As ordencompra_linea_comprobante_linea) x.cantidad)
+            Dim cantidadFacturas As Decimal = lst_ordencompra_linea_comprobante_linea.Where(Function(x As ordencompra_linea_comprobante_linea) x.factura_linea_id <> 0 AndAlso x.Factura_linea.Factura.anulado = 0 AndAlso (x.remito_linea_id <> 0 AndAlso Not x.Remito_linea.Remito.anulado)).Sum(Function(x As ordencompra_linea_comprobante_linea) x.cantidad)
             Dim cantidadPendiente As Decimal = cantidadTotal - cantidadFacturas
             Return cantidadPendiente
         End Get
@@ -770,7 +770,7 @@ Public Class ordencompra_linea
             ' Starts from the received quantity, not from cantidad. It then subtracts links
             ' that have both an invoice line and a delivery-note line that are not annulled.
             Dim cantidadPendiente As Decimal = vCantidadRecibida
-            Dim cantidadFacs = lst_ordencompra_linea_comprobante_linea.Where(Function(x As ordencompra_linea_comprobante_linea) x.factura_linea_id <> 0 AndAlso Not x.Factura_linea.Factura.anulado AndAlso (x.remito_linea_id <> 0 AndAlso Not x.Remito_linea.Remito.anulado)) _
+            Dim cantidadFacs = lst_ordencompra_linea_comprobante_linea.Where(Function(x As ordencompra_linea_comprobante_linea) x.factura_linea_id <> 0 AndAlso x.Factura_linea.Factura.anulado = 0 AndAlso (x.remito_linea_id <> 0 AndAlso Not x.Remito_linea.Remito.anulado)) _
                 .Sum(Function(x As ordencompra_linea_comprobante_linea) x.cantidad)
             cantidadPendiente = cantidadPendiente - cantidadFacs
             Return cantidadPendiente

@@ -364,13 +364,11 @@ Public Class proveedor
                 .CommandText = "SELECT " & CAMPOS & " FROM proveedor p 
  JOIN entidad e ON p.entidad_id=e.id
 "
-                ' When the user has roles, suppliers with a category restricted for any of those
-                ' roles are excluded, and suppliers with no category always pass. The LEFT JOIN
-                ' gives one row per category, so a supplier passes if at least one of its category
-                ' rows is unrestricted. The GROUP BY below collapses those rows.
+                ' When the user has roles, suppliers with any category restricted for any of those
+                ' roles are excluded, and suppliers with no category always pass.
                 If ClsVariablesSesion.Instancia.Usuario.StringIdsRoles.Trim.Length > 0 Then
-                    .CommandText &= " LEFT JOIN proveedor_proveedor_categoria ppc ON ppc.proveedor_id=p.id
- WHERE (ISNULL(ppc.proveedor_categoria_id) OR   ppc.proveedor_categoria_id NOT IN (SELECT rrl.proveedor_categoria_id FROM rol_restriccion rr JOIN rol_restriccion_linea rrl on rrl.rol_restriccion_id=rr.id WHERE rr.rol_id IN (" & ClsVariablesSesion.Instancia.Usuario.StringIdsRoles & ") AND NOT ISNULL(rrl.proveedor_categoria_id))) 
+                    .CommandText &= " WHERE NOT EXISTS (SELECT 1 FROM proveedor_proveedor_categoria ppc WHERE ppc.proveedor_id=p.id
+ AND ppc.proveedor_categoria_id IN (SELECT rrl.proveedor_categoria_id FROM rol_restriccion rr JOIN rol_restriccion_linea rrl on rrl.rol_restriccion_id=rr.id WHERE rr.rol_id IN (" & ClsVariablesSesion.Instancia.Usuario.StringIdsRoles & ") AND NOT ISNULL(rrl.proveedor_categoria_id))) 
 "
                 Else
                     ' Lets every later filter start with AND whether or not the role clause was

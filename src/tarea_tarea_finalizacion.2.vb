@@ -183,7 +183,7 @@ End Sub
     Cmd.Transaction = tran
     Cmd.Connection = _Conexion
     Try
-     Cmd.CommandText = "UPDATE tarea_tarea_finalizacion SET WHERE tarea_id=?tarea_id"
+     Cmd.CommandText = "UPDATE tarea_tarea_finalizacion SET tarea_id=?tarea_id WHERE tarea_id=?tarea_id"
      Param = Cmd.Parameters.Add("?tarea_id", MySqlDbType.UInt32, 10)
      Param.Value = Me.tarea_id
      Param = Cmd.Parameters.Add("?tarea_finalizacion_id", MySqlDbType.UInt32, 5)
@@ -208,7 +208,7 @@ End Sub
     Cmd.Transaction = tran
     Cmd.Connection = _Conexion
     Try
-     Cmd.CommandText = "INSERT INTO tarea_tarea_finalizacion (tarea_id,tarea_finalizacion_id) VALUES (?tarea_id,?tarea_finalizacion_id)" & vbCrLf & " ON DUPLICATE KEY UPDATE"
+     Cmd.CommandText = "INSERT INTO tarea_tarea_finalizacion (tarea_id,tarea_finalizacion_id) VALUES (?tarea_id,?tarea_finalizacion_id)" & vbCrLf & " ON DUPLICATE KEY UPDATE tarea_finalizacion_id=?tarea_finalizacion_id"
      Param = Cmd.Parameters.Add("?tarea_id", MySqlDbType.UInt32, 10)
      Param.Value = Me.tarea_id
      Param = Cmd.Parameters.Add("?tarea_finalizacion_id", MySqlDbType.UInt32, 5)

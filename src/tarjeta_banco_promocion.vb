@@ -225,7 +225,7 @@ Public Class tarjeta_banco_promocion
             cmd.Transaction = tran
             cmd.Connection = _Conexion
             Try
-                cmd.CommandText = "UPDATE tarjeta_banco_promocion SET WHERE tarjeta_banco_id=?tarjeta_banco_id"
+                cmd.CommandText = "UPDATE tarjeta_banco_promocion SET tarjeta_banco_id=?tarjeta_banco_id WHERE tarjeta_banco_id=?tarjeta_banco_id"
                 param = cmd.Parameters.Add("?tarjeta_banco_id", MySql.Data.MySqlClient.MySqlDbType.UInt24, 5)
                 param.Value = tarjeta_banco_id
                 param = cmd.Parameters.Add("?tarjeta_promocion_id", MySql.Data.MySqlClient.MySqlDbType.UInt24, 5)
@@ -254,7 +254,7 @@ Public Class tarjeta_banco_promocion
             cmd.Transaction = tran
             cmd.Connection = _Conexion
             Try
-                cmd.CommandText = "INSERT INTO tarjeta_banco_promocion (tarjeta_banco_id,tarjeta_promocion_id) VALUES (?tarjeta_banco_id,?tarjeta_promocion_id)" & vbCrLf & " ON DUPLICATE KEY UPDATE"
+                cmd.CommandText = "INSERT INTO tarjeta_banco_promocion (tarjeta_banco_id,tarjeta_promocion_id) VALUES (?tarjeta_banco_id,?tarjeta_promocion_id)" & vbCrLf & " ON DUPLICATE KEY UPDATE tarjeta_promocion_id=?tarjeta_promocion_id"
                 param = cmd.Parameters.Add("?tarjeta_banco_id", MySql.Data.MySqlClient.MySqlDbType.UInt24, 5)
                 param.Value = tarjeta_banco_id
                 param = cmd.Parameters.Add("?tarjeta_promocion_id", MySql.Data.MySqlClient.MySqlDbType.UInt24, 5)

@@ -209,7 +209,7 @@ Public Class tarjeta_comercio_posnet
             Comm.Connection = _Conexion
 
             Try
-                Comm.CommandText = "UPDATE tarjeta_comercio_posnet SET WHERE posnet_id=?posnet_id"
+                Comm.CommandText = "UPDATE tarjeta_comercio_posnet SET posnet_id=?posnet_id WHERE posnet_id=?posnet_id"
                 oParam = Comm.Parameters.Add("?posnet_id", MySqlDbType.UInt24, 5)
                 oParam.Value = posnet_id
                 oParam = Comm.Parameters.Add("?tarjeta_comercio_id", MySqlDbType.UInt24, 5)
@@ -235,7 +235,7 @@ Public Class tarjeta_comercio_posnet
 
             Try
                 Comm.CommandText = "INSERT INTO tarjeta_comercio_posnet (posnet_id,tarjeta_comercio_id) VALUES (?posnet_id,?tarjeta_comercio_id)" & vbCrLf &
-                    " ON DUPLICATE KEY UPDATE"
+                    " ON DUPLICATE KEY UPDATE tarjeta_comercio_id=?tarjeta_comercio_id"
                 oParam = Comm.Parameters.Add("?posnet_id", MySqlDbType.UInt24, 5)
                 oParam.Value = posnet_id
                 oParam = Comm.Parameters.Add("?tarjeta_comercio_id", MySqlDbType.UInt24, 5)

@@ -320,7 +320,7 @@ Public Class tarjeta_promocion_comercio
 
             Try
                 With Cmd
-                    .CommandText = "UPDATE tarjeta_promocion_comercio SET WHERE tarjeta_comercio_id=?tarjeta_comercio_id"
+                    .CommandText = "UPDATE tarjeta_promocion_comercio SET tarjeta_comercio_id=?tarjeta_comercio_id WHERE tarjeta_comercio_id=?tarjeta_comercio_id"
 
                     Param = .Parameters.Add("?tarjeta_comercio_id", MySqlDbType.UInt24, 5)
                     Param.Value = tarjeta_comercio_id
@@ -371,7 +371,7 @@ Public Class tarjeta_promocion_comercio
                 With Cmd
                     .CommandText = "INSERT INTO tarjeta_promocion_comercio (tarjeta_comercio_id,tarjeta_promocion_id) " & _
                                    "VALUES (?tarjeta_comercio_id,?tarjeta_promocion_id)" & vbCrLf & _
-                                   " ON DUPLICATE KEY UPDATE"
+                                   " ON DUPLICATE KEY UPDATE tarjeta_promocion_id=?tarjeta_promocion_id"
 
                     Param = .Parameters.Add("?tarjeta_comercio_id", MySqlDbType.UInt24, 5)
                     Param.Value = tarjeta_comercio_id

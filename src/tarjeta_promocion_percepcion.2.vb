@@ -225,7 +225,7 @@ Public Class tarjeta_promocion_percepcion
             objCmd.Transaction = myTrans
             objCmd.Connection = _Conexion
             Try
-                objCmd.CommandText = "UPDATE tarjeta_promocion_percepcion SET WHERE tarjeta_promocion_id=?tarjeta_promocion_id"
+                objCmd.CommandText = "UPDATE tarjeta_promocion_percepcion SET tarjeta_promocion_id=?tarjeta_promocion_id WHERE tarjeta_promocion_id=?tarjeta_promocion_id"
                 _p = objCmd.Parameters.Add("?tarjeta_promocion_id", MySqlDbType.UInt24, 5)
                 _p.Value = tarjeta_promocion_id
                 _p = objCmd.Parameters.Add("?tarjeta_percepcion_id", MySqlDbType.UInt24, 5)
@@ -257,7 +257,7 @@ Public Class tarjeta_promocion_percepcion
             objCmd.Connection = _Conexion
             Try
                 objCmd.CommandText = "INSERT INTO tarjeta_promocion_percepcion (tarjeta_promocion_id,tarjeta_percepcion_id) VALUES (?tarjeta_promocion_id,?tarjeta_percepcion_id)" & vbCrLf
-                objCmd.CommandText += " ON DUPLICATE KEY UPDATE"
+                objCmd.CommandText += " ON DUPLICATE KEY UPDATE tarjeta_percepcion_id=?tarjeta_percepcion_id"
                 _p = objCmd.Parameters.Add("?tarjeta_promocion_id", MySqlDbType.UInt24, 5)
                 _p.Value = tarjeta_promocion_id
                 _p = objCmd.Parameters.Add("?tarjeta_percepcion_id", MySqlDbType.UInt24, 5)

@@ -290,7 +290,7 @@ Public Class trabajo_fornitura
             cmd.Connection = _Conexion
 
             Try
-                cmd.CommandText = "UPDATE trabajo_fornitura SET WHERE trabajo_precio_id=?trabajo_precio_id"
+                cmd.CommandText = "UPDATE trabajo_fornitura SET trabajo_precio_id=?trabajo_precio_id WHERE trabajo_precio_id=?trabajo_precio_id"
                 _Parameter = cmd.Parameters.Add("?trabajo_precio_id", MySqlDbType.UInt32, 10)
                 _Parameter.Value = trabajo_precio_id
                 _Parameter = cmd.Parameters.Add("?fornitura_id", MySqlDbType.UInt32, 10)
@@ -324,7 +324,7 @@ Public Class trabajo_fornitura
 
             Try
                 cmd.CommandText = "INSERT INTO trabajo_fornitura (trabajo_precio_id,fornitura_id) VALUES (?trabajo_precio_id,?fornitura_id)" & vbCrLf &
-                " ON DUPLICATE KEY UPDATE"
+                " ON DUPLICATE KEY UPDATE fornitura_id=fornitura_id"
                 _Parameter = cmd.Parameters.Add("?trabajo_precio_id", MySqlDbType.UInt32, 10)
                 _Parameter.Value = trabajo_precio_id
                 _Parameter = cmd.Parameters.Add("?fornitura_id", MySqlDbType.UInt32, 10)

@@ -10,14 +10,14 @@ Public Class billete
 
   ''' <summary>
   ''' The lookup runs once and is cached. Changing moneda_id afterwards does not refresh it. A
-  ''' moneda_id of 0 yields an empty moneda, and an id missing from lst_Moneda makes First throw.
+  ''' moneda_id of 0, or an id missing from lst_Moneda, yields an empty moneda.
   ''' </summary>
   Public Overloads Property Moneda As moneda
     Get
       If _Moneda Is Nothing Then
         _Moneda = New moneda
         If _moneda_id > 0 Then
-          _Moneda = ClsEnumerados.Instancia.lst_Moneda.Where(Function(m) m.id = moneda_id).First()
+          _Moneda = If(ClsEnumerados.Instancia.lst_Moneda.FirstOrDefault(Function(m) m.id = moneda_id), _Moneda)
         End If
       End If
       Return _Moneda

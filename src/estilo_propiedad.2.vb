@@ -66,9 +66,9 @@ Public Class estilo_propiedad
                 ' 0, never Nothing.
                 If Me._estilo_control_id > 0 Then
                     If estilo_control_id > 0 Then
-                        ' Looks only in the list held by ClsEnumerados.Instancia. First throws
-                        ' InvalidOperationException when no entry there has this id.
-                        _Estilo_control = ClsEnumerados.Instancia.lst_estilo_control.Where(Function(ec) ec.id = estilo_control_id).First
+                        ' Looks only in the list held by ClsEnumerados.Instancia. An id with no entry
+                        ' there leaves the empty estilo_control.
+                        _Estilo_control = If(ClsEnumerados.Instancia.lst_estilo_control.FirstOrDefault(Function(ec) ec.id = estilo_control_id), _Estilo_control)
                     End If
                 End If
             End If

@@ -178,8 +178,8 @@ Public Class material
             If _moneda Is Nothing Then
                 _moneda = New moneda
                 If moneda_id > 0 Then
-                    ' First throws when moneda_id is not in the enumerated currency list.
-                    _moneda = ClsEnumerados.Instancia.lst_Moneda.Where(Function(m) m.id = moneda_id).First
+                    ' A moneda_id not in the enumerated currency list leaves the empty moneda.
+                    _moneda = If(ClsEnumerados.Instancia.lst_Moneda.FirstOrDefault(Function(m) m.id = moneda_id), _moneda)
                 End If
 
             End If

@@ -450,9 +450,9 @@ Public Class orden_pago_linea
         Get
             If _cuenta Is Nothing Then
                 _cuenta = New cuenta
-                ' First throws InvalidOperationException when no account in the cached list
-                ' matches cuenta_id. The cuenta built on the line above is discarded either way.
-                _cuenta = ClsEnumerados.Instancia.Cuentas.Where(Function(c) c.id = cuenta_id).First
+                ' The cuenta built on the line above is kept when no account in the cached list
+                ' matches cuenta_id.
+                _cuenta = If(ClsEnumerados.Instancia.Cuentas.FirstOrDefault(Function(c) c.id = cuenta_id), _cuenta)
             End If
             Return _cuenta
         End Get

@@ -576,9 +576,9 @@ Public Class pago_prov
         Get
             If _Forma_pago Is Nothing Then
                 _Forma_pago = New forma_pago
-                ' First throws if forma_pago_id is not in the cached list of payment methods. A
-                ' zero id returns an empty forma_pago instead.
-                If forma_pago_id > 0 Then _Forma_pago = ClsEnumerados.Instancia.Formas_Pago.Where(Function(f As forma_pago) f.id = forma_pago_id).First
+                ' A zero id, or one not in the cached list of payment methods, returns an empty
+                ' forma_pago.
+                If forma_pago_id > 0 Then _Forma_pago = If(ClsEnumerados.Instancia.Formas_Pago.FirstOrDefault(Function(f As forma_pago) f.id = forma_pago_id), _Forma_pago)
             End If
             Return _Forma_pago
         End Get

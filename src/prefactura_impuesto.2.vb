@@ -108,16 +108,15 @@ WHERE factura_id IN (" & FilterIds & ")"
     Private _Impuesto As impuesto
 
     ''' <summary>
-    ''' Looked up once in the cached tax list. An id with no match makes First throw
-    ''' InvalidOperationException, unlike Modelo in producto_modelo, which falls back to an empty
-    ''' object.
+    ''' Looked up once in the cached tax list. An id with no match gives an empty
+    ''' impuesto, as Modelo in producto_modelo falls back to an empty object.
     ''' </summary>
     Public Property Impuesto() As impuesto
         Get
             If (_Impuesto Is Nothing) Then
                 _Impuesto = New impuesto()
                 If (_impuesto_id > 0) Then
-                    _Impuesto = ClsEnumerados.Instancia.lst_impuesto.Where(Function(i) i.id = impuesto_id).First()
+                    _Impuesto = If(ClsEnumerados.Instancia.lst_impuesto.FirstOrDefault(Function(i) i.id = impuesto_id), _Impuesto)
                 End If
             End If
             Return _Impuesto

@@ -1677,9 +1677,8 @@ Public Class remito_linea
             If _Deposito_Origen Is Nothing Then
                 _Deposito_Origen = New deposito
                 If _deposito_origen_id > 0 Then
-                    ' First() throws InvalidOperationException when the id is not in the cached
-                    ' deposit list.
-                    _Deposito_Origen = ClsEnumerados.Instancia.lst_Deposito.Where(Function(d) d.id = _deposito_origen_id).First()
+                    ' An id not in the cached deposit list leaves the empty deposito.
+                    _Deposito_Origen = If(ClsEnumerados.Instancia.lst_Deposito.FirstOrDefault(Function(d) d.id = _deposito_origen_id), _Deposito_Origen)
                 End If
             End If
             Return _Deposito_Origen
@@ -1695,7 +1694,7 @@ Public Class remito_linea
             If _Deposito_Destino Is Nothing Then
                 _Deposito_Destino = New deposito
                 If _deposito_destino_id > 0 Then
-                    _Deposito_Destino = ClsEnumerados.Instancia.lst_Deposito.Where(Function(d) d.id = _deposito_destino_id).First()
+                    _Deposito_Destino = If(ClsEnumerados.Instancia.lst_Deposito.FirstOrDefault(Function(d) d.id = _deposito_destino_id), _Deposito_Destino)
                 End If
             End If
             Return _Deposito_Destino

@@ -276,14 +276,14 @@ Public Class tarjeta_cuenta
 
     Public Property Localidad As localidad
         Get
-            ' An id of 0 yields an empty localidad, never Nothing. A positive id is looked up in
-            ' the cached list with First, which throws if the id is missing. The result is kept,
+            ' An id of 0 yields an empty localidad, never Nothing. So does a positive id missing
+            ' from the cached list. The result is kept,
             ' so changing localidad_id later does not refresh it; assign Nothing to force a new
             ' lookup.
             If _Localidad Is Nothing Then
                 _Localidad = New localidad
                 If _localidad_id > 0 Then
-                    _Localidad = ClsEnumerados.Instancia.lstLocalidadUsada.Where(Function(l) l.id = localidad_id).First
+                    _Localidad = If(ClsEnumerados.Instancia.lstLocalidadUsada.FirstOrDefault(Function(l) l.id = localidad_id), _Localidad)
                 End If
             End If
 
@@ -303,7 +303,7 @@ Public Class tarjeta_cuenta
             If _Tarjeta_cobro Is Nothing Then
                 _Tarjeta_cobro = New tarjeta_cobro
                 If _tarjeta_cobro_id > 0 Then
-                    _Tarjeta_cobro = ClsEnumerados.Instancia.lst_tarjeta_cobro.Where(Function(t) t.id = tarjeta_cobro_id).First
+                    _Tarjeta_cobro = If(ClsEnumerados.Instancia.lst_tarjeta_cobro.FirstOrDefault(Function(t) t.id = tarjeta_cobro_id), _Tarjeta_cobro)
                 End If
             End If
 
@@ -321,7 +321,7 @@ Public Class tarjeta_cuenta
             If _Tarjeta Is Nothing Then
                 _Tarjeta = New tarjeta
                 If _tarjeta_id > 0 Then
-                    _Tarjeta = ClsEnumerados.Instancia.lst_tarjeta.Where(Function(t) t.id = _tarjeta_id).First
+                    _Tarjeta = If(ClsEnumerados.Instancia.lst_tarjeta.FirstOrDefault(Function(t) t.id = _tarjeta_id), _Tarjeta)
                 End If
             End If
 
@@ -340,7 +340,7 @@ Public Class tarjeta_cuenta
             If _Tarjeta_Percepcion Is Nothing Then
                 _Tarjeta_Percepcion = New tarjeta_percepcion
                 If tarjeta_percepcion_id > 0 Then
-                    _Tarjeta_Percepcion = ClsEnumerados.Instancia.lst_tarjeta_percepcion.Where(Function(tp) tp.id = tarjeta_percepcion_id).First
+                    _Tarjeta_Percepcion = If(ClsEnumerados.Instancia.lst_tarjeta_percepcion.FirstOrDefault(Function(tp) tp.id = tarjeta_percepcion_id), _Tarjeta_Percepcion)
                 End If
             End If
 

@@ -109,12 +109,12 @@ Public Class tarjeta_liquidacion_gastos_extra
     Public Property Gasto_tipo As gasto_tipo
         Get
             ' Caches on first read and never refreshes, so changing gasto_tipo_id later leaves the
-            ' old object in place. An id of 0 or less yields an empty gasto_tipo. Any other id
-            ' must exist in lst_Gasto_tipoTodos, or First throws InvalidOperationException.
+            ' old object in place. An id of 0 or less yields an empty gasto_tipo. So does an id
+            ' missing from lst_Gasto_tipoTodos.
             If _Gasto_tipo Is Nothing Then
                 _Gasto_tipo = New gasto_tipo
                 If gasto_tipo_id > 0 Then
-                    _Gasto_tipo = ClsEnumerados.Instancia.lst_Gasto_tipoTodos.Where(Function(gt As gasto_tipo) gt.id = gasto_tipo_id).First
+                    _Gasto_tipo = If(ClsEnumerados.Instancia.lst_Gasto_tipoTodos.FirstOrDefault(Function(gt As gasto_tipo) gt.id = gasto_tipo_id), _Gasto_tipo)
                 End If
             End If
             Return _Gasto_tipo
@@ -141,11 +141,11 @@ Public Class tarjeta_liquidacion_gastos_extra
 
     Public Property Impuesto As impuesto
         Get
-            ' Unlike Gasto_tipo, zero is not guarded here. First throws InvalidOperationException
-            ' unless lst_impuesto holds an entry with this exact id, including 0.
+            ' Unlike Gasto_tipo, zero is not guarded here: unless lst_impuesto holds an entry with
+            ' this exact id, 0 included, an empty impuesto is returned.
             If _impuesto Is Nothing Then
                 _impuesto = New impuesto
-                _impuesto = ClsEnumerados.Instancia.lst_impuesto.Where(Function(i As impuesto) i.id = impuesto_id).First
+                _impuesto = If(ClsEnumerados.Instancia.lst_impuesto.FirstOrDefault(Function(i As impuesto) i.id = impuesto_id), _impuesto)
             End If
             Return _impuesto
         End Get

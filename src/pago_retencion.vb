@@ -482,7 +482,7 @@ Public Class pago_retencion
         ' Distinct ids, so each payment is read once in a single query. Records with the same
         ' pago_id end up sharing the same pago instance.
         Dim lstPagosIds As List(Of Integer) = lstPagoRetencion.Select(Function(p) p.pago_id).Distinct.ToList
-        Dim dst As List(Of pago_retencion)
+        Dim dst As List(Of pago_retencion) = lstPagoRetencion
         Dim lstPagos = pago.FillListByIds(lstPagosIds, ClsVariablesSesion.Instancia.getConn)
         pago.CargarRelaciones(lstPagos)
         For Each unPagoRet In lstPagoRetencion

@@ -203,7 +203,7 @@ Public Class pago_tarjeta
             ' used. Example for "FECHA CIERRE": reference day 20, dia_cierre 25, dia_cobro 5 gives
             ' day 25 of the same month, then day 5 of the following month.
             Dim _q = _tarjetas_cobros.OrderBy(Function(t) t.cuota)
-            If _q IsNot Nothing Then
+            If _q.Any() Then
                 _tarjetaCobro = _q.First()
 
                 Select Case _tarjetaCobro.tipo

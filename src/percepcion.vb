@@ -192,6 +192,9 @@ Public Class percepcion
                    End If
                Next
            End If
+           If nombres.Count = 0 Then
+               Return Datos
+           End If
            cmd.CommandText &= "WHERE provincia_id IN (" & String.Join(",", nombres) & ")"
            cmd.Connection = _Conexion
            Dim Da As New MySqlDataAdapter(cmd)

@@ -286,14 +286,15 @@ Partial Public Class pregunta
                 param.Value = baja
                 cmd.ExecuteNonQuery()
                 If _tran Is Nothing Then tran.Commit()
-                ' Waits until the user closes the box. With a caller's transaction this happens
-                ' before that transaction is committed.
-                MessageBox.Show("actualizado")
-
             Catch ex As Exception
                 If _tran Is Nothing Then tran.Rollback()
                 Throw New Exception(ex.Message)
             End Try
+            ' Waits until the user closes the box. Shown only after a commit made here, and only
+            ' when a user is present to close it.
+            If _tran Is Nothing AndAlso Environment.UserInteractive Then
+                MessageBox.Show("actualizado")
+            End If
             Return True
         End Using
 

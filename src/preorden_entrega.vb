@@ -84,9 +84,9 @@ Public Class preorden_entrega
             ' The lookup runs again on each Get for as long as the cache is Nothing.
             If (_Usuario Is Nothing) Then
                 _Usuario = New usuario()
-                ' The lookup runs only when entidad_id is above zero; otherwise a blank usuario is
+                ' The lookup runs only when usuario_id is above zero; otherwise a blank usuario is
                 ' cached and returned from then on.
-                If (_entidad_id > 0) Then
+                If (_usuario_id > 0) Then
                     ' List.Find returns Nothing when no user has this usuario_id, so the getter
                     ' can return Nothing and will retry on the next Get.
                     _Usuario = modEntities.ClsEnumerados.Instancia.lst_Usuario.Find(Function(x) x.id = _usuario_id)

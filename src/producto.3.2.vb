@@ -361,7 +361,7 @@ Partial Public Class producto
         Dim tipoPrecio As Object = Nothing
         ' Only the client's first category is used to choose the price type. If no type with
         ' precio_por_monto exists for it, PRECIO VTA is used.
-        If Cliente.lst_ClienteClienteCat.Any Then
+        If Cliente IsNot Nothing AndAlso Cliente.lst_ClienteClienteCat.Any Then
             ClienteCatId = Cliente.lst_ClienteClienteCat.First.Cliente_categoria.id
             tipoPrecio = ClsEnumerados.Instancia.lstTipoProductoCalculo.Where(Function(tpc) tpc.precio_por_monto AndAlso tpc.cliente_categoria_id = ClienteCatId).Select(Function(tpc) tpc).ToList.FirstOrDefault
         End If
@@ -369,9 +369,9 @@ Partial Public Class producto
         Dim Precio As Decimal
         If tipoPrecio IsNot Nothing AndAlso tipoPrecio.id > 0 Then
             'si tiene un tipo de precio para los clientes en monto calculo y trabajo con ese
-            Precio = ObtenerCalculo(tipoPrecio.tipo, listProdCalculoEmrpesa, True, 0, Date.MinValue, Cliente.lista_precio_id, 0)
+            Precio = ObtenerCalculo(tipoPrecio.tipo, listProdCalculoEmrpesa, True, 0, Date.MinValue, If(Cliente Is Nothing, 0, Cliente.lista_precio_id), 0)
         Else
-            Precio = ObtenerCalculo("PRECIO VTA", listProdCalculoEmrpesa, True, 0, Date.MinValue, Cliente.lista_precio_id, 0)
+            Precio = ObtenerCalculo("PRECIO VTA", listProdCalculoEmrpesa, True, 0, Date.MinValue, If(Cliente Is Nothing, 0, Cliente.lista_precio_id), 0)
         End If
 
         Dim PrePromocion = Me.lst_Promocion_linea.FindAll(Function(x) x.Promocion.vPromocionActiva)

@@ -198,8 +198,8 @@ Partial Public Class producto
                         Dim fleteImporte = ObtenerFleteImporte(ListaProductoCalculo, False, proveedor_id, cotizadoAFecha, idListaPrecio, 0)
                         ' This list repeats the supplier and date filter on the company list
                         ' without the currency filter, so the margin ignores monedaId here.
-                        Dim LstUtilidad = LstProductoCalculoEmpresa.FindAll(Function(x) (x.cotizado_proveedor_id = proveedor_id Or x.cotizado_proveedor_id = 0) And (x.fechacotizacion = cotizadoAFecha Or x.fechacotizacion = "#12:00:00 AM#"))
-                        Dim utilidad = ObtenerUtilidad(LstUtilidad, False, cotizadoAFecha, 0, 0)
+                        Dim LstUtilidad = LstProductoCalculoEmpresa.FindAll(Function(x) (x.cotizado_proveedor_id = proveedor_id Or x.cotizado_proveedor_id = 0) And (x.fechacotizacion = cotizadoAFecha Or x.fechacotizacion = "#12:00:00 AM#") And (x.listaprecio_id = idListaPrecio Or x.listaprecio_id = 0))
+                        Dim utilidad = ObtenerUtilidad(LstUtilidad, False, cotizadoAFecha, idListaPrecio, 0)
 
                         ' The financing percentage is applied to a base that already includes the
                         ' margin amount.
@@ -246,10 +246,10 @@ Partial Public Class producto
 
             Case "PRECIO VTA"
                 ' A stored PRECIO VENTA row overrides the formula. Only the first matching row is
-                ' taken, not a sum.
+                ' taken, not a sum, preferring a row of the requested price list.
                 If TienePrecioVenta(ListaProductoCalculo, idListaPrecio) Then
                     'Existe el campo precio de venta con un valor >= 0
-                    resultado = ListaProductoCalculo.Find(Function(x) x.Tipo_producto_calculo.tipo = "PRECIO VENTA").importe
+                    resultado = If(ListaProductoCalculo.Find(Function(x) x.Tipo_producto_calculo.tipo = "PRECIO VENTA" AndAlso x.listaprecio_id = idListaPrecio), ListaProductoCalculo.Find(Function(x) x.Tipo_producto_calculo.tipo = "PRECIO VENTA")).importe
                 Else
                     'Calculo en base a los resultados obtenidos anteriormente
                     Dim costoBruto As Decimal = ObtenerCostoBruto(ListaProductoCalculo, False, proveedor_id, cotizadoAFecha, idListaPrecio, monedaId)

@@ -185,9 +185,9 @@ Partial Public Class producto
                 End If
             Case "PRECIO VTA" 'el valor final 
                 ' A stored sale price for the list replaces the computed one. Only the first
-                ' PRECIO VENTA row counts.
+                ' PRECIO VENTA row of that list counts.
                 If TienePrecioVenta(LstProductoCalculoPorMoneda, idListaPrecio) Then
-                    Dim PrecioVenta = LstProductoCalculoPorMoneda.Find(Function(x) x.Tipo_producto_calculo.tipo = "PRECIO VENTA").importe
+                    Dim PrecioVenta = If(LstProductoCalculoPorMoneda.Find(Function(x) x.Tipo_producto_calculo.tipo = "PRECIO VENTA" AndAlso x.lista_precio_id = idListaPrecio), LstProductoCalculoPorMoneda.Find(Function(x) x.Tipo_producto_calculo.tipo = "PRECIO VENTA")).importe
                     Return PrecioVenta
                 End If
                 Dim cbrutoAux = ObtenerCostoBruto(LstProductoCalculoPorMoneda, False, proveedor_id, cotizadoAFecha, idListaPrecio, monedaId)

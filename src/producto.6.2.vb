@@ -166,6 +166,19 @@ Partial Public Class producto
                 ' combo rows appears once per row.
                 .CommandText = "SELECT " & CAMPOS & " FROM producto p" & vbCrLf
                 .CommandText &= " JOIN combo c on c.producto_id = p.id" & vbCrLf
+                .CommandText &= " WHERE 1=1" & vbCrLf
+                If Not String.IsNullOrEmpty(desc) Then
+                    .CommandText &= " AND p.descripcion LIKE @desc" & vbCrLf
+                    .Parameters.AddWithValue("@desc", "%" & desc & "%")
+                End If
+                If Not String.IsNullOrEmpty(cod) Then
+                    .CommandText &= " AND p.cod_bar LIKE @cod" & vbCrLf
+                    .Parameters.AddWithValue("@cod", "%" & cod & "%")
+                End If
+                If Not String.IsNullOrEmpty(codProv) Then
+                    .CommandText &= " AND p.cod_bar_proveedor LIKE @codProv" & vbCrLf
+                    .Parameters.AddWithValue("@codProv", "%" & codProv & "%")
+                End If
                 .Connection = ClsVariablesSesion.Instancia.getConn
                 Dim da As New MySqlDataAdapter(cmd)
                 Dim dt As New DataTable

@@ -83,10 +83,9 @@ Partial Public Class producto
                 If LstProdCalculo.Find(Function(x)
                                            Return x.Tipo_Producto_Calculo.tipo = "IVA"
                                        End Function) IsNot Nothing Then
-                    ' Nested calls pass no proveedor_id, so they filter the already-filtered list
-                    ' again by proveedor 0. With a nonzero proveedor_id they find no rows and
-                    ' return 0.
-                    Dim CostoBruto = ObtenerCalculoHistorico("COSTO BRUTO", LstProdCalculo)
+                    ' Nested calls pass the same proveedor_id, so filtering the already-filtered
+                    ' list again keeps the same rows.
+                    Dim CostoBruto = ObtenerCalculoHistorico("COSTO BRUTO", LstProdCalculo, proveedor_id)
                     Dim ivaporcentaje = LstProdCalculo.FindAll(Function(x)
                                                                    Return x.Tipo_Producto_Calculo.tipo = "IVA"
                                                                End Function).Sum(Function(x)
@@ -101,9 +100,9 @@ Partial Public Class producto
                 If LstProdCalculo.Find(Function(x)
                                            Return x.Tipo_Producto_Calculo.tipo = "UTILIDAD"
                                        End Function) IsNot Nothing Then
-                    Dim CostoBruto = ObtenerCalculoHistorico("COSTO BRUTO", LstProdCalculo)
-                    Dim ivaporcentaje = ObtenerCalculoHistorico("IVA", LstProdCalculo)
-                    Dim flete = ObtenerCalculoHistorico("FLETE", LstProdCalculo)
+                    Dim CostoBruto = ObtenerCalculoHistorico("COSTO BRUTO", LstProdCalculo, proveedor_id)
+                    Dim ivaporcentaje = ObtenerCalculoHistorico("IVA", LstProdCalculo, proveedor_id)
+                    Dim flete = ObtenerCalculoHistorico("FLETE", LstProdCalculo, proveedor_id)
                     Dim utilidadPorcentaje = LstProdCalculo.FindAll(Function(x)
                                                                         Return x.Tipo_Producto_Calculo.tipo = "UTILIDAD"
                                                                     End Function).Sum(Function(x)
@@ -119,9 +118,9 @@ Partial Public Class producto
                 If LstProdCalculo.Find(Function(x)
                                            Return x.Tipo_Producto_Calculo.tipo = "COSTO FINANCIERO"
                                        End Function) IsNot Nothing Then
-                    Dim CostoBruto = ObtenerCalculoHistorico("COSTO BRUTO", LstProdCalculo)
-                    Dim ivaporcentaje = ObtenerCalculoHistorico("IVA", LstProdCalculo)
-                    Dim flete = ObtenerCalculoHistorico("FLETE", LstProdCalculo)
+                    Dim CostoBruto = ObtenerCalculoHistorico("COSTO BRUTO", LstProdCalculo, proveedor_id)
+                    Dim ivaporcentaje = ObtenerCalculoHistorico("IVA", LstProdCalculo, proveedor_id)
+                    Dim flete = ObtenerCalculoHistorico("FLETE", LstProdCalculo, proveedor_id)
                     ' UTILIDAD is taken from the full company list rather than LstProdCalculo, and
                     ' the nested call keeps only the proveedor 0 rows.
                     Dim utilidadPorcentaje = ObtenerCalculoHistorico("UTILIDAD", LstProductoCalculoEmpresa)
@@ -145,9 +144,9 @@ Partial Public Class producto
                     If LstProdCalculo.Find(Function(x)
                                                Return x.Tipo_Producto_Calculo.tipo = "FLETE" And x.Tipo_Producto_Calculo.formacalculo = "Porcentaje"
                                            End Function) IsNot Nothing Then
-                        Dim Costosincalculos = ObtenerCalculoHistorico("COSTO BRUTO", LstProdCalculo)
+                        Dim Costosincalculos = ObtenerCalculoHistorico("COSTO BRUTO", LstProdCalculo, proveedor_id)
 
-                        Dim ivaporcentajeparaflete = ObtenerCalculoHistorico("IVA", LstProdCalculo)
+                        Dim ivaporcentajeparaflete = ObtenerCalculoHistorico("IVA", LstProdCalculo, proveedor_id)
                         'calculo cuando es porcentaje=========
                         Dim fletefinalporcentajeparticipacion = LstProdCalculo.FindAll(Function(x)
                                                                                            Return x.Tipo_Producto_Calculo.tipo = "FLETE" And x.Tipo_Producto_Calculo.formacalculo = "Porcentaje"
@@ -177,11 +176,11 @@ Partial Public Class producto
                 Else : Return 0
                 End If
             Case "PRECIO VTA"
-                Dim costoFinal = ObtenerCalculoHistorico("COSTO BRUTO", LstProdCalculo)
-                Dim ivaFinal = ObtenerCalculoHistorico("IVA", LstProdCalculo)
+                Dim costoFinal = ObtenerCalculoHistorico("COSTO BRUTO", LstProdCalculo, proveedor_id)
+                Dim ivaFinal = ObtenerCalculoHistorico("IVA", LstProdCalculo, proveedor_id)
                 Dim utilidadFinal = ObtenerCalculoHistorico("UTILIDAD", LstProductoCalculoEmpresa)
-                Dim costofinancieroFinal = ObtenerCalculoHistorico("COSTO FINANCIERO", LstProdCalculo)
-                Dim fleteFinal = ObtenerCalculoHistorico("FLETE", LstProdCalculo)
+                Dim costofinancieroFinal = ObtenerCalculoHistorico("COSTO FINANCIERO", LstProdCalculo, proveedor_id)
+                Dim fleteFinal = ObtenerCalculoHistorico("FLETE", LstProdCalculo, proveedor_id)
                 ' Each part recomputes its own lower parts, so COSTO BRUTO is evaluated several
                 ' times per call. Only the total is rounded, using Math.Round's default banker's
                 ' rounding on Decimal; the example parts sum to 181.6815 and return 181.68.

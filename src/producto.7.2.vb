@@ -478,7 +478,7 @@ Partial Public Class producto
                 CargarFila(oFila, O)
                 'CargaCantidad Agragdo 06/10/2023
                 If oFila.Table.Columns.Contains("cantProd") Then
-                    If Not String.IsNullOrWhiteSpace(oFila.Item("cantProd")) Then
+                    If Not oFila.IsNull("cantProd") AndAlso Not String.IsNullOrWhiteSpace(oFila.Item("cantProd")) Then
                         O.setAdicional("cantProd", CDec(oFila.Item("cantProd")))
                     Else
                         O.setAdicional("cantProd", 0D)

@@ -525,6 +525,7 @@ Partial Public Class producto
     ''' rather than bound as parameters. For example, {3, 7} becomes "IN (3,7)".
     ''' </summary>
     Public Shared Function FillListByPadreProducto(ByVal lstPadreProdId As List(Of Integer), ByRef _Conexion As MySqlConnection) As List(Of producto)
+        If lstPadreProdId.Count = 0 Then Return New List(Of producto)
         Using Com As New MySqlCommand
             Dim Lista As New List(Of producto)
             With Com
@@ -577,7 +578,7 @@ Partial Public Class producto
                 ' its value is stored through setAdicional rather than as a mapped property. A
                 ' blank value is stored as zero, so readers always get a Decimal.
                 If Fila.Table.Columns.Contains("cantProd") Then
-                    If Not String.IsNullOrWhiteSpace(Fila("cantProd")) Then
+                    If Not Fila.IsNull("cantProd") AndAlso Not String.IsNullOrWhiteSpace(Fila("cantProd").ToString) Then
                         O.setAdicional("cantProd", CDec(Fila("cantProd")))
                     Else
                         O.setAdicional("cantProd", Decimal.Zero)

@@ -216,10 +216,11 @@ Public Class producto_modelo
 			With _Command
 				.CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & "
 "
-				.CommandText += "producto_id=?producto_id AND modelo_id=?modelo_id"
+				.CommandText += "WHERE producto_id=?producto_id AND modelo_id=?modelo_id"
 
 				.Connection = ClsVariablesSesion.Instancia.getConn
-				.Parameters.AddWithValue("id", Id)
+				.Parameters.AddWithValue("?producto_id", producto_id)
+				.Parameters.AddWithValue("?modelo_id", modelo_id)
 
 				Dim _Dp = New MySqlDataAdapter(_Command)
 				Dim _Dt = New DataTable()

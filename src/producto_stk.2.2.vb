@@ -152,12 +152,11 @@ Partial Public Class producto_stk
 
        Dim sql As New StringBuilder
        sql.AppendLine("SELECT ps.producto_id, m.deposito_id,")
-       ' Every movement counts as one unit: +1 when its state's efecto is 'INGRESO', -1 for any
-       ' other state, summed over the whole history. For example, 3 ingresos and 1 other movement
-       ' give 2.
-       sql.AppendLine("SUM(CASE WHEN me.efecto='INGRESO' THEN 1 ELSE -1 END) AS cantidad")
+       ' Only each item's latest movement is taken: the item counts as one unit in that
+       ' movement's deposit when its state's efecto is 'INGRESO', and as zero otherwise.
+       sql.AppendLine("SUM(CASE WHEN me.efecto='INGRESO' THEN 1 ELSE 0 END) AS cantidad")
        sql.AppendLine("FROM producto_stk ps")
-       sql.AppendLine("JOIN movimiento m ON m.producto_stk_id = ps.id")
+       sql.AppendLine("JOIN movimiento m ON m.producto_stk_id = ps.id AND m.id=(SELECT id FROM movimiento WHERE producto_stk_id=ps.id ORDER BY fechahora DESC LIMIT 1)")
        sql.AppendLine("JOIN movimiento_estado me ON me.id = m.movimiento_estado_id")
        sql.AppendLine("JOIN deposito d ON d.id = m.deposito_id")
        sql.AppendLine("JOIN sector se ON se.id = d.sector_id")
@@ -239,10 +238,10 @@ Partial Public Class producto_stk
            End If
 
        Else
-           ' No product filter was given, so an empty id list is passed and stockMin is sent as 0
-           ' whatever the caller gave.
+           ' No product filter was given, so an empty id list is passed along with the caller's
+           ' stockMin.
            Return FillListByParameters(GroupByProducto, New List(Of Integer), list_id_not_in, idSuc, idSector, idDeposito, propio, ProveedorID, detalle, IncluirSinStock, soloSucursalConciliadas,
-                                       list_idProd_NOT_IN, tipoSector, ProductoID, marca_id, list_idProd_IN, externo, IIf(Modelo IsNot Nothing, Modelo, Nothing), agruparPorDeposito, Nothing, Nothing, Nothing, mostrarSoloAlarmados, grupoDeposito, 0, lstSectorIds, lstDepositosIds)
+                                       list_idProd_NOT_IN, tipoSector, ProductoID, marca_id, list_idProd_IN, externo, IIf(Modelo IsNot Nothing, Modelo, Nothing), agruparPorDeposito, Nothing, Nothing, Nothing, mostrarSoloAlarmados, grupoDeposito, stockMin, lstSectorIds, lstDepositosIds)
        End If
 
    End Function

@@ -376,7 +376,7 @@ JOIN producto p ON p.id=ps.producto_id
                 Return New List(Of producto_stk)
             End If
         Else
-            Return producto_stk.FillListByParameters(GroupByProducto, New List(Of Integer), list_id_not_in, idSuc, idSector, idDeposito, propio, ProveedorID, detalle, IncluirSinStock, soloSucursalConciliadas, list_idProd_NOT_IN, tipoSector, ProductoID, marca_id, list_idProd_IN, externo, IIf(Modelo IsNot Nothing, Modelo, Nothing), agruparPorDeposito, Nothing, Nothing, Nothing, mostrarSoloAlarmados, grupoDeposito, 0, lstSectorIds, lstDepositosIds)
+            Return producto_stk.FillListByParameters(GroupByProducto, New List(Of Integer), list_id_not_in, idSuc, idSector, idDeposito, propio, ProveedorID, detalle, IncluirSinStock, soloSucursalConciliadas, list_idProd_NOT_IN, tipoSector, ProductoID, marca_id, list_idProd_IN, externo, IIf(Modelo IsNot Nothing, Modelo, Nothing), agruparPorDeposito, Nothing, Nothing, Nothing, mostrarSoloAlarmados, grupoDeposito, stockMin, lstSectorIds, lstDepositosIds)
         End If
     End Function
 

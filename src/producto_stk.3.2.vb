@@ -174,6 +174,7 @@ Partial Public Class producto_stk
                     .CommandText += " LEFT JOIN producto_calculo pcult ON pcult.producto_id=p.id AND " &
                                     "pcult.id = (SELECT c.id FROM producto_calculo c JOIN tipo_producto_calculo tpc ON tpc.id=c.tipo_producto_calculo_id " & vbCrLf &
                                     " WHERE c.producto_id=p.id AND c.empresa_id=?empresa_id AND ISNULL(proveedor_id) ORDER BY c.fechahora DESC LIMIT 1)" & vbCrLf
+                    .Parameters.AddWithValue("?empresa_id", ClsVariablesSesion.Instancia.Empresa.id)
 
                 End If
 

@@ -256,7 +256,7 @@ WHERE fl.factura_id=?factura_id AND se.sucursal_id=?sucursal_id AND me.efecto ='
  JOIN deposito d ON m.deposito_id = d.id
  JOIN sector se ON d.sector_id = se.id
  JOIN producto p ON p.id=ps.producto_id
- WHERE me.efecto ='INGRESO' AND se.sucursal_id = ?sucursal_id  AND m.propio AND producto_stk_id = ?producto_stk_id"
+ WHERE me.efecto ='INGRESO' AND se.sucursal_id = ?sucursal_id  AND m.propio AND ps.id = ?producto_stk_id"
                 .Parameters.AddWithValue("?producto_stk_id", producto_stk_id)
                 .Parameters.AddWithValue("?sucursal_id", sucursal_id)
 

@@ -271,7 +271,7 @@ Partial Public Class producto_stk
  JOIN orden_producto_stk ops ON ops.producto_stk_id = ps.id AND ops.tipo='CLIENTE'
  JOIN orden o ON o.id=ops.orden_id
  JOIN producto p On p.id=ps.producto_id
- WHERE o.cliente_id=?cliente_id GROUP BY ps.id ORDER BY o.fecha_hora DESC "
+ WHERE o.cliente_id=?cliente_id GROUP BY ps.id ORDER BY MAX(o.fecha_hora) DESC "
 				.Connection = _Conexion
 				.Parameters.AddWithValue("?cliente_id", cliente_id)
 			End With

@@ -57,7 +57,7 @@ Partial Public Class producto_stk
 WHERE me.efecto = 'INGRESO' AND m.propio AND p.id  IN (" & listaIDs & ") " & vbCrLf
                     ' Nothing means every deposit is included. The ids are joined as written, for
                     ' example 2 and 5 become "IN (2,5)".
-                    If (lstDepositoId IsNot Nothing) Then .CommandText += String.Format(" AND m.deposito_id IN ({0})", String.Join(",", lstDepositoId.ToList()))
+                    If (lstDepositoId IsNot Nothing AndAlso lstDepositoId.Count > 0) Then .CommandText += String.Format(" AND m.deposito_id IN ({0})", String.Join(",", lstDepositoId.ToList()))
 
                     If agruparPorProducto Then
                         .CommandText += vbCrLf & "GROUP BY ps.producto_id"

@@ -127,7 +127,7 @@ WHERE me.efecto = 'INGRESO' AND m.propio AND p.id  IN (" & ListadoProducto & ") 
                      
                     ' Nothing means no deposit filter. This clause must be appended before GROUP
                     ' BY to stay part of the WHERE.
-                    If (lstDepositoId IsNot Nothing) Then
+                    If (lstDepositoId IsNot Nothing AndAlso lstDepositoId.Count > 0) Then
                         .CommandText &= String.Format(" AND m.deposito_id IN ({0})", String.Join(",", lstDepositoId.ToList()))
                     End If
 

@@ -242,7 +242,7 @@ Partial Public Class producto_stk
                     v_PrecioPublico = precio2
                 Else
                     If precio = 0 Then
-                        v_PrecioPublico = costo * utilidad / 100
+                        v_PrecioPublico = costo * (1 + utilidad / 100)
                     Else
                         v_PrecioPublico = precio
                     End If

@@ -111,7 +111,8 @@ Public Class promocion_cliente
     End Function
     Public Sub FillBypromocion_cliente(ByRef _Conexion As MySqlConnection)
         Using command As New MySqlCommand
-            command.CommandText = "SELECT id,fecha_inicio,fecha_fin,descuento,cliente_id,promocion_id FROM promocion_cliente LIMIT 1"
+            command.CommandText = "SELECT id,fecha_inicio,fecha_fin,descuento,cliente_id,promocion_id FROM promocion_cliente WHERE id = ?id LIMIT 1"
+            command.Parameters.Add("?id", MySqlDbType.UInt32, 10).Value = id
             command.Connection = _Conexion
             Dim sqlDa As New MySqlDataAdapter(command)
             Dim dtDatos As New DataTable

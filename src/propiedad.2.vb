@@ -108,7 +108,7 @@ Public Class propiedad
 
     ''' <summary>
     ''' The getter recreates the list when Nothing has been assigned, so callers never read Nothing
-    ''' here. RemoverValorPropiedades uses the field directly and does not get this guard.
+    ''' here. RemoverValorPropiedades also reads the list through this getter.
     ''' </summary>
     Public Property lst_propiedad_valor_remove As List(Of propiedad_valor)
         Get
@@ -270,10 +270,10 @@ Public Class propiedad
     ''' already deleted.
     ''' </summary>
     Public Sub RemoverValorPropiedades()
-        For Each valor In _lst_propiedad_valor_remove
+        For Each valor In lst_propiedad_valor_remove
             valor.Delete(ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn)
         Next
-        _lst_propiedad_valor_remove.Clear()
+        lst_propiedad_valor_remove.Clear()
     End Sub
 
     ''' <summary>

@@ -72,7 +72,7 @@ Public Class proveedor
         Get
             Dim ApellidoAux As String
 
-            ApellidoAux = Me.Entidad.apellido.Trim
+            ApellidoAux = If(Me.Entidad.apellido, "").Trim
 
             Return ApellidoAux
         End Get
@@ -328,7 +328,7 @@ Public Class proveedor
 
                 If legajo.Length > 0 Then
                     If buscarPorTextoOLegajo Then
-                        .CommandText &= " OR legajo LIKE ?legajo"
+                        .CommandText &= " OR (e.baja=?baja AND legajo LIKE ?legajo)"
                     Else
                         .CommandText &= " AND legajo LIKE ?legajo"
                     End If

@@ -97,7 +97,7 @@ Public Class puntoMarketing
             ' With no row for this ID, Rows(0) throws before any property is touched. A NULL
             ' column leaves that property as it was before the call.
             Dim rw As DataRow = dt.Rows(0)
-            If rw.Item("id") IsNot DBNull.Value Then id = rw.Item("id")
+            If rw.Item("id") IsNot DBNull.Value Then Me.id = rw.Item("id")
             If rw.Item("fechahora") IsNot DBNull.Value Then fechahora = rw.Item("fechahora")
             If rw.Item("descripcion") IsNot DBNull.Value Then descripcion = rw.Item("descripcion")
             If rw.Item("lst_Punto") IsNot DBNull.Value Then lst_Punto = rw.Item("lst_Punto")

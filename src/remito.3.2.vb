@@ -352,8 +352,8 @@ Partial Public Class remito
     End Function
 
     ''' <summary>
-    ''' tipo sets the scope against the session's branch. An unmatched tipo adds no filter and
-    ''' returns every note.
+    ''' tipo sets the scope against the session's branch. An unmatched tipo adds no scope filter,
+    ''' and only the other filters apply.
     ''' </summary>
     Public Shared Function FillListByTipoSucSesion(tipo As String, pendiente As String, Optional desde As Date = #12:00:00 AM#, Optional hasta As Date = #12:00:00 AM#, Optional entidadID As Integer = 0, Optional anulado As Boolean = False) As List(Of remito)
         Using _Comando = New MySqlCommand
@@ -370,7 +370,7 @@ Partial Public Class remito
                         .CommandText &= " AND sucursal_origen_id=?sucursal_origen_id AND ISNULL(entidad_destino_id)"
                         .Parameters.AddWithValue("?sucursal_origen_id", ClsVariablesSesion.Instancia.Sucursal.id)
                     Case "IntAmbos"
-                        .CommandText &= " AND (sucursal_origen_id=?sucursal_origen_id OR sucursal_destino_id=?sucursal_destino_id ) AND ISNULL(entidad_destino_id) AND ISNULL(entidad_destino_id)"
+                        .CommandText &= " AND (sucursal_origen_id=?sucursal_origen_id OR sucursal_destino_id=?sucursal_destino_id ) AND ISNULL(entidad_destino_id) AND ISNULL(entidad_origen_id)"
                         .Parameters.AddWithValue("?sucursal_origen_id", ClsVariablesSesion.Instancia.Sucursal.id)
                         .Parameters.AddWithValue("?sucursal_destino_id", ClsVariablesSesion.Instancia.Sucursal.id)
                     Case "ExtRecibidos"
@@ -388,6 +388,21 @@ Partial Public Class remito
                         .Parameters.AddWithValue("?sucursal_destino_id", ClsVariablesSesion.Instancia.Sucursal.id)
                         .Parameters.AddWithValue("?entidadID", entidadID)
                 End Select
+                If LCase(pendiente) = "si" Then
+                    .CommandText &= " AND ISNULL(r.entregado) "
+                ElseIf LCase(pendiente) = "no" Then
+                    .CommandText &= " AND NOT ISNULL(r.entregado) "
+                End If
+                If desde <> Nothing Then
+                    .CommandText &= " AND DATE(r.fechahora) >= ?desde"
+                    .Parameters.AddWithValue("desde", desde.Date)
+                End If
+                If hasta <> Nothing Then
+                    .CommandText &= " AND DATE(r.fechahora) <= ?hasta"
+                    .Parameters.AddWithValue("hasta", hasta.Date)
+                End If
+                .CommandText &= " AND r.anulado = ?anulado"
+                .Parameters.AddWithValue("?anulado", anulado)
                 .Connection = ClsVariablesSesion.Instancia.getConn
                 Dim _Adapter As New MySqlDataAdapter(_Comando)
                 Dim _Table As New DataTable

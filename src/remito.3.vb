@@ -466,7 +466,7 @@ WHERE fl.factura_id=?factura_id"
             With cmd
 
                 ' Filters use the session branch. For the Int cases the other side must have no
-                ' party. A tipo not listed adds no condition and returns every note.
+                ' party. A tipo not listed adds no condition of its own; the other filters apply.
                 Select Case [tipo]
                     Case "IntRecibidos"
                         .CommandText += " AND sucursal_destino_id=?sucursal_destino_id AND ISNULL(entidad_origen_id)"
@@ -475,7 +475,7 @@ WHERE fl.factura_id=?factura_id"
                         .CommandText += " AND sucursal_origen_id=?sucursal_origen_id AND ISNULL(entidad_destino_id)"
                         .Parameters.AddWithValue("?sucursal_origen_id", ClsVariablesSesion.Instancia.Sucursal.id)
                     Case "IntAmbos"
-                        .CommandText += " AND (sucursal_origen_id=?sucursal_origen_id OR sucursal_destino_id=?sucursal_destino_id ) AND ISNULL(entidad_destino_id) AND ISNULL(entidad_destino_id)"
+                        .CommandText += " AND (sucursal_origen_id=?sucursal_origen_id OR sucursal_destino_id=?sucursal_destino_id ) AND ISNULL(entidad_destino_id) AND ISNULL(entidad_origen_id)"
                         .Parameters.AddWithValue("?sucursal_origen_id", ClsVariablesSesion.Instancia.Sucursal.id)
                         .Parameters.AddWithValue("?sucursal_destino_id", ClsVariablesSesion.Instancia.Sucursal.id)
                     Case "ExtRecibidos"
@@ -493,6 +493,25 @@ WHERE fl.factura_id=?factura_id"
                         .Parameters.AddWithValue("?entidadID", entidadID)
                     Case Else
                 End Select
+
+                If desde <> Nothing Then
+                    .CommandText += " AND DATE(fechahora) >= ?desde"
+                    .Parameters.AddWithValue("?desde", desde.Date)
+                End If
+
+                If hasta <> Nothing Then
+                    .CommandText += " AND DATE(fechahora) <= ?hasta"
+                    .Parameters.AddWithValue("?hasta", hasta.Date)
+                End If
+
+                If LCase(pendiente) = "si" Then
+                    .CommandText += " AND ISNULL(entregado) "
+                ElseIf LCase(pendiente) = "no" Then
+                    .CommandText += " AND NOT ISNULL(entregado) "
+                End If
+
+                .CommandText += " AND anulado = ?anulado"
+                .Parameters.AddWithValue("?anulado", anulado)
 
                 .Connection = ClsVariablesSesion.Instancia.getConn
             End With

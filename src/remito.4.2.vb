@@ -288,7 +288,7 @@ SELECT " & CAMPOS & ",p.cod_bar AS codigo,p.descripcion,ps.id AS producto_stk_id
         If Not Fila("descripcion") Is DBNull.Value Then
             O.descripcion = CStr(Fila("descripcion"))
         Else
-            O.descripcion = 0
+            O.descripcion = ""
         End If
         If Not Fila("producto_stk_id") Is DBNull.Value Then
             O.producto_stk_id = CInt(Fila("producto_stk_id"))

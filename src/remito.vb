@@ -514,11 +514,11 @@ Partial Public Class remito
     End Property
     Public ReadOnly Property v_NroOrdenEntrega As String
         Get
-            ' Any line with both order ids above zero qualifies, but the number is read through
-            ' the first line. Voided notes without such a line fall back to the order text kept in
+            ' Any line with both order ids above zero qualifies, and the number is read through
+            ' that line. Voided notes without such a line fall back to the order text kept in
             ' observaciones.
             If lst_RemitoLinea.Find(Function(x) x.OrdenEntregaRetiroLinea.orden_entrega_linea_id > 0 And x.OrdenEntregaRetiroLinea.orden_entrega_retiro_id > 0) IsNot Nothing Then
-                Return lst_RemitoLinea.First.OrdenEntregaRetiroLinea.Orden_entrega_linea.Orden_entrega.nro_orden
+                Return lst_RemitoLinea.Find(Function(x) x.OrdenEntregaRetiroLinea.orden_entrega_linea_id > 0 And x.OrdenEntregaRetiroLinea.orden_entrega_retiro_id > 0).OrdenEntregaRetiroLinea.Orden_entrega_linea.Orden_entrega.nro_orden
             ElseIf anulado Then
                 Dim nroAnulado = "Anulado"
                 If observaciones.Contains("O.E.: ") Then

@@ -161,20 +161,20 @@ Public Class remitoLineaViewModel
             If Fila("nroFactura") IsNot DBNull.Value Then
                 O.nroFactura = CStr(Fila("nroFactura"))
             Else
-                O.nroFactura = 0
+                O.nroFactura = ""
             End If
         Catch ex As Exception
-            O.nroFactura = 0
+            O.nroFactura = ""
         End Try
 
         Try
             If Fila("nroFactura") IsNot DBNull.Value Then
                 O.nroFactura = CStr(Fila("nroFactura"))
             Else
-                O.nroFactura = 0
+                O.nroFactura = ""
             End If
         Catch ex As Exception
-            O.nroFactura = 0
+            O.nroFactura = ""
         End Try
 
         Try

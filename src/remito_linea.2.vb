@@ -600,7 +600,7 @@ Public Class remito_linea
             End If
 
             If lstPC.Count > 0 Then
-                Return Convert.ToDouble(Producto.ObtenerUtilidad(Producto.lstProductoCalculo.FindAll(Function(x) x.empresa_id = ClsVariablesSesion.Instancia.Empresa.id), True, Nothing, 0, 0))
+                Return Convert.ToDouble(If(producto_id > 0, Producto, Producto_Stk.Producto).ObtenerUtilidad(lstPC, True, Nothing, 0, 0))
             Else
                 Return 0
             End If
@@ -951,9 +951,9 @@ Public Class remito_linea
         Get
             ' Same rule as v_DepositoNombre: the destination wins when both branches match.
             If Remito.sucursal_destino_id = ClsVariablesSesion.Instancia.Sucursal.id Then 'es INGRESO para la sucursal origen
-                Return v_DepositoDestinoNombre
+                Return v_DepositoEmpresaSucursalDestino
             ElseIf Remito.sucursal_origen_id = ClsVariablesSesion.Instancia.Sucursal.id Then 'es EGRESO para la sucursal origen
-                Return v_DepositoOrigenNombre
+                Return v_DepositoEmpresaSucursalOrigen
             End If
             Return ""
         End Get
@@ -1017,7 +1017,11 @@ Public Class remito_linea
             If factura_linea_id > 0 Then
                 ' Prorates the factura subtotal by quantity. Without a factura line it returns 0,
                 ' since Nothing is 0 for Decimal.
-                Return (Factura_Linea.v_Subtotal / Factura_Linea.cantidad) * cantidad
+                If Factura_Linea.cantidad <> 0 Then
+                    Return (Factura_Linea.v_Subtotal / Factura_Linea.cantidad) * cantidad
+                Else
+                    Return (Factura_Linea.v_Subtotal * cantidad)
+                End If
             Else
                 Return Nothing
             End If

@@ -594,7 +594,7 @@ Public Class reserva
             Dim rta = ""
             For Each fc In npLstFactura
                 If Not String.IsNullOrWhiteSpace(rta) Then rta &= "/"
-                rta = fc.vNroComprobante
+                rta &= fc.vNroComprobante
             Next
             Return rta
         End Get

@@ -229,7 +229,6 @@ Public Class salutacion_linea
             res.Add(VARmailEmpresa)
             res.Add(VARprefijoInstagram)
             res.Add(VARprefijoFacebook)
-            res.Add(VARprefijoFacebook)
             res.Add(VARdetallePago)
             res.Add(VARtextoReemplazable)
 

@@ -884,6 +884,7 @@ Public Class salutacion_linea
                 mjeMail = "El destinatario no tiene configurado un mail al cual enviar."
                 Return String.Empty
             End If
+            Return lstMails.First.v_email
         Else
             mjeMail = "El destinatario no tiene configurado un mail al cual enviar."
         End If
@@ -969,7 +970,7 @@ Public Class salutacion_linea
             ' The Replace only takes effect if CAMPOS contains exactly "s.fecha_salutacion", which
             ' means the table prefix must be "s".
             cm.CommandText = "SELECT " + CAMPOS.Replace("s.fecha_salutacion", "MAX(s.fecha_salutacion) AS fecha_salutacion") + "                 FROM " + tabla + " " + prefijo + vbCrLf
-            cm.CommandText += "WHERE vehiculo_estado_id = ?vehiculo_estado_id LIMIT 1" & vbCrLf
+            cm.CommandText += "WHERE vehiculo_estado_id = ?vehiculo_estado_id GROUP BY vehiculo_estado_id LIMIT 1" & vbCrLf
             cm.Parameters.AddWithValue("?vehiculo_estado_id", vehiculo_estado_id)
             cm.Connection = ClsVariablesSesion.Instancia.getConn
             Dim da As New MySqlDataAdapter(cm)
@@ -1228,7 +1229,7 @@ Public Class salutacion_linea
         Get
             If _Equipo_Estado Is Nothing Then
                 _Equipo_Estado = New equipo_estado
-                If Me._cliente_id > 0 Then
+                If Me._equipo_estado_id > 0 Then
                     _Equipo_Estado.FillByequipo_estado(Me._equipo_estado_id, ClsVariablesSesion.Instancia.getConn)
                 End If
             End If
@@ -1243,7 +1244,7 @@ Public Class salutacion_linea
         Get
             If _Vehiculo_Estado Is Nothing Then
                 _Vehiculo_Estado = New vehiculo_estado
-                If Me._cliente_id > 0 Then
+                If Me._vehiculo_estado_id > 0 Then
                     _Vehiculo_Estado.FillByvehiculo_estado(Me._vehiculo_estado_id, ClsVariablesSesion.Instancia.getConn)
                 End If
             End If

@@ -145,7 +145,8 @@ Public Class sf_guard_user_group
             With _MySqlCommand
                 .CommandText = "SELECT " & CAMPOS & " FROM sf_guard_user_group s WHERE user_id=?user_id AND group_id=?group_id"
                 .Connection = _Conexion
-                .Parameters.AddWithValue("id", Id)
+                .Parameters.AddWithValue("?user_id", _user_id)
+                .Parameters.AddWithValue("?group_id", _group_id)
                 Dim MySqlDataAdapter As New MySqlDataAdapter(_MySqlCommand)
                 Dim Dt As New DataTable
                 MySqlDataAdapter.Fill(Dt)

@@ -167,7 +167,8 @@ Public Class sf_guard_user_permission
             With Comando
                 .CommandText = "SELECT " & sf_guard_user_permission.CAMPOS & " FROM sf_guard_user_permission s WHERE user_id=?user_id AND permission_id=?permission_id"
                 .Connection = _Conexion
-                .Parameters.AddWithValue("id", Id)
+                .Parameters.AddWithValue("?user_id", user_id)
+                .Parameters.AddWithValue("?permission_id", permission_id)
                 Dim Da As MySqlDataAdapter = New MySqlDataAdapter(Comando)
                 Dim Dt As DataTable = New DataTable
                 Da.Fill(Dt)

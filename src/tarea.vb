@@ -105,11 +105,11 @@ Public Class tarea
     Public Property vPrefactura() As prefactura
         Get
             ' The empty prefactura is cached as well, so the query runs at most once per instance
-            ' until the setter replaces it. For an unsaved task (id 0) there is no query.
+            ' until the setter replaces it. Without a communication line there is no query.
             If _vPrefactura Is Nothing Then
                 _vPrefactura = New prefactura
-                If id > 0 Then
-                    Dim Lista = prefactura.FillListByComunicacion_linea(id, ClsVariablesSesion.Instancia.getConn)
+                If comunicacion_linea_id > 0 Then
+                    Dim Lista = prefactura.FillListByComunicacion_linea(comunicacion_linea_id, ClsVariablesSesion.Instancia.getConn)
                     ' Only an exactly single match is adopted; zero or several matches leave the
                     ' empty prefactura.
                     If Lista IsNot Nothing AndAlso Lista.Count = 1 Then

@@ -333,8 +333,10 @@ Public Class tarjeta_cuenta
                     .Parameters.AddWithValue("?desde", desde.Date)
                 End If
                 If hasta <> Date.MinValue Then
-                    .CommandText &= " AND DATE(hasta) <= ?hasta"
+                    ' 1900-01-01 in hasta means no end date, so those rules never fall under an upper bound.
+                    .CommandText &= " AND DATE(hasta) <= ?hasta AND DATE(hasta) <> ?sin_fin"
                     .Parameters.AddWithValue("?hasta", hasta.Date)
+                    .Parameters.AddWithValue("?sin_fin", CDate("1900-01-01"))
                 End If
                 .CommandText &= " ORDER BY t.hasta"
 

@@ -297,9 +297,9 @@ Public Class tarjeta_empresa_banco
                 If IsNothing(_tran) Then Comm_local.Rollback()
                 Throw New Exception(ex.Message)
             End Try
-            ' Overwrites tarjeta_id with the id MySQL reports for this insert and returns that
-            ' value.
-            tarjeta_id = Comm.LastInsertedId
+            ' tarjeta_id is replaced only when MySQL reports a positive id for this insert. The
+            ' reported value is returned.
+            If Comm.LastInsertedId > 0 Then tarjeta_id = Comm.LastInsertedId
             Return Comm.LastInsertedId
         End Using
     End Function
@@ -408,9 +408,9 @@ Public Class tarjeta_empresa_banco
             Comm.Connection = _Conexion
             Try
                 With Comm
-                    ' Deletes every row for this card, across all companies and accounts. The
-                    ' company and account parameters are not referenced by the statement.
-                    .CommandText = "DELETE FROM tarjeta_empresa_banco WHERE tarjeta_id=?tarjeta_id"
+                    ' Deletes the row for this card and company. The account parameter is not
+                    ' referenced by the statement.
+                    .CommandText = "DELETE FROM tarjeta_empresa_banco WHERE tarjeta_id=?tarjeta_id AND empresa_id=?empresa_id"
 
                     Campo = .Parameters.Add("?tarjeta_id", MySqlDbType.Int32, 10)
                     Campo.Value = Me.tarjeta_id

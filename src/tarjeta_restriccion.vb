@@ -129,10 +129,9 @@ Public Class tarjeta_restriccion
             If _Tarjeta_cuenta Is Nothing Then
                 _Tarjeta_cuenta = New tarjeta_cuenta()
                 If _tarjeta_cuenta_id > 0 Then
-                    ' First throws InvalidOperationException when the list has no account with
-                    ' this id. A zero or negative id skips the lookup and keeps an empty
+                    ' An id missing from the list, or a zero or negative id, leaves the empty
                     ' tarjeta_cuenta.
-                    _Tarjeta_cuenta = (From tc In ClsEnumerados.Instancia.lst_tarjeta_cuenta Where tc.id = tarjeta_cuenta_id).First
+                    _Tarjeta_cuenta = If((From tc In ClsEnumerados.Instancia.lst_tarjeta_cuenta Where tc.id = tarjeta_cuenta_id).FirstOrDefault, _Tarjeta_cuenta)
                 End If
             End If
             Return _Tarjeta_cuenta

@@ -95,9 +95,9 @@ Public Class tramite
         Get
             If _Sucursal Is Nothing Then
                 _Sucursal = New sucursal
-                ' Find gives Nothing when the id is not in the cached list. The field then stays
-                ' Nothing and the lookup repeats on the next read.
-                If _sucursal_id > 0 Then _Sucursal = ClsEnumerados.Instancia.lst_Sucursal.Find(Function(x) x.id = _sucursal_id)
+                ' Find gives Nothing when the id is not in the cached list. The field then keeps
+                ' the empty sucursal.
+                If _sucursal_id > 0 Then _Sucursal = If(ClsEnumerados.Instancia.lst_Sucursal.Find(Function(x) x.id = _sucursal_id), _Sucursal)
             End If
             Return _Sucursal
         End Get

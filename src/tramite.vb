@@ -210,8 +210,9 @@ Public Class tramite
             If _Sucursal Is Nothing Then
                 _Sucursal = New sucursal
                 If _sucursal_id > 0 Then
-                    ' Looked up in the cached branch list instead of the database.
-                    _Sucursal = ClsEnumerados.Instancia.lst_Sucursal.Find(Function(x) x.id = _sucursal_id)
+                    ' Looked up in the cached branch list instead of the database. An id missing
+                    ' there keeps the empty sucursal.
+                    _Sucursal = If(ClsEnumerados.Instancia.lst_Sucursal.Find(Function(x) x.id = _sucursal_id), _Sucursal)
                 End If
             End If
             Return _Sucursal

@@ -1,25 +1,24 @@
 Partial Public Class producto
 
     ''' <summary>
-    ''' Cliente must not be Nothing: its category list and price list id are read before any null
-    ''' check. Only the client's first category picks the price type, and "PRECIO VTA" is used when
-    ''' that category has no price type.
+    ''' With no Cliente (Nothing) the default price list is used. Only the client's first category
+    ''' picks the price type, and "PRECIO VTA" is used when that category has no price type.
     ''' </summary>
     Public Function ObtenerPrecioVtaCliente(ByVal listProdCalculoEmrpesa As List(Of producto_calculo), ByVal Cliente As cliente) As Decimal
         Dim PrecioIncluido As Decimal = 0
         Dim Precio As Decimal
         Dim clientecategoriaid As Integer = 0
         Dim TipoCliente = Nothing
-        If Cliente.lst_ClienteClienteCat.Any Then
+        If Cliente IsNot Nothing AndAlso Cliente.lst_ClienteClienteCat.Any Then
             clientecategoriaid = Cliente.lst_ClienteClienteCat.First.Cliente_categoria.id
             ' Takes the first price type bound to the category. If there is none, TipoCliente
             ' stays Nothing and the else branch below applies.
             TipoCliente = (From tpc In ClsEnumerados.Instancia.lstTipoProductoCalculo Where tpc.clientes_categoria_id = clientecategoriaid).Select(Function(tpc) tpc).ToList.FirstOrDefault()
         End If
         If TipoCliente IsNot Nothing AndAlso TipoCliente.id > 0 Then
-            Precio = Me.ObtenerCalculo(TipoCliente.tipo, listProdCalculoEmrpesa, True, 0, Date.MinValue, Cliente.lista_precio_id, 0)
+            Precio = Me.ObtenerCalculo(TipoCliente.tipo, listProdCalculoEmrpesa, True, 0, Date.MinValue, If(Cliente Is Nothing, 0, Cliente.lista_precio_id), 0)
         Else
-            Precio = ObtenerCalculo("PRECIO VTA", listProdCalculoEmrpesa, True, 0, Date.MinValue, Cliente.lista_precio_id, 0)
+            Precio = ObtenerCalculo("PRECIO VTA", listProdCalculoEmrpesa, True, 0, Date.MinValue, If(Cliente Is Nothing, 0, Cliente.lista_precio_id), 0)
         End If
 
         Dim PromocionLinea As promocion_linea = Nothing

@@ -253,6 +253,19 @@ Partial Public Class producto
             ' The inner JOIN gives one row per combo row, so a product that is in several combos
             ' appears more than once, and a product in no combo is left out.
             cmd.CommandText += " JOIN combo c on c.producto_id = p.id" + vbCrLf
+            cmd.CommandText += " WHERE 1=1" + vbCrLf
+            If Not String.IsNullOrEmpty(desc) Then
+                cmd.CommandText += " AND p.descripcion LIKE ?desc" + vbCrLf
+                cmd.Parameters.AddWithValue("?desc", "%" & desc & "%")
+            End If
+            If Not String.IsNullOrEmpty(cod) Then
+                cmd.CommandText += " AND p.cod_bar LIKE ?cod" + vbCrLf
+                cmd.Parameters.AddWithValue("?cod", "%" & cod & "%")
+            End If
+            If Not String.IsNullOrEmpty(codProv) Then
+                cmd.CommandText += " AND p.cod_bar_proveedor LIKE ?codProv" + vbCrLf
+                cmd.Parameters.AddWithValue("?codProv", "%" & codProv & "%")
+            End If
             cmd.Connection = ClsVariablesSesion.Instancia.getConn
             Dim da As New MySqlDataAdapter(cmd)
             Dim dt As New DataTable

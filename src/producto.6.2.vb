@@ -7,8 +7,8 @@ Partial Public Class producto
 
     ''' <summary>
     ''' Works out one price component from past calculation rows of one supplier, 0 by default. An
-    ''' unknown tipo, or a tipo with no rows, gives 0. Every nested call filters again with supplier
-    ''' 0.
+    ''' unknown tipo, or a tipo with no rows, gives 0. Nested calls filter again with the same
+    ''' supplier.
     ''' </summary>
     Private Function ObtenerCalculoHistorico(tipo As String, LstProductoCalculoEmpresa As List(Of producto_calculo_historico), Optional proveedor_id As Integer = 0) As Decimal
         Dim lstCalculos As List(Of producto_calculo_historico) = LstProductoCalculoEmpresa.FindAll(Function(x) x.proveedor_id = proveedor_id)
@@ -42,7 +42,7 @@ Partial Public Class producto
                 Return 0
             Case "IVA"
                 If lstCalculos.Find(Function(x) x.Tipo_Producto_Calculo.tipo = "IVA") IsNot Nothing Then
-                    Dim costoIva As Decimal = ObtenerCalculoHistorico("COSTO BRUTO", lstCalculos, 0)
+                    Dim costoIva As Decimal = ObtenerCalculoHistorico("COSTO BRUTO", lstCalculos, proveedor_id)
                     Dim porcIva As Decimal = lstCalculos.FindAll(Function(x) x.Tipo_Producto_Calculo.tipo = "IVA").Sum(Function(x) x.importe)
                     ' For COSTO BRUTO the amount comes from vImportePeso, while here importe holds
                     ' a percentage. For example, 855 * 21 / 100 = 179.55.
@@ -51,9 +51,9 @@ Partial Public Class producto
                 Return 0
             Case "UTILIDAD"
                 If lstCalculos.Find(Function(x) x.Tipo_Producto_Calculo.tipo = "UTILIDAD") IsNot Nothing Then
-                    Dim costoUtil As Decimal = ObtenerCalculoHistorico("COSTO BRUTO", lstCalculos, 0)
-                    Dim ivaUtil As Decimal = ObtenerCalculoHistorico("IVA", lstCalculos, 0)
-                    Dim fleteUtil As Decimal = ObtenerCalculoHistorico("FLETE", lstCalculos, 0)
+                    Dim costoUtil As Decimal = ObtenerCalculoHistorico("COSTO BRUTO", lstCalculos, proveedor_id)
+                    Dim ivaUtil As Decimal = ObtenerCalculoHistorico("IVA", lstCalculos, proveedor_id)
+                    Dim fleteUtil As Decimal = ObtenerCalculoHistorico("FLETE", lstCalculos, proveedor_id)
                     Dim porcUtil As Decimal = lstCalculos.FindAll(Function(x) x.Tipo_Producto_Calculo.tipo = "UTILIDAD").Sum(Function(x) x.importe)
                     ' Each step charges its percentage on the running total of the steps before
                     ' it. Margin is charged on cost + IVA + freight, and financing on cost + IVA +
@@ -63,9 +63,9 @@ Partial Public Class producto
                 Return 0
             Case "COSTO FINANCIERO"
                 If lstCalculos.Find(Function(x) x.Tipo_Producto_Calculo.tipo = "COSTO FINANCIERO") IsNot Nothing Then
-                    Dim costoFin As Decimal = ObtenerCalculoHistorico("COSTO BRUTO", lstCalculos, 0)
-                    Dim ivaFin As Decimal = ObtenerCalculoHistorico("IVA", lstCalculos, 0)
-                    Dim fleteFin As Decimal = ObtenerCalculoHistorico("FLETE", lstCalculos, 0)
+                    Dim costoFin As Decimal = ObtenerCalculoHistorico("COSTO BRUTO", lstCalculos, proveedor_id)
+                    Dim ivaFin As Decimal = ObtenerCalculoHistorico("IVA", lstCalculos, proveedor_id)
+                    Dim fleteFin As Decimal = ObtenerCalculoHistorico("FLETE", lstCalculos, proveedor_id)
                     Dim utilFin As Decimal = ObtenerCalculoHistorico("UTILIDAD", LstProductoCalculoEmpresa, 0)
                     Dim porcFin As Decimal = lstCalculos.FindAll(Function(x) x.Tipo_Producto_Calculo.tipo = "COSTO FINANCIERO").Sum(Function(x) x.importe)
                     Return (costoFin + ivaFin + fleteFin + utilFin) * porcFin / 100
@@ -77,8 +77,8 @@ Partial Public Class producto
                     ' Percentage freight is charged on cost + IVA only. Fixed amounts are then
                     ' added on top. Rows of both kinds can be present, and both count.
                     If lstCalculos.Find(Function(x) x.Tipo_Producto_Calculo.tipo = "FLETE" And x.Tipo_Producto_Calculo.formacalculo = "Porcentaje") IsNot Nothing Then
-                        Dim costoFlete As Decimal = ObtenerCalculoHistorico("COSTO BRUTO", lstCalculos, 0)
-                        Dim ivaFlete As Decimal = ObtenerCalculoHistorico("IVA", lstCalculos, 0)
+                        Dim costoFlete As Decimal = ObtenerCalculoHistorico("COSTO BRUTO", lstCalculos, proveedor_id)
+                        Dim ivaFlete As Decimal = ObtenerCalculoHistorico("IVA", lstCalculos, proveedor_id)
                         Dim porcFlete As Decimal = lstCalculos.FindAll(Function(x) x.Tipo_Producto_Calculo.tipo = "FLETE" And x.Tipo_Producto_Calculo.formacalculo = "Porcentaje").Sum(Function(x) x.importe)
                         totalFlete = (costoFlete + ivaFlete) * porcFlete / 100
                     End If
@@ -90,13 +90,13 @@ Partial Public Class producto
                 End If
                 Return 0
             Case "PRECIO VTA"
-                Dim costoVta As Decimal = ObtenerCalculoHistorico("COSTO BRUTO", lstCalculos, 0)
+                Dim costoVta As Decimal = ObtenerCalculoHistorico("COSTO BRUTO", lstCalculos, proveedor_id)
                 Dim costoFinVta As Decimal
-                Dim ivaVta As Decimal = ObtenerCalculoHistorico("IVA", lstCalculos, 0)
+                Dim ivaVta As Decimal = ObtenerCalculoHistorico("IVA", lstCalculos, proveedor_id)
                 Dim fleteVta As Decimal
                 Dim utilVta As Decimal = ObtenerCalculoHistorico("UTILIDAD", LstProductoCalculoEmpresa, 0)
-                costoFinVta = ObtenerCalculoHistorico("COSTO FINANCIERO", lstCalculos, 0)
-                fleteVta = ObtenerCalculoHistorico("FLETE", lstCalculos, 0)
+                costoFinVta = ObtenerCalculoHistorico("COSTO FINANCIERO", lstCalculos, proveedor_id)
+                fleteVta = ObtenerCalculoHistorico("FLETE", lstCalculos, proveedor_id)
                 ' The sale price is the sum of every component, rounded to 2 decimals only at the
                 ' end.
                 Return Math.Round(costoVta + ivaVta + fleteVta + utilVta + costoFinVta, 2)

@@ -428,9 +428,10 @@ Partial Public Class producto
 
     ''' <summary>
     ''' The ids are joined into the SQL text, not bound as parameters. For example, {3, 7} gives IN
-    ''' (3,7). The list must hold at least one id, or the IN clause is left empty.
+    ''' (3,7). An empty list gives an empty list.
     ''' </summary>
     Public Shared Function FillListByPadreProducto(lstPadreProdId As List(Of Integer), ByRef _Conexion As MySqlConnection) As List(Of producto)
+        If lstPadreProdId.Count = 0 Then Return New List(Of producto)
 
         Using dbComand = New MySqlCommand()
             Dim oLista = New List(Of producto)

@@ -245,10 +245,10 @@ Public Class propiedad
     Public Sub RemoverValorPropiedades()
         ' Each queued value is deleted on the session connection inside the session transaction.
         ' The list is then cleared so a second call does not delete the same rows again.
-        For Each x As propiedad_valor In _lst_propiedad_valor_remove
+        For Each x As propiedad_valor In Me.lst_propiedad_valor_remove
             x.Delete(ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn)
         Next
-        _lst_propiedad_valor_remove.Clear()
+        Me.lst_propiedad_valor_remove.Clear()
     End Sub
 
     Public Function LastIDPropiedadValor() As Integer

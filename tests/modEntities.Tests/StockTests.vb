@@ -165,6 +165,8 @@ Public Class StockProductoTests
         Assert.Equal(157.3D, leido.ObtenerPrecioActual(leido, 990001))
         Assert.Equal(157.3D, leido.ObtenerPrecioVtaByCategoriaCliente(0))
         Assert.Equal(157.3D, leido.ObtenerPrecioVtaCliente(leido.lstProductoCalculo.FindAll(Function(x) x.empresa_id = LaEmpresa.id), New cliente))
+        ' With no client, the default price list.
+        Assert.Equal(157.3D, leido.ObtenerPrecioVtaCliente(leido.lstProductoCalculo.FindAll(Function(x) x.empresa_id = LaEmpresa.id), Nothing))
 
         ' With a wholesale price, the category price is the wholesale one.
         Guardar(Componente("MAYORISTA", "Importe", 140, p.id))
@@ -227,6 +229,12 @@ Public Class StockProductoTests
         filas.Add(Componente("PRECIO VENTA", "Importe", 199.99D))
         Assert.True(p.TienePrecioVenta(filas, 990001))
         Assert.Equal(199.99D, p.ObtenerPrecioVta(filas, False, 0, 990001))
+        ' A stored sale price of another list is that list's price only.
+        Dim deOtraLista = Componente("PRECIO VENTA", "Importe", 250)
+        deOtraLista.lista_precio_id = 990002
+        filas.Add(deOtraLista)
+        Assert.Equal(250D, p.ObtenerPrecioVta(filas, False, 0, 990002))
+        Assert.Equal(199.99D, p.ObtenerPrecioVta(filas, False, 0, 990001))
         Assert.Equal(0D, p.ObtenerPrecioMayorista(filas))
         ' Rows of a supplier count only when that supplier is asked for, and a currency filter keeps
         ' only the rows of that currency.
@@ -259,6 +267,10 @@ Public Class StockProductoTests
         Assert.Equal("G", leido.lst_PropiedadProducto.Find(Function(x) x.propiedad_id = talle.id).Propiedad_valor.codigo)
         Assert.Contains("TALLE " & Sello & "=GRANDE", leido.v_Propiedades)
         Assert.Equal(3D, leido.vPropiedadProductoPesoValor)
+        ' Saving after a Refresh removes no value.
+        talle.Refresh()
+        talle.RemoverValorPropiedades()
+        Assert.Single(talle.lst_PropiedadValor)
 
         ' A combo of two products, two of the first.
         Dim combo As New combo With {.producto_id = p.id, .tipo_descuento = "PORCENTAJE", .valor_descuento = 10}
@@ -273,6 +285,8 @@ Public Class StockProductoTests
         Dim elProducto As New producto With {.id = p.id}
         Assert.True(elProducto.v_EsCombo)
         Assert.Contains(producto.FillListCombos("", "", ""), Function(x) x.id = p.id)
+        Assert.Contains(producto.FillListCombos(p.descripcion, p.cod_bar, p.cod_bar_proveedor), Function(x) x.id = p.id)
+        Assert.DoesNotContain(producto.FillListCombos("otro " & Sello, "", ""), Function(x) x.id = p.id)
         ' The inactive bundles asked for by product are only that product's.
         Dim deBaja As New combo With {.producto_id = otro.id}
         deBaja.Insert(cn)
@@ -288,6 +302,25 @@ Public Class StockProductoTests
         tocado.FillByproducto(p.id, cn)
         Assert.Equal(antes, tocado.descripcion)
         Assert.True(Math.Abs((tocado.updated_at - ClsVariablesSesion.Instancia.FechaHora).TotalMinutes) < 2)
+    End Sub
+
+    <Fact>
+    Public Sub NingunPadreNoTieneHijos()
+        Assert.Empty(producto.FillListByPadreProducto(New List(Of Integer), StockDatos.Cn()))
+    End Sub
+
+    <Fact>
+    Public Sub UnLoteVencidoSinCantidadSeLista()
+        StockDatos.Cn()
+        Dim p = NuevoProducto("Lote")
+        Escalar("UPDATE producto SET dias_aviso_lote=1 WHERE id=?p", "?p", p.id)
+        Dim lote = Fila("producto_lote", "producto_id", p.id, "deposito_id", Depo1.id, "cantidad", DBNull.Value, "vencimiento", Today.AddDays(-10))
+        Try
+            Assert.Contains(producto.FillListByProductosAVencer(0), Function(x) x.id = p.id)
+        Finally
+            Escalar("DELETE FROM producto_lote WHERE id=?l", "?l", lote)
+            Escalar("DELETE FROM producto WHERE id=?p", "?p", p.id)
+        End Try
     End Sub
 End Class
 

@@ -373,11 +373,9 @@ Public Class proveedor_cuenta
             _Cmd.Transaction = _Tran_local
             _Cmd.Connection = _Conexion
             Try
-                ' On a duplicate key only banco, cbu and proveedor_id are overwritten. An existing
-                ' row keeps its stored descripcion, tipo and cuit, so changes to those three are
-                ' lost through this method.
+                ' On a duplicate key every column but id is overwritten.
                 _Cmd.CommandText = "INSERT INTO proveedor_cuenta (id,descripcion,tipo,banco,cbu,cuit,proveedor_id) VALUES (?id,?descripcion,?tipo,?banco,?cbu,?cuit,?proveedor_id)
- ON DUPLICATE KEY UPDATE banco=?banco,cbu=?cbu,proveedor_id=?proveedor_id"
+ ON DUPLICATE KEY UPDATE descripcion=?descripcion,tipo=?tipo,banco=?banco,cbu=?cbu,cuit=?cuit,proveedor_id=?proveedor_id"
                 _Parametro = _Cmd.Parameters.Add("?id", MySqlDbType.UInt24, 5)
                 ' An id of 0 is sent as NULL so the database assigns a new id instead of writing a
                 ' row with id 0.

@@ -207,7 +207,7 @@ Public Class tarjeta_banco_promocion
                 Throw New Exception(ex.Message)
 
             End Try
-            Me.tarjeta_banco_id = cmd.LastInsertedId
+            If cmd.LastInsertedId > 0 Then Me.tarjeta_banco_id = cmd.LastInsertedId
             Return cmd.LastInsertedId
         End Using
     End Function

@@ -194,7 +194,7 @@ Public Class tarjeta_comercio_posnet
                 ' MySqlException or see the original stack.
                 Throw New Exception(ex.Message)
             End Try
-            posnet_id = Comm.LastInsertedId
+            If Comm.LastInsertedId > 0 Then posnet_id = Comm.LastInsertedId
             Return Comm.LastInsertedId
         End Using
     End Function

@@ -285,9 +285,9 @@ Public Class tarjeta_promocion_comercio
             End Try
 
             ' Runs after the commit. When the table generates no id, LastInsertedId is 0 and
-            ' tarjeta_comercio_id becomes 0. The Long value is narrowed to Integer on both
+            ' tarjeta_comercio_id keeps its value. The Long value is narrowed to Integer on both
             ' assignment and return.
-            tarjeta_comercio_id = Cmd.LastInsertedId
+            If Cmd.LastInsertedId > 0 Then tarjeta_comercio_id = Cmd.LastInsertedId
 
             Return Cmd.LastInsertedId
         End Using

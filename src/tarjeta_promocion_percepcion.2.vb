@@ -206,9 +206,9 @@ Public Class tarjeta_promocion_percepcion
                 ' type and stack trace are not kept.
                 Throw New Exception(ex.Message)
             End Try
-            ' Whatever the server reports as the last generated id is written into
-            ' tarjeta_promocion_id and also returned.
-            Me.tarjeta_promocion_id = objCmd.LastInsertedId
+            ' A positive id reported by the server is written into tarjeta_promocion_id; the
+            ' reported value is returned.
+            If objCmd.LastInsertedId > 0 Then Me.tarjeta_promocion_id = objCmd.LastInsertedId
             Return objCmd.LastInsertedId()
         End Using
     End Function

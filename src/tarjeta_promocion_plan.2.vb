@@ -254,7 +254,7 @@ Public Class tarjeta_promocion_plan
                 If _tran Is Nothing Then myTrans.Rollback()
                 Throw New System.Exception(ex.Message)
             End Try
-            Me.tarjeta_promocion_id = CInt(_Command.LastInsertedId)
+            If (_Command.LastInsertedId > 0) Then Me.tarjeta_promocion_id = CInt(_Command.LastInsertedId)
             Return CInt(_Command.LastInsertedId)
         Finally
             if _Command IsNot Nothing Then _Command.Dispose()

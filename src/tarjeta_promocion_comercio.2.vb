@@ -425,9 +425,7 @@ Public Class tarjeta_promocion_comercio
 
             Try
                 With Cmd
-                    ' Matches on tarjeta_comercio_id alone, so every row for that merchant is
-                    ' removed, whatever its tarjeta_promocion_id.
-                    .CommandText = "DELETE FROM tarjeta_promocion_comercio WHERE tarjeta_comercio_id=?tarjeta_comercio_id"
+                    .CommandText = "DELETE FROM tarjeta_promocion_comercio WHERE tarjeta_comercio_id=?tarjeta_comercio_id AND tarjeta_promocion_id=?tarjeta_promocion_id"
 
                     Param = .Parameters.Add("?tarjeta_comercio_id", MySqlDbType.UInt24, 5)
                     Param.Value = tarjeta_comercio_id

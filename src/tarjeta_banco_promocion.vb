@@ -290,9 +290,7 @@ Public Class tarjeta_banco_promocion
             cmd.Transaction = tran
             cmd.Connection = _Conexion
             Try
-                ' Removes every promotion link for this bank card, not just the pair held by this
-                ' object.
-                cmd.CommandText = "DELETE FROM tarjeta_banco_promocion WHERE tarjeta_banco_id=?tarjeta_banco_id"
+                cmd.CommandText = "DELETE FROM tarjeta_banco_promocion WHERE tarjeta_banco_id=?tarjeta_banco_id AND tarjeta_promocion_id=?tarjeta_promocion_id"
                 param = cmd.Parameters.Add("?tarjeta_banco_id", MySql.Data.MySqlClient.MySqlDbType.UInt24, 5)
                 param.Value = tarjeta_banco_id
                 param = cmd.Parameters.Add("?tarjeta_promocion_id", MySql.Data.MySqlClient.MySqlDbType.UInt24, 5)

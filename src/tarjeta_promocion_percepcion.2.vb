@@ -294,10 +294,7 @@ Public Class tarjeta_promocion_percepcion
             objCmd.Transaction = myTrans
             objCmd.Connection = _Conexion
             Try
-                ' The WHERE clause uses only tarjeta_promocion_id, so every link of this promotion
-                ' is removed, whatever its tarjeta_percepcion_id. The second parameter is bound
-                ' but not referenced by the statement.
-                objCmd.CommandText = "DELETE FROM tarjeta_promocion_percepcion WHERE tarjeta_promocion_id=?tarjeta_promocion_id"
+                objCmd.CommandText = "DELETE FROM tarjeta_promocion_percepcion WHERE tarjeta_promocion_id=?tarjeta_promocion_id AND tarjeta_percepcion_id=?tarjeta_percepcion_id"
                 _p = objCmd.Parameters.Add("?tarjeta_promocion_id", MySqlDbType.UInt24, 5)
                 _p.Value = tarjeta_promocion_id
                 _p = objCmd.Parameters.Add("?tarjeta_percepcion_id", MySqlDbType.UInt24, 5)

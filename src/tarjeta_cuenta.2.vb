@@ -152,8 +152,9 @@ Public Class tarjeta_cuenta
                     .Parameters.AddWithValue("?desde", desde.Date)
                 End If
                 If hasta <> Nothing Then
-                    .CommandText &= " AND DATE(hasta) <= ?hasta"
+                    .CommandText &= " AND DATE(hasta) <= ?hasta AND DATE(hasta) <> ?sin_fin"
                     .Parameters.AddWithValue("?hasta", hasta.Date)
+                    .Parameters.AddWithValue("?sin_fin", CDate("1900-01-01"))
                 End If
                 .CommandText &= " ORDER BY t.hasta"
                 .Connection = _Conexion

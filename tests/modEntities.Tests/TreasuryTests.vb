@@ -457,6 +457,8 @@ Public Class TreasuryTests
         Assert.Equal("Σimporte*0.02", cta.v_formula)
         Assert.True(cta.v_valido(0, Fecha.AddDays(30)))
         Assert.False(cta.v_valido(0, Fecha.AddDays(-1)))
+        ' an account with no end date is not listed as expiring by a given date
+        Assert.DoesNotContain(cta.id, tarjeta_cuenta.FillListByVencimiento(cn, Date.MinValue, Fecha).Select(Function(x) x.id))
         Assert.Equal(comercio.id, tarjeta_comercio.FillListByTarjeta(n, cn).Single().id)
         Assert.Equal(n, posnet.posnet_id)
         Assert.Equal(comercio.id, tarjeta_comercio_posnet.FillListByPosnet(n, cn).Single().tarjeta_comercio_id)
@@ -673,6 +675,18 @@ Public Class TreasuryTests
         Dim leido As New proveedor
         leido.FillByproveedor(prov.id, cn)
         Assert.Equal("Proveedor " & n, leido.razon_social)
+        ' a search by text or file number keeps to the asked drop state for either match
+        Assert.Contains(prov.id, prov.FillListByVarios(cn, "Proveedor " & n, CStr(n), False, True).Select(Function(x) x.id))
+        Assert.DoesNotContain(prov.id, prov.FillListByVarios(cn, "Proveedor " & n, CStr(n), True, True).Select(Function(x) x.id))
+        ' saving a bank account again keeps every edited field
+        Dim cuenta As New proveedor_cuenta With {.descripcion = "Caja " & n, .tipo = "CA", .banco = "Banco", .cuit = "20", .proveedor_id = prov.id}
+        cuenta.Insert(cn)
+        cuenta.descripcion = "Corriente " & n : cuenta.tipo = "CC" : cuenta.cuit = "30"
+        cuenta.InsertUpdate(cn)
+        Dim cuentaLeida As New proveedor_cuenta
+        cuentaLeida.FillByproveedor_cuenta(cuenta.id, cn)
+        Assert.Equal({"Corriente " & n, "CC", "30"}, {cuentaLeida.descripcion, cuentaLeida.tipo, cuentaLeida.cuit})
+        cuenta.Delete(cn)
 
         Dim mon = Fila(cn, "proveedor_moneda", "proveedor_id,moneda_id", prov.id, 2)
         Assert.Equal(2, leido.lstProveedorMoneda.Single().moneda_id)

@@ -255,7 +255,8 @@ WHERE factura_id IN (" & FilterIds & ")"
                 .CommandText = "SELECT " & CAMPOS & " FROM prefactura_impuesto f WHERE factura_id=?factura_id AND impuesto_id=?impuesto_id"
 
                 .Connection = _Conexion
-                .Parameters.AddWithValue("id", Id)
+                .Parameters.AddWithValue("factura_id", factura_id)
+                .Parameters.AddWithValue("impuesto_id", impuesto_id)
 
                 Dim _Dp = New MySqlDataAdapter(_Command)
                 Dim _Dt = New DataTable()

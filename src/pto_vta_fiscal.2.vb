@@ -312,8 +312,8 @@ Public Class pto_vta_fiscal
                 ' MySqlException.
                 Throw New Exception(ex.Message)
             End Try
-            Me.pto_vta_id = CInt(Comm.LastInsertedId)
-            Return CInt(Comm.LastInsertedId)
+            If Comm.LastInsertedId > 0 Then Me.pto_vta_id = CInt(Comm.LastInsertedId)
+            Return Me.pto_vta_id
         End Using
     End Function
 

@@ -299,7 +299,7 @@ Public Class pto_vta_fiscal
             ' This runs only after a successful execute, since the Catch block rethrows. The id is
             ' kept when the driver reports no generated key.
             If Comm.LastInsertedId > 0 Then Me.pto_vta_id = Comm.LastInsertedId
-            Return Comm.LastInsertedId
+            Return Me.pto_vta_id
         End Using
     End Function
     ''' <summary>

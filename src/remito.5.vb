@@ -572,15 +572,15 @@ Partial Public Class remito
     End Property
 
     ''' <summary>
-    ''' The number is read from the first line's order, so the first line's link must be filled
-    ''' whenever any line's is. For an annulled note the reference is cut from the observations:
+    ''' The number is read from the order of the first line that has an order link. For an
+    ''' annulled note the reference is cut from the observations:
     ''' "O.E.: " plus up to 13 more characters, 19 in all. A shorter tail, such as "O.E.: 12345" (11
     ''' characters), is returned whole.
     ''' </summary>
     Public ReadOnly Property v_NroOrdenEntrega As String
         Get
             If lst_RemitoLinea.Find(Function(x) x.OrdenEntregaRetiroLinea.orden_entrega_linea_id > 0 And x.OrdenEntregaRetiroLinea.orden_entrega_retiro_id > 0) IsNot Nothing Then
-                Return lst_RemitoLinea.First.OrdenEntregaRetiroLinea.Orden_entrega_linea.Orden_entrega.nro_orden
+                Return lst_RemitoLinea.Find(Function(x) x.OrdenEntregaRetiroLinea.orden_entrega_linea_id > 0 And x.OrdenEntregaRetiroLinea.orden_entrega_retiro_id > 0).OrdenEntregaRetiroLinea.Orden_entrega_linea.Orden_entrega.nro_orden
             ElseIf anulado Then
                 Dim vRet = "Anulado"
                 If observaciones.Contains("O.E.: ") Then

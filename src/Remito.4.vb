@@ -336,7 +336,7 @@ SELECT {CAMPOS},p.cod_bar AS codigo,p.descripcion,ps.id AS producto_stk_id
         If Fila("descripcion") IsNot DBNull.Value Then
             O.descripcion = Fila("descripcion")
         Else
-            O.descripcion = 0
+            O.descripcion = ""
         End If
         If Fila("producto_stk_id") IsNot DBNull.Value Then
             O.producto_stk_id = Fila("producto_stk_id")

@@ -645,7 +645,7 @@ Public Class remito_linea
             End If
 
             If vprodCalc.Count > 0 Then
-                Return Convert.ToDouble(Me.Producto.ObtenerUtilidad(Me.Producto.lstProductoCalculo.FindAll(Function(x) x.empresa_id = ClsVariablesSesion.Instancia.Empresa.id), True))
+                Return Convert.ToDouble(If(Me.producto_id > 0, Me.Producto, Me.Producto_Stk.Producto).ObtenerUtilidad(vprodCalc, True))
             Else
                 Return 0
             End If

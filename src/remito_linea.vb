@@ -1050,9 +1050,9 @@ Public Class remito_linea
         Get
             Dim ret As String
             If Me.Remito.sucursal_destino_id = ClsVariablesSesion.Instancia.Sucursal.id Then
-                ret = Me.v_DepositoDestinoNombre
+                ret = Me.v_DepositoEmpresaSucursalDestino
             ElseIf Me.Remito.sucursal_origen_id = ClsVariablesSesion.Instancia.Sucursal.id Then
-                ret = Me.v_DepositoOrigenNombre
+                ret = Me.v_DepositoEmpresaSucursalOrigen
             Else
                 ret = ""
             End If

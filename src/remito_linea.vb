@@ -1128,14 +1128,18 @@ Public Class remito_linea
         End Get
     End Property
     ''' <summary>
-    ''' Assumes the linked invoice line has a non-zero cantidad; v_CostoLinea treats that case on
-    ''' its own. Without an invoice line the result is 0.
+    ''' A linked invoice line of zero cantidad gives its subtotal times the quantity, as in
+    ''' v_CostoLinea. Without an invoice line the result is 0.
     ''' </summary>
     Public ReadOnly Property vSubTotal As Decimal
         Get
             Dim ret As Decimal
             If Me.factura_linea_id > 0 Then
-                ret = ((Me.Factura_Linea.v_Subtotal / Me.Factura_Linea.cantidad) * Me.cantidad)
+                If Me.Factura_Linea.cantidad <> 0 Then
+                    ret = ((Me.Factura_Linea.v_Subtotal / Me.Factura_Linea.cantidad) * Me.cantidad)
+                Else
+                    ret = ((Me.Factura_Linea.v_Subtotal) * Me.cantidad)
+                End If
             End If
 
             Return ret

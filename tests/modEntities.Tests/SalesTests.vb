@@ -345,6 +345,10 @@ Public Class SalesTests
         Dim releida As New remito_linea
         releida.FillByremito_linea(rl.id, Sesion.Conn())
         Assert.Equal(otra.id, releida.factura_linea_id)
+
+        ' An invoice line of no quantity values the line at its subtotal times the quantity, as its cost does.
+        Dim sinCantidad As New remito_linea With {.factura_linea_id = NuevaLinea(f, PESOS, 0, 50, 21).id, .cantidad = 2}
+        Assert.Equal(sinCantidad.v_CostoLinea, sinCantidad.vSubTotal)
     End Sub
 
     <Fact>
@@ -377,6 +381,76 @@ Public Class SalesTests
         Assert.Equal(6D, leido.lst_RemitoLinea.Single.v_CantPendienteIngr)
         Assert.True(leido.vPendiente)
         Assert.False(leido.v_entregadoTotal)
+    End Sub
+
+    <Fact>
+    Public Sub Remito_NumeroDeOrdenDeEntrega_SeLeePorLaLineaQueLaTiene()
+        Dim r = NuevoRemito("0001-" & Sello(), entidad_destino_id:=5, pertenece:="CLIENTE")
+        Dim nro = "OE-" & Sello()
+        Dim oe = Insertar("INSERT INTO orden_entrega (nro_orden) VALUES (?p0)", nro)
+        Try
+            ' The first line is a manual one; the second came from the delivery order.
+            Dim manual As New remito_linea With {.remito_id = r.id, .descripcion = "Manual", .cantidad = 1}
+            manual.Insert(Sesion.Conn())
+            Dim deOrden As New remito_linea With {.remito_id = r.id, .descripcion = "X", .cantidad = 1}
+            deOrden.Insert(Sesion.Conn())
+            Dim oel = Insertar("INSERT INTO orden_entrega_linea (orden_entrega_id) VALUES (?p0)", oe)
+            Ejecutar("INSERT INTO orden_entrega_retiro_linea (orden_entrega_retiro_id, orden_entrega_linea_id, remito_linea_id) VALUES (?p0, ?p0, ?p1)", oel, deOrden.id)
+
+            Dim leido As New remito
+            leido.FillByremito(r.id, Sesion.Conn())
+            Assert.Equal(nro, leido.v_NroOrdenEntrega)
+        Finally
+            Ejecutar("DELETE oerl, oel FROM orden_entrega_linea oel LEFT JOIN orden_entrega_retiro_linea oerl ON oerl.orden_entrega_linea_id = oel.id WHERE oel.orden_entrega_id = ?p0", oe)
+            Ejecutar("DELETE FROM orden_entrega WHERE id = ?p0", oe)
+            Ejecutar("DELETE FROM remito_linea WHERE remito_id = ?p0", r.id)
+            r.Delete(Sesion.Conn())
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Remito_InternosDeLaSucursalDeSesion_PendientesDelDiaSinAnular()
+        Dim suc = Numero()
+        ClsVariablesSesion.Instancia.Sucursal = New sucursal With {.id = suc}
+        ' One from a customer, one delivered, one voided and one of another day are left out.
+        Dim notas = {NuevoRemito("0001-" & Sello(), sucursal_origen_id:=suc + 1, sucursal_destino_id:=suc),
+                     NuevoRemito("0001-" & Sello(), sucursal_destino_id:=suc, entidad_origen_id:=5, pertenece:="CLIENTE"),
+                     NuevoRemito("0001-" & Sello(), sucursal_origen_id:=suc, sucursal_destino_id:=suc + 1),
+                     NuevoRemito("0001-" & Sello(), sucursal_origen_id:=suc, sucursal_destino_id:=suc + 1),
+                     NuevoRemito("0001-" & Sello(), sucursal_origen_id:=suc + 1, sucursal_destino_id:=suc)}
+        Try
+            notas(2).entregado = Date.Now
+            notas(3).anulado = True
+            notas(4).fechahora = Date.Now.AddDays(-10)
+            For Each r In notas
+                r.Update(Sesion.Conn())
+            Next
+            Assert.Equal({notas(0).id}, remito.FillListByTipoSucSesion("IntAmbos", "si", Date.Today, Date.Today).Select(Function(x) x.id))
+            Assert.Equal({notas(3).id}, remito.FillListByTipoSucSesion("IntAmbos", "ambos", Date.Today, Date.Today, anulado:=True).Select(Function(x) x.id))
+        Finally
+            ClsVariablesSesion.Instancia.Sucursal = Nothing
+            For Each r In notas
+                r.Delete(Sesion.Conn())
+            Next
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub RemitoLinea_DeUnaUnidadDeStock_TomaLaUtilidadDeSuProducto()
+        StockDatos.Cn()
+        Dim p = StockDatos.NuevoProducto("Remito")
+        Dim u As New producto_stk With {.producto_id = p.id}
+        Try
+            u.Insert(Sesion.Conn())
+            StockDatos.Guardar(StockDatos.Componente("UTILIDAD", "Importe", 30, p.id))
+            Assert.Equal(30.0, New remito_linea With {.producto_stk_id = u.id}.vUtilidad)
+        Finally
+            ClsVariablesSesion.Instancia.Sucursal = Nothing
+            ClsVariablesSesion.Instancia.Empresa = Nothing
+            Ejecutar("DELETE FROM producto_calculo WHERE producto_id = ?p0", p.id)
+            Ejecutar("DELETE FROM producto_stk WHERE producto_id = ?p0", p.id)
+            Ejecutar("DELETE FROM producto WHERE id = ?p0", p.id)
+        End Try
     End Sub
 
     <Fact>
@@ -787,6 +861,18 @@ Public Class SalesTests
 
         Dim pe As New preorden_entrega With {.nro_orden = Sello(), .fechahora = Date.Now}
         pe.Insert(Sesion.Conn())
+        ' With no customer, the pre-order still finds its user.
+        Dim u As New usuario With {.entidad_id = Insertar("INSERT INTO entidad (nombre) VALUES ('Prueba')")}
+        u.Insert(Sesion.Conn())
+        Try
+            ClsEnumerados.Instancia.lst_Usuario = Nothing
+            pe.usuario_id = u.entidad_id
+            Assert.Equal(u.entidad_id, pe.Usuario.entidad_id)
+        Finally
+            u.Delete(Sesion.Conn())
+            Ejecutar("DELETE FROM entidad WHERE id=?p0", u.entidad_id)
+            ClsEnumerados.Instancia.lst_Usuario = Nothing
+        End Try
         Dim n = Numero()
         Dim pel As New preorden_entrega_linea With {.preorden_entrega_id = pe.id, .prefactura_linea_id = n, .descripcion = "X", .cantidad = 2}
         pel.Insert(Sesion.Conn())

@@ -80,14 +80,14 @@ Public Class promocion_cliente
 
         Using cmd As New MySqlCommand
             With cmd
-                .CommandText = "SELECT id,fecha_inicio,fecha_fin,descuento,cliente_id,promocion_id FROM promocion_cliente LIMIT 1"
+                .CommandText = "SELECT id,fecha_inicio,fecha_fin,descuento,cliente_id,promocion_id FROM promocion_cliente WHERE id = ?id LIMIT 1"
+                .Parameters.Add("?id", MySqlDbType.UInt32, 10).Value = id
                 .Connection = _Conexion
             End With
             Dim da As New MySqlDataAdapter(cmd)
             Dim dt As New DataTable
             da.Fill(dt)
-            ' The query has no filter, so this takes whichever row the server returns first. With
-            ' an empty table Rows(0) throws and no property is changed.
+            ' With no row for this id Rows(0) throws and no property is changed.
             Dim rw As DataRow = dt.Rows(0)
             If rw.Item("id") IsNot DBNull.Value Then id = rw.Item("id")
             If rw.Item("fecha_inicio") IsNot DBNull.Value Then fecha_inicio = rw.Item("fecha_inicio")

@@ -263,9 +263,6 @@ Public Class pregunta
                 If _tran Is Nothing Then
                     _miTran.Commit()
                 End If
-                ' This is modal, so Update does not return until the user closes the box. It also
-                ' means the method needs a UI thread.
-                MessageBox.Show("actualizado")
             Catch ex As Exception
                 If _tran Is Nothing Then
                     _miTran.Rollback()
@@ -274,6 +271,11 @@ Public Class pregunta
                 Throw New Exception(ex.Message)
 
             End Try
+            ' The box waits until the user closes it. It is shown only after a commit made here, and
+            ' only when a user is present to close it.
+            If _tran Is Nothing AndAlso Environment.UserInteractive Then
+                MessageBox.Show("actualizado")
+            End If
             Return True
         End Using
 

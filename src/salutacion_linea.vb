@@ -1165,7 +1165,7 @@ Public Class salutacion_linea
                 .CommandText = "SELECT " & CAMPOS.Replace("s.fecha_salutacion", "MAX(s.fecha_salutacion) AS fecha_salutacion") &
                                 "                 FROM " & tabla & " " & prefijo & vbCrLf
 
-                .CommandText += "WHERE " & columna & " = ?vehiculo_estado_id LIMIT 1" & vbCrLf
+                .CommandText += "WHERE " & columna & " = ?vehiculo_estado_id GROUP BY " & columna & " LIMIT 1" & vbCrLf
 
                 .Parameters.AddWithValue("?vehiculo_estado_id", vehiculo_estado_id)
 

@@ -90,6 +90,10 @@ Public Class CustomersCrmTests
         Assert.Equal("SI", leida.lstEncuestaRespuesta.Single().valor)
         Assert.Single(encuesta_linea.FillListByEncuesta(e.id, cn))
         Assert.Contains(encuesta.FillListByActivas(cn), Function(x) x.id = e.id)
+        ' Saved where no one can close a box, the question returns and keeps its change.
+        activa.baja = True
+        Assert.True(activa.Update(cn))
+        Assert.DoesNotContain(pregunta.FillPreguntasActivas(cn), Function(p) p.id = activa.id)
     End Sub
 
     <Fact>
@@ -104,6 +108,9 @@ Public Class CustomersCrmTests
         Dim promo As New promocion_cliente With {.cliente_id = c.id, .promocion_id = 3, .descuento = 12.5D, .fecha_inicio = Today, .fecha_fin = Today.AddDays(30)}
         promo.Insert(cn)
         Assert.Equal(12.5D, promocion_cliente.FillList(cn).Single(Function(x) x.cliente_id = c.id).descuento)
+        Dim leida As New promocion_cliente With {.id = (New promocion_cliente With {.cliente_id = c.id, .promocion_id = 4, .descuento = 5D, .fecha_inicio = Today, .fecha_fin = Today}).Insert(cn)}
+        leida.FillBypromocion_cliente(cn)
+        Assert.Equal(4, leida.promocion_id)
 
         Dim cat As New caso_categoria With {.descripcion = "Garantía"}
         cat.Insert(cn)

@@ -81,6 +81,21 @@ Public Class CustomersOperacionesTests
     End Sub
 
     <Fact>
+    Public Sub LaPrefacturaDeUnaTareaEsLaDeSuLineaDeComunicacion()
+        Dim cn = Sesion.Conn()
+        Dim linea = CustomersTests.Azar.Next(100000, 999999)
+        Dim pf = CInt(Escalar("INSERT INTO prefactura (comunicacion_linea_id) VALUES (?p0); SELECT LAST_INSERT_ID()", linea))
+        Dim t As New tarea With {.descripcion = "Facturar", .fecha_hora = Now, .comunicacion_linea_id = linea}
+        Try
+            t.Insert(cn)
+            Assert.Equal(pf, t.vPrefactura.id)
+        Finally
+            Escalar("DELETE FROM tarea WHERE id=?p0", t.id)
+            Escalar("DELETE FROM prefactura WHERE id=?p0", pf)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub UnTramiteRechazaSuNumeroRepetidoYSabeDeQuienSonSusPresupuestos()
         Dim cn = Sesion.Conn()
         Dim titular = CustomersTests.NuevoCliente("Titular" & CustomersTests.Azar.Next())
@@ -91,6 +106,8 @@ Public Class CustomersOperacionesTests
         t.Insert(cn)
         Assert.True((New tramite With {.numero = nro, .cliente_id = titular.id}).NroRepetido())
         Assert.False((New tramite With {.numero = nro, .cliente_id = beneficiario.id}).NroRepetido())
+        ' A branch missing from the session's list gives an empty branch.
+        Assert.Equal(0, (New tramite With {.sucursal_id = Integer.MaxValue}).Sucursal.id)
 
         Dim pres = CInt(Escalar("INSERT INTO presupuesto (entidad_id) VALUES (?p0); SELECT LAST_INSERT_ID()", beneficiario.id))
         Dim linea As New tramite_linea With {.tramite_id = t.id, .presupuesto_id = pres, .fechahora = Now}
@@ -169,6 +186,7 @@ Public Class CustomersOperacionesTests
 
         ' The status shows a notice once a greeting was sent for it after it was recorded.
         Assert.False(estado.v_TieneAviso)
+        Assert.Null(salutacion_linea.GetLastSalutacionVehiculo(estado.id, "equipo_estado_id"))
         Dim saludo As New salutacion_linea With {.salutacion_id = CustomersTests.Azar.Next(100000, 999999), .numero = 1, .cliente_id = c.id, .equipo_estado_id = estado.id, .fecha_salutacion = Today}
         saludo.Insert(cn)
         Assert.True(estado.v_TieneAviso)

@@ -122,7 +122,8 @@ Public Class sf_guard_group_permission
 
             _MySqlCommand.Connection = _Conexion
 
-            _MySqlCommand.Parameters.AddWithValue("id", Id)
+            _MySqlCommand.Parameters.AddWithValue("?group_id", group_id)
+            _MySqlCommand.Parameters.AddWithValue("?permission_id", permission_id)
 
             Dim _MySqlDataAdapter = New MySql.Data.MySqlClient.MySqlDataAdapter(_MySqlCommand)
             Dim _DataTable As DataTable = New DataTable()

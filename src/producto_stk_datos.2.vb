@@ -270,9 +270,7 @@ Public Class producto_stk_datos
                 Throw New Exception(ex.Message)
 
             End Try
-            producto_stk_id = objCmd.LastInsertedId
-
-            Return objCmd.LastInsertedId
+            Return producto_stk_id
         End Using
 
 

@@ -319,11 +319,11 @@ JOIN producto p ON p.id=ps.producto_id
         Dim sql As New StringBuilder()
 
         sql.AppendLine("SELECT ps.producto_id, m.deposito_id,")
-        ' Each movement counts as one unit, whatever quantity it carries. For example, 3 INGRESO
-        ' rows and 1 EGRESO row in one deposit give 2.
-        sql.AppendLine("SUM(CASE WHEN me.efecto='INGRESO' THEN 1 ELSE -1 END) AS cantidad")
+        ' Only each item's latest movement counts: one unit in that movement's deposit when its
+        ' efecto is INGRESO, none otherwise.
+        sql.AppendLine("SUM(CASE WHEN me.efecto='INGRESO' THEN 1 ELSE 0 END) AS cantidad")
         sql.AppendLine("FROM producto_stk ps")
-        sql.AppendLine("JOIN movimiento m ON m.producto_stk_id = ps.id")
+        sql.AppendLine("JOIN movimiento m ON m.producto_stk_id = ps.id AND m.id=(SELECT id FROM movimiento WHERE producto_stk_id=ps.id ORDER BY fechahora DESC LIMIT 1)")
         sql.AppendLine("JOIN movimiento_estado me ON me.id = m.movimiento_estado_id")
         sql.AppendLine("JOIN deposito d ON d.id = m.deposito_id")
         sql.AppendLine("JOIN sector se ON se.id = d.sector_id")

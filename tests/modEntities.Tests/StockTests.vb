@@ -372,6 +372,41 @@ Public Class StockUnidadesTests
         Assert.Equal(u2.id, movimiento.FillListByParameters(deposito_id:=Depo1.id, estado:="BAJA " & Sello, producto_id:=p.id).Single.producto_stk_id)
         Mover(u1, Depo2, Ingreso, t0.AddHours(2))
         Assert.Equal(Depo1.id, movimiento.FillEgresosPorReubicacion(cn, t0, t0, producto_id:=p.id).Single.deposito_id)
+
+        ' Stock by product and deposit counts each item where its latest movement left it: u1,
+        ' moved on, is no longer in Depo1, and u2's egress leaves Depo1 at 0.
+        Dim porDepositoYProducto = producto_stk.GetStockCantidadBulk(cn, New List(Of Integer) From {p.id}, New List(Of Integer) From {Depo1.id, Depo2.id})
+        Assert.Equal(0D, porDepositoYProducto(p.id & "|" & Depo1.id))
+        Assert.Equal(2D, porDepositoYProducto(p.id & "|" & Depo2.id))
+        ' An empty deposit list filters no deposit, as Nothing does.
+        Assert.Equal(2, producto_stk.FillListStockDisponibleByProductos(New List(Of producto) From {p}, True, False, New List(Of Integer)).Single.cantidad)
+        ' The caller's minimum stock holds also when no product filter is given.
+        Assert.Contains(producto_stk.FillListByParameters(True, "", idSuc:=LaSucursal.id, stockMin:=2), Function(x) x.producto_id = p.id)
+        Assert.DoesNotContain(producto_stk.FillListByParameters(True, "", idSuc:=LaSucursal.id, stockMin:=3), Function(x) x.producto_id = p.id)
+    End Sub
+
+    <Fact>
+    Public Sub LasUnidadesPedidasPorUnClienteVanDeLaDeSuPedidoMasRecienteALaMasAntigua()
+        Dim cn = StockDatos.Cn()
+        Dim p = NuevoProducto("Pedida")
+        Dim t0 = New Date(2024, 3, 3, 10, 0, 0)
+        Dim a = NuevaUnidad(p, Depo1, t0)
+        Dim b = NuevaUnidad(p, Depo1, t0)
+        Dim cliente = 800000000 + a.id
+        Dim ordenes As New List(Of Integer)
+        Try
+            ' a was ordered first and again last, b in between.
+            For Each pedido In {({a.id, 0}), ({b.id, 1}), ({a.id, 2})}
+                ordenes.Add(Fila("orden", "cliente_id", cliente, "fecha_hora", t0.AddDays(pedido(1))))
+                Fila("orden_producto_stk", "orden_id", ordenes.Last, "producto_stk_id", pedido(0), "tipo", "CLIENTE")
+            Next
+            Assert.Equal({a.id, b.id}, producto_stk.FillListByOrdenesCliente(cliente, cn).Select(Function(x) x.id))
+        Finally
+            For Each o In ordenes
+                Escalar("DELETE FROM orden_producto_stk WHERE orden_id=?o", "?o", o)
+                Escalar("DELETE FROM orden WHERE id=?o", "?o", o)
+            Next
+        End Try
     End Sub
 
     <Fact>

@@ -225,9 +225,9 @@ Public Class carrito_estado
 		Get
 			If IsNothing(_Carrito_Estado_Tipo) Then
 				_Carrito_Estado_Tipo = New carrito_estado_tipo
-				' First throws if the id is not in the cached type list. The result is cached like
+				' An id not in the cached type list leaves the empty type. The result is cached like
 				' the cart.
-				If carrito_estado_tipo_id > 0 Then _Carrito_Estado_Tipo = (From ce As carrito_estado_tipo In ClsEnumerados.Instancia.lst_CarritoEstadoTipo Where ce.id = Me.carrito_estado_tipo_id Select ce).First
+				If carrito_estado_tipo_id > 0 Then _Carrito_Estado_Tipo = If((From ce As carrito_estado_tipo In ClsEnumerados.Instancia.lst_CarritoEstadoTipo Where ce.id = Me.carrito_estado_tipo_id Select ce).FirstOrDefault, _Carrito_Estado_Tipo)
 			End If
 			Return _Carrito_Estado_Tipo
 		End Get

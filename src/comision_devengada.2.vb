@@ -53,14 +53,14 @@ Public Class comision_devengada
     End Property
     Private _Usuario As usuario
     ''' <summary>
-    ''' Taken from the in-memory user list, not from the database. First throws if no user in that
-    ''' list has usuario_id, so the list must be loaded before this is read for a nonzero id.
+    ''' Taken from the in-memory user list, not from the database. If no user in that list has
+    ''' usuario_id, the empty usuario is kept.
     ''' </summary>
     Public Property Usuario() As usuario
         Get
             If _Usuario Is Nothing Then
                 _Usuario = New usuario
-                If _usuario_id > 0 Then _Usuario = (From u As usuario In ClsEnumerados.Instancia.lst_Usuario Where u.id = Me._usuario_id).First
+                If _usuario_id > 0 Then _Usuario = If((From u As usuario In ClsEnumerados.Instancia.lst_Usuario Where u.id = Me._usuario_id).FirstOrDefault, _Usuario)
             End If
             Return _Usuario
         End Get
@@ -72,13 +72,13 @@ Public Class comision_devengada
     Private _comision As comision
     ''' <summary>
     ''' Same as Usuario but from the cached commission list. A comision_id missing from lstComision
-    ''' makes First throw.
+    ''' keeps the empty comision.
     ''' </summary>
     Public Property Comision() As comision
         Get
             If _comision Is Nothing Then
                 _comision = New comision
-                If _comision_id > 0 Then _comision = (From c In ClsEnumerados.Instancia.lstComision Where c.id = Me._comision_id).First
+                If _comision_id > 0 Then _comision = If((From c In ClsEnumerados.Instancia.lstComision Where c.id = Me._comision_id).FirstOrDefault, _comision)
             End If
             Return _comision
         End Get

@@ -148,10 +148,9 @@ Public Class comunicacion_linea
             If _Motivo Is Nothing Then
                 _Motivo = New motivo
                 If _motivo_id > 0 Then
-                    ' First needs a motivo with this id in ClsEnumerados.Instancia.Motivos. With
-                    ' no match it throws InvalidOperationException instead of keeping the empty
-                    ' motivo created above.
-                    _Motivo = (From m In ClsEnumerados.Instancia.Motivos Where m.id = _motivo_id).First
+                    ' Looked up in ClsEnumerados.Instancia.Motivos. With no match the empty motivo
+                    ' created above is kept.
+                    _Motivo = If((From m In ClsEnumerados.Instancia.Motivos Where m.id = _motivo_id).FirstOrDefault, _Motivo)
                 End If
             End If
 

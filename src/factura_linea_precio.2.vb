@@ -57,9 +57,9 @@ Public Class factura_linea_precio
             If _Moneda Is Nothing Then
                 _Moneda = New moneda
                 ' When moneda_id is 0 or less, a blank moneda is returned. When it is positive but
-                ' missing from lst_Moneda, First throws instead of returning Nothing.
+                ' missing from lst_Moneda, the blank moneda is kept.
                 If _moneda_id > 0 Then
-                    _Moneda = (From m In ClsEnumerados.Instancia.lst_Moneda Where m.id = _moneda_id).First
+                    _Moneda = If((From m In ClsEnumerados.Instancia.lst_Moneda Where m.id = _moneda_id).FirstOrDefault, _Moneda)
                 End If
             End If
             Return _Moneda

@@ -16,9 +16,9 @@ Public Class ingreso_tipo
 			If _Cuenta Is Nothing Then
 				_Cuenta = New cuenta
 				If _cuenta_id > 0 Then
-					' First throws when no cached account has this id. The result stays cached
+					' With no cached account of this id the empty one stays. The result stays cached
 					' until Cuenta is set, so a later change to cuenta_id is not reflected.
-					_Cuenta = (From c In ClsEnumerados.Instancia.Cuentas Where c.id = cuenta_id).First
+					_Cuenta = If((From c In ClsEnumerados.Instancia.Cuentas Where c.id = cuenta_id).FirstOrDefault, _Cuenta)
 				End If
 			End If
 			Return _Cuenta

@@ -18,13 +18,13 @@ Public Class moneda_historico
     Property Moneda As moneda
         Get
             ' The lookup happens once and is cached. Changing moneda_id afterwards does not
-            ' refresh it. With moneda_id 0 this returns an empty moneda. First throws if the id is
-            ' missing from the enumerated list.
+            ' refresh it. With moneda_id 0, or an id missing from the enumerated list, this returns
+            ' an empty moneda.
             If (_Moneda Is Nothing) Then
                 _Moneda = New moneda
                 If _moneda_id > 0 Then
-                    _Moneda = (From m As moneda In ClsEnumerados.Instancia.lst_Moneda
-                               Where m.id = moneda_id).First
+                    _Moneda = If((From m As moneda In ClsEnumerados.Instancia.lst_Moneda
+                               Where m.id = moneda_id).FirstOrDefault, _Moneda)
                 End If
             End If
             Return _Moneda

@@ -514,9 +514,9 @@ Public Class orden_pago_linea
         Get
             If _cuenta Is Nothing Then
                 _cuenta = New cuenta
-                ' First requires an account in ClsEnumerados.Instancia.Cuentas whose id equals
-                ' cuenta_id. With no match it throws InvalidOperationException.
-                _cuenta = (From c In ClsEnumerados.Instancia.Cuentas Where c.id = cuenta_id).First
+                ' Looked up in ClsEnumerados.Instancia.Cuentas by cuenta_id. With no match the
+                ' empty cuenta is kept.
+                _cuenta = If((From c In ClsEnumerados.Instancia.Cuentas Where c.id = cuenta_id).FirstOrDefault, _cuenta)
             End If
             Return _cuenta
         End Get

@@ -974,9 +974,9 @@ Public Class pago_tarjeta
             If _Tarjeta_Cobro Is Nothing Then
                 _Tarjeta_Cobro = New tarjeta_cobro
                 If tarjeta_cobro_id > 0 Then
-                    ' Read from the cached ClsEnumerados list, not the database. The id must be
-                    ' present there because First throws when no element matches.
-                    _Tarjeta_Cobro = (From tc In ClsEnumerados.Instancia.lst_tarjeta_cobro Where tc.id = tarjeta_cobro_id).First()
+                    ' Read from the cached ClsEnumerados list, not the database. An id missing there
+                    ' keeps the empty tarjeta_cobro.
+                    _Tarjeta_Cobro = If((From tc In ClsEnumerados.Instancia.lst_tarjeta_cobro Where tc.id = tarjeta_cobro_id).FirstOrDefault, _Tarjeta_Cobro)
                 End If
             End If
             Return _Tarjeta_Cobro

@@ -701,10 +701,10 @@ Public Class pago_tarjeta
         Get
             If _Tarjeta_Cobro Is Nothing Then
                 _Tarjeta_Cobro = New tarjeta_cobro
-                ' First throws if the cached plan list has no entry with this id. An id of 0 keeps
-                ' an empty tarjeta_cobro.
-                If tarjeta_cobro_id > 0 Then _Tarjeta_Cobro = (From tc In ClsEnumerados.Instancia.lst_tarjeta_cobro
-                                                               Where tc.id = tarjeta_cobro_id).First
+                ' An id of 0, or one the cached plan list has no entry for, keeps an empty
+                ' tarjeta_cobro.
+                If tarjeta_cobro_id > 0 Then _Tarjeta_Cobro = If((From tc In ClsEnumerados.Instancia.lst_tarjeta_cobro
+                                                               Where tc.id = tarjeta_cobro_id).FirstOrDefault, _Tarjeta_Cobro)
             End If
             Return _Tarjeta_Cobro
         End Get

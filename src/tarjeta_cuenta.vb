@@ -777,13 +777,13 @@ Public Class tarjeta_cuenta
     Public Property Localidad() As localidad
         Get
             ' The locality is looked up once and cached. Changing localidad_id later does not
-            ' refresh it until the property is set to Nothing. First throws if the id is not in
-            ' lstLocalidadUsada. An id of 0 yields an empty new localidad.
+            ' refresh it until the property is set to Nothing. An id of 0, or one not in
+            ' lstLocalidadUsada, yields an empty new localidad.
             If _Localidad Is Nothing Then
                 _Localidad = New localidad
                 If _localidad_id > 0 Then
-                    _Localidad = (From l As localidad In ClsEnumerados.Instancia.lstLocalidadUsada
-                                          Where l.id = localidad_id).First
+                    _Localidad = If((From l As localidad In ClsEnumerados.Instancia.lstLocalidadUsada
+                                          Where l.id = localidad_id).FirstOrDefault, _Localidad)
                 End If
             End If
             Return _Localidad
@@ -795,13 +795,12 @@ Public Class tarjeta_cuenta
     Private _Tarjeta_cobro As tarjeta_cobro
     Public Property Tarjeta_cobro() As tarjeta_cobro
         Get
-            ' Cached in the same way as Localidad. First throws if the id is not in
-            ' lst_tarjeta_cobro.
+            ' Cached in the same way as Localidad, from lst_tarjeta_cobro.
             If _Tarjeta_cobro Is Nothing Then
                 _Tarjeta_cobro = New tarjeta_cobro
                 If _tarjeta_cobro_id > 0 Then
-                    _Tarjeta_cobro = (From t As tarjeta_cobro In ClsEnumerados.Instancia.lst_tarjeta_cobro
-                                          Where t.id = tarjeta_cobro_id).First
+                    _Tarjeta_cobro = If((From t As tarjeta_cobro In ClsEnumerados.Instancia.lst_tarjeta_cobro
+                                          Where t.id = tarjeta_cobro_id).FirstOrDefault, _Tarjeta_cobro)
                 End If
             End If
             Return _Tarjeta_cobro
@@ -813,12 +812,12 @@ Public Class tarjeta_cuenta
     Private _Tarjeta As tarjeta
     Public Property Tarjeta() As tarjeta
         Get
-            ' Cached in the same way as Localidad. First throws if the id is not in lst_tarjeta.
+            ' Cached in the same way as Localidad, from lst_tarjeta.
             If _Tarjeta Is Nothing Then
                 _Tarjeta = New tarjeta
                 If _tarjeta_id > 0 Then
-                    _Tarjeta = (From t As tarjeta In ClsEnumerados.Instancia.lst_tarjeta _
-                    Where t.id = _tarjeta_id).First
+                    _Tarjeta = If((From t As tarjeta In ClsEnumerados.Instancia.lst_tarjeta _
+                    Where t.id = _tarjeta_id).FirstOrDefault, _Tarjeta)
                 End If
             End If
             Return _Tarjeta
@@ -830,13 +829,12 @@ Public Class tarjeta_cuenta
     Private _Tarjeta_Percepcion As tarjeta_percepcion
     Public Property Tarjeta_Percepcion() As tarjeta_percepcion
         Get
-            ' Cached in the same way as Localidad. First throws if the id is not in
-            ' lst_tarjeta_percepcion.
+            ' Cached in the same way as Localidad, from lst_tarjeta_percepcion.
             If _Tarjeta_Percepcion Is Nothing Then
                 _Tarjeta_Percepcion = New tarjeta_percepcion
                 If tarjeta_percepcion_id > 0 Then
-                    _Tarjeta_Percepcion = (From tp As tarjeta_percepcion In ClsEnumerados.Instancia.lst_tarjeta_percepcion
-                                          Where tp.id = tarjeta_percepcion_id).First
+                    _Tarjeta_Percepcion = If((From tp As tarjeta_percepcion In ClsEnumerados.Instancia.lst_tarjeta_percepcion
+                                          Where tp.id = tarjeta_percepcion_id).FirstOrDefault, _Tarjeta_Percepcion)
                 End If
             End If
             Return _Tarjeta_Percepcion

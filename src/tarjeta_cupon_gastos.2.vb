@@ -126,9 +126,9 @@ Public Class tarjeta_cupon_gastos
             If _Tarjeta_Percepcion Is Nothing Then
                 _Tarjeta_Percepcion = New tarjeta_percepcion
                 If Me.tarjeta_percepcion_id > 0 Then
-                    ' Searches the in-memory list in ClsEnumerados, not the database. First throws
-                    ' if no entry has this id.
-                    _Tarjeta_Percepcion = (From tp As tarjeta_percepcion In ClsEnumerados.Instancia.lst_tarjeta_percepcion Where tp.id = _tarjeta_percepcion_id).First
+                    ' Searches the in-memory list in ClsEnumerados, not the database. If no entry
+                    ' has this id, the empty one is kept.
+                    _Tarjeta_Percepcion = If((From tp As tarjeta_percepcion In ClsEnumerados.Instancia.lst_tarjeta_percepcion Where tp.id = _tarjeta_percepcion_id).FirstOrDefault, _Tarjeta_Percepcion)
                 End If
             End If
             Return _Tarjeta_Percepcion

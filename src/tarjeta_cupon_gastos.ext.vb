@@ -35,8 +35,8 @@ Partial Public Class tarjeta_cupon_gastos
 			If _Tarjeta_Percepcion Is Nothing Then
 				_Tarjeta_Percepcion = New tarjeta_percepcion
 				If tarjeta_percepcion_id > 0 Then
-					' First throws if the shared list holds no entry with this id.
-					_Tarjeta_Percepcion = (From tp As tarjeta_percepcion In ClsEnumerados.Instancia.lst_tarjeta_percepcion Where tp.id = _tarjeta_percepcion_id).First
+					' If the shared list holds no entry with this id, the empty one is kept.
+					_Tarjeta_Percepcion = If((From tp As tarjeta_percepcion In ClsEnumerados.Instancia.lst_tarjeta_percepcion Where tp.id = _tarjeta_percepcion_id).FirstOrDefault, _Tarjeta_Percepcion)
 				End If
 			End If
 			Return _Tarjeta_Percepcion

@@ -23,10 +23,10 @@ Public Class tarjeta_liquidacion_acreditacion
             If _Ingreso_tipo Is Nothing Then
                 _Ingreso_tipo = New ingreso_tipo
                 ' This reads the backing field of the ingreso_tipo_id auto-property. An id of 0 or
-                ' less leaves an empty ingreso_tipo. With no matching entry in lstIngresoTipo,
-                ' First throws.
+                ' less, or one with no matching entry in lstIngresoTipo, leaves an empty
+                ' ingreso_tipo.
                 If _ingreso_tipo_id > 0 Then
-                    _Ingreso_tipo = (From it In ClsEnumerados.Instancia.lstIngresoTipo Where it.id = ingreso_tipo_id).First
+                    _Ingreso_tipo = If((From it In ClsEnumerados.Instancia.lstIngresoTipo Where it.id = ingreso_tipo_id).FirstOrDefault, _Ingreso_tipo)
                 End If
             End If
             Return _Ingreso_tipo

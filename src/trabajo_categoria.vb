@@ -165,11 +165,11 @@ Public Class trabajo_categoria
             ' refresh it unless this property is set again.
             If _Trabajo_categoria Is Nothing Then
                 _Trabajo_categoria = New trabajo_categoria
-                ' With no parent (id 0) this returns an empty category rather than Nothing. A
-                ' parent id missing from the in-memory list makes First throw.
+                ' With no parent (id 0), or a parent id missing from the in-memory list, this
+                ' returns an empty category rather than Nothing.
                 If (_trabajo_categoria_id > 0) Then
-                    _Trabajo_categoria = (From tc In ClsEnumerados.Instancia.lstTrabajoCategoria
-                                          Where tc.id = trabajo_categoria_id).First
+                    _Trabajo_categoria = If((From tc In ClsEnumerados.Instancia.lstTrabajoCategoria
+                                          Where tc.id = trabajo_categoria_id).FirstOrDefault, _Trabajo_categoria)
                 End If
             End If
             Return _Trabajo_categoria

@@ -453,6 +453,8 @@ Public Class TreasuryTests
         leida.FillBytarjeta_restriccion(hija.id, cn)
         Assert.Equal("@importe*0.02", leida.v_formula)
         Assert.Equal("Monto", leida.v_logico_recursivo)
+        ' an account missing from the session's list gives the empty account
+        Assert.Equal(0, (New tarjeta_restriccion With {.tarjeta_cuenta_id = n}).Tarjeta_cuenta.id)
         Assert.Equal({padre.id, hija.id}, tarjeta_restriccion.FillListByTarjeta_cuenta(cta.id, cn).Select(Function(x) x.id).OrderBy(Function(i) i))
         Assert.Equal("Σimporte*0.02", cta.v_formula)
         Assert.True(cta.v_valido(0, Fecha.AddDays(30)))

@@ -72,15 +72,15 @@ Partial Public Class calendario_producto
 
 
     ''' <summary>
-    ''' Looked up in the in-memory list rather than the database. If no entry has this id, Find
-    ''' returns Nothing, so the getter returns Nothing and the next read repeats the lookup.
+    ''' Looked up in the in-memory list rather than the database. If no entry has this id, the
+    ''' empty menu_plato is kept.
     ''' </summary>
     Public Property Menu_plato() As menu_plato
         Get
             If IsNothing(_Menu_plato) Then
                 _Menu_plato = New menu_plato
                 If _menu_plato_id > 0 Then
-                    _Menu_plato = ClsEnumerados.Instancia.lstMenuPlato.Find(Function(x) x.id = _menu_plato_id)
+                    _Menu_plato = If(ClsEnumerados.Instancia.lstMenuPlato.Find(Function(x) x.id = _menu_plato_id), _Menu_plato)
                 End If
             End If
             Return _Menu_plato

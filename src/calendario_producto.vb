@@ -25,12 +25,12 @@ Public Class calendario_producto
     End Property
     Public Property Menu_plato As menu_plato
         Get
-            ' Looked up in the in-memory list, not the database. When no entry matches, Find
-            ' yields Nothing, so this getter returns Nothing and tries again on the next read.
+            ' Looked up in the in-memory list, not the database. When no entry matches, the
+            ' empty menu_plato is kept.
             If _Menu_plato Is Nothing Then
                 _Menu_plato = New menu_plato()
                 If _menu_plato_id > 0 Then
-                    _Menu_plato = ClsEnumerados.Instancia.lstMenuPlato.Find(Function(x) x.id = _menu_plato_id)
+                    _Menu_plato = If(ClsEnumerados.Instancia.lstMenuPlato.Find(Function(x) x.id = _menu_plato_id), _Menu_plato)
                 End If
             End If
             Return _Menu_plato

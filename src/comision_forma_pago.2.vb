@@ -63,8 +63,8 @@ Public Class comision_forma_pago
 
 #Region "FOREIGN PROPERTYS"
     ''' <summary>
-    ''' Resolved from the cached Formas_Pago list, not from the database. Unlike
-    ''' orden_entrega_retiro, a missing id keeps the blank forma_pago instead of returning Nothing.
+    ''' Resolved from the cached Formas_Pago list, not from the database. A missing id keeps the
+    ''' blank forma_pago instead of returning Nothing.
     ''' </summary>
     Public Property Forma_pago() As forma_pago
         Get

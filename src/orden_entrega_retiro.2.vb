@@ -127,9 +127,8 @@ Public Class orden_entrega_retiro
         Get
             If _Deposito Is Nothing Then
                 _Deposito = New deposito
-                ' If the id is not in lst_Deposito, Find returns Nothing, so the property returns
-                ' Nothing. The lookup then runs again on every read.
-                If _deposito_id > 0 Then _Deposito = ClsEnumerados.Instancia.lst_Deposito.Find(Function(x) x.id = _deposito_id)
+                ' If the id is not in lst_Deposito, the empty deposito is kept.
+                If _deposito_id > 0 Then _Deposito = If(ClsEnumerados.Instancia.lst_Deposito.Find(Function(x) x.id = _deposito_id), _Deposito)
             End If
             Return _Deposito
         End Get
@@ -138,14 +137,14 @@ Public Class orden_entrega_retiro
         End Set
     End Property
     ''' <summary>
-    ''' Same rules as Deposito: a blank usuario for usuario_id 0 or less, and Nothing when the id is
-    ''' not in lst_Usuario.
+    ''' Same rules as Deposito: a blank usuario for usuario_id 0 or less, or when the id is not in
+    ''' lst_Usuario.
     ''' </summary>
     Public Property Usuario() As usuario
         Get
             If _Usuario Is Nothing Then
                 _Usuario = New usuario
-                If _usuario_id > 0 Then _Usuario = ClsEnumerados.Instancia.lst_Usuario.Find(Function(x) x.id = _usuario_id)
+                If _usuario_id > 0 Then _Usuario = If(ClsEnumerados.Instancia.lst_Usuario.Find(Function(x) x.id = _usuario_id), _Usuario)
             End If
             Return _Usuario
         End Get

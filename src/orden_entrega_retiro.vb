@@ -48,8 +48,8 @@ Public Class orden_entrega_retiro
 
 
     ''' <summary>
-    ''' List.Find returns Nothing for an unknown id, so this getter can return Nothing. In that case
-    ''' the next access repeats the lookup. An id of 0 yields an empty deposito, which stays cached.
+    ''' An id of 0, or one missing from the cached list, yields an empty deposito, which stays
+    ''' cached.
     ''' </summary>
     Public Property Deposito() As deposito
         Get
@@ -58,7 +58,7 @@ Public Class orden_entrega_retiro
                 ' _deposito_id is the backing field that VB creates for the auto-property
                 ' deposito_id.
                 If _deposito_id > 0 Then
-                    _Deposito = ClsEnumerados.Instancia.lst_Deposito.Find(Function(x) x.id = _deposito_id)
+                    _Deposito = If(ClsEnumerados.Instancia.lst_Deposito.Find(Function(x) x.id = _deposito_id), _Deposito)
 
                 End If
             End If
@@ -70,7 +70,7 @@ Public Class orden_entrega_retiro
     End Property
 
     ''' <summary>
-    ''' Same rules as Deposito. An unknown usuario_id makes this return Nothing.
+    ''' Same rules as Deposito: an unknown usuario_id keeps the empty usuario.
     ''' </summary>
     Public Property Usuario() As usuario
         Get
@@ -78,7 +78,7 @@ Public Class orden_entrega_retiro
                 _Usuario = New usuario
                 ' _usuario_id is the backing field of the auto-property usuario_id.
                 If _usuario_id > 0 Then
-                    _Usuario = ClsEnumerados.Instancia.lst_Usuario.Find(Function(x) x.id = _usuario_id)
+                    _Usuario = If(ClsEnumerados.Instancia.lst_Usuario.Find(Function(x) x.id = _usuario_id), _Usuario)
                 End If
             End If
             Return _Usuario

@@ -639,7 +639,7 @@ Public Class SalesTests
         Dim r = NuevoRemito("0001-" & Sello())
         Dim rl As New remito_linea With {.remito_id = r.id, .descripcion = "X", .cantidad = 5}
         rl.Insert(Sesion.Conn())
-        Dim retiro As New orden_entrega_retiro With {.retira = "Prueba", .fecha_retiro = Date.Now}
+        Dim retiro As New orden_entrega_retiro With {.retira = "Prueba", .fecha_retiro = Date.Now, .usuario_id = 987654}
         retiro.Insert(Sesion.Conn())
         Dim retiroLinea As New orden_entrega_retiro_linea With {.orden_entrega_retiro_id = retiro.id, .orden_entrega_linea_id = oel, .remito_linea_id = rl.id}
         retiroLinea.Insert(Sesion.Conn())
@@ -647,6 +647,8 @@ Public Class SalesTests
         lineaEntrega.FillByorden_entrega_linea(oel, Sesion.Conn())
         Assert.Equal(0D, lineaEntrega.v_CantidadPendienteEntrega)
         Assert.Equal(r.num_remito, orden_entrega_retiro_linea.FillListByOrden_entrega_retiro(retiro.id, Sesion.Conn()).Single.v_RemitoNro)
+        ' Picked up by a user missing from the session's list, the line shows no name.
+        Assert.True(String.IsNullOrEmpty(orden_entrega_retiro_linea.FillListByOrden_entrega_retiro(retiro.id, Sesion.Conn()).Single.v_UsuarioNombre))
         Assert.Equal(orden_pickeo.ESTADO_FINALIZADA, leer().vEstado)
     End Sub
 

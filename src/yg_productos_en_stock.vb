@@ -112,10 +112,10 @@ Public Class yg_productos_en_stock
                 .CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo
                 ' "1=1" lets each optional filter below start with AND, whichever of them apply.
                 .CommandText &= $"  WHERE 1=1"
-                ' A Nothing list skips this filter. An empty list produces the text "IN ()", which
-                ' MySQL does not accept. For example, ids {3,7} give "producto_id IN (3,7)".
-                If (lstProductosIds IsNot Nothing) Then .CommandText &= $" AND producto_id IN ({String.Join(",", lstProductosIds.ToList())})"
-                If (lstDepositosIds IsNot Nothing) Then .CommandText &= $" AND deposito_id IN ({String.Join(",", lstDepositosIds.ToList())})"
+                ' A Nothing or empty list skips this filter. For example, ids {3,7} give
+                ' "producto_id IN (3,7)".
+                If (lstProductosIds IsNot Nothing AndAlso lstProductosIds.Count > 0) Then .CommandText &= $" AND producto_id IN ({String.Join(",", lstProductosIds.ToList())})"
+                If (lstDepositosIds IsNot Nothing AndAlso lstDepositosIds.Count > 0) Then .CommandText &= $" AND deposito_id IN ({String.Join(",", lstDepositosIds.ToList())})"
                 ' A minimum of 0 or less adds no quantity filter. A minimum of 5 keeps rows with
                 ' cantidad of 5 or more.
                 If (CantidadMinimaStock > 0) Then .CommandText &= $" AND cantidad >= {CantidadMinimaStock} "

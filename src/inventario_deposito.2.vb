@@ -598,11 +598,12 @@ Public Class inventario_deposito
 
     ''' <summary>
     ''' Ids are joined straight into the SQL text, so {3, 7} gives "IN (3,7)". An empty list gives
-    ''' "IN ()", which MySQL rejects, so callers must pass at least one id.
+    ''' no rows.
     ''' </summary>
     Public Shared Function FillListByIds(InventarioIds As List(Of Int32), ByRef _Conexion As MySqlConnection) As List(Of inventario_deposito)
         Using _Command As New MySqlCommand
             Dim Lista As New List(Of inventario_deposito)
+            If InventarioIds.Count = 0 Then Return Lista
             With _Command
                 Dim ids = String.Join(",", InventarioIds)
                 .CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & vbCrLf

@@ -620,11 +620,12 @@ Public Class inventario_deposito
 
     ''' <summary>
     ''' The ids are joined straight into the IN list, e.g. {3, 7} becomes "IN (3,7)". An empty list
-    ''' gives "IN ()", which MySQL does not accept, so at least one id is needed.
+    ''' gives no rows.
     ''' </summary>
     Public Shared Function FillListByIds(InventarioIds As List(Of Int32), ByRef _Conexion As MySqlConnection) As List(Of inventario_deposito)
         Using _Comando As New MySqlCommand
             Dim Lista As New List(Of inventario_deposito)
+            If InventarioIds.Count = 0 Then Return Lista
             Dim inIDs = String.Join(",", InventarioIds)
             With _Comando
                 .CommandText = "SELECT " & CAMPOS & " FROM " & tabla & " " & prefijo & vbCrLf

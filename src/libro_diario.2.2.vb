@@ -267,6 +267,7 @@ Partial Public Class libro_diario
     Public Shared Function FillListDeudasCtaCte(ByRef _Conexion As MySqlClient.MySqlConnection, lstCuentMayor As List(Of Integer)) As List(Of libro_diario)
         Using Cmd As New MySqlClient.MySqlCommand
             Dim Lista As New List(Of libro_diario)
+            If lstCuentMayor.Count = 0 Then Return Lista
             With Cmd
                 Dim camposAgrupados As String = CAMPOS ' mas adelante modifico el query y pongo como aliases los campos agrupados
                 camposAgrupados = camposAgrupados.Replace("l.debe", "sum(debe) as debe")

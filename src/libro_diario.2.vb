@@ -292,6 +292,7 @@ Partial Public Class libro_diario
     Public Shared Function FillListDeudasCtaCte(ByRef _Conexion As MySqlConnection, lstCuentMayor As List(Of Integer)) As List(Of libro_diario)
         Using Cmd As New MySqlCommand
             Dim Lst As New List(Of libro_diario)
+            If lstCuentMayor.Count = 0 Then Return Lst
             Dim CamposSelect = CAMPOS
             CamposSelect = CamposSelect.Replace("l.debe", "sum(debe) as debe")
             CamposSelect = CamposSelect.Replace("l.haber", "sum(haber) as haber")

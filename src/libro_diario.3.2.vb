@@ -62,6 +62,7 @@ Partial Public Class libro_diario
         Return getSaldoAFecha(_Conexion, cuenta_id, entidad_id:=entidad_id, conciliado:=conciliado, lstSucursalIds:=lstSucursalIds) * -1
     End Function
     Public Shared Function getSaldoAFechaCtaMadre(ByVal MadreIds As List(Of Integer), Optional ByVal hasta As Date = Nothing, Optional ByVal todaLaEmpresa As Boolean = False, Optional ByVal entidad_id As Integer = 0, Optional conciliado As Boolean? = Nothing, Optional ByVal lstSucursalIds As List(Of Integer) = Nothing, Optional Empresa As empresa = Nothing) As Decimal
+        If MadreIds.Count = 0 Then Return 0
         Using Comando As New MySqlCommand
             With Comando
                 .CommandText = "SELECT IFNULL(SUM(debe)-SUM(haber), 0) AS saldo " & vbCrLf &
@@ -72,8 +73,7 @@ Partial Public Class libro_diario
                 For Each int_madre In MadreIds
                     StrIds += int_madre & ","
                 Next
-                ' MadreIds must hold at least one id. Remove drops the trailing comma and throws
-                ' on an empty string.
+                ' An empty MadreIds returned 0 above. Remove drops the trailing comma.
                 StrIds = StrIds.Remove(StrIds.Length - 1)
                 .CommandText += " WHERE c.madre_id IN (" & StrIds & ")"
                 .CommandText += " AND (l.moneda_id=c.moneda_id OR m.moneda_base_id=c.moneda_id)" & vbCrLf

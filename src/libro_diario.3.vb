@@ -141,6 +141,7 @@ Partial Public Class libro_diario
                                                   Optional conciliado As Boolean? = Nothing,
                                                   Optional lstSucursalIds As List(Of Integer) = Nothing,
                                                   Optional Empresa As empresa = Nothing) As Decimal
+        If MadreIds.Count = 0 Then Return 0
         Using cmd = New MySqlCommand
             With cmd
                 .CommandText = "SELECT IFNULL(SUM(debe)-SUM(haber), 0) AS saldo " _
@@ -152,8 +153,7 @@ Partial Public Class libro_diario
                 For Each madreId As Integer In MadreIds
                     ids &= madreId & ","
                 Next
-                ' An empty MadreIds makes Remove(-1) throw ArgumentOutOfRangeException before any
-                ' query runs, so callers must pass at least one id.
+                ' An empty MadreIds returned 0 above, so there is a trailing comma to drop.
                 ids = ids.Remove(ids.Length - 1)
                 .CommandText &= " WHERE c.madre_id IN (" & ids & ")"
                 .CommandText &= " AND (l.moneda_id=c.moneda_id OR m.moneda_base_id=c.moneda_id)" & vbCrLf

@@ -408,14 +408,14 @@ Partial Public Class producto_stk
     End Function
     ''' <summary>
     ''' One row per product, counting its in-stock units in the given deposits and keeping those
-    ''' with at least cantidadMinima. Both lists must be non-empty, since an empty one leaves "IN
-    ''' ()", which the database rejects.
+    ''' with at least cantidadMinima. An empty list gives no rows.
     ''' </summary>
     Public Shared Function FillListDepositosCantidad(lstProductoIds As List(Of Integer), lstDepositoIds As List(Of Integer), cantidadMinima As Integer) As List(Of producto_stk)
 
         Using cmd As New MySqlCommand
 
             Dim lst As New List(Of producto_stk)
+            If lstProductoIds.Count = 0 OrElse lstDepositoIds.Count = 0 Then Return lst
 
             With cmd
                 ' Rows are already limited to INGRESO below, so this sum equals the unit count.

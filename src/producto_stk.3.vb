@@ -328,14 +328,14 @@ Partial Public Class producto_stk
     ''' <summary>
     ''' Returns products having at least cantidadMinima INGRESO units across all listed warehouses
     ''' combined. For example, 2 units in one warehouse and 3 in another meet a minimum of 4 with
-    ''' cantidad 5. Both lists must be non-empty, because an empty list leaves IN () in the SQL,
-    ''' which MySQL rejects.
+    ''' cantidad 5. An empty list gives no rows.
     ''' </summary>
     Public Shared Function FillListDepositosCantidad(lstProductoIds As List(Of Integer),
                                                      lstDepositoIds As List(Of Integer),
                                                      cantidadMinima As Integer) As List(Of producto_stk)
         Using cmd As New MySqlCommand
             Dim lst As New List(Of producto_stk)
+            If lstProductoIds.Count = 0 OrElse lstDepositoIds.Count = 0 Then Return lst
             With cmd
                 ' The WHERE clause keeps only INGRESO rows, so this SUM counts every unit that
                 ' reaches the grouping.

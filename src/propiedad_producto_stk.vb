@@ -24,12 +24,13 @@ Partial Public Class propiedad_producto_stk
     End Property
 
     ''' <summary>
-    ''' lst_ProductoStkId must hold at least one id, because trimming the trailing comma assumes a
-    ''' non-empty string. lst_PropiedadId may be Nothing, but if given it must not be empty either.
+    ''' An empty lst_ProductoStkId gives no rows. A Nothing or empty lst_PropiedadId skips the
+    ''' property filter.
     ''' </summary>
     Public Overloads Shared Function FillListByProdStk_Ultima(ByRef _Conexion As MySqlConnection, lst_ProductoStkId As List(Of Integer), Optional lst_PropiedadId As List(Of Integer) = Nothing) As List(Of propiedad_producto_stk)
         Using cmd = New MySqlCommand()
             Dim Lista = New List(Of propiedad_producto_stk)
+            If lst_ProductoStkId.Count = 0 Then Return Lista
             Dim lce_ProductoStkId As String = ""
             For Each id In lst_ProductoStkId
                 lce_ProductoStkId &= id & ","
@@ -37,7 +38,7 @@ Partial Public Class propiedad_producto_stk
             lce_ProductoStkId = lce_ProductoStkId.Remove(lce_ProductoStkId.Length - 1)
 
             Dim lce_PropiedadId As String = ""
-            If lst_PropiedadId IsNot Nothing Then
+            If lst_PropiedadId IsNot Nothing AndAlso lst_PropiedadId.Count > 0 Then
                 For Each id In lst_PropiedadId
                     lce_PropiedadId &= id & ","
                 Next
@@ -51,7 +52,7 @@ Partial Public Class propiedad_producto_stk
 WHERE p.producto_stk_id IN (" & lce_ProductoStkId & ") AND p.fecha_hora = (select MAX(fecha_hora) FROM propiedad_producto_stk WHERE propiedad_id=p.propiedad_id AND producto_stk_id=p.producto_stk_id)"
                 ' This property filter applies to the outer rows only, so "latest" is still
                 ' computed per pair.
-                If lst_PropiedadId IsNot Nothing Then .CommandText &= " AND p.propiedad_id IN (" & lce_PropiedadId & ")"
+                If lce_PropiedadId <> "" Then .CommandText &= " AND p.propiedad_id IN (" & lce_PropiedadId & ")"
 
                 .Connection = _Conexion
 

@@ -218,6 +218,8 @@ Public Class AccountingTests
         Assert.Equal(70D, libro_diario.getSaldoAFecha(Conn(), CTA_A, #3/20/2020#, entidad_id:=ENTIDAD))
         Assert.Equal(77D, libro_diario.getSaldoAFecha(Conn(), CTA_A, entidad_id:=ENTIDAD))
         Assert.Equal(120D, libro_diario.getSaldoAFechaCtaMadre(New List(Of Integer) From {CTA_MADRE}, #3/20/2020#, entidad_id:=ENTIDAD))
+        ' No parent account has no balance.
+        Assert.Equal(0D, libro_diario.getSaldoAFechaCtaMadre(New List(Of Integer), entidad_id:=ENTIDAD))
         ' A debit balance is no credit in favour: it comes back negative.
         Assert.Equal(-77D, libro_diario.getCreditoAFavorDisponible(Conn(), CTA_A, ENTIDAD))
     End Sub

@@ -142,6 +142,8 @@ Public Class SharedTests
             otro.InsertUpdate(conn)
             Dim stock = Function() String.Join(" ", yg_productos_en_stock.FillListByProducto(producto).OrderBy(Function(x) x.deposito_id).Select(Function(x) x.deposito_id & ":" & x.cantidad))
             Assert.Equal("3:8 4:1", stock())
+            ' An empty deposit list filters no deposit.
+            Assert.Equal(2, yg_productos_en_stock.FillListByProductosDepositos(New List(Of Integer) From {producto}, New List(Of Integer), 0).Count)
             ' A row is found by its whole key.
             Assert.True(s.Delete(conn))
             Assert.Equal("4:1", stock())

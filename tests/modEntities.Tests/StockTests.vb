@@ -358,6 +358,7 @@ Public Class StockUnidadesTests
         Dim porDeposito = producto_stk.FillListDepositosCantidad(New List(Of Integer) From {p.id}, New List(Of Integer) From {Depo1.id, Depo2.id}, 2)
         Assert.Equal(2, porDeposito.Single.cantidad)
         Assert.Empty(producto_stk.FillListDepositosCantidad(New List(Of Integer) From {p.id}, New List(Of Integer) From {Depo1.id, Depo2.id}, 3))
+        Assert.Empty(producto_stk.FillListDepositosCantidad(New List(Of Integer) From {p.id}, New List(Of Integer), 0))
 
         ' The last movement of an item, and the units available in the branch between two dates.
         Assert.Equal(Egreso.id, movimiento.FillLastMovimientoByProducto_stk(u2.id).movimiento_estado_id)

@@ -311,8 +311,6 @@ CREATE TABLE IF NOT EXISTS pago (
 CREATE TABLE IF NOT EXISTS usuario (
   entidad_id INT NOT NULL PRIMARY KEY,
   activo TINYINT(1) NOT NULL DEFAULT 0,
-  ltj VARCHAR(255) NULL,
-  mem VARCHAR(255) NULL,
   usuario VARCHAR(255) NULL,
   json TEXT NULL
 );
@@ -1795,7 +1793,7 @@ CREATE TABLE IF NOT EXISTS inventario_diferencia (
 -- Materials priced in a currency, their margin by quantity, and their cost in a stock item
 CREATE TABLE IF NOT EXISTS material (
   id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
-  mej VARCHAR(100) NULL,
+  material VARCHAR(100) NULL,
   tipo VARCHAR(50) NULL,
   moneda_id INT NULL,
   codifica TINYINT(1) NOT NULL DEFAULT 0,
@@ -1827,7 +1825,7 @@ CREATE TABLE IF NOT EXISTS trabajo_categoria (
 
 CREATE TABLE IF NOT EXISTS trabajo (
   id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
-  mel VARCHAR(100) NULL,
+  trabajo VARCHAR(100) NULL,
   grupo VARCHAR(100) NULL,
   trabajo_categoria_id INT NULL,
   rubro_id INT NULL

@@ -547,7 +547,7 @@ Public Class caso_linea
     ''' </summary>
     Public ReadOnly Property v_Registro As String
         Get
-            Return Usuario.ltj
+            Return Usuario.usuario
         End Get
     End Property
 

@@ -534,7 +534,7 @@ Public Class caso_linea
     ''' </summary>
     ReadOnly Property v_Registro As String
         Get
-            Return Usuario.mem
+            Return Usuario.usuario
         End Get
     End Property
 End Class

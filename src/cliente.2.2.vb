@@ -168,7 +168,7 @@ Partial Public Class cliente
     ''' </summary>
     Public ReadOnly Property v_Pareja As String
         Get
-            Dim r As relacion = relacion.FillListByEntidad_origen(Me.id, ClsVariablesSesion.Instancia.getConn).Find(Function(x) x.mek = "PAREJA")
+            Dim r As relacion = relacion.FillListByEntidad_origen(Me.id, ClsVariablesSesion.Instancia.getConn).Find(Function(x) x.relacion = "PAREJA")
             If r Is Nothing Then Return ""
             Return r.Entidad_destino.vAyN
         End Get

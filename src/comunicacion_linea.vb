@@ -564,7 +564,7 @@ Public Class comunicacion_linea
     ''' </summary>
     ReadOnly Property Responsable As String
         Get
-            Return Usuario.mem
+            Return Usuario.usuario
         End Get
     End Property
 

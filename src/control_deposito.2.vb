@@ -495,12 +495,12 @@ Public Class control_deposito
 
     Public ReadOnly Property vUsuario As String
         Get
-            Return Usuario.ltj
+            Return Usuario.usuario
         End Get
     End Property
     Public ReadOnly Property vResponsable As String
         Get
-            Return Responsable.ltj
+            Return Responsable.usuario
         End Get
     End Property
 

@@ -309,12 +309,12 @@ Public Class control_deposito
     End Property
     Public ReadOnly Property vUsuario As String
         Get
-            Return Usuario.mem
+            Return Usuario.usuario
         End Get
     End Property
     Public ReadOnly Property vResponsable As String
         Get
-            Return Responsable.mem
+            Return Responsable.usuario
         End Get
     End Property
     Public ReadOnly Property vGrupo As String

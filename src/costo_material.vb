@@ -349,7 +349,7 @@ Public Class costo_material
     ''' </summary>
     Public ReadOnly Property v_costoSubtotal(ByVal cant As Integer) As String
         Get
-            Return Material.mej & " " & Material.v_moneda & " " & Math.Round(v_costo * cant, 2)
+            Return Material.material & " " & Material.v_moneda & " " & Math.Round(v_costo * cant, 2)
         End Get
     End Property
     Public ReadOnly Property v_monedaDescripcion As String
@@ -359,7 +359,7 @@ Public Class costo_material
     End Property
     Public ReadOnly Property v_materialDescripcion As String
         Get
-            Return Material.mej
+            Return Material.material
         End Get
     End Property
     Public ReadOnly Property v_materialPrecio As Decimal
@@ -371,7 +371,7 @@ Public Class costo_material
         Get
             ' Searches lstMaterial on every read instead of using the cached Material, so it
             ' reflects the current material_id. It throws if that id is not in the list.
-            Return ClsEnumerados.Instancia.lstMaterial.Where(Function(m) m.id = material_id).Select(Function(m) m.mej).First
+            Return ClsEnumerados.Instancia.lstMaterial.Where(Function(m) m.id = material_id).Select(Function(m) m.material).First
         End Get
     End Property
     Public Shared Function FillListByIds(ByVal ProductoStkIds As List(Of Integer), ByRef _Conexion As MySqlConnection) As List(Of costo_material)

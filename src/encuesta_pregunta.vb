@@ -284,7 +284,7 @@ Public Class encuesta_pregunta
     ''' </summary>
     Public ReadOnly Property vPreguntaNombre As String
         Get
-            Return Me.Pregunta.meg
+            Return Me.Pregunta.pregunta
         End Get
     End Property
 End Class

@@ -5,7 +5,7 @@ Imports modFunciones
 
 
 ''' <summary>
-''' Entity over the estado table. The column estado is exposed through the property ltf.
+''' Entity over the estado table. The column estado is exposed through the property estado.
 ''' </summary>
 Public Class estado
     'Entidad  "estado"
@@ -20,7 +20,7 @@ Public Class estado
     End Property
 
     Private _estado As String
-    Public Property ltf() As String
+    Public Property estado() As String
         Get
             ' Reading trims surrounding spaces. If the field is set to Nothing, Trim throws. The
             ' constructor sets "" so that a new object can be read.
@@ -53,7 +53,7 @@ Public Class estado
 
     Public Sub New()
         Me.id = 0
-        Me.ltf = ""
+        Me.estado = ""
         Me.negativo = 0
     End Sub
 
@@ -89,9 +89,9 @@ Public Class estado
                 For Each Fila As DataRow In Dt.Rows
                     Dim O As estado = New estado
                     ' A NULL column leaves the constructor default in place: 0 for id and
-                    ' negativo, "" for ltf.
+                    ' negativo, "" for estado.
                     If Fila("id") IsNot DBNull.Value Then O.id = Fila("id")
-                    If Fila("estado") IsNot DBNull.Value Then O.ltf = Fila("estado")
+                    If Fila("estado") IsNot DBNull.Value Then O.estado = Fila("estado")
                     If Fila("negativo") IsNot DBNull.Value Then O.negativo = Fila("negativo")
                     Lista.Add(O)
                 Next
@@ -118,7 +118,7 @@ Public Class estado
                 If Dt.Rows.Count > 0 Then
                     With Dt.Rows(0)
                         If .Item("id") IsNot DBNull.Value Then Me.id = .Item("id")
-                        If .Item("estado") IsNot DBNull.Value Then Me.ltf = .Item("estado")
+                        If .Item("estado") IsNot DBNull.Value Then Me.estado = .Item("estado")
                         If .Item("negativo") IsNot DBNull.Value Then Me.negativo = .Item("negativo")
 
                     End With
@@ -149,7 +149,7 @@ Public Class estado
             Cmd.CommandText = "INSERT INTO estado (estado,negativo) VALUES (?estado,?negativo)"
 
             Param = Cmd.Parameters.Add("?estado", MySqlDbType.VarChar, 60)
-            Param.Value = Me.ltf
+            Param.Value = Me.estado
 
             Param = Cmd.Parameters.Add("?negativo", MySqlDbType.Int16, 1)
             Param.Value = Me.negativo
@@ -189,7 +189,7 @@ Public Class estado
             Param = Cmd.Parameters.Add("?id", MySqlDbType.UInt32, 10)
             Param.Value = Me.id
             Param = Cmd.Parameters.Add("?estado", MySqlDbType.VarChar, 60)
-            Param.Value = Me.ltf
+            Param.Value = Me.estado
             Param = Cmd.Parameters.Add("?negativo", MySqlDbType.Int16, 1)
             Param.Value = Me.negativo
             Cmd.ExecuteNonQuery()

@@ -15,9 +15,9 @@ Public Class estado
 			_id = value
 		End Set
 	End Property
-	Public Property mei() As String
+	Public Property estado() As String
 		Get
-			' The getter calls Trim, so mei must not be set to Nothing; the constructor starts
+			' The getter calls Trim, so estado must not be set to Nothing; the constructor starts
 			' it as an empty string.
 			Return _estado.Trim
 		End Get
@@ -44,7 +44,7 @@ Public Class estado
 	End Property
 	Public Sub New()
 		id = 0
-		mei = ""
+		estado = ""
 		negativo = 0
 	End Sub
 	'Defino funcion para devolver un dataTable para que, quien lo llame pueda definir como implementalo/listarlo
@@ -80,7 +80,7 @@ Public Class estado
 				End If
 
 				If Fila("estado") IsNot System.DBNull.Value Then
-					O.mei = Fila("estado")
+					O.estado = Fila("estado")
 				End If
 
 				If Fila("negativo") IsNot System.DBNull.Value Then
@@ -116,7 +116,7 @@ Public Class estado
 				End If
 
 				If Fila("estado") IsNot System.DBNull.Value Then
-					Me.mei = Fila("estado")
+					Me.estado = Fila("estado")
 				End If
 
 				If Fila("negativo") IsNot System.DBNull.Value Then
@@ -152,7 +152,7 @@ Public Class estado
 			oCmd.CommandText = "INSERT INTO estado (estado,negativo) " & _
 						"VALUES (?estado,?negativo)"
 
-			oCmd.Parameters.Add("?estado", MySqlDbType.VarChar, 60).Value = mei
+			oCmd.Parameters.Add("?estado", MySqlDbType.VarChar, 60).Value = estado
 			oCmd.Parameters.Add("?negativo", MySqlDbType.Int16, 1).Value = negativo
 
 			oCmd.ExecuteNonQuery()
@@ -199,7 +199,7 @@ Public Class estado
 				" id = ?id "
 
 			oCmd.Parameters.Add("?id", MySqlDbType.UInt32, 10).Value = id
-			oCmd.Parameters.Add("?estado", MySqlDbType.VarChar, 60).Value = mei
+			oCmd.Parameters.Add("?estado", MySqlDbType.VarChar, 60).Value = estado
 			oCmd.Parameters.Add("?negativo", MySqlDbType.Int16, 1).Value = negativo
 			oCmd.ExecuteNonQuery()
 			' True is returned whenever no exception occurs, even if no row had this id.

@@ -182,7 +182,7 @@ Partial Public Class factura
 
     Public ReadOnly Property UsuarioNombre As String
         Get
-            Return Usuario.mem
+            Return Usuario.usuario
         End Get
     End Property
 

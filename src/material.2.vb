@@ -25,7 +25,7 @@ Partial Public Class material
 			_id=value
 		End Set
 	End Property
-	Public Property mej() As String 
+	Public Property material() As String 
 		Get
 			Return _material
 		End Get

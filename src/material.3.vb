@@ -119,7 +119,7 @@ Public Class material
             _id = value
         End Set
     End Property
-    Public Property ltg() As String
+    Public Property material() As String
         Get
             Return _material
         End Get

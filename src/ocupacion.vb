@@ -10,7 +10,7 @@ Public Class ocupacion
     Private _lst_Cliente As List(Of cliente)
     Public ReadOnly Property vOcupacionFecha As String
         Get
-            vOcupacionFecha = Me.med.Trim
+            vOcupacionFecha = Me.ocupacion.Trim
             ' The day is appended only when it differs from the type default; the "m" pattern
             ' prints month and day in the current culture, without the year.
             If Me.fecha_celebracion <> dbCOLUMNS.getDefaultValue(Me.fecha_celebracion.GetType) Then
@@ -26,7 +26,7 @@ Public Class ocupacion
             _id = value
         End Set
     End Property
-    Public Property med As String
+    Public Property ocupacion As String
         Get
             Return _ocupacion
         End Get
@@ -75,7 +75,7 @@ Public Class ocupacion
     End Property
     Public Sub New()
         Me.id = 0
-        Me.med = ""
+        Me.ocupacion = ""
         ' This is the same value the save methods write as NULL.
         Me.fecha_celebracion = "1900-01-01 00:00:00"
     End Sub
@@ -110,9 +110,9 @@ Public Class ocupacion
             O.id = 0
         End If
         If Fila("ocupacion") IsNot DBNull.Value Then
-            O.med = CStr(Fila("ocupacion"))
+            O.ocupacion = CStr(Fila("ocupacion"))
         Else
-            O.med = ""
+            O.ocupacion = ""
         End If
         If Fila("fecha_celebracion") IsNot DBNull.Value Then
             O.fecha_celebracion = Date.Parse(Fila("fecha_celebracion").ToString)
@@ -138,7 +138,7 @@ Public Class ocupacion
         ' The client list is not copied; the clone loads its own list when first read.
         Dim _Clase As New modEntities.ocupacion()
         _Clase.id = Me.id
-        _Clase.med = Me.med
+        _Clase.ocupacion = Me.ocupacion
         _Clase.fecha_celebracion = Me.fecha_celebracion
         _Clase.EstadoFila = Me.EstadoFila
         Return _Clase
@@ -170,7 +170,7 @@ Public Class ocupacion
 
                 'Parámetros 
                 _Param = com.Parameters.Add("?ocupacion", MySqlDbType.VarChar, 60)
-                _Param.Value = Me.med
+                _Param.Value = Me.ocupacion
 
 
                 _Param = com.Parameters.Add("?fecha_celebracion", MySqlDbType.Date, 0)
@@ -229,7 +229,7 @@ Public Class ocupacion
 
 
                 _Param = com.Parameters.Add("?ocupacion", MySqlDbType.VarChar, 60)
-                _Param.Value = Me.med
+                _Param.Value = Me.ocupacion
 
 
                 _Param = com.Parameters.Add("?fecha_celebracion", MySqlDbType.Date, 0)
@@ -289,7 +289,7 @@ Public Class ocupacion
                 End If
 
                 _Param = com.Parameters.Add("?ocupacion", MySqlDbType.VarChar, 60)
-                _Param.Value = Me.med
+                _Param.Value = Me.ocupacion
 
 
                 _Param = com.Parameters.Add("?fecha_celebracion", MySqlDbType.Date, 0)

@@ -224,7 +224,7 @@ Partial Public Class orden
             For Each o In lst_OrdenTrabajo
                 ' Every work code is followed by a space, so the result ends with a trailing
                 ' space.
-                res &= o.Trabajo_precio.Trabajo.lti & " "
+                res &= o.Trabajo_precio.Trabajo.trabajo & " "
             Next
             Return res
         End Get

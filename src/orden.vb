@@ -273,7 +273,7 @@ Partial Public Class orden
             Dim str = ""
             For Each ot In Me.lst_OrdenTrabajo
                 ' Every code is followed by a space, so a non-empty result ends with one.
-                str += ot.Trabajo_precio.Trabajo.mel + " "
+                str += ot.Trabajo_precio.Trabajo.trabajo + " "
             Next
             Return str
         End Get

@@ -129,7 +129,7 @@ Partial Public Class orden_linea
             If lst_orden_extraordinaria.Count > 0 Then
                 Dim _trabajos = ""
                 For Each oe In lst_orden_extraordinaria
-                    _trabajos += oe.Orden_trabajo.Trabajo_precio.Trabajo.lti & " "
+                    _trabajos += oe.Orden_trabajo.Trabajo_precio.Trabajo.trabajo & " "
                 Next
                 Return _trabajos
             Else

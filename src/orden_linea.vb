@@ -91,12 +91,12 @@ Public Class orden_linea
 
     Public ReadOnly Property v_trabajos As String
         Get
-            ' Each extraordinary line adds its work's mel plus a space. "A" and "B" give "A B ",
+            ' Each extraordinary line adds its work's trabajo plus a space. "A" and "B" give "A B ",
             ' with a trailing space. The value is returned through the property name.
             If lst_orden_extraordinaria.Count > 0 Then
                 v_trabajos = ""
                 For Each oe In lst_orden_extraordinaria
-                    v_trabajos += oe.Orden_trabajo.Trabajo_precio.Trabajo.mel + " "
+                    v_trabajos += oe.Orden_trabajo.Trabajo_precio.Trabajo.trabajo + " "
                 Next
             Else
                 v_trabajos = Orden.v_trabajos

@@ -87,7 +87,7 @@ Public Class orden_material
     Public ReadOnly Property v_material() As String
 
         Get
-            Return Me.Material.ltg
+            Return Me.Material.material
         End Get
     End Property
 
@@ -97,7 +97,7 @@ Public Class orden_material
         Get
             ' CStr formats with the current culture, so the decimal separator follows the machine
             ' settings.
-            Return "(" + CStr(cantidad) + " " + Material.ltg + ") $ " + CStr(vSubTotal)
+            Return "(" + CStr(cantidad) + " " + Material.material + ") $ " + CStr(vSubTotal)
         End Get
     End Property
 
@@ -105,13 +105,13 @@ Public Class orden_material
     Public ReadOnly Property v_MaterialPerteneceImporte() As String
 
         Get
-            Return "(" + CStr(cantidad) + " " + Material.ltg + " - " + pertenece + ") $ " + CStr(vSubTotal)
+            Return "(" + CStr(cantidad) + " " + Material.material + " - " + pertenece + ") $ " + CStr(vSubTotal)
         End Get
     End Property
     Public ReadOnly Property v_MaterialPerteneceCosto() As String
 
         Get
-            Return "(" + CStr(cantidad) + " " + Material.ltg + " - " + pertenece + ") $ " + v_costoJC
+            Return "(" + CStr(cantidad) + " " + Material.material + " - " + pertenece + ") $ " + v_costoJC
         End Get
     End Property
 

@@ -72,25 +72,25 @@ Public Class orden_material
 
     Public ReadOnly Property v_material As String
         Get
-            Return Material.mej
+            Return Material.material
         End Get
     End Property
 
     Public ReadOnly Property v_materialImporte As String
         Get
-            Return "(" & cantidad & " " & Material.mej & ") $ " & vSubTotal
+            Return "(" & cantidad & " " & Material.material & ") $ " & vSubTotal
         End Get
     End Property
 
     Public ReadOnly Property v_MaterialPerteneceImporte As String
         Get
-            Return "(" & cantidad & " " & Material.mej & " - " & pertenece & ") $ " & vSubTotal
+            Return "(" & cantidad & " " & Material.material & " - " & pertenece & ") $ " & vSubTotal
         End Get
     End Property
 
     Public ReadOnly Property v_MaterialPerteneceCosto As String
         Get
-            Return "(" & cantidad & " " & Material.mej & " - " & pertenece & ") $ " & v_costoJC
+            Return "(" & cantidad & " " & Material.material & " - " & pertenece & ") $ " & v_costoJC
         End Get
     End Property
 

@@ -339,9 +339,9 @@ Public Class orden_pago
             ' Prefers the user of the proceso. If there is no proceso, or it has no user, it falls
             ' back to the comunicacion_linea.
             If proceso_id > 0 AndAlso Proceso.usuario_id > 0 Then
-                Return Proceso.Usuario.ltj
+                Return Proceso.Usuario.usuario
             ElseIf comunicacion_linea_id > 0 Then
-                Return Comunicacion_linea.Usuario.ltj
+                Return Comunicacion_linea.Usuario.usuario
             End If
             Return ""
         End Get

@@ -443,9 +443,9 @@ Public Class orden_pago
             ' The user of the order's process comes first. The communication line is used only
             ' when the process has no user.
             If proceso_id > 0 AndAlso Proceso.usuario_id > 0 Then
-                Return Proceso.Usuario.mem
+                Return Proceso.Usuario.usuario
             ElseIf comunicacion_linea_id > 0 Then
-                Return Comunicacion_linea.Usuario.mem
+                Return Comunicacion_linea.Usuario.usuario
             Else
                 Return ""
             End If

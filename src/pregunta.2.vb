@@ -5,7 +5,7 @@ Partial Public Class pregunta
 
     Public Sub New()
         id = 0
-        ltd = ""
+        pregunta = ""
         tipo = ""
         observacion = False
         baja = False
@@ -19,7 +19,7 @@ Partial Public Class pregunta
         Dim Cloned As New pregunta
         With Cloned
             .id = Me.id
-            .ltd = Me.ltd
+            .pregunta = Me.pregunta
             .tipo = Me.tipo
             .observacion = Me.observacion
             .baja = Me.baja
@@ -40,7 +40,7 @@ Partial Public Class pregunta
     ''' <summary>
     ''' Holds the question text, stored in the column named pregunta.
     ''' </summary>
-    Public Property ltd() As String
+    Public Property pregunta() As String
         Get
             Return _pregunta
         End Get
@@ -169,9 +169,9 @@ Partial Public Class pregunta
         End If
 
         If Fila("pregunta") IsNot DBNull.Value Then
-            O.ltd = CType(Fila("pregunta"), String)
+            O.pregunta = CType(Fila("pregunta"), String)
         Else
-            O.ltd = ""
+            O.pregunta = ""
         End If
 
         If Fila("tipo") IsNot DBNull.Value Then
@@ -236,7 +236,7 @@ Partial Public Class pregunta
                 param = cmd.Parameters.Add("?id", MySqlDbType.Int24, 6)
                 param.Value = id
                 param = cmd.Parameters.Add("?pregunta", MySqlDbType.VarChar, 250)
-                param.Value = ltd
+                param.Value = pregunta
                 param = cmd.Parameters.Add("?tipo", MySqlDbType.[Enum], 0)
                 param.Value = tipo
                 param = cmd.Parameters.Add("?observacion", MySqlDbType.Bit, 1)
@@ -277,7 +277,7 @@ Partial Public Class pregunta
                 param = cmd.Parameters.Add("?id", MySqlDbType.Int24, 6)
                 param.Value = id
                 param = cmd.Parameters.Add("?pregunta", MySqlDbType.VarChar, 250)
-                param.Value = ltd
+                param.Value = pregunta
                 param = cmd.Parameters.Add("?tipo", MySqlDbType.[Enum], 0)
                 param.Value = tipo
                 param = cmd.Parameters.Add("?observacion", MySqlDbType.Bit, 1)
@@ -321,7 +321,7 @@ Partial Public Class pregunta
                 param = cmd.Parameters.Add("?id", MySqlDbType.Int24, 6)
                 param.Value = id
                 param = cmd.Parameters.Add("?pregunta", MySqlDbType.VarChar, 250)
-                param.Value = ltd
+                param.Value = pregunta
                 param = cmd.Parameters.Add("?tipo", MySqlDbType.[Enum], 0)
                 param.Value = tipo
                 param = cmd.Parameters.Add("?observacion", MySqlDbType.Bit, 1)

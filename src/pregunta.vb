@@ -30,7 +30,7 @@ Public Class pregunta
         End Set
     End Property
 
-    Public Property meg As String
+    Public Property pregunta As String
         Get
             Return _pregunta
         End Get
@@ -110,7 +110,7 @@ Public Class pregunta
     End Property
     Public Sub New()
         id = 0
-        meg = ""
+        pregunta = ""
         tipo = ""
         ' The 0 becomes False.
         observacion = 0
@@ -122,7 +122,7 @@ Public Class pregunta
     Public Function Clone() As pregunta
         Dim _clon As New pregunta
         _clon.id = id
-        _clon.meg = meg
+        _clon.pregunta = pregunta
         _clon.tipo = tipo
         _clon.observacion = observacion
         _clon.baja = baja
@@ -162,7 +162,7 @@ Public Class pregunta
         ' A NULL id, observacion or baja becomes Nothing, which is 0 for the id and False for the
         ' flags. NULL text columns become "".
         If Fila("id") IsNot DBNull.Value Then O.id = Fila("id") Else O.id = Nothing
-        If Fila("pregunta") IsNot DBNull.Value Then O.meg = Fila("pregunta") Else O.meg = ""
+        If Fila("pregunta") IsNot DBNull.Value Then O.pregunta = Fila("pregunta") Else O.pregunta = ""
         If Fila("tipo") IsNot DBNull.Value Then O.tipo = Fila("tipo") Else O.tipo = ""
         If Fila("observacion") IsNot DBNull.Value Then O.observacion = Fila("observacion") Else O.observacion = Nothing
         If Fila("baja") IsNot DBNull.Value Then O.baja = Fila("baja") Else O.baja = Nothing
@@ -211,7 +211,7 @@ Public Class pregunta
             Try
                 _Cmd.CommandText = "INSERT INTO pregunta (id,pregunta,tipo,observacion,baja) VALUES (?id,?pregunta,?tipo,?observacion,?baja)"
                 _Cmd.Parameters.Add("?id", MySqlDbType.Int24, 6).Value = Me.id
-                _Cmd.Parameters.Add("?pregunta", MySqlDbType.VarChar, 250).Value = Me.meg
+                _Cmd.Parameters.Add("?pregunta", MySqlDbType.VarChar, 250).Value = Me.pregunta
                 _Cmd.Parameters.Add("?tipo", MySqlDbType.Enum, 0).Value = Me.tipo
                 _Cmd.Parameters.Add("?observacion", MySqlDbType.Bit, 1).Value = Me.observacion
                 _Cmd.Parameters.Add("?baja", MySqlDbType.Bit, 1).Value = Me.baja
@@ -252,7 +252,7 @@ Public Class pregunta
             Try
                 _Cmd.CommandText = "UPDATE pregunta SET pregunta=?pregunta,tipo=?tipo,observacion=?observacion,baja=?baja WHERE id=?id"
                 _Cmd.Parameters.Add("?id", MySqlDbType.Int24, 6).Value = Me.id
-                _Cmd.Parameters.Add("?pregunta", MySqlDbType.VarChar, 250).Value = Me.meg
+                _Cmd.Parameters.Add("?pregunta", MySqlDbType.VarChar, 250).Value = Me.pregunta
                 _Cmd.Parameters.Add("?tipo", MySqlDbType.Enum, 0).Value = Me.tipo
                 _Cmd.Parameters.Add("?observacion", MySqlDbType.Bit, 1).Value = Me.observacion
                 _Cmd.Parameters.Add("?baja", MySqlDbType.Bit, 1).Value = Me.baja
@@ -299,7 +299,7 @@ Public Class pregunta
                 _Cmd.CommandText = "INSERT INTO pregunta (id,pregunta,tipo,observacion,baja) VALUES (?id,?pregunta,?tipo,?observacion,?baja)
  ON DUPLICATE KEY UPDATE pregunta=?pregunta,tipo=?tipo,observacion=?observacion,baja=?baja"
                 _Cmd.Parameters.Add("?id", MySqlDbType.Int24, 6).Value = Me.id
-                _Cmd.Parameters.Add("?pregunta", MySqlDbType.VarChar, 250).Value = Me.meg
+                _Cmd.Parameters.Add("?pregunta", MySqlDbType.VarChar, 250).Value = Me.pregunta
                 _Cmd.Parameters.Add("?tipo", MySqlDbType.Enum, 0).Value = Me.tipo
                 _Cmd.Parameters.Add("?observacion", MySqlDbType.Bit, 1).Value = Me.observacion
                 _Cmd.Parameters.Add("?baja", MySqlDbType.Bit, 1).Value = Me.baja

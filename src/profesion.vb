@@ -11,7 +11,7 @@ Public Class profesion
     ''' </summary>
     Public ReadOnly Property vProfesionFecha As String
         Get
-            Dim Nombre As String = mee.Trim
+            Dim Nombre As String = profesion.Trim
             If fecha_celebracion <> dbCOLUMNS.getDefaultValue(fecha_celebracion.GetType) Then
                 ' The "m" format gives month and day only, for the current culture, because the
                 ' day repeats every year. For example, 2024-05-12 shows as "May 12" under en-US,
@@ -30,7 +30,7 @@ Public Class profesion
             _id = value
         End Set
     End Property
-    Public Overloads Property mee() As String
+    Public Overloads Property profesion() As String
         Get
             Return _profesion
         End Get
@@ -80,7 +80,7 @@ Public Class profesion
 #End Region
     Public Sub New()
         Me.id = 0
-        Me.mee = ""
+        Me.profesion = ""
         ' 1900-01-01 marks "no celebration day". Insert, Update and InsertUpdate write it as NULL,
         ' and CargarFila turns a NULL back into this value, so changing it here means changing
         ' every one of those places.
@@ -120,9 +120,9 @@ Public Class profesion
         End If
 
         If Fila("profesion") IsNot DBNull.Value Then
-            O.mee = CType(Fila("profesion"), String)
+            O.profesion = CType(Fila("profesion"), String)
         Else
-            O.mee = ""
+            O.profesion = ""
         End If
 
         If Fila("fecha_celebracion") IsNot DBNull.Value Then
@@ -165,7 +165,7 @@ Public Class profesion
     Public Function Clone() As profesion
         Dim o As New profesion
         o.id = Me.id
-        o.mee = Me.mee
+        o.profesion = Me.profesion
         o.fecha_celebracion = Me.fecha_celebracion
         o.EstadoFila = Me.EstadoFila
         Return o
@@ -191,7 +191,7 @@ Public Class profesion
             Try
                 oComm.CommandText = "INSERT INTO profesion (profesion,fecha_celebracion) VALUES (?profesion,?fecha_celebracion)"
                 oParam = oComm.Parameters.Add("?profesion", MySqlDbType.VarChar, 50)
-                oParam.Value = mee
+                oParam.Value = profesion
                 oParam = oComm.Parameters.Add("?fecha_celebracion", MySqlDbType.Date, 0)
                 If fecha_celebracion = "1900-01-01 00:00:00" Then
                     oParam.Value = DBNull.Value
@@ -228,7 +228,7 @@ Public Class profesion
                 oParam = oComm.Parameters.Add("?id", MySqlDbType.UInt32, 10)
                 oParam.Value = id
                 oParam = oComm.Parameters.Add("?profesion", MySqlDbType.VarChar, 50)
-                oParam.Value = mee
+                oParam.Value = profesion
                 oParam = oComm.Parameters.Add("?fecha_celebracion", MySqlDbType.Date, 0)
                 If fecha_celebracion = "1900-01-01 00:00:00" Then
                     oParam.Value = DBNull.Value
@@ -276,7 +276,7 @@ Public Class profesion
                     oParam.Value = id
                 End If
                 oParam = oComm.Parameters.Add("?profesion", MySqlDbType.VarChar, 50)
-                oParam.Value = mee
+                oParam.Value = profesion
                 oParam = oComm.Parameters.Add("?fecha_celebracion", MySqlDbType.Date, 0)
                 If fecha_celebracion = "1900-01-01 00:00:00" Then
                     oParam.Value = DBNull.Value

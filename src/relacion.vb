@@ -1,6 +1,6 @@
 Imports MySql.Data.MySqlClient
 ''' <summary>
-''' One row of the relacion table, linking an origin entidad to a destination entidad. The mek
+''' One row of the relacion table, linking an origin entidad to a destination entidad. The relacion
 ''' property holds the text of the relacion column, and the display properties below describe the
 ''' destination side.
 ''' </summary>
@@ -46,7 +46,7 @@ Public Class relacion
         Get
             ' Only a PAREJA relation shows an anniversary. A wedding date equal to 1900-01-01
             ' 00:00:00 is treated the same as having no date.
-            If Me.mek = "PAREJA" And Not Entidad_destino.Cliente.fecha_casamiento = "1900-01-01 00:00:00" Then
+            If Me.relacion = "PAREJA" And Not Entidad_destino.Cliente.fecha_casamiento = "1900-01-01 00:00:00" Then
                 Return Entidad_destino.Cliente.fecha_casamiento.Date
             Else
                 ' For a Date, Nothing is the default value 01/01/0001 and not a null reference, so
@@ -103,7 +103,7 @@ Public Class relacion
     End Function
     Public Sub New()
         Me.id = 0
-        Me.mek = ""
+        Me.relacion = ""
         Me.entidad_id_Origen = 0
         Me.entidad_id_Destino = 0
     End Sub
@@ -165,7 +165,7 @@ Public Class relacion
         ' NULL columns keep the constructor defaults (0 or ""), so a NULL relacion reads back as
         ' "".
         If Fila("id") IsNot DBNull.Value Then O.id = Fila("id")
-        If Fila("relacion") IsNot DBNull.Value Then O.mek = Fila("relacion")
+        If Fila("relacion") IsNot DBNull.Value Then O.relacion = Fila("relacion")
         If Fila("entidad_id_Origen") IsNot DBNull.Value Then O.entidad_id_Origen = Fila("entidad_id_Origen")
         If Fila("entidad_id_Destino") IsNot DBNull.Value Then O.entidad_id_Destino = Fila("entidad_id_Destino")
     End Sub
@@ -195,7 +195,7 @@ Public Class relacion
     Public Function Clone() As relacion
         Dim NewRegistro As New relacion
         NewRegistro.id = Me.id
-        NewRegistro.mek = Me.mek
+        NewRegistro.relacion = Me.relacion
         NewRegistro.entidad_id_Origen = Me.entidad_id_Origen
         NewRegistro.entidad_id_Destino = Me.entidad_id_Destino
         Return NewRegistro
@@ -224,10 +224,10 @@ Public Class relacion
                     Param = .Parameters.Add("?relacion", MySqlDbType.VarChar, 100)
                     ' An empty string is stored as NULL. On reading, NULL becomes "" again, so the
                     ' value round-trips.
-                    If Me.mek = "" Then
+                    If Me.relacion = "" Then
                         Param.Value = DBNull.Value
                     Else
-                        Param.Value = Me.mek
+                        Param.Value = Me.relacion
                     End If
                     Param = .Parameters.Add("?entidad_id_Origen", MySqlDbType.UInt32, 10)
                     Param.Value = Me.entidad_id_Origen
@@ -268,10 +268,10 @@ Public Class relacion
                     Param = .Parameters.Add("?id", MySqlDbType.UInt32, 10)
                     Param.Value = Me.id
                     Param = .Parameters.Add("?relacion", MySqlDbType.VarChar, 100)
-                    If Me.mek = "" Then
+                    If Me.relacion = "" Then
                         Param.Value = DBNull.Value
                     Else
-                        Param.Value = Me.mek
+                        Param.Value = Me.relacion
                     End If
                     Param = .Parameters.Add("?entidad_id_Origen", MySqlDbType.UInt32, 10)
                     Param.Value = Me.entidad_id_Origen
@@ -316,10 +316,10 @@ Public Class relacion
                         Param.Value = Me.id
                     End If
                     Param = .Parameters.Add("?relacion", MySqlDbType.VarChar, 100)
-                    If Me.mek = "" Then
+                    If Me.relacion = "" Then
                         Param.Value = DBNull.Value
                     Else
-                        Param.Value = Me.mek
+                        Param.Value = Me.relacion
                     End If
                     Param = .Parameters.Add("?entidad_id_Origen", MySqlDbType.UInt32, 10)
                     Param.Value = Me.entidad_id_Origen
@@ -373,7 +373,7 @@ Public Class relacion
             _id = Value
         End Set
     End Property
-    Public Property mek() As String
+    Public Property relacion() As String
         Get
             Return _relacion
         End Get

@@ -2,11 +2,11 @@ Imports MySql.Data.MySqlClient
 Imports modFunciones
 
 ''' <summary>
-''' A job the workshop does, in a job category and a product category. mel holds its name.
+''' A job the workshop does, in a job category and a product category. trabajo holds its name.
 ''' </summary>
 Public Class trabajo
     Public Property id As Integer
-    Public Property mel As String
+    Public Property trabajo As String
     Public Property grupo As String
     Public Property trabajo_categoria_id As Integer
     Public Property rubro_id As Integer

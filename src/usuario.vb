@@ -8,8 +8,7 @@ Public Class usuario
 
     Public Property entidad_id As Integer
     Public Property activo As Boolean
-    Public Property ltj As String
-    Public Property mem As String
+    Public Property usuario As String
     Public Property json As String
 
     Private Shared ReadOnly Property tabla As String

@@ -732,10 +732,10 @@ Public Class CoreTablasTests
     Public Sub LasProfesionesOcupacionesFuentesYRelacionesSeGuardanYSeLeen()
         Dim cn = Sesion.Conn()
         Try
-            Dim p As New profesion With {.mee = "PRUEBA CORE"}
+            Dim p As New profesion With {.profesion = "PRUEBA CORE"}
             p.Insert(cn)
             Assert.Equal("PRUEBA CORE", profesion.FillList(cn).Single(Function(x) x.id = p.id).vProfesionFecha)
-            Dim o As New ocupacion With {.med = "PRUEBA CORE", .fecha_celebracion = #2031-05-12#}
+            Dim o As New ocupacion With {.ocupacion = "PRUEBA CORE", .fecha_celebracion = #2031-05-12#}
             o.Insert(cn)
             Dim oLeida As New ocupacion
             oLeida.FillByocupacion(o.id, cn)
@@ -751,7 +751,7 @@ Public Class CoreTablasTests
             ' 99011 and 99012 are related both ways, 99013 only towards 99012: the inverse list of
             ' 99012 holds just the one it has no row of its own for.
             For Each par In {"99011|99012", "99012|99011", "99013|99012"}
-                Dim r As New relacion With {.mek = "PRUEBA CORE", .entidad_id_Origen = CInt(par.Split("|"c)(0)), .entidad_id_Destino = CInt(par.Split("|"c)(1))}
+                Dim r As New relacion With {.relacion = "PRUEBA CORE", .entidad_id_Origen = CInt(par.Split("|"c)(0)), .entidad_id_Destino = CInt(par.Split("|"c)(1))}
                 r.Insert(cn)
             Next
             Assert.Equal(99013, Assert.Single(relacion.FillListRelacionInversa(99012, cn)).entidad_id_Origen)

@@ -70,9 +70,9 @@ Public Class CustomersCrmTests
         Dim c = CustomersTests.NuevoCliente("Encuesta" & CustomersTests.Azar.Next())
         Dim e As New encuesta With {.nombre = "Satisfacción", .inicio = Today, .fin = Today.AddDays(10)}
         e.Insert(cn)
-        Dim activa As New pregunta With {.meg = "¿Volvería?", .tipo = "SI/NO"}
+        Dim activa As New pregunta With {.pregunta = "¿Volvería?", .tipo = "SI/NO"}
         activa.Insert(cn)
-        Dim deBaja As New pregunta With {.meg = "¿Vieja?", .tipo = "SI/NO", .baja = True}
+        Dim deBaja As New pregunta With {.pregunta = "¿Vieja?", .tipo = "SI/NO", .baja = True}
         deBaja.Insert(cn)
         Dim ep As New encuesta_pregunta With {.encuesta_id = e.id, .pregunta_id = activa.id}
         ep.Insert(cn)
@@ -86,7 +86,7 @@ Public Class CustomersCrmTests
         Assert.DoesNotContain(activas, Function(p) p.id = deBaja.id)
         Dim leida As New encuesta
         leida.FillByencuesta(e.id, cn)
-        Assert.Equal("¿Volvería?", leida.lstEncuestaPregunta.Single().Pregunta.meg)
+        Assert.Equal("¿Volvería?", leida.lstEncuestaPregunta.Single().Pregunta.pregunta)
         Assert.Equal("SI", leida.lstEncuestaRespuesta.Single().valor)
         Assert.Single(encuesta_linea.FillListByEncuesta(e.id, cn))
         Assert.Contains(encuesta.FillListByActivas(cn), Function(x) x.id = e.id)

@@ -329,11 +329,11 @@ Public Class CustomersOperacionesTests
         prl.FillByproyecto(pr.id, cn)
         Assert.Equal("caja2.dll", prl.ensamblado)
 
-        Dim est As New estado With {.mei = "Moroso" & n, .negativo = 1}
+        Dim est As New estado With {.estado = "Moroso" & n, .negativo = 1}
         Dim estId = est.Insert(cn)
         Dim estl As New estado
         estl.FillByestado(estId, cn)
-        Assert.Equal("Moroso" & n, estl.mei)
+        Assert.Equal("Moroso" & n, estl.estado)
 
         Dim ccfp As New cliente_categoria_forma_pago With {.cliente_categoria_id = n, .forma_pago_id = 2}
         ccfp.Insert(cn)

@@ -492,7 +492,7 @@ Public Class SalesTests
             ' Each job is its agreed price less the customer's discount, and costs what was agreed.
             Ejecutar("INSERT INTO orden_trabajo (orden_id, precio_pactado, bonificacion_cliente, costo_pactado) VALUES (?p0,500,50,300),(?p0,200,0,120)", o.id)
             ' A material costs its quantity at its currency's rate (10); the customer's own costs nothing and is not charged.
-            Dim mat = Insertar("INSERT INTO material (mej, moneda_id) VALUES ('Prueba', ?p0)", DOLAR)
+            Dim mat = Insertar("INSERT INTO material (material, moneda_id) VALUES ('Prueba', ?p0)", DOLAR)
             ClsEnumerados.Instancia.lstMaterial = Nothing
             For Each m In {New orden_material With {.orden_id = o.id, .material_id = mat, .cantidad = 2, .importe = 150, .bonificacion = 10, .pertenece = "ESTUDIO"},
                            New orden_material With {.orden_id = o.id, .material_id = mat, .cantidad = 1, .importe = 99, .pertenece = "CLIENTE"},
@@ -561,7 +561,7 @@ Public Class SalesTests
         Dim o As New orden With {.nro_orden = "1-" & Sello(), .sucursal_id = 1}
         o.Insert(Sesion.Conn())
         Dim trabajo = Insertar("INSERT INTO orden_trabajo (orden_id, precio_pactado, costo_pactado) VALUES (?p0, 500, 300)", o.id)
-        Dim mat = Insertar("INSERT INTO material (mej, moneda_id) VALUES ('Prueba', ?p0)", DOLAR)
+        Dim mat = Insertar("INSERT INTO material (material, moneda_id) VALUES ('Prueba', ?p0)", DOLAR)
         ClsEnumerados.Instancia.lstMaterial = Nothing
         Dim taller As New orden_material With {.orden_id = o.id, .material_id = mat, .cantidad = 3, .pertenece = "TALLER"}
         taller.Insert(Sesion.Conn())
@@ -601,7 +601,7 @@ Public Class SalesTests
 
     <Fact>
     Public Sub OrdenMaterial_SinCantidadNiPertenencia_CoeficienteCeroYPertenenciaVacia()
-        Dim mat = Insertar("INSERT INTO material (mej, moneda_id) VALUES ('Prueba', ?p0)", DOLAR)
+        Dim mat = Insertar("INSERT INTO material (material, moneda_id) VALUES ('Prueba', ?p0)", DOLAR)
         ClsEnumerados.Instancia.lstMaterial = Nothing
         Dim id = Insertar("INSERT INTO orden_material (material_id, cantidad, importe) VALUES (?p0, 0, 50)", mat)
         Dim om As New orden_material

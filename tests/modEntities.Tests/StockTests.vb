@@ -563,7 +563,7 @@ Public Class StockMaterialTests
         Dim cn = StockDatos.Cn()
         Dim dolar As New moneda With {.nombre = "DOLAR " & Sello, .simbolo = "U$S", .cotizacion = 10}
         dolar.Insert(cn)
-        Dim cuero As New material With {.mej = "CUERO " & Sello, .moneda_id = dolar.id}
+        Dim cuero As New material With {.material = "CUERO " & Sello, .moneda_id = dolar.id}
         cuero.Insert(cn)
         ' The session's lists are read again, as after a change in the program.
         ClsEnumerados.Instancia.lst_Moneda = Nothing
@@ -602,7 +602,7 @@ Public Class StockMaterialTests
         Dim cat As New trabajo_categoria With {.nombre = "Cat" & Sello}
         cat.Insert(cn)
         For Each g In {"CHAPA", "PINTURA", "CHAPA"}
-            Fila("trabajo", "mel", g & " " & Sello, "grupo", g & Sello, "trabajo_categoria_id", cat.id)
+            Fila("trabajo", "trabajo", g & " " & Sello, "grupo", g & Sello, "trabajo_categoria_id", cat.id)
         Next
         Assert.Equal(3, cat.lst_Trabajo.Count)
         ClsEnumerados.Instancia.lstTrabajoGrupos = Nothing
@@ -714,7 +714,7 @@ Public Class StockTablasTests
         PorId(New control_deposito_diferencia With {.control_deposito_id = 1}, "situacion", a, b)
         PorId(New inventario, "pertenece", a, b)
         PorId(New inventario_diferencia, "situacion", a, b)
-        PorId(New material, "mej", a, b)
+        PorId(New material, "material", a, b)
         PorId(New material_utilidad, "utilidad", 1D, 2D)
         PorId(New costo_material, "cantidad", 1D, 2D)
         PorId(New trabajo_categoria, "nombre", a, b)

@@ -2,7 +2,6 @@ Imports MySql.Data.MySqlClient
 
 ''' <summary>
 ''' A product that a contract's calendar delivers, tied to the production line that makes it.
-''' Written from its callers: the columns and loaders they use.
 ''' </summary>
 Public Class contrato_calendario_producto
     Private _id As Integer

@@ -2,7 +2,7 @@ Imports MySql.Data.MySqlClient
 
 ''' <summary>
 ''' A delivery note or an invoice carried on a route sheet, with the state of its delivery (e.g. NO
-''' ENTREGADO). Written from its callers: the columns and loaders they use.
+''' ENTREGADO).
 ''' </summary>
 Public Class hoja_ruta_comprobante
     Private _id As Integer

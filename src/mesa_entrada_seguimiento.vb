@@ -2,7 +2,6 @@ Imports MySql.Data.MySqlClient
 
 ''' <summary>
 ''' The follow-up of an invoice or a delivery note (remito_id) at the incoming documents desk.
-''' Written from its callers: the columns and loaders they use.
 ''' </summary>
 Public Class mesa_entrada_seguimiento
     Private _id As Integer

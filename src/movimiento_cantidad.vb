@@ -3,7 +3,7 @@ Imports MySql.Data.MySqlClient
 ''' <summary>
 ''' A stock movement of a product kept by quantity (not by stock item): its quantity, its state
 ''' (whose efecto tells an INGRESO) and the document that moved it (a delivery note, an invoice or
-''' an order line). Written from its callers: the columns and loaders they use.
+''' an order line).
 ''' </summary>
 Public Class movimiento_cantidad
     Private _id As Integer

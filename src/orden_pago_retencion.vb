@@ -2,7 +2,6 @@ Imports MySql.Data.MySqlClient
 
 ''' <summary>
 ''' A withholding (retencion) made on a payment order, with its certificate number (nro_retencion).
-''' Written from its callers: the columns and loaders they use.
 ''' </summary>
 Public Class orden_pago_retencion
     Private _id As Integer

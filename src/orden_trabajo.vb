@@ -3,8 +3,7 @@ Imports MySql.Data.MySqlClient
 ''' <summary>
 ''' A job of a work order (orden): its price (trabajo_precio), the price agreed with the customer
 ''' and the customer's discount, the cost agreed with the workshop, the quote line it comes from;
-''' anulado is the date it was cancelled. Written from its callers: the columns and loaders they
-''' use.
+''' anulado is the date it was cancelled.
 ''' </summary>
 Public Class orden_trabajo
     Private _id As Integer

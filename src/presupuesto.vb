@@ -2,7 +2,7 @@ Imports MySql.Data.MySqlClient
 
 ''' <summary>
 ''' A quote to a customer (entidad_id), with its lines (presupuesto_linea) and characteristics; a
-''' procedure (tramite) follows it. Written from its callers: the columns and loaders they use.
+''' procedure (tramite) follows it.
 ''' </summary>
 Public Class presupuesto
     Private _id As Integer

@@ -3,7 +3,7 @@ Imports MySql.Data.MySqlClient
 ''' <summary>
 ''' The discount of a promotion (promocion) on a product: a percentage when tipo is PORCENTAJE,
 ''' else an amount. A line with no product is generic: it applies to any product sold to the
-''' promotion's customer category. Written from its callers: the columns and loaders they use.
+''' promotion's customer category.
 ''' </summary>
 Public Class promocion_linea
     Private _id As Integer

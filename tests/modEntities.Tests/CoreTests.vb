@@ -2,8 +2,9 @@ Imports System.Drawing
 Imports System.Windows.Forms
 
 ''' <summary>
-''' The core part's jobs (issue 4), each from the session of the example on data in MariaDB, then the
-''' rules they rest on. Each test makes its own rows and takes them away.
+''' The core's jobs (lists, settings, grid columns, bank files, call records, JSON, reports and the
+''' setup tables), each from the session of the example on data in MariaDB, then the rules they rest
+''' on. Each test makes its own rows and takes them away.
 ''' </summary>
 Public Module CoreDatos
     Public Function Ejecutar(sql As String, ParamArray valores() As Object) As Object
@@ -658,7 +659,7 @@ End Class
 Public Class CoreTablasTests
 
     <Fact>
-    Public Sub LasTablasDeLaParteSeGuardanYSeLeen()
+    Public Sub LosEstilosFormulariosSucursalesPuntosDeVentaCondicionesDeIvaYMotivacionesSeGuardanYSeLeen()
         Dim cn = Sesion.Conn()
         Try
             Dim ec As New estilo_control With {.nombre = "PRUEBA CORE"}

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Part security: users, groups, permissions, remember and forgot-password keys, access records,
+''' Security: users, groups, permissions, remember and forgot-password keys, access records,
 ''' authorisations, audit rows and role restriction lines, on the session's connection.
 ''' </summary>
 Public Class SecurityTests

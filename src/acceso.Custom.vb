@@ -596,12 +596,12 @@ Partial Public Class acceso
     ''' </summary>
     Public ReadOnly Property latitud() As Decimal
         Get
-            Return CDec(Punto.latitud)
+            Return Punto.latitud
         End Get
     End Property
     Public ReadOnly Property longitud() As Decimal
         Get
-            Return CDec(Punto.longitud)
+            Return Punto.longitud
         End Get
     End Property
     ''' <summary>

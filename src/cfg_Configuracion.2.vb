@@ -556,7 +556,7 @@ Public Class cfg_Configuracion
             If Decimal.TryParse(valor, numero) Then
                 Return numero.ToString("0.00")
             End If
-            Dim tipoIva As String = CStr(valor).Trim().ToUpper()
+            Dim tipoIva As String = valor.Trim().ToUpper()
             If tipoIva = "EX" OrElse tipoIva = "NG" Then Return tipoIva
             ' This literal always uses a dot, whereas a parsed value uses the culture's decimal
             ' mark.

@@ -686,13 +686,13 @@ Public Class CoreTablasTests
             sg.Insert(cn)
             Dim sgLeido As New sucursal_grupo
             sgLeido.FillBysucursal_grupo(sg.id, cn)
-            Assert.Equal(3, CInt(sgLeido.sucursal_id))
+            Assert.Equal(3, sgLeido.sucursal_id)
             sg.nombre = "PRUEBA CORE 2"
             sg.sucursal_id = 4
             sg.Update(cn)
             sgLeido.FillBysucursal_grupo(sg.id, cn)
             Assert.Equal("PRUEBA CORE 2", sgLeido.nombre)
-            Assert.Equal(4, CInt(sgLeido.sucursal_id))
+            Assert.Equal(4, sgLeido.sucursal_id)
 
             Dim upv As New usuario_pto_vta With {.pto_vta_id = 77, .usuario_id = 99001, .baja = False}
             upv.Insert(cn)

@@ -186,12 +186,12 @@ Partial Public Class ClsEnumerados
                 result = ClsVariablesSesion.Instancia.Empresa.lstSucursal.FindAll(Function(s) Not s.hasAdicional("permiso", "SIN_LOGIN")).ToList
             End If
             If incluirTodas Then
-                Dim tpt As New sucursal
-                tpt.nombre = "(TODAS)"
-                tpt.id = 0
+                Dim objTodas As New sucursal
+                objTodas.nombre = "(TODAS)"
+                objTodas.id = 0
                 ' The "(TODAS)" entry goes first with id 0. The exclusion below runs after this
                 ' insert. If the session branch id is also 0, the placeholder is removed again.
-                result.Insert(0, tpt)
+                result.Insert(0, objTodas)
             End If
             If excluirSesion Then
                 result = result.FindAll(Function(s) s.id <> ClsVariablesSesion.Instancia.Sucursal.id).ToList

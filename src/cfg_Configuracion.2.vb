@@ -1801,9 +1801,9 @@ Public Class cfg_Configuracion
             ' Unlike the other Decimal readers, the dot is not swapped for a comma here. "1.5" is
             ' therefore read according to the current culture exactly as stored. The session's
             ' branch id is passed with the key.
-            Dim aet As String = parametro.GetValor("MARGEN OCUPACION RESERVAS", "1", "Margen de ocupación en horas que puede haber entre las reservas", ClsVariablesSesion.Instancia.Sucursal.id)
-            If IsNumeric(aet) Then
-                _margen = aet
+            Dim valor As String = parametro.GetValor("MARGEN OCUPACION RESERVAS", "1", "Margen de ocupación en horas que puede haber entre las reservas", ClsVariablesSesion.Instancia.Sucursal.id)
+            If IsNumeric(valor) Then
+                _margen = valor
             Else
                 ' Non-numeric text gives a margin of 0 hours.
                 _margen = 0

@@ -1,8 +1,7 @@
 Imports MySql.Data.MySqlClient
 
 ''' <summary>
-''' The accrual that a proceso (of an invoice or a payment order) records. Written from its
-''' callers: the columns and loaders they use.
+''' The accrual that a proceso (of an invoice or a payment order) records.
 ''' </summary>
 Public Class devengamiento_proceso
     Private _id As Integer

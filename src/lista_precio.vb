@@ -2,7 +2,7 @@ Imports MySql.Data.MySqlClient
 
 ''' <summary>
 ''' A price list. A list may be derived from another (lista_precio_depende_id): its prices are the
-''' parent's, raised by its percentages. Written from its callers: the columns and loaders they use.
+''' parent's, raised by its percentages.
 ''' </summary>
 Public Class lista_precio
     Private _id As Integer

@@ -1,8 +1,7 @@
 Imports MySql.Data.MySqlClient
 
 ''' <summary>
-''' A delivery order (orden_entrega) that a picking order (orden_pickeo) gathers. Written from its
-''' callers: the columns and loaders they use.
+''' A delivery order (orden_entrega) that a picking order (orden_pickeo) gathers.
 ''' </summary>
 Public Class orden_pickeo_entrega
     Private _id As Integer

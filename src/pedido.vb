@@ -1,8 +1,7 @@
 Imports MySql.Data.MySqlClient
 
 ''' <summary>
-''' A customer's order; its lines are pedido_linea. Written from its callers: the columns and
-''' loaders they use.
+''' A customer's order; its lines are pedido_linea.
 ''' </summary>
 Public Class pedido
     Private _id As Integer

@@ -2,7 +2,7 @@ Imports MySql.Data.MySqlClient
 
 ''' <summary>
 ''' A line of a quote (presupuesto): its product, quantity and price, and the invoice lines and
-''' work orders that come from it. Written from its callers: the columns and loaders they use.
+''' work orders that come from it.
 ''' </summary>
 Public Class presupuesto_linea
     Private _id As Integer

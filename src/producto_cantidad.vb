@@ -1,8 +1,7 @@
 Imports MySql.Data.MySqlClient
 
 ''' <summary>
-''' The quantity of a product kept by quantity (not by stock item) in a depot. Written from its
-''' callers: the columns and loaders they use.
+''' The quantity of a product kept by quantity (not by stock item) in a depot.
 ''' </summary>
 Public Class producto_cantidad
     Private _id As Integer

@@ -1,8 +1,7 @@
 Imports MySql.Data.MySqlClient
 
 ''' <summary>
-''' The settlement (rendicion) that a proceso of an invoice records. Written from its callers: the
-''' columns and loaders they use.
+''' The settlement (rendicion) that a proceso of an invoice records.
 ''' </summary>
 Public Class rendicion_proceso
     Private _id As Integer

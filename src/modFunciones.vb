@@ -4,8 +4,8 @@ Imports System.Security.Cryptography
 Imports System.Text
 Imports System.Text.RegularExpressions
 
-' The program's own helpers, named by the files as modFunciones (Imports modFunciones,
-' modFunciones.FuncUtiles.X, FuncUtiles.X). Outside the root namespace, as the files import it.
+' The program's own helpers, outside the root namespace: files reach them as modFunciones
+' (Imports modFunciones, modFunciones.FuncUtiles.X, FuncUtiles.X).
 Namespace Global.modFunciones
 
     Public Module FuncUtiles
@@ -90,8 +90,8 @@ Namespace Global.modFunciones
         End Function
 
         ''' <summary>
-        ''' Writes the text to carpeta\nombre+extension, in UTF-8 when no encoding is given. The
-        ''' callers ask for no dialog (elegir, filtro) and no opening (abrir).
+        ''' Writes the text to carpeta\nombre+extension, in UTF-8 when no encoding is given. elegir,
+        ''' filtro and abrir are not used: no dialog is shown and the file is not opened.
         ''' </summary>
         Public Sub CrearArchivoTxt(elegir As Boolean, filtro As String, carpeta As String, contenido As String, nombre As String, extension As String, codificacion As Encoding, abrir As Boolean)
             File.WriteAllText(Path.Combine(carpeta, nombre & extension), contenido, If(codificacion, Encoding.UTF8))

@@ -599,7 +599,7 @@ Public Class ecom_alta
         If valor Is Nothing Then valor = ""
         ' Example: "B-0123" keeps "0123" and then becomes "123". A value made only of zeros, or
         ' with no digits, gives "".
-        Dim s = New String(CStr(valor).Where(Function(c) Char.IsDigit(c)).ToArray())
+        Dim s = New String(valor.Where(Function(c) Char.IsDigit(c)).ToArray())
         s = s.TrimStart("0"c)
         Return s
     End Function

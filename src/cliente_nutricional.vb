@@ -365,7 +365,6 @@ Public Class cliente_nutricional
 	''' Returns the new id and also stores it in cliente_nutricional_id.
 	''' </summary>
 	Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-		Dim IdInsertado As Integer = 0
 		Dim _resultados As Integer = 0
 		Dim Parametro As New MySqlParameter
 		Dim tran As MySqlTransaction
@@ -491,8 +490,7 @@ Public Class cliente_nutricional
 			' LastInsertedId is a Long. A value above Integer.MaxValue raises OverflowException
 			' here, after the row is already committed.
 			Me.cliente_nutricional_id = cmd.LastInsertedId
-			IdInsertado = cmd.LastInsertedId
-			Return IdInsertado
+			Return cmd.LastInsertedId
 		End Using
 	End Function
 

@@ -25,8 +25,7 @@ Public Class promocion_categoria
 #Region "Base"
     Private Shared ReadOnly Property tabla As String
         Get
-            Dim sTabla As String = "promocion_categoria"
-            Return sTabla
+            Return "promocion_categoria"
         End Get
     End Property
 

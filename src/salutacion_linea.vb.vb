@@ -1443,8 +1443,7 @@ Public Class salutacion_linea
     ''' InsertUpdate and Delete take it the same way.
     ''' </summary>
     Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        Dim retorno As Integer = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
-        Return retorno
+        Return dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
     End Function
 
     Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
@@ -1452,8 +1451,7 @@ Public Class salutacion_linea
     End Function
 
     Public Function InsertUpdate(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-        Dim retorno As Integer = dbTABLAS.InsertUpdate(Me, tabla, _Conexion, _tran)
-        Return retorno
+        Return dbTABLAS.InsertUpdate(Me, tabla, _Conexion, _tran)
     End Function
 
     Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean

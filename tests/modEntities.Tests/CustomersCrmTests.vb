@@ -1,5 +1,5 @@
 ''' <summary>
-''' Part customers, CRM: communications, notifications, surveys, marketing points, promotions,
+''' Customers, CRM: communications, notifications, surveys, marketing points, promotions,
 ''' recommendations and greetings.
 ''' </summary>
 Public Class CustomersCrmTests

@@ -1,7 +1,7 @@
 ''' <summary>
-''' Part customers, operations: cases, tasks, procedures, route agenda, network nodes, equipment
+''' Customers, operations: cases, tasks, procedures, route agenda, network nodes, equipment
 ''' status, e-commerce records, dealers, menus; and the load/list/insert/update/delete round trip
-''' of the part's simple tables.
+''' of the simple tables around them.
 ''' </summary>
 Public Class CustomersOperacionesTests
 
@@ -249,7 +249,7 @@ Public Class CustomersOperacionesTests
     End Sub
 
     <Fact>
-    Public Sub LasTablasSimplesDeLaParteHacenElCicloDeAltaLecturaCambioYBaja()
+    Public Sub LasTablasSimplesHacenElCicloDeAltaLecturaCambioYBaja()
         Dim cn = Sesion.Conn()
         Dim n = CustomersTests.Azar.Next(1000, 9999)
 

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Part customers: the customer (cliente over entidad) and what hangs from it, on the session's
+''' Customers: the customer (cliente over entidad) and what hangs from it, on the session's
 ''' connection. Each test makes its own rows, with a random suffix.
 ''' </summary>
 Public Class CustomersTests

@@ -1,7 +1,7 @@
 Imports MySql.Data.MySqlClient
 
 ''' <summary>
-''' A tax of an invoice. Written from its callers: the columns and loaders they use.
+''' A tax of an invoice.
 ''' </summary>
 Public Class factura_impuesto
     Private _id As Integer

@@ -1,8 +1,7 @@
 Imports MySql.Data.MySqlClient
 
 ''' <summary>
-''' A line to pick. orden_pickeo_id is 0 (NULL) while no picking order has taken it yet. Written
-''' from its callers: the columns and loaders they use.
+''' A line to pick. orden_pickeo_id is 0 (NULL) while no picking order has taken it yet.
 ''' </summary>
 Public Class orden_pickeo_linea
     Private _id As Integer

@@ -3,8 +3,7 @@ Imports MySql.Data.MySqlClient
 ''' <summary>
 ''' The part of a supplier payment (pago_prov), or of a withholding of a payment order
 ''' (orden_pago_id and retencion_id), assigned to a proceso. conciliado and reg_real mark the
-''' assignments that count as reconciled and as real. Written from its callers: the columns and
-''' loaders they use.
+''' assignments that count as reconciled and as real.
 ''' </summary>
 Public Class pago_prov_proceso
     Private _id As Integer

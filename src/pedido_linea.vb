@@ -2,7 +2,6 @@ Imports MySql.Data.MySqlClient
 
 ''' <summary>
 ''' A line of a customer's order (pedido): the quantity ordered and the invoice line that bills it.
-''' Written from its callers: the columns and loaders they use.
 ''' </summary>
 Public Class pedido_linea
     Private _id As Integer

@@ -2,7 +2,6 @@ Imports MySql.Data.MySqlClient
 
 ''' <summary>
 ''' A line of a pre-invoice (prefactura), that an invoice line or a pre-delivery line comes from.
-''' Written from its callers: the columns and loaders they use.
 ''' </summary>
 Public Class prefactura_linea
     Private _id As Integer

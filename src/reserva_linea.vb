@@ -2,7 +2,7 @@ Imports MySql.Data.MySqlClient
 
 ''' <summary>
 ''' A line of a booking (reserva): what is charged, its quantity and price, and the invoice line
-''' that bills it. Written from its callers: the columns and loaders they use.
+''' that bills it.
 ''' </summary>
 Public Class reserva_linea
     Private _id As Integer

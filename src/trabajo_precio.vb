@@ -1,8 +1,7 @@
 Imports MySql.Data.MySqlClient
 
 ''' <summary>
-''' The price list entry of a job (trabajo): its number, variation and currency. Written from its
-''' callers: the columns and loaders they use.
+''' The price list entry of a job (trabajo): its number, variation and currency.
 ''' </summary>
 Public Class trabajo_precio
     Private _id As Integer

@@ -1,6 +1,6 @@
 ''' <summary>
-''' Part accounting, beside the journal: accounts of an entity, loans, credit data, economic aid,
-''' quota history, commissions, and the load/insert/update/delete round trip of the part's tables.
+''' Accounting beside the journal: accounts of an entity, loans, credit data, economic aid,
+''' quota history, commissions, and the load/insert/update/delete round trip of the accounting tables.
 ''' </summary>
 Public Class AccountingCuentasTests
     Inherits ContabilidadBase
@@ -250,7 +250,7 @@ Public Class AccountingCuentasTests
     End Sub
 
     ''' <summary>
-    ''' Insert, load, update and delete through each class of the part.
+    ''' Insert, load, update and delete through each accounting class.
     ''' </summary>
     <Fact>
     Public Sub IdaYVuelta_TablasDeContabilidad()

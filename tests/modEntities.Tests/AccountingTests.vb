@@ -109,7 +109,7 @@ Public MustInherit Class ContabilidadBase
 End Class
 
 ''' <summary>
-''' Part accounting, the journal: entries, balances, customer and supplier statements, debts, the
+''' The journal: entries, balances, customer and supplier statements, debts, the
 ''' cash sheet, cash and bank balances, cash flow, VAT purchases pending and the export.
 ''' </summary>
 Public Class AccountingTests

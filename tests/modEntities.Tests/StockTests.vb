@@ -642,7 +642,7 @@ Public Class StockMaterialTests
 End Class
 
 ''' <summary>
-''' Each table of the part whose class writes it makes the round trip through that class: insert,
+''' Each stock table whose class writes it makes the round trip through that class: insert,
 ''' list and load back, update, upsert (still one row), clone and delete.
 ''' </summary>
 Public Class StockTablasTests

@@ -371,7 +371,7 @@ Public Class calendario_producto
                     ' The values are Integers, so the list holds only numbers; for example, ids 3,
                     ' 7 and 12 become "3,7,12" once the trailing comma is removed.
                     For Each id As Integer In calendarioProductoIds
-                        Array &= CInt(id) & ","
+                        Array &= id & ","
                     Next
                     Array = Array.Remove(Array.Length - 1)
                     .CommandText = "SELECT " & calendario_producto.CAMPOS & " FROM calendario_producto c 
@@ -399,7 +399,7 @@ Public Class calendario_producto
                 If calendarioIds.Count > 0 Then
                     Dim Array As String = ""
                     For Each id As Integer In calendarioIds
-                        Array &= CInt(id) & ","
+                        Array &= id & ","
                     Next
                     Array = Array.Remove(Array.Length - 1)
                     .CommandText = "SELECT " & calendario_producto.CAMPOS & " FROM calendario_producto c 

@@ -221,19 +221,18 @@ Partial Public Class producto
         listaRubros.Add(Pro.Rubro)
         For Each rub In listaRubros
 
-            For Each pplist In Pro.lst_PropiedadProducto.Where(Function(x)
+            For Each pp In Pro.lst_PropiedadProducto.Where(Function(x)
                                                                    Return x.Propiedad.rubro_id = rub.id
                                                                End Function).OrderBy(Function(x)
                                                                                          Return x.Propiedad.orden
                                                                                      End Function).ToList
-                Dim pp = DirectCast(pplist, propiedad_producto)
                 ' Properties with codifica False add nothing to the code. SELECCION properties add
                 ' the chosen value's codigo, and every other type adds its raw valor text.
                 If pp.Propiedad.codifica Then
                     If pp.Propiedad.tipo = "SELECCION" Then
-                        codigoArmado &= DirectCast(pp, propiedad_producto).Propiedad_valor.codigo
+                        codigoArmado &= pp.Propiedad_valor.codigo
                     Else
-                        codigoArmado &= DirectCast(pp, propiedad_producto).valor
+                        codigoArmado &= pp.valor
                     End If
                 End If
             Next

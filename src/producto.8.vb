@@ -158,13 +158,13 @@ Partial Public Class producto
 
                         palabra = lstPalabras(i)
 
-                        _Comm.CommandText &= " AND (p.descripcion Like ?palabra" & CStr(ip).Trim() & " Or m.descripcion Like ?palabra" & CStr(ip.ToString()).Trim() & " Or cod_bar Like ?palabra" & CStr(ip.ToString()).Trim() & " Or cod_bar_proveedor Like ?palabra" & CStr(ip.ToString()).Trim()
+                        _Comm.CommandText &= " AND (p.descripcion Like ?palabra" & CStr(ip).Trim() & " Or m.descripcion Like ?palabra" & ip.ToString().Trim() & " Or cod_bar Like ?palabra" & ip.ToString().Trim() & " Or cod_bar_proveedor Like ?palabra" & ip.ToString().Trim()
 
                         'BUSCAR POR CODIGO EN TABLA PRODUCTO CALCULO
                         If agregarJoinProductoCalculo Then
                             ' pc and tpc exist only when one of the joins above was added, so the
                             ' code match is added under the same flag.
-                            _Comm.CommandText &= " Or (tpc.tipo='CODIGO' AND TRIM(pc.texto) LIKE ?palabra" & CStr(ip.ToString()).Trim() & ")"
+                            _Comm.CommandText &= " Or (tpc.tipo='CODIGO' AND TRIM(pc.texto) LIKE ?palabra" & ip.ToString().Trim() & ")"
                         End If
 
                         _Comm.CommandText &= " Or p.id In (Select pr.id FROM producto " & vbCrLf &

@@ -157,8 +157,7 @@ Public Class comision_condicion
 
     Private Shared ReadOnly Property tabla As String
         Get
-            Dim nombreTabla As String = "comision_condicion"
-            Return nombreTabla
+            Return "comision_condicion"
         End Get
     End Property
     Protected Shared ReadOnly Property prefijo As String

@@ -99,8 +99,7 @@ Public Class comision_devengada
 
     Private Shared ReadOnly Property tabla As String
         Get
-            Dim _Tabla As String = "comision_devengada"
-            Return _Tabla
+            Return "comision_devengada"
         End Get
     End Property
 

@@ -136,8 +136,7 @@ Public Class inventario_diferencia
   ''' </summary>
   Private Shared ReadOnly Property tabla As String
     Get
-      Dim _tabla As String = "inventario_diferencia"
-      Return _tabla
+      Return "inventario_diferencia"
     End Get
   End Property
   Protected Shared ReadOnly Property prefijo As String

@@ -348,8 +348,7 @@ Public Class material
         Return id
     End Function
     Public Function Update(ByRef _Conexion As MySql.Data.MySqlClient.MySqlConnection, Optional ByRef _tran As MySql.Data.MySqlClient.MySqlTransaction = Nothing) As Boolean
-        Dim OK As Boolean = dbTABLAS.Update(Me, tabla, _Conexion, _tran)
-        Return OK
+        Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
     End Function
     Public Function InsertUpdate(ByRef _Conexion As MySql.Data.MySqlClient.MySqlConnection, Optional ByRef _tran As MySql.Data.MySqlClient.MySqlTransaction = Nothing) As Integer
         Dim ID As Integer = dbTABLAS.InsertUpdate(Me, tabla, _Conexion, _tran)
@@ -360,8 +359,7 @@ Public Class material
         Return Me.id
     End Function
     Public Function Delete(ByRef _Conexion As MySql.Data.MySqlClient.MySqlConnection, Optional ByRef _tran As MySql.Data.MySqlClient.MySqlTransaction = Nothing) As Boolean
-        Dim OK As Boolean = dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
-        Return OK
+        Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)
     End Function
 
 #End Region 'metodos de acceso a BD

@@ -783,9 +783,7 @@ Public Class prestamo
     Public ReadOnly Property v_Total As Decimal
         Get
             ' The total is the sum of all lines in pesos.
-            Dim total As Decimal = Me.lst_PrestamoLinea.Sum(Function(x) x.v_ImportePeso)
-
-            Return total
+            Return Me.lst_PrestamoLinea.Sum(Function(x) x.v_ImportePeso)
         End Get
     End Property
 
@@ -793,18 +791,14 @@ Public Class prestamo
         Get
             ' Sums the lines' own amounts, in their currency, for the lines whose payment currency
             ' shares a base with M.
-            Dim total As Decimal = Me.lst_PrestamoLinea.FindAll(Function(x) x.Forma_pago.Moneda.TienenMismaBase(M)).Sum(Function(y) y.importe)
-
-            Return total
+            Return Me.lst_PrestamoLinea.FindAll(Function(x) x.Forma_pago.Moneda.TienenMismaBase(M)).Sum(Function(y) y.importe)
         End Get
     End Property
 
     Public ReadOnly Property v_TotalPeso(ByVal M As moneda) As Decimal
         Get
             ' Sums the peso value of the lines whose payment currency shares a base with M.
-            Dim total As Decimal = Me.lst_PrestamoLinea.FindAll(Function(x) x.Forma_pago.Moneda.TienenMismaBase(M)).Sum(Function(y) y.v_ImportePeso)
-
-            Return total
+            Return Me.lst_PrestamoLinea.FindAll(Function(x) x.Forma_pago.Moneda.TienenMismaBase(M)).Sum(Function(y) y.v_ImportePeso)
         End Get
     End Property
 
@@ -812,9 +806,7 @@ Public Class prestamo
         Get
             ' interes is a percentage of the total. For example, 1000 at 5 gives 50. This overall
             ' figure is not rounded.
-            Dim total As Decimal = (Me.v_Total * Me.interes) / 100
-
-            Return total
+            Return (Me.v_Total * Me.interes) / 100
         End Get
     End Property
 

@@ -107,8 +107,7 @@ Partial Public Class producto
             ' expected to belong to the same product.
             productoTemporal.id = lstPCH.First.producto_id
 
-            Dim precio As Decimal = productoTemporal.ObtenerPrecioVta(productoTemporal.lstProductoCalculo, False, 0, idListaPrecio)
-            Return precio
+            Return productoTemporal.ObtenerPrecioVta(productoTemporal.lstProductoCalculo, False, 0, idListaPrecio)
         Else
             ' Return Nothing from a Decimal function yields 0, so an empty history reads as a zero
             ' price, not as a missing one.
@@ -158,8 +157,7 @@ Partial Public Class producto
     Public Function ObtenerUtilidad(listProdCalculoEmrpesa As List(Of producto_calculo), importe As Boolean, Optional cotizadoAFecha As Date = Nothing,
                                     Optional idListaPrecio As Integer = Nothing, Optional monedaId As Integer = 0) As Decimal
 
-        Dim Utilidad = ObtenerCalculo("UTILIDAD", listProdCalculoEmrpesa, importe, 0, cotizadoAFecha, idListaPrecio, monedaId)
-        Return Utilidad
+        Return ObtenerCalculo("UTILIDAD", listProdCalculoEmrpesa, importe, 0, cotizadoAFecha, idListaPrecio, monedaId)
     End Function
     Public Function ObtenerIVA(listProdCalculoEmrpesa As List(Of producto_calculo), importe As Boolean, Optional proveedor_id As Integer = 0, Optional cotizadoAFecha As Date = Nothing,
                                Optional idListaPrecio As Integer = Nothing, Optional monedaId As Integer = 0) As Decimal

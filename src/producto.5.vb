@@ -179,16 +179,14 @@ Partial Public Class producto
                     If monedaId = 0 Then 'no se especifica moneda
                         Return LstProductoCalculoPorMoneda.FindAll(Function(x) x.Tipo_producto_calculo.tipo = "FLETE" And x.Tipo_producto_calculo.formacalculo = "Importe").Sum(Function(x) x.importe)
                     Else
-                        Dim flete_importe = LstProductoCalculoPorMoneda.FindAll(Function(x) x.Tipo_producto_calculo.tipo = "FLETE" And x.Tipo_producto_calculo.formacalculo = "Importe").Sum(Function(x) x.importe)
-                        Return flete_importe
+                        Return LstProductoCalculoPorMoneda.FindAll(Function(x) x.Tipo_producto_calculo.tipo = "FLETE" And x.Tipo_producto_calculo.formacalculo = "Importe").Sum(Function(x) x.importe)
                     End If
                 End If
             Case "PRECIO VTA" 'el valor final 
                 ' A stored sale price for the list replaces the computed one. Only the first
                 ' PRECIO VENTA row of that list counts.
                 If TienePrecioVenta(LstProductoCalculoPorMoneda, idListaPrecio) Then
-                    Dim PrecioVenta = If(LstProductoCalculoPorMoneda.Find(Function(x) x.Tipo_producto_calculo.tipo = "PRECIO VENTA" AndAlso x.lista_precio_id = idListaPrecio), LstProductoCalculoPorMoneda.Find(Function(x) x.Tipo_producto_calculo.tipo = "PRECIO VENTA")).importe
-                    Return PrecioVenta
+                    Return If(LstProductoCalculoPorMoneda.Find(Function(x) x.Tipo_producto_calculo.tipo = "PRECIO VENTA" AndAlso x.lista_precio_id = idListaPrecio), LstProductoCalculoPorMoneda.Find(Function(x) x.Tipo_producto_calculo.tipo = "PRECIO VENTA")).importe
                 End If
                 Dim cbrutoAux = ObtenerCostoBruto(LstProductoCalculoPorMoneda, False, proveedor_id, cotizadoAFecha, idListaPrecio, monedaId)
                 Dim IvaAux As Decimal = 0

@@ -248,8 +248,7 @@ Partial Public Class producto
         Get
             ' A literal Integer binds to the monedaId overload, not the idProv one, so this means
             ' provider 0, Date.MinValue and currency 0.
-            Dim costoProducto As Decimal = vCostoBruto(0)
-            Return costoProducto
+            Return vCostoBruto(0)
         End Get
 
     End Property
@@ -257,17 +256,13 @@ Partial Public Class producto
     Public ReadOnly Property vCostoBruto(ByVal cotizadoAFecha As Object) As Decimal
         Get
             ' CDate(Nothing) gives Date.MinValue, and a value that is not a date throws here.
-            Dim costoProducto As Decimal = vCostoBruto(0, CDate(cotizadoAFecha), 0)
-
-            Return costoProducto
+            Return vCostoBruto(0, CDate(cotizadoAFecha), 0)
         End Get
     End Property
 
     Public ReadOnly Property vCostoBruto(ByVal monedaId As Integer) As Decimal
         Get
-            Dim costoProducto As Decimal = vCostoBruto(0, Date.MinValue, monedaId)
-
-            Return costoProducto
+            Return vCostoBruto(0, Date.MinValue, monedaId)
         End Get
     End Property
 
@@ -284,8 +279,7 @@ Partial Public Class producto
 
     Public ReadOnly Property vIva As Decimal
         Get
-            Dim costoProducto As Decimal = vIva(0, Date.MinValue)
-            Return costoProducto
+            Return vIva(0, Date.MinValue)
         End Get
     End Property
 

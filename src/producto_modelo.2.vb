@@ -236,15 +236,13 @@ Public Class producto_modelo
 	''' Nothing, is forwarded unchanged.
 	''' </summary>
 	Public Function Insert(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-		Dim resultado As Integer = dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
-		Return resultado
+		Return dbTABLAS.Insert(Me, tabla, _Conexion, _tran)
 	End Function
 	Public Function Update(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
 		Return dbTABLAS.Update(Me, tabla, _Conexion, _tran)
 	End Function
 	Public Function InsertUpdate(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Integer
-		Dim resultado As Integer = dbTABLAS.InsertUpdate(Me, tabla, _Conexion, _tran)
-		Return resultado
+		Return dbTABLAS.InsertUpdate(Me, tabla, _Conexion, _tran)
 	End Function
 	Public Function Delete(ByRef _Conexion As MySqlConnection, Optional ByRef _tran As MySqlTransaction = Nothing) As Boolean
 		Return dbTABLAS.Delete(Me, tabla, _Conexion, _tran)

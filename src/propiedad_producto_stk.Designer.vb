@@ -3,8 +3,7 @@ Partial Public Class propiedad_producto_stk
 
     Private Shared ReadOnly Property tabla As String
         Get
-            Dim ret As String = "propiedad_producto_stk"
-            Return ret
+            Return "propiedad_producto_stk"
         End Get
     End Property
     Protected Shared ReadOnly Property prefijo As String

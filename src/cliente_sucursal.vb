@@ -2,7 +2,7 @@ Imports MySql.Data.MySqlClient
 
 ''' <summary>
 ''' A branch (delivery address) of a customer, or of a supplier: cliente_id or proveedor_id names
-''' its owner. Written from its callers: the columns and loaders they use.
+''' its owner.
 ''' </summary>
 Public Class cliente_sucursal
     Private _id As Integer

@@ -1,8 +1,7 @@
 Imports MySql.Data.MySqlClient
 
 ''' <summary>
-''' A room of a branch (sucursal) that bookings (reserva) take. Written from its callers: the
-''' columns and loaders they use.
+''' A room of a branch (sucursal) that bookings (reserva) take.
 ''' </summary>
 Public Class habitacion
     Private _id As Integer

@@ -3,7 +3,7 @@ Imports MySql.Data.MySqlClient
 ''' <summary>
 ''' A delivery order: the goods of invoice lines that the customer takes away or that are carried
 ''' to an address, either all from the issuing branch (tipo COMPLETA) or in parts. Its lines are
-''' orden_entrega_linea. Written from its callers: the columns and loaders they use.
+''' orden_entrega_linea.
 ''' </summary>
 Public Class orden_entrega
     Private _id As Integer

@@ -1,8 +1,7 @@
 Imports MySql.Data.MySqlClient
 
 ''' <summary>
-''' A production order; its lines are orden_produccion_linea. Written from its callers: the columns
-''' and loaders they use.
+''' A production order; its lines are orden_produccion_linea.
 ''' </summary>
 Public Class orden_produccion
     Private _id As Integer

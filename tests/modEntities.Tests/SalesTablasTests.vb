@@ -1,8 +1,8 @@
 Imports System.Reflection
 
 ''' <summary>
-''' Part sales: each table of the part makes the round trip through its class (insert, load by
-''' its id, update, upsert, full list, delete) on the session's connection.
+''' Sales: each sales table makes the round trip through its class (insert, load by its id,
+''' update, upsert, full list, delete) on the session's connection.
 ''' </summary>
 Public Class SalesTablasTests
     Private Shared ReadOnly Azar As New Random()

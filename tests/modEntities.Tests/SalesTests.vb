@@ -1,8 +1,8 @@
 ''' <summary>
-''' Part sales: invoices, delivery notes, work, delivery, picking, production and payment orders,
+''' Sales: invoices, delivery notes, work, delivery, picking, production and payment orders,
 ''' purchase orders, order notes, fiscal lots, contracts, characteristics, bookings. Each job goes
 ''' through the entity classes on the session's connection, as the program joins them. Rows that
-''' no class of the part inserts are written with SQL. The test currencies are 9801 (pesos, rate 1)
+''' no sales class inserts are written with SQL. The test currencies are 9801 (pesos, rate 1)
 ''' and 9802 (rate 10); currency 1 is the pesos that payment orders count withholdings in.
 ''' </summary>
 Public Class SalesTests

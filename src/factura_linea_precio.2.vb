@@ -90,8 +90,7 @@ Public Class factura_linea_precio
         Get
             ' Every SELECT in this class must alias the table as f for these column names to
             ' resolve.
-            Dim campos As String = "f.factura_linea_id,f.moneda_id,f.conciliado,f.importe"
-            Return campos
+            Return "f.factura_linea_id,f.moneda_id,f.conciliado,f.importe"
         End Get
     End Property
     'Constructores

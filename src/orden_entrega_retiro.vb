@@ -111,8 +111,7 @@ Public Class orden_entrega_retiro
     ''' </summary>
     Private Shared ReadOnly Property tabla As String
         Get
-            Dim c As String = "orden_entrega_retiro"
-            Return c
+            Return "orden_entrega_retiro"
         End Get
     End Property
     Protected Shared ReadOnly Property prefijo As String

@@ -204,8 +204,7 @@ Public Class orden_pickeo
 
     Private Shared ReadOnly Property tabla As String
         Get
-            Dim tb As String = "orden_pickeo"
-            Return tb
+            Return "orden_pickeo"
         End Get
     End Property
 

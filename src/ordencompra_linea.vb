@@ -472,8 +472,7 @@ Public Class ordencompra_linea
                                                                                        End Function).Sum(Function(x)
                                                                                                              Return x.cantidad
                                                                                                          End Function)
-            Dim res As Decimal = total - cantRemitos
-            Return res
+            Return total - cantRemitos
         End Get
     End Property
     'Calculo la cantidad pendiente de factura
@@ -494,8 +493,7 @@ Public Class ordencompra_linea
                                                                                        End Function).Sum(Function(x)
                                                                                                              Return x.cantidad
                                                                                                          End Function)
-            Dim res As Decimal = total - cantFactura
-            Return res
+            Return total - cantFactura
         End Get
     End Property
     'Calculo los remitos asociados
@@ -596,8 +594,7 @@ Public Class ordencompra_linea
                                                                                        End Function).Sum(Function(x)
                                                                                                              Return x.cantidad
                                                                                                          End Function)
-            Dim res As Decimal = total - cantFactura
-            Return res
+            Return total - cantFactura
         End Get
     End Property
     'Calcula la cantidad pendiente de avance de remito de la linea recibida
@@ -614,8 +611,7 @@ Public Class ordencompra_linea
                                                                                        End Function).Sum(Function(x)
                                                                                                              Return x.cantidad
                                                                                                          End Function)
-            Dim res As Decimal = total - cantRemitos
-            Return res
+            Return total - cantRemitos
         End Get
     End Property
     'Trae la cantidad de una linea recibida

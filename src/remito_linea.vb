@@ -929,8 +929,7 @@ Public Class remito_linea
             Dim vmAd = From m As moneda In Me.vLstMonedasImportes
                        Select m.simbolo & (Me.vImporte(m.id) * cant)
 
-            Dim ret = String.Join(" | ", vmAd)
-            Return ret
+            Return String.Join(" | ", vmAd)
         End Get
     End Property
 

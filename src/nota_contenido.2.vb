@@ -446,7 +446,7 @@ Public Class nota_contenido
                     _Parametro.Value = Me.numero
 
                     _Parametro = .Parameters.Add("?fechahora", MySqlDbType.DateTime, 0)
-                    _Parametro.Value = CDate(Me.fechahora)
+                    _Parametro.Value = Me.fechahora
 
                     _Parametro = .Parameters.Add("?contenido", MySqlDbType.VarChar, 250)
                     _Parametro.Value = Me.contenido
@@ -520,7 +520,7 @@ Public Class nota_contenido
                     _Parametro.Value = Me.numero
 
                     _Parametro = .Parameters.Add("?fechahora", MySqlDbType.DateTime, 0)
-                    _Parametro.Value = CDate(Me.fechahora)
+                    _Parametro.Value = Me.fechahora
 
                     _Parametro = .Parameters.Add("?contenido", MySqlDbType.VarChar, 250)
                     _Parametro.Value = Me.contenido
@@ -593,7 +593,7 @@ Public Class nota_contenido
                     _Parametro.Value = Me.numero
 
                     _Parametro = .Parameters.Add("?fechahora", MySqlDbType.DateTime, 0)
-                    _Parametro.Value = CDate(Me.fechahora)
+                    _Parametro.Value = Me.fechahora
 
                     _Parametro = .Parameters.Add("?contenido", MySqlDbType.VarChar, 250)
                     _Parametro.Value = Me.contenido

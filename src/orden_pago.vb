@@ -325,15 +325,15 @@ Public Class orden_pago
                         orden_total_suntuario += _OPL.Factura.v_TotalSuntuario
 
                     ElseIf _OPL.gasto_id > 0 Then
-                        orden_total_Iva = CDec(orden_total_Iva) + _OPL.Gasto.lst_GastoLinea.FindAll(Function(x) x.impuesto_id > 0 And x.Impuesto.grupo = "IVA").Sum(Function(y) y.ImportePeso)
-                        orden_total_suntuario = CDec(orden_total_suntuario) + _OPL.Gasto.lst_GastoLinea.FindAll(Function(x) x.impuesto_id > 0 And x.Impuesto.grupo = "SUNTUARIO").Sum(Function(y) y.ImportePeso)
+                        orden_total_Iva = orden_total_Iva + _OPL.Gasto.lst_GastoLinea.FindAll(Function(x) x.impuesto_id > 0 And x.Impuesto.grupo = "IVA").Sum(Function(y) y.ImportePeso)
+                        orden_total_suntuario = orden_total_suntuario + _OPL.Gasto.lst_GastoLinea.FindAll(Function(x) x.impuesto_id > 0 And x.Impuesto.grupo = "SUNTUARIO").Sum(Function(y) y.ImportePeso)
 
                     ElseIf _OPL.orden_id > 0 Then
                     End If
                 Next
                 ' total_orden is already net of withholdings, so the result leaves out
                 ' withholdings, IVA and the suntuario tax.
-                _v_totalNeto = total_orden - CDec(orden_total_Iva) - CDec(orden_total_suntuario)
+                _v_totalNeto = total_orden - orden_total_Iva - orden_total_suntuario
             End If
             Return _v_totalNeto
         End Get

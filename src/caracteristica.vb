@@ -3,7 +3,7 @@ Imports MySql.Data.MySqlClient
 ''' <summary>
 ''' A characteristic of a kind (tipo, e.g. PRESUPUESTO.SITUACION or ORDEN RETRASO.TALLER) that
 ''' invoices, orders, quotes, receipts and entities are given; recordatorio is the number of days
-''' after which an order delay takes it. Written from its callers: the columns and loaders they use.
+''' after which an order delay takes it.
 ''' </summary>
 Public Class caracteristica
     Private _id As Integer

@@ -1,8 +1,7 @@
 Imports MySql.Data.MySqlClient
 
 ''' <summary>
-''' A line of the incoming documents desk (mesa de entrada). Written from its callers: the columns
-''' and loaders they use.
+''' A line of the incoming documents desk (mesa de entrada).
 ''' </summary>
 Public Class mesa_entrada_linea
     Private _id As Integer

@@ -2,8 +2,7 @@ Imports MySql.Data.MySqlClient
 
 ''' <summary>
 ''' A line of a delivery order (orden_entrega): the invoice line it delivers and its product, job
-''' or service and quantity. The lists leave out cancelled lines (anulada). Written from its
-''' callers: the columns and loaders they use.
+''' or service and quantity. The lists leave out cancelled lines (anulada).
 ''' </summary>
 Public Class orden_entrega_linea
     Private _id As Integer

@@ -2,8 +2,7 @@ Imports MySql.Data.MySqlClient
 
 ''' <summary>
 ''' A promotion: its kind (tipo, e.g. NORMAL), the customer category it is for (0 for any) and the
-''' days it is in force. Its discounts per product are promocion_linea. Written from its callers:
-''' the columns and loaders they use.
+''' days it is in force. Its discounts per product are promocion_linea.
 ''' </summary>
 Public Class promocion
     Private _id As Integer

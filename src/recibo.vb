@@ -2,7 +2,7 @@ Imports MySql.Data.MySqlClient
 
 ''' <summary>
 ''' A receipt: the customer's payment (entidad_id) that a user took, with its number; conciliado
-''' marks it reconciled. Written from its callers: the columns and loaders they use.
+''' marks it reconciled.
 ''' </summary>
 Public Class recibo
     Private _id As Integer

@@ -38,7 +38,7 @@ Public Class usuario
         Return dbTABLAS.Listar(Of usuario)(tabla, donde, _Conexion, parametros)
     End Function
 
-    ''' <summary>Every user. The one caller passes "" as the second argument, which asks for no filter.</summary>
+    ''' <summary>Every user; filtro is not applied.</summary>
     Public Shared Function FillList(ByRef _Conexion As MySqlConnection, Optional filtro As String = "") As List(Of usuario)
         Return Listar(_Conexion, "")
     End Function
@@ -94,7 +94,7 @@ Public Class usuario
     End Property
     ''' <summary>
     ''' True while the user has a cash register open: an operation of it with no closing time.
-    ''' The caller in the build passes False (mostrarMensaje); nothing is shown.
+    ''' mostrarMensaje is not used; nothing is shown.
     ''' </summary>
     Public Function CajaValida(Optional mostrarMensaje As Boolean = True) As Boolean
         Using cmd As New MySqlCommand("SELECT COUNT(*) FROM caja_operacion WHERE usuario_id=?id AND cierre IS NULL", ClsVariablesSesion.Instancia.getConn)

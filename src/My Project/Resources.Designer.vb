@@ -1,7 +1,7 @@
 Namespace My.Resources
 
     ''' <summary>
-    ''' The project's images. The art is missing: each one is a blank 1x1 placeholder.
+    ''' The project's images, each one a blank 1x1 bitmap.
     ''' </summary>
     Friend Module Resources
 

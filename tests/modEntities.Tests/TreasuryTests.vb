@@ -1,7 +1,7 @@
 Imports System.Reflection
 
 ''' <summary>
-''' Part treasury: banks, cheques, bank notes, cards and their settlements and promotions, the
+''' Treasury: banks, cheques, bank notes, cards and their settlements and promotions, the
 ''' payments of each kind, gift cards, suppliers and expenses, on the session's connection.
 ''' </summary>
 Public Class TreasuryTests

@@ -393,7 +393,7 @@ Public Class banco_operacion_cheque
 
     Public ReadOnly Property v_banco As String
         Get
-            Return CStr(Cheque.v_Banco)
+            Return Cheque.v_Banco
         End Get
     End Property
 

@@ -198,7 +198,7 @@ Public Class pago_prov
     End Property
     Public ReadOnly Property v_BancoCheque As String
         Get
-            Return CStr(Cheque.v_Banco)
+            Return Cheque.v_Banco
         End Get
     End Property
 

@@ -284,7 +284,7 @@ Public Class pago_tarjeta
             If cupon > 0 Then
                 ' Example: lote 12 and cupon 345 give "12/345". A coupon number of 0 gives an
                 ' empty string even when a batch is set.
-                Return CStr(lote & "/" & cupon)
+                Return lote & "/" & cupon
             End If
             Return ""
         End Get

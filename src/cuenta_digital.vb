@@ -72,9 +72,7 @@ Public Class cuenta_digital
         Get
             ' Every column has the alias c, so any query that uses CAMPOS must name the table as
             ' c.
-            Dim sCampos As String = "c.id,c.fecha_alta,c.usuario,c.numero_cuenta,c.cuenta_id,c.entidad_id,c.url"
-
-            Return sCampos
+            Return "c.id,c.fecha_alta,c.usuario,c.numero_cuenta,c.cuenta_id,c.entidad_id,c.url"
         End Get
     End Property
 

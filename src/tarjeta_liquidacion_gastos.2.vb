@@ -248,8 +248,7 @@ Public Class tarjeta_liquidacion_gastos
         Dim Dt As New DataTable()
         DA.Fill(Dt)
         If Dt.Rows.Count > 0 Then
-          Dim row_0 As DataRow = Dt.Rows(0)
-          CargarFila(row_0, Me)
+          CargarFila(Dt.Rows(0), Me)
         End If
       End With
     End Using

@@ -113,8 +113,7 @@ Public Class tarjeta_liquidacion_gastos
     ''' </summary>
     Public Shared ReadOnly Property CAMPOS() As String
         Get
-            Dim listaCampos As String = "t.id,t.importe,t.formula,t.tarjeta_liquidacion_id,t.tarjeta_percepcion_id"
-            Return listaCampos
+            Return "t.id,t.importe,t.formula,t.tarjeta_liquidacion_id,t.tarjeta_percepcion_id"
         End Get
     End Property
     Public Sub New()

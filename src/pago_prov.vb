@@ -271,7 +271,7 @@ Public Class pago_prov
     Public Property v_idAux As Integer
 #End Region
 
-#Region " M/channelTodos Custom "
+#Region " Metodos Custom "
 
     ''' <summary>
     ''' Unlike Clone, this shares the related objects and the billete list by reference, so a

@@ -107,11 +107,11 @@ Public Class cred_deb
             If FacturaLineaIds.Count > 0 Then
                 Dim cadena As String
 
-                For Each categoria As Integer In FacturaLineaIds
+                For Each lineaId As Integer In FacturaLineaIds
                     ' Ids are joined into a literal: {3, 7, 9} becomes "3,7,9," and the trailing
                     ' comma is removed below. The items are Integers, so the text holds only
                     ' digits, minus signs and commas.
-                    cadena = cadena + CType(categoria, String) + ","
+                    cadena = cadena + CType(lineaId, String) + ","
                 Next
 
                 cadena = cadena.Remove(cadena.Length() - 1)
@@ -141,8 +141,8 @@ Public Class cred_deb
             If CredDebLineaIds.Count > 0 Then
                 Dim cadena As String
 
-                For Each categoria As Integer In CredDebLineaIds
-                    cadena = cadena + CType(categoria, String) + ","
+                For Each lineaId As Integer In CredDebLineaIds
+                    cadena = cadena + CType(lineaId, String) + ","
                 Next
 
                 cadena = cadena.Remove(cadena.Length() - 1)

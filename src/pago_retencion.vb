@@ -482,7 +482,6 @@ Public Class pago_retencion
         ' Distinct ids, so each payment is read once in a single query. Records with the same
         ' pago_id end up sharing the same pago instance.
         Dim lstPagosIds As List(Of Integer) = lstPagoRetencion.Select(Function(p) p.pago_id).Distinct.ToList
-        Dim dst As List(Of pago_retencion) = lstPagoRetencion
         Dim lstPagos = pago.FillListByIds(lstPagosIds, ClsVariablesSesion.Instancia.getConn)
         pago.CargarRelaciones(lstPagos)
         For Each unPagoRet In lstPagoRetencion
@@ -490,6 +489,6 @@ Public Class pago_retencion
             ' its own lazy load on the next read.
             unPagoRet.Pago = lstPagos.Find(Function(x) x.id = unPagoRet.pago_id)
         Next
-        Return dst
+        Return lstPagoRetencion
     End Function
 End Class

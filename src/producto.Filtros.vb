@@ -274,8 +274,8 @@ Partial Public Class producto
 
                 ' Matches products with a calculation row for this supplier in any company.
                 If ProveedorID > 0 Then
-                    _Comm.CommandText &= " AND p.id IN (SELECT DISTINCT producto_id FROM producto_calculo WHERE proveedor_id=?proveedor_id)"
-                    _Comm.Parameters.AddWithValue("?proveedor_id", ProveedorID)
+                    _Comm.CommandText &= " AND p.id IN (SELECT DISTINCT producto_id FROM producto_calculo WHERE proveedor_id=?ProveedorID)"
+                    _Comm.Parameters.AddWithValue("?ProveedorID", ProveedorID)
                 End If
 
                 If Not String.IsNullOrWhiteSpace(productoPertenece) Then

@@ -131,6 +131,15 @@ Public Class StockProductoTests
         otro.cod_bar = p.cod_bar
         Assert.True(otro.isExistCodigo)
 
+        ' The filter finds it by a supplier's catalogue, its last update and that supplier at once.
+        Dim m As New marca With {.descripcion = "Busca " & Sello}
+        m.Insert(cn)
+        p.marca_id = m.id
+        p.Update(cn)
+        Fila("producto_calculo", "producto_id", p.id, "tipo_producto_calculo_id", Tipo("COSTO BRUTO", "Importe").id, "empresa_id", LaEmpresa.id,
+             "proveedor_id", 990001, "importe", 100, "fechahora", Now)
+        Assert.Equal({p.id}, producto.FillListByFilter(cn, idProveedorCatalogo:=990001, actualizadosDespuesDe:=Today, ProveedorID:=990001, productoId:=p.id).Select(Function(x) x.id))
+
         ' A product given up (baja) is no longer found.
         p.baja = Now
         p.Update(cn)

@@ -308,9 +308,9 @@ Public Class libro_iva_linea
 				' cannot catch it by the MySQL exception type.
 				Throw New Exception(ex.Message)
 			End Try
-			' Insert sends libro_diario_id itself, and this line then sets the property to
-			' whatever LastInsertedId reports for the statement.
-			libro_diario_id = _Command.LastInsertedId
+			' Insert sends libro_diario_id itself, so it is replaced only when LastInsertedId is
+			' above zero, as in InsertUpdate.
+			If _Command.LastInsertedId > 0 Then libro_diario_id = _Command.LastInsertedId
 			Return _Command.LastInsertedId
 		End Using
 	End Function

@@ -120,8 +120,8 @@ Public Class comision_devengada
     Public Sub New()
         dbTABLAS.Nuevo(Me, tabla)
     End Sub
-    Public Function Clone() As factura_linea
-        Dim duplicado As New factura_linea
+    Public Function Clone() As comision_devengada
+        Dim duplicado As New comision_devengada
         dbTABLAS.Clone(Me, tabla, duplicado)
         Return duplicado
     End Function

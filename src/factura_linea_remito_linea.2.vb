@@ -252,7 +252,8 @@ Public Class factura_linea_remito_linea
             With cmd
                 .CommandText = "SELECT " & CAMPOS & " FROM factura_linea_remito_linea f WHERE factura_linea_id=?factura_linea_id AND remito_linea_id=?remito_linea_id"
                 .Connection = _Conexion
-                .Parameters.AddWithValue("id", Id)
+                .Parameters.AddWithValue("factura_linea_id", factura_linea_id)
+                .Parameters.AddWithValue("remito_linea_id", remito_linea_id)
                 Dim Da As New MySqlDataAdapter(cmd)
                 Dim Dt As New DataTable
 

@@ -297,7 +297,8 @@ Public Class orden_entrega_retiro_linea
                 .CommandText = "SELECT " + CAMPOS + " FROM " + tabla + " " + prefijo + vbCrLf
                 .CommandText += " WHERE orden_entrega_retiro_id =?orden_entrega_retiro_id And orden_entrega_linea_id=?orden_entrega_linea_id Limit 1"
                 .Connection = _Conexion
-                .Parameters.AddWithValue("id", Id)
+                .Parameters.AddWithValue("orden_entrega_retiro_id", orden_entrega_retiro_id)
+                .Parameters.AddWithValue("orden_entrega_linea_id", orden_entrega_linea_id)
                 Dim da As New MySqlDataAdapter(comm)
                 Dim dt As New DataTable()
                 da.Fill(dt)

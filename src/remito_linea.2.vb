@@ -1413,9 +1413,7 @@ Public Class remito_linea
                 With cmd
                     Dim ids As String = String.Join(",", FacturaLineaIDs.Select(Function(x) x.ToString))
                     .CommandText = "SELECT " & CAMPOS & " FROM remito_linea  " & prefijo _
-                        & vbCrLf & " JOIN " _
-                        & vbCrLf & " WHERE factura_linea_id IN (" & ids & ")" _
-                        & vbCrLf & " AND  "
+                        & vbCrLf & " WHERE factura_linea_id IN (" & ids & ")"
 
                     .Connection = _Conexion
                     Dim Da As New MySqlDataAdapter(cmd)

@@ -9,7 +9,7 @@ Public Class dbCOLUMNS
     Public Property TABLE_SCHEMA As String = ""
     Public Property TABLE_NAME As String = ""
     Public Property COLUMN_NAME As String = ""
-    Public Property ORDINAL_POSITION As String = 0
+    Public Property ORDINAL_POSITION As Integer = 0
     Public Property COLUMN_DEFAULT As String = ""
     Public Property IS_NULLABLE As String = ""
     Public Property DATA_TYPE As String = ""

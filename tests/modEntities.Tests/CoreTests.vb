@@ -76,6 +76,9 @@ Public Class CoreEnumeradosTests
             Assert.Contains(.lstTables, Function(t) t.name = "convenio_archivo_procesado")
             Assert.DoesNotContain(.lstTables, Function(t) t.name = "cdr")
         End With
+        ' Sorted on their position, a table's columns keep its order past the ninth.
+        Assert.Equal("id|fechahora|estado|producto_stk_id|deposito_id|usuario_id|factura_id|orden_linea_id|prefactura_id|movimiento_estado_id|remito_id|propio",
+                     String.Join("|", dbCOLUMNS.FillList(Sesion.Conn()).Where(Function(c) c.TABLE_NAME = "movimiento").OrderBy(Function(c) c.ORDINAL_POSITION).Select(Function(c) c.COLUMN_NAME)))
     End Sub
 End Class
 

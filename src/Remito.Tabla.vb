@@ -69,6 +69,7 @@ Partial Public Class remito
 
         Dim lstProdStkIds As List(Of Integer) = lstRl.Where(Function(rl) rl.producto_stk_id > 0).Select(Function(rl) rl.producto_stk_id).Distinct.ToList
         lstProdStk = producto_stk.FillListByIds(lstProdStkIds, ClsVariablesSesion.Instancia.getConn)
+        lstMovimiento = movimiento.FillListByProductoStkIds(lstProdStkIds, ClsVariablesSesion.Instancia.getConn)
         Dim lstProdIds As List(Of Integer) = lstRl.Where(Function(rl) rl.producto_id > 0).Select(Function(rl) rl.producto_id).Distinct.ToList
         ' Products come from two paths: directly from the line, or through its stock item. The
         ' merged list is deduplicated so each product is loaded once.
@@ -81,7 +82,7 @@ Partial Public Class remito
         lstProveedor = proveedor.FillListByIDS(lstProvIds, ClsVariablesSesion.Instancia.getConn)
         Dim lstProvIdsProd As List(Of Integer) = lstProd.Select(Function(x) x.ProveedorCatalogo.id).Distinct.ToList
         Dim lstProveedorProd As List(Of proveedor) = proveedor.FillListByIDS(lstProvIdsProd, ClsVariablesSesion.Instancia.getConn)
-        Dim lstCostoMaterial As New List(Of costo_material)
+        Dim lstCostoMaterial As List(Of costo_material) = costo_material.FillListByIds(lstProdStkIds, ClsVariablesSesion.Instancia.getConn)
         ' A calculation with no supplier gets an empty proveedor rather than Nothing.
         For Each pc In lstProductoCalculo
             If pc.proveedor_id > 0 Then

@@ -436,7 +436,7 @@ Public Class SalesTests
     End Sub
 
     <Fact>
-    Public Sub RemitoLinea_DeUnaUnidadDeStock_TomaLaUtilidadDeSuProducto()
+    Public Sub RemitoLinea_DeUnaUnidadDeStock_TomaLaUtilidadDeSuProductoYSusMovimientosYCostos()
         StockDatos.Cn()
         Dim p = StockDatos.NuevoProducto("Remito")
         Dim u As New producto_stk With {.producto_id = p.id}
@@ -444,9 +444,21 @@ Public Class SalesTests
             u.Insert(Sesion.Conn())
             StockDatos.Guardar(StockDatos.Componente("UTILIDAD", "Importe", 30, p.id))
             Assert.Equal(30.0, New remito_linea With {.producto_stk_id = u.id}.vUtilidad)
+
+            ' Loaded with its note's relations, the unit holds its movements and material costs.
+            Dim r = NuevoRemito("0001-" & Sello())
+            Dim rl As New remito_linea With {.remito_id = r.id, .producto_stk_id = u.id, .descripcion = "X", .cantidad = 1}
+            rl.Insert(Sesion.Conn())
+            Dim mov = Insertar("INSERT INTO movimiento (fechahora, estado, producto_stk_id, remito_id) VALUES (NOW(), 'INGRESO', ?p0, ?p1)", u.id, r.id)
+            Dim costo = Insertar("INSERT INTO costo_material (cantidad, producto_stk_id, material_id) VALUES (2, ?p0, 1)", u.id)
+            Dim unidad = remito.CargarRelaciones(New List(Of remito) From {r}).Single.lst_RemitoLinea.Single.Producto_Stk
+            Assert.Equal(mov, unidad.lst_Movimiento.Single.id)
+            Assert.Equal(costo, unidad.lst_CostoMaterial.Single.id)
         Finally
             ClsVariablesSesion.Instancia.Sucursal = Nothing
             ClsVariablesSesion.Instancia.Empresa = Nothing
+            Ejecutar("DELETE FROM movimiento WHERE producto_stk_id = ?p0", u.id)
+            Ejecutar("DELETE FROM costo_material WHERE producto_stk_id = ?p0", u.id)
             Ejecutar("DELETE FROM producto_calculo WHERE producto_id = ?p0", p.id)
             Ejecutar("DELETE FROM producto_stk WHERE producto_id = ?p0", p.id)
             Ejecutar("DELETE FROM producto WHERE id = ?p0", p.id)

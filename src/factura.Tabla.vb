@@ -664,11 +664,11 @@ Partial Public Class factura
             With _Cmd
                 .CommandText = "SELECT " & factura.CAMPOS & " FROM " & tabla & " " & factura.prefijo & vbCrLf
                 ' The join returns one row per matching factura_linea, so an invoice with three
-                ' lines appears three times in the list. Invoices with no lines are left out.
+                ' promotion lines appears three times in the list. Invoices with none are left out.
                 .CommandText &= "JOIN factura_linea fl ON fl.factura_id = f.id"
                 ' BETWEEN includes both ends. Both bounds go through the FechaHora helpers before
                 ' binding.
-                .CommandText &= " WHERE ( f.fecha BETWEEN ?desde AND ?hasta )"
+                .CommandText &= " WHERE ( f.fecha BETWEEN ?desde AND ?hasta ) AND fl.promocion_linea_id > 0"
                 .Parameters.AddWithValue("?desde", FechaHoraDesdeInicio(desde))
                 .Parameters.AddWithValue("?hasta", FechaHoraHastaFin(hasta))
                 .Connection = _Conexion

@@ -243,6 +243,12 @@ Public Class SalesTests
         l.Insert(Sesion.Conn())
         Dim porPromocion = factura.FillListByPromocionLineas(Sesion.Conn(), Date.Today, Date.Today, New List(Of Integer) From {entidad}, New List(Of Integer), New List(Of Integer))
         Assert.Contains(ultima.id, porPromocion.Select(Function(x) x.id))
+        ' Only invoices that have a promotion line are listed as such.
+        Dim sinPromocion = NuevaFactura(True)
+        NuevaLinea(sinPromocion, PESOS, 1, 1, 21)
+        Dim conPromocion = factura.FillListByFacConLineasPromocion(Sesion.Conn(), Date.Today, Date.Today).Select(Function(x) x.id)
+        Assert.Contains(ultima.id, conPromocion)
+        Assert.DoesNotContain(sinPromocion.id, conPromocion)
         ' A branch missing from the session's list gives an empty branch.
         Assert.Equal(0, (New factura With {.sucursal_id = entidad}).Sucursal.id)
     End Sub

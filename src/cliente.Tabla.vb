@@ -685,7 +685,7 @@ SET c.legajo = IF((ISNULL(c.baja_cliente) AND e.baja = 0), (@Var := @Var + 1), 0
         Using _Command As New MySqlCommand
             Dim _cli As New List(Of cliente)
             With _Command
-                .CommandText = "SELECT " & CAMPOS & " FROM cliente c
+                .CommandText = "SELECT DISTINCT " & CAMPOS & " FROM cliente c
  JOIN entidad e ON c.entidad_id=e.id
  JOIN cliente_cliente_cat cat ON cat.entidad_id = c.entidad_id
  AND e.baja = 0 AND ISNULL(c.baja_cliente)

@@ -129,6 +129,10 @@ Public Class CustomersTests
         Assert.Single(cliente.FillListByCategoriaCuota(Sesion.Conn(), cat, 150D))
         Assert.Empty(cliente.FillListByCategoriaCuota(Sesion.Conn(), cat, 151D))
         Assert.True(cliente.FillListByCategoriaCuota(Sesion.Conn(), cat).Single().perteneceALaCategoria(New cliente_categoria With {.id = cat}))
+        ' In two categories, the customer goes once to the mobile database.
+        Escalar("INSERT INTO cliente_cliente_cat (entidad_id, cliente_categoria_id) VALUES (?p0, ?p1)", c.id, cat + 1)
+        Escalar("UPDATE cliente SET fecha_actualizacion=NOW() WHERE entidad_id=?p0", c.id)
+        Assert.Single(cliente.GetClientesParaBdMovil(Date.Today), Function(x) x.id = c.id)
     End Sub
 
     <Fact>

@@ -39,4 +39,11 @@ Public Class FrmIngresar
             AddHandler Load, Sub() cboDato.SelectedValue = valorInicial
         End If
     End Sub
+
+    ''' <summary>The value of the item chosen.</summary>
+    Public ReadOnly Property Valor As Object
+        Get
+            Return cboDato.SelectedValue
+        End Get
+    End Property
 End Class

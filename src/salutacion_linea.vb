@@ -848,6 +848,7 @@ Public Class salutacion_linea
                 mjeMail = "El destinatario no tiene configurado un mail al cual enviar."
             ElseIf PermitirSeleccionar Then
                 Dim frm As New FrmIngresar("Seleccione el destinatario", "Destinatario", lstMails, "v_email", "v_email", "")
+                If frm.ShowDialog() = DialogResult.OK Then lstRes.Add(frm.Valor)
             ElseIf Not enviarTodosMails Then
                 lstRes.Add(lstMails.First.v_email)
             Else

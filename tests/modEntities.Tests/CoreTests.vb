@@ -326,16 +326,11 @@ Public Class CoreArchivoProcesadoTests
 
     ''' <summary>Answers the save dialog that opens next as a user does: types the path and presses Save.</summary>
     Private Shared Sub GuardarComo(ruta As String)
-        Dim reloj As New System.Windows.Forms.Timer With {.Interval = 100}
-        AddHandler reloj.Tick,
-            Sub()
-                Dim dialogo = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Modal)
-                If dialogo Is Nothing Then Return
-                reloj.Stop()
+        Sesion.ResponderDialogo(
+            Sub(dialogo)
                 dialogo.Controls.OfType(Of ComboBox)().First(Function(c) c.Text = "banco-prueba-core.txt").Text = ruta
                 dialogo.Controls.OfType(Of Button)().First(Function(b) b.Text = "Save").PerformClick()
-            End Sub
-        reloj.Start()
+            End Sub)
     End Sub
 
     <Fact>

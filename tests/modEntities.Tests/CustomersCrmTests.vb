@@ -130,6 +130,15 @@ Public Class CustomersCrmTests
         Assert.Equal("Pérez, Juan (DNI 30123456)", linea.vMensajeSinVariables)
     End Sub
 
+    ''' <summary>Answers the choice dialog that opens next as a user does: picks the address and presses Aceptar.</summary>
+    Private Shared Sub ElegirDestinatario(direccion As String)
+        Sesion.ResponderDialogo(
+            Sub(dialogo)
+                dialogo.Controls.OfType(Of ComboBox)().Single().SelectedValue = direccion
+                dialogo.Controls.OfType(Of Button)().First(Function(b) b.Text = "Aceptar").PerformClick()
+            End Sub)
+    End Sub
+
     <Fact>
     Public Sub UnSaludoSeEnviaAlPrimerMailValidoDelCliente()
         Dim c = CustomersTests.NuevoCliente("Mail" & CustomersTests.Azar.Next())
@@ -138,6 +147,9 @@ Public Class CustomersCrmTests
         Next
         Dim linea As New salutacion_linea With {.cliente_id = c.id, .Salutacion = New salutacion}
         Assert.Equal("primero@x.com", linea.vMailEnviar())
+        ' Offered the choice, the user picks the recipient among the valid addresses.
+        ElegirDestinatario("segundo@x.com")
+        Assert.Equal({"segundo@x.com"}, linea.vLstMailEnviar(True))
         Dim mje = ""
         Dim sinMail As New salutacion_linea With {.cliente_id = CustomersTests.NuevoCliente("SinMail").id, .Salutacion = New salutacion}
         Assert.Equal("", sinMail.vMailEnviar(False, mje))

@@ -29,4 +29,17 @@ Public Module Sesion
             Threading.Thread.Sleep(20)
         End While
     End Sub
+
+    ''' <summary>Answers the modal dialog that opens next, as the given action does.</summary>
+    Public Sub ResponderDialogo(ByVal respuesta As Action(Of Form))
+        Dim reloj As New System.Windows.Forms.Timer With {.Interval = 100}
+        AddHandler reloj.Tick,
+            Sub()
+                Dim dialogo = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Modal)
+                If dialogo Is Nothing Then Return
+                reloj.Stop()
+                respuesta(dialogo)
+            End Sub
+        reloj.Start()
+    End Sub
 End Module

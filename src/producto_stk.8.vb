@@ -400,7 +400,7 @@ Partial Public Class producto_stk
                 For Each pps In lst_PropiedadProducto_stk
                     ' Entries of dropped properties get an empty ultimas and are skipped. Count is
                     ' checked before First.
-                    Dim ultimas = lst_PropiedadProducto_stk.Where(Function(pps2) Not pps2.Propiedad.vDadaDeBaja AndAlso pps2.propiedad_id = pps.propiedad_id).OrderByDescending(Function(pps2) pps2.fecha_hora)
+                    Dim ultimas = lst_PropiedadProducto_stk.Where(Function(pps2) Not pps2.Propiedad.vDadaDeBaja AndAlso pps2.propiedad_id = pps.propiedad_id AndAlso pps2.fecha_hora.Date >= desde.Date AndAlso pps2.fecha_hora.Date <= hasta.Date).OrderByDescending(Function(pps2) pps2.fecha_hora)
                     If ultimas.Count > 0 _
                         AndAlso pps.fecha_hora = ultimas.First.fecha_hora Then
                         'déjimelo en la lista.

@@ -203,7 +203,8 @@ Public Class usuario_pto_vta
         Using Cmd As New MySqlCommand
             Cmd.CommandText = "SELECT " & usuario_pto_vta.CAMPOS & " FROM usuario_pto_vta u WHERE pto_vta_id=?pto_vta_id AND usuario_id=?usuario_id"
             Cmd.Connection = _Conexion
-            Cmd.Parameters.AddWithValue("id", Id)
+            Cmd.Parameters.AddWithValue("pto_vta_id", pto_vta_id)
+            Cmd.Parameters.AddWithValue("usuario_id", usuario_id)
             Dim Da As New MySqlDataAdapter(Cmd)
             Dim Dt As New DataTable
             Da.Fill(Dt)

@@ -336,7 +336,7 @@ Public Class orden_pickeo
 
     ReadOnly Property v_lstOrdenPickeoLineaPendiente As List(Of orden_pickeo_linea)
         Get
-            Return lstOrdenPickeoLinea.Where(Function(opl) opl.orden_pickeo_id = 0).Select(Function(opl) opl).ToList
+            Return orden_pickeo_linea.FillListByOrdenPickeoIds(New List(Of Integer) From {0}, ClsVariablesSesion.Instancia.getConn)
         End Get
     End Property
 

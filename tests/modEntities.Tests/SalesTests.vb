@@ -646,6 +646,9 @@ Public Class SalesTests
                        Return x
                    End Function
         Assert.Equal("PENDIENTE", leer().vEstado)
+        ' A saved order's pending lines are those no order has taken yet.
+        Dim libre = Insertar("INSERT INTO orden_pickeo_linea (orden_pickeo_id) VALUES (NULL)")
+        Assert.Contains(leer().v_lstOrdenPickeoLineaPendiente, Function(x) x.id = libre)
         op.usuario_pickeo_id = 3
         op.Update(Sesion.Conn())
         Assert.Equal(orden_pickeo.ESTADO_ASIGNADA, leer().vEstado)
